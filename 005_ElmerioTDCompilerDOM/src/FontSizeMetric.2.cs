@@ -1,0 +1,2 @@
+namespace Elmerio.TD.Compiler.DOM {
+}

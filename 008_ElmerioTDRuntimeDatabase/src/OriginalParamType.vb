@@ -1,0 +1,17 @@
+Public Enum OriginalParamType
+    ''' <summary>
+    ''' Explicit values mean adding a member cannot renumber the existing ones.
+    ''' </summary>
+    StringParam = 0
+    LongParam = 1
+    SalLongParam = 2
+    DecimalParam = 3
+    SalDecimalParam = 4
+    SalDateParam = 5
+    BinaryParam = 6
+    BooleanParam = 7
+    SalArrayOfStringParam = 8
+    SalArrayOfDecimal = 9
+    SalArrayOfDate = 10
+    SalArrayOfBoolean = 11
+End Enum

@@ -1,0 +1,17 @@
+using System.Linq.Expressions;
+using Elmerio.TD.Runtime.Framework;
+using Telerik.Windows.Data;
+
+namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
+{
+    /// <summary>
+    /// Summary that always shows "--" whatever the rows contain.
+    /// </summary>
+    public class InvalidatedAggregateFunction : AggregateFunction
+    {
+        public override Expression CreateAggregateExpression(Expression enumerableExpression)
+        {
+            return Expression.Constant("--");
+        }
+    }
+}
