@@ -49,6 +49,36 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 	}
 	#endregion
 
+	#region IXMLParameter
+	/// <summary>
+	/// A call's parameters already parsed from their XML payload.
+	/// </summary>
+	internal interface IXMLParameter
+	{
+	}
+	#endregion
+
+	#region IXMLReturn
+	/// <summary>
+	/// A call's results before they are written to XML.
+	/// </summary>
+	internal interface IXMLReturn
+	{
+	}
+	#endregion
+
+	#region IObjectTable
+	/// <summary>
+	/// The live objects of the bridge, kept by object ID.
+	/// </summary>
+	public interface IObjectTable
+	{
+		IClassInstanceMap this[string qualifiedClassName] { get; }
+		int GenerateUniqueObjectId();
+		IClassInstanceMap FindObject(object obj);
+	}
+	#endregion
+
 	#region IGIDManager
 	public interface IIdentifier
 	{

@@ -412,7 +412,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 						int objectID = 0;
 						// Looked up by class name, so any live instance of the class supplies the
 						// type.
-						ClassInstanceMap objectMap = objectTable[param.ClassName];
+						IClassInstanceMap objectMap = objectTable[param.ClassName];
 						// force load of assembly and create object if our internal object map does not have it
 						// support the passing of static class names to a method that includes references, such as
 						// another class, etc. ex: System.Object.ReferenceEquals()
@@ -527,7 +527,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 							returnValue = ProcessArrayValue(res, methodInfo.ReturnParameter.ParameterType.GetElementType());
 						}
 					}
-					else if (TypeMap.IsSimpleType(methodInfo.ReturnParameter.ParameterType))
+					else if (TypeMap.IsSimpleType(methodInfo.ReturnParameter.ParameterType) || methodInfo.ReturnParameter.ParameterType.IsEnum)
 					{
 						returnValue = ProcessSimpleObjectValue(res, methodInfo.ReturnParameter.ParameterType);
 					}
@@ -648,7 +648,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 				{
 					returnValue = ProcessArrayValue(res, methodInfo.ReturnParameter.ParameterType.GetElementType());
 				}
-				else if (TypeMap.IsSimpleType(methodInfo.ReturnParameter.ParameterType))
+				else if (TypeMap.IsSimpleType(methodInfo.ReturnParameter.ParameterType) || methodInfo.ReturnParameter.ParameterType.IsEnum)
 				{
 					returnValue = ProcessSimpleObjectValue(res, methodInfo.ReturnParameter.ParameterType);
 				}
