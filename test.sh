@@ -8,9 +8,10 @@ dotnet build Elmerio.slnx -nologo -v q -clp:ErrorsOnly || { echo "0 passed, 1 fa
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 passed=0; failed=0; rc=0
 mkdir -p TestResults
-for dll in $(ls */tests/bin/Debug/*.Tests.dll 2>/dev/null); do
+for proj in $(grep -o 'Path="[^"]*/tests/[^"]*\.Tests\.[a-z]*proj"' Elmerio.slnx | cut -d'"' -f2); do
+  dll="$(dirname "$proj")/bin/Debug/$(basename "${proj%.*}").dll"
   name=$(basename "$dll" .dll)
-  echo "== $name"
+  echo "== $name"; rm -f "TestResults/$name.xml"
   xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none -xml "TestResults/$name.xml" || rc=1
   p=$(grep -o 'passed="[0-9]*"' "TestResults/$name.xml" | head -1 | grep -o '[0-9]*')
   f=$(grep -o 'failed="[0-9]*"' "TestResults/$name.xml" | head -1 | grep -o '[0-9]*')

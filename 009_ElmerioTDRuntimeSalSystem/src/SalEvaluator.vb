@@ -345,7 +345,7 @@ Public Class SalEvaluator
       Dim currSalParser As New SalParser()
       ' Parser exceptions are wrapped so callers see one exception type; a SalParserException
       ' keeps its message in the text.
-      salRefTree = currSalParser.Parse(salRef, False, lookupErrorMessage)
+      salRefTree = currSalParser.Parse(salRef, False, lookupErrorMessage, Nothing)
     Catch parserError As SalParserException
       Throw New SalEvaluatorException("Parser failed to parse: " & salRef & "  Reason: " & parserError.Message, parserError)
     Catch exp As Exception
@@ -822,7 +822,7 @@ Public Class SalEvaluator
       Dim currSalParser As New SalParser()
       ' All parser exceptions, including SalParserException, are wrapped as
       ' SalEvaluatorException with the original kept as the inner exception.
-      salExpr = currSalParser.Parse(express, False, lookupErrorMessage)
+      salExpr = currSalParser.Parse(express, False, lookupErrorMessage, Nothing)
     Catch e As Exception
       Throw New SalEvaluatorException("Parser failed to parse: " & express, e)
     End Try
@@ -886,20 +886,20 @@ Public Class SalEvaluator
       Throw New SalEvaluatorException("evaluationSteps must be instantiated.")
     End If
     Select Case literal.DataType
-      Case TokenDataType.Long
+      Case TokenDataType.TokenDataInteger
         ' CLng converts the literal text; a value beyond the Int64 range raises
         ' OverflowException.
         evaluationSteps.Add(New EvalOpLoadLiteralInt(CLng(literal.Text), setDataType))
         ' With a set type, the step converts the value and reports that type. Without one, the
         ' natural type is reported; for example, Int64 for a whole number.
         If setDataType Is Nothing Then datatype = GetType(Int64) Else datatype = setDataType
-      Case TokenDataType.Dec, TokenDataType.Numeric
+      Case TokenDataType.TokenDataDecimal, TokenDataType.TokenDataFloat
         evaluationSteps.Add(New EvalOpLoadLiteralDec(literal.Text, setDataType))
         If setDataType Is Nothing Then datatype = GetType(Decimal) Else datatype = setDataType
-      Case TokenDataType.Str
+      Case TokenDataType.TokenDataString
         evaluationSteps.Add(New EvalOpLoadLiteralString(literal.Text, setDataType))
         If setDataType Is Nothing Then datatype = GetType(String) Else datatype = setDataType
-      Case TokenDataType.Date
+      Case TokenDataType.TokenDataDate
         evaluationSteps.Add(New EvalOpLoadLiteralDate(setDataType, literal.Text))
         If setDataType Is Nothing Then datatype = GetType(SalDate) Else datatype = setDataType
       Case Else
@@ -907,6 +907,14 @@ Public Class SalEvaluator
     End Select
   End Sub
 
+  ''' <summary>
+  ''' Shows an evaluation error. Only this method names the WPF message box, so evaluation runs
+  ''' where WPF is missing as long as errors are inhibited.
+  ''' </summary>
+  <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)> _
+  Private Shared Sub ShowEvalError(ByVal msg As String)
+    System.Windows.MessageBox.Show(msg, "Team Developer", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
+  End Sub
   Public Shared Function CompileAndEvaluate(ByVal strExpression As String, ByRef nError As SalDecimal, ByRef nErrorPos As SalDecimal, _
                                         ByRef nReturn As SalDecimal, ByRef strReturn As String, ByRef dtReturn As SalDate, ByRef hWndReturn As IVarLookupWindow, _
                                         ByVal bInhibitErrors As Boolean, ByVal strContext As String) As Int64
@@ -946,7 +954,7 @@ Public Class SalEvaluator
     If DataDict Is Nothing Then
       Dim msg As String = "Unable to use CompileAndEvaluate because Data Dictionary has not been created.  Call SalEvaluator.SetupDataDictionary(SalDataDictType.Runtime) on Application Startup."
       SalTrace.WriteLine("SalEvaluator", "CompileAndEvaluate", msg, System.Diagnostics.TraceLevel.Error)
-      If Not bInhibitErrors Then System.Windows.MessageBox.Show(msg, "Team Developer", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
+      If Not bInhibitErrors Then ShowEvalError(msg)
       nError = EVAL_If
       Return 0
     End If
@@ -965,7 +973,7 @@ Public Class SalEvaluator
 
     Try
       Dim currSalParser As New SalParser()
-      salRefTree = currSalParser.Parse(strExpression, False, lookupErrorMessage)
+      salRefTree = currSalParser.Parse(strExpression, False, lookupErrorMessage, Nothing)
     Catch ex As Exception
       Dim msgErr As String
       ' Parse failures report 3641 for SalParserException and 1 for any other exception.
@@ -979,7 +987,7 @@ Public Class SalEvaluator
                                   ex.Message
       ' The message box is shown only when errors are not inhibited. The trace is written either
       ' way.
-      If Not bInhibitErrors Then System.Windows.MessageBox.Show(msgErr, "Team Developer", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
+      If Not bInhibitErrors Then ShowEvalError(msgErr)
       SalTrace.WriteLine("SalEvaluator", "CompileAndEvaluate", msgErr, System.Diagnostics.TraceLevel.Error)
       Return 0
 
@@ -1014,7 +1022,7 @@ Public Class SalEvaluator
         msgEx = "Unable to evaluate expression: " & strExpression & Constants.vbCr & _
                                     ex.Message
       End If
-      If Not bInhibitErrors Then System.Windows.MessageBox.Show(msgEx, "Team Developer", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
+      If Not bInhibitErrors Then ShowEvalError(msgEx)
       SalTrace.WriteLine("SalEvaluator", "CompileAndEvaluate", msgEx, System.Diagnostics.TraceLevel.Error)
       Return 0
     End Try
@@ -1234,7 +1242,7 @@ Public Class SalEvaluator
     If setExpr Is Nothing OrElse setExpr.OpType <> OperatorType.OpEquals Then
       nError = 2
       If Not bInhibitErrors Then
-        System.Windows.MessageBox.Show("Set statement not properly formed.", "Team Developer", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
+        ShowEvalError("Set statement not properly formed.")
       End If
       Exit Function
     End If
@@ -1243,7 +1251,7 @@ Public Class SalEvaluator
     If setOperand1AsRef Is Nothing Then
       nError = 3
       If Not bInhibitErrors Then
-        System.Windows.MessageBox.Show("Only a reference to a variable can be set.", "Team Developer", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
+        ShowEvalError("Only a reference to a variable can be set.")
       End If
       Exit Function
     End If

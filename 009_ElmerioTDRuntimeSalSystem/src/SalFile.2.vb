@@ -2,13 +2,6 @@ Imports System.IO
 
 Partial Public Class SalFile
 
-    ''' <summary>
-    ''' VisFileAppend returns -32 for IO failures, VisFileRename returns -183 when the target
-    ''' already exists.
-    ''' </summary>
-    Public Const VTERR_SharingViolation As Int64 = -32
-    Public Const VTERR_FileAlreadyExists As Int64 = -183
-
 
     ''' <summary>
     ''' Appends the text of one file, or of every file matching a wildcard pattern, to

@@ -8,8 +8,6 @@ Imports System.ArgumentNullException
 Imports System.UnauthorizedAccessException
 Imports System.NotSupportedException
 Imports System.Security.SecurityException
-Imports System.IO.DirectoryInfo
-Imports System.IO.FileInfo
 Imports System.IO.DirectoryNotFoundException
 Imports System.IO.FileNotFoundException
 Imports System.IO.IOException

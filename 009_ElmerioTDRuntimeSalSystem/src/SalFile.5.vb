@@ -633,18 +633,18 @@ Catch_handler:
                 If textEncoding Is UTF16_Encoding Then
 
                     'Add newline to file (UTF16).
-                    Dim newln() As Byte = textEncoding.GetBytes(Environment.NewLine)
+                    Dim newln() As Byte = textEncoding.GetBytes(vbCrLf)
                     Write(intFileNumber, newln, newln.Length)
 
                 Else
-                    FilePut(intFileNumber, Environment.NewLine)
+                    FilePut(intFileNumber, vbCrLf)
                 End If
 
             Else
                 ' With no entry, or an entry holding Nothing, both the text and the newline go
                 ' through FilePut.
                 FilePut(intFileNumber, strBuffer)
-                FilePut(intFileNumber, Environment.NewLine)
+                FilePut(intFileNumber, vbCrLf)
             End If
 
             Return True

@@ -2,15 +2,6 @@ Imports System.IO
 Imports System.Text
 
 Partial Public Class SalFile
-    Public Const OF_Binary As Long = &H10000&
-    Public Const OF_Create As Long = &H1000&
-    Public Const OF_Delete As Long = &H200&
-    Public Const OF_Parse As Long = &H100&
-    Public Const OF_Share_Deny_None As Long = &H40&
-    Public Const OF_Share_Deny_Read As Long = &H30&
-    Public Const OF_Share_Exclusive As Long = &H16&
-    Public Const OF_UTF8 As Long = &H40000&
-    Public Const OF_UTF16 As Long = &H20000&
 
     Public Shared Function GetDrive() As String
         Try
@@ -333,7 +324,7 @@ Partial Public Class SalFile
             If (Not CreateOption) Then
                 If (Not OpenInfo.Exists) Then
                     If ((intStyleFlags And &H2000&) = &H2000&) Then
-                        MessageBox.Show("Cannot find " & strFileName, "File Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        System.Windows.Forms.MessageBox.Show("Cannot find " & strFileName, "File Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
                     Else
                         SalTrace.WriteLine("SalFile", "Open", "Cannot find " & strFileName, TraceLevel.Warning)
                     End If

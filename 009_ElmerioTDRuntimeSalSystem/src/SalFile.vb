@@ -146,6 +146,15 @@ Partial Public Class SalFile
   Private Shared m_bUseRegistry As Boolean = False
   Private Shared m_strCompanyName As String = String.Empty
 
+  ''' <summary>
+  ''' Turns registry mode on or off for the profile functions; companyName is the key below
+  ''' HKEY_CURRENT_USER\Software that they then use.
+  ''' </summary>
+  Public Shared Sub UseRegistry(ByVal bUseRegistry As Boolean, ByVal companyName As String)
+    m_bUseRegistry = bUseRegistry
+    m_strCompanyName = companyName
+  End Sub
+
   Private Shared isOpen As New Hashtable
 
   'Store open file encoding, in the case that different encodings

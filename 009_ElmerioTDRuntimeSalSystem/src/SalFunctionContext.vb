@@ -14,10 +14,10 @@ Public Class SalFunctionContext
     ''' <summary>
     ''' Unknown names give Nothing instead of raising an error.
     ''' </summary>
-    Public Function LateGet(ByVal varName As String) as Object
+    Public Function LateGet(ByVal varName As String) as Object Implements IVarLookupControl.LateGet
         Return LateGet(varName, false)
     End function
-    Public Function LateGet(ByVal varName As String, errorOnNotFound As Boolean) as Object
+    Public Function LateGet(ByVal varName As String, errorOnNotFound As Boolean) as Object Implements IVarLookupControl.LateGet
         Dim varResult as Object = nothing
 
         If SalReflection.LateGetHelper(Me ,varName, varResult, errorOnNotFound) Then
@@ -28,10 +28,10 @@ Public Class SalFunctionContext
 
     end function
 
-    Public Sub LateSet(ByVal varName As String, newValue As Object)
+    Public Sub LateSet(ByVal varName As String, newValue As Object) Implements IVarLookupControl.LateSet
         LateSet(varName, newValue, false)
     End sub
-    Public Sub LateSet(ByVal varName As String, newValue As Object, errorOnNotFound As Boolean)
+    Public Sub LateSet(ByVal varName As String, newValue As Object, errorOnNotFound As Boolean) Implements IVarLookupControl.LateSet
         SalReflection.LateSetHelper(Me, varName,  newValue, errorOnNotFound)
     End Sub
 
@@ -41,7 +41,7 @@ Public Class SalFunctionContext
     End Function
 
 
-    Public Function GetHost() As IVariableLookup Implements IVarLookupControl.GetHost
+    Public Function GetHost() As IVariableLookup
         Return parentCtx
     End Function
 

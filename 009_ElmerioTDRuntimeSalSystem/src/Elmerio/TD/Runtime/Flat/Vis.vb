@@ -378,7 +378,6 @@ Public Interface IVarLookupMDI
 End Interface
 Public Interface IVarLookupControl
     Inherits IVarLookupWindow
-    Function GetParent() As IVarLookupParent
 End Interface
 Public Interface IVarLookupFieldValue
     Inherits IVarLookupControl
@@ -433,6 +432,13 @@ Public Interface IVariableLookup
     Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object
     Sub LateSet(ByVal varName As String, ByVal newValue As Object)
     Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean)
+End Interface
+Public Interface IVarLookupWindow
+    Inherits IVariableLookup
+    Function GetParent() As IVarLookupParent
+End Interface
+Public Interface IVarLookupFunClass
+    Inherits IVariableLookup
 End Interface
 ''' <summary>
 ''' Numbering starts at 1, so a field of this type left at its default reads 0, which matches no

@@ -1,0 +1,377 @@
+Imports System.Web.Services.Protocols
+Imports Elmerio.TD.Runtime.i18n
+
+''' <summary>
+''' A functional class of a SAL program, as the compiler emits it: variables are public fields.
+''' </summary>
+Public Class Account
+    Inherits SalFunctionalClass
+    Public nCount As SalDecimal = New SalDecimal(10D)
+    Public sName As String = "acct"
+    Public dtOpened As SalDate = New SalDate(New DateTime(2024, 3, 15))
+    Public nLimit As Long = 7
+
+    Public Function Twice(ByVal n As SalDecimal) As SalDecimal
+        Return New SalDecimal(n.Value * 2)
+    End Function
+End Class
+
+Public Class Quotes
+    Inherits SalWebService
+    Public sSymbol As String = "ELM"
+End Class
+
+Public Class StringJobTests
+    <Fact>
+    Public Sub StringFunctions()
+        Dim text As String = "Hello SAL world, hello SAL world"
+        Dim packed As String = text
+        Assert.True(Sal.SalStrCompress(packed))
+        Assert.NotEqual(text, packed)
+        Assert.True(Sal.SalStrUncompress(packed))
+        Assert.Equal(text, packed)
+
+        Dim result As String = Nothing
+        Assert.Equal(5L, Sal.StrUpper("hello", result))
+        Assert.Equal("HELLO", result)
+        Assert.Equal(3L, Sal.StrLower("ABC", result))
+        Assert.Equal("abc", result)
+        Assert.Equal(3L, Sal.StrRight("abcdef", 3, result))
+        Assert.Equal("def", result)
+        Assert.Equal(4L, Sal.StrLength("four"))
+
+        Assert.True(Sal.SalStrIsValidIdentifierName("df_Name[1]"))
+        Assert.False(Sal.SalStrIsValidIdentifierName("1abc"))
+
+        Dim handle As Long = Sal.SalHStringToNumber("kept text")
+        Assert.Equal("kept text", Sal.SalNumberToHString(New SalLong(handle)))
+        Assert.Equal(String.Empty, Sal.SalNumberToHString(New SalLong(handle + 1)))
+
+        Assert.Equal("yes", Vis.StrChoose(True, "yes", "no"))
+        Dim b64 As New SalBase64String(String.Empty)
+        b64.Encode(New Byte() {1, 2, 255})
+        Assert.Equal("AQL/", b64.Value)
+        Assert.Equal(New Byte() {1, 2, 255}, b64.Decode())
+    End Sub
+
+    <Fact>
+    Public Sub StrRightBeyondLengthAndUncompressOfPlainText()
+        Dim result As String = Nothing
+        Sal.StrRight("ab", 5, result)
+        Assert.Equal("ab", result)
+        Sal.StrRight("ab", 0, result)
+        Assert.Equal("", result)
+        Dim notPacked As String = "not base64!"
+        Assert.False(Sal.SalStrUncompress(notPacked))
+        Assert.Equal("not base64!", notPacked)
+    End Sub
+End Class
+
+Public Class FileJobTests
+    ''' <summary>
+    ''' A fresh folder, named the way a SAL program names paths (backslashes; MONO_IOMAP maps them).
+    ''' </summary>
+    Private Shared Function TempDir() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "salsys_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir.Replace("/"c, "\"c)
+    End Function
+
+    <Fact>
+    Public Sub FileIOByHandle()
+        Dim dir As String = TempDir()
+        Dim name As String = dir & "\data.txt"
+        Dim hFile As Integer
+        Assert.True(SalFile.Open(hFile, name, SalFile.OF_Create Or SalFile.OF_ReadWrite))
+        Assert.True(SalFile.PutStr(hFile, "first line"))
+        Assert.True(SalFile.PutStr(hFile, "second"))
+        Assert.True(SalFile.Close(hFile))
+
+        Assert.True(SalFile.Open(hFile, name, SalFile.OF_Read))
+        Dim line As String = Nothing
+        Assert.True(SalFile.GetStr(hFile, line, 100))
+        Assert.Equal("first line", line)
+        Assert.True(SalFile.GetStr(hFile, line, 100))
+        Assert.Equal("second", line)
+        Assert.False(SalFile.GetStr(hFile, line, 100))
+        Assert.True(SalFile.SeekPosition(hFile, 6, SalFile.FILE_SeekBegin))
+        Assert.Equal(6L, SalFile.Tell(hFile))
+        Dim buffer As String = Nothing
+        Assert.Equal(4L, SalFile.Read(hFile, buffer, 4))
+        Assert.Equal("line", buffer)
+        Assert.True(SalFile.Close(hFile))
+
+        Dim copy As String = dir & "\copy.txt"
+        Assert.Equal(SalFile.FILE_CopyOK, SalFile.Copy(name, copy, False))
+        Assert.Equal("first line" & vbCrLf & "second" & vbCrLf, File.ReadAllText(copy))
+
+        Dim subDir As String = dir & "\sub"
+        Assert.True(SalFile.CreateDirectory(subDir))
+        Assert.True(Directory.Exists(subDir))
+        Assert.True(SalFile.RemoveDirectory(subDir))
+        Assert.False(Directory.Exists(subDir))
+        Directory.Delete(dir, True)
+    End Sub
+
+    <Fact>
+    Public Sub FileSystemAndProfileHelpers()
+        Dim dir As String = TempDir()
+        Dim src As String = dir & "\a.txt"
+        File.WriteAllText(src, "x")
+        Assert.Equal(1L, SalFile.VisFileCopy(src, dir & "\b.txt"))
+        Assert.Equal(1L, SalFile.VisFileRename(dir & "\b.txt", dir & "\c.txt"))
+        Assert.True(File.Exists(dir & "\c.txt"))
+        Assert.False(File.Exists(dir & "\b.txt"))
+        Assert.Equal(dir & "\c.txt", SalFile.VisFileFind(dir & "\c.txt"))
+
+        Dim files As New SalArray(Of String)()
+        Assert.Equal(2L, SalFile.VisDosEnumFiles(dir & "\*.txt", SalFile.FA_Standard, files))
+
+        Dim deep As String = dir & "\x\y"
+        SalFile.VisDosMakeAllDir(deep)
+        Assert.True(Directory.Exists(deep))
+        Dim dirs As New SalArray(Of String)()
+        Assert.Equal(1L, SalFile.VisDosEnumDirs(dir & "\*", dirs))
+
+        Dim drive As String = Nothing, folder As String = Nothing, base As String = Nothing, ext As String = Nothing
+        Assert.True(SalFile.VisDosSplitPath(src, drive, folder, base, ext))
+        Assert.Equal("a", base)
+        Assert.Equal(".txt", ext)
+        Assert.Equal(src, SalFile.VisDosMakePath(drive, folder, base, ext))
+
+        SalFile.VisFileSetAttribute(src, SalFile.FA_ReadOnly, True)
+        Assert.NotEqual(0L, SalFile.VisFileGetAttribute(src) And SalFile.FA_ReadOnly)
+        SalFile.VisFileSetAttribute(src, SalFile.FA_ReadOnly, False)
+
+        Dim ini As String = dir & "\app.ini"
+        Assert.True(SalFile.SetProfileString("Main", "User", "alice", ini))
+        Dim value As String = Nothing
+        Assert.Equal(5L, SalFile.GetProfileString("Main", "User", "none", value, ini))
+        Assert.Equal("alice", value)
+        SalFile.GetProfileString("Main", "Missing", "none", value, ini)
+        Assert.Equal("none", value)
+
+        Dim section As String = "SalSystemTests" & Guid.NewGuid().ToString("N")
+        Assert.True(SalFile.SetRegistryString(section, "Color", "blue"))
+        Assert.Equal(4L, SalFile.GetRegistryString(section, "Color", "none", value))
+        Assert.Equal("blue", value)
+        SalFile.GetProfileString("Main", "User", "none", value, ini)
+        Assert.Equal("alice", value)
+
+        Assert.Equal(1L, SalFile.VisFileDelete(dir & "\c.txt"))
+        Assert.False(File.Exists(dir & "\c.txt"))
+        Directory.Delete(dir, True)
+    End Sub
+
+    <Fact>
+    Public Sub OpenOfMissingFileForReadFails()
+        Dim hFile As Integer
+        Assert.False(SalFile.Open(hFile, Path.GetTempPath() & Guid.NewGuid().ToString("N") & ".none", SalFile.OF_Read))
+    End Sub
+End Class
+
+Public Class ArrayJobTests
+    <Fact>
+    Public Sub SalArraysGrowSumSortAndFind()
+        Dim numbers As New DecimalArray()
+        numbers.Value(0) = 4D
+        numbers.Value(1) = 1D
+        numbers.Value(20) = 5D
+        Assert.Equal(20, numbers.UpperBound(0))
+        Assert.Equal(10D, Sal.ArraySum(numbers))
+        Assert.Equal(5D, Sal.ArrayMax(numbers).Value)
+        Assert.Equal(0D, Sal.ArrayMin(numbers).Value)
+        Assert.Equal(10D / 21D, Sal.ArrayAvg(numbers).Value)
+
+        Dim lower As New SalDecimal(0D), upper As New SalDecimal(0D)
+        Assert.NotEqual(0L, Sal.QueryArrayBounds(numbers, lower, upper))
+        Assert.Equal(20D, upper.Value)
+
+        Dim longs As New SalLongArray()
+        longs.Value(0) = 30
+        longs.Value(1) = 10
+        longs.Value(2) = 20
+        Vis.ArraySort(longs, SalBaseArray.SORT_Ascending)
+        Assert.Equal(New Long() {10, 20, 30}, {longs.Value(0), longs.Value(1), longs.Value(2)})
+        Assert.Equal(2L, Vis.ArrayFindNumber(longs, New SalDecimal(30D)))
+        Assert.Equal(-1L, Vis.ArrayFindNumber(longs, New SalDecimal(99D)))
+
+        Dim names As New SalArray(Of String)()
+        names(0) = "b"
+        names(1) = "a"
+        Vis.ArraySort(names, SalBaseArray.SORT_Ascending)
+        Assert.Equal("a", names(0))
+    End Sub
+
+    <Fact>
+    Public Sub MinimumOfNullElementIsNullAndMaximumSkipsIt()
+        Dim numbers As New SalDecimalArray()
+        numbers(0) = New SalDecimal(3D)
+        numbers(1) = SalDecimal.Null
+        Assert.True(Sal.ArrayMin(numbers).IsNull)
+        Assert.Equal(3D, Sal.ArrayMax(numbers).Value)
+    End Sub
+
+    <Fact>
+    Public Sub TwoDimensionalSumAndBoundsQueries()
+        Dim grid As New LongArray(2, 3)
+        grid(1, 2) = 6
+        grid(0, 0) = 1
+        Assert.Equal(7D, Sal.ArraySum(grid))
+        Dim bound As New SalLong(0L)
+        Assert.True(grid.GetUpperBound(2, bound))
+        Assert.Equal(2L, bound.Value)
+        Assert.False(grid.GetUpperBound(3, bound))
+    End Sub
+
+    <Fact>
+    Public Sub SalLongArrayFillAndDescendingSort()
+        Dim longs As New SalLongArray()
+        Assert.True(Vis.ArrayFillNumber(longs, New SalLong(4L), 2))
+        Assert.Equal(4L, longs.Value(1))
+        longs.Value(3) = 9
+        Vis.ArraySort(longs, SalBaseArray.SORT_Descending)
+        Assert.Equal(9L, longs.Value(0))
+    End Sub
+End Class
+
+Public Class EvaluationJobTests
+    Private Shared Function Evaluate(ByVal expression As String, ByVal target As Object, ByRef nError As SalDecimal, ByRef nReturn As SalDecimal, ByRef strReturn As String, ByRef dtReturn As SalDate) As Long
+        Dim contextId As String = Sal.SalContextCurrent(New SalContext(CType(target, IVariableLookup)))
+        Dim nErrorPos As SalDecimal
+        Return Sal.SalNetCompileAndEvaluate(expression, nError, nErrorPos, nReturn, strReturn, dtReturn, True, contextId)
+    End Function
+
+    <Fact>
+    Public Sub CompileAndEvaluateAgainstFunctionalClassFields()
+        Dim acct As New Account()
+        Dim nError As New SalDecimal(0D), nReturn As SalDecimal, strReturn As String = Nothing, dtReturn As SalDate
+
+        Assert.Equal(SalEvaluator.EVAL_Number, Evaluate("nCount + 5 - 2", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(13D, nReturn.Value)
+        Assert.Equal(SalEvaluator.EVAL_String, Evaluate("sName", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal("acct", strReturn)
+        Assert.Equal(SalEvaluator.EVAL_Date, Evaluate("dtOpened", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(New DateTime(2024, 3, 15), dtReturn.Value)
+
+        Assert.Equal(SalEvaluator.EVAL_Set, Evaluate("Set nCount = nLimit + 1", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(8D, acct.nCount.Value)
+        Assert.Equal(SalEvaluator.EVAL_Set, Evaluate("Set sName = 'renamed'", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal("renamed", acct.sName)
+
+        Assert.Equal(SalEvaluator.EVAL_If, Evaluate("If nCount - 8", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(0D, nReturn.Value)
+        Assert.Equal(SalEvaluator.EVAL_If, Evaluate("If nCount", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(1D, nReturn.Value)
+
+        nError = New SalDecimal(0D)
+        Assert.Equal(0L, Evaluate("nMissing + 1", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(2D, nError.Value)
+    End Sub
+
+    <Fact>
+    Public Sub LiteralsConstantsAndParseErrors()
+        Dim acct As New Account()
+        Dim nError As New SalDecimal(0D), nReturn As SalDecimal, strReturn As String = Nothing, dtReturn As SalDate
+        Assert.Equal(SalEvaluator.EVAL_Number, Evaluate("FILE_SeekEnd + 1.5", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(3.5D, nReturn.Value)
+        Assert.Equal(SalEvaluator.EVAL_Date, Evaluate("2023-12-31", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(New DateTime(2023, 12, 31), dtReturn.Value)
+        Assert.Equal(SalEvaluator.EVAL_Number, Evaluate("NUMBER_Null", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.True(nReturn.IsNull)
+        Assert.Equal(SalEvaluator.EVAL_Number, Evaluate("this.nCount + Twice(nLimit)", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(24D, nReturn.Value)
+        Assert.Equal(0L, Evaluate("nCount +", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.NotEqual(0D, nError.Value)
+        Assert.Equal(0L, Sal.SalNetCompileAndEvaluate("1", nError, nReturn, nReturn, strReturn, dtReturn, True, "no such context"))
+    End Sub
+End Class
+
+Public Class LateBindingJobTests
+    <Fact>
+    Public Sub LateGetAndSetThroughReflection()
+        Dim acct As New Account()
+        Assert.Equal("acct", SalReflection.LateGetEvaluator(acct, "sName", Nothing, True))
+        Assert.True(SalReflection.LateSetEvaluator(acct, "nLimit", 42D, Nothing, True))
+        Assert.Equal(42L, acct.nLimit)
+        acct.LateSet("sName", "late")
+        Assert.Equal("late", acct.LateGet("sName"))
+        Assert.Throws(Of SalReflectionException)(Function() SalReflection.LateGetEvaluator(acct, "nope", Nothing, True))
+        Assert.True(SalReflection.ObjIsDerived(acct, GetType(SalFunctionalClass)))
+        Assert.Equal("Account", SalReflection.ObjGetType(acct))
+    End Sub
+
+    <Fact>
+    Public Sub NullObjectInSalArrayReadsBackAsNothing()
+        Dim accounts As New SalArray(Of Account)()
+        accounts(0) = Nothing
+        Assert.Null(accounts(0))
+        accounts(1) = New Account()
+        Assert.NotNull(accounts(1))
+    End Sub
+End Class
+
+Public Class ExceptionTraceJobTests
+    <Fact>
+    Public Sub ProcessExceptionAndTraceFile()
+        Try
+            Throw New InvalidOperationException("boom")
+        Catch ex As Exception
+            Sal.ProcessException(ex, "frmMain", 1024)
+        End Try
+        Dim lastWindow As String = Nothing, lastMsg As Long, message As String = Nothing
+        Dim stack As New SalArray(Of String)()
+        Assert.True(Sal.SalGetLastException(lastWindow, lastMsg, message, stack))
+        Assert.Equal("frmMain", lastWindow)
+        Assert.Equal(1024L, lastMsg)
+        Assert.Equal("boom", message)
+        Assert.True(stack.Count(0) > 0)
+
+        Dim traceFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".log")
+        Sal.SalStartTrace(0, traceFile, True)
+        Assert.True(Sal.SalTrace(1, "traced line"))
+        Assert.False(Sal.SalTrace(3, "not traced"))
+        Sal.SalEndTrace()
+        Dim written As String = File.ReadAllText(traceFile)
+        Assert.Contains("traced line", written)
+        Assert.DoesNotContain("not traced", written)
+        File.Delete(traceFile)
+    End Sub
+End Class
+
+Public Class EnvironmentJobTests
+    <Fact>
+    Public Sub VersionColoursAndDebugTiming()
+        Assert.Equal(61D, Sal.SalGetVersion().Value)
+        Assert.Matches("^\d+\.\d+", Sal.VisGetVersion())
+        Dim red As SalDecimal, green As SalDecimal, blue As SalDecimal
+        Assert.True(Sal.SalColorToRGB(&H123456, red, green, blue))
+        Assert.Equal({18D, 52D, 86D}, {red.Value, green.Value, blue.Value})
+        Dim window As System.Drawing.Color = System.Drawing.SystemColors.Window
+        Assert.Equal((CLng(window.R) << 16) + (CLng(window.G) << 8) + window.B, Sal.SalColorGetSysColor(&H10000000))
+        Assert.Equal(0L, Sal.SalColorGetSysColor(12345))
+        Sal.VisDebugBeginTime()
+        Assert.True(Sal.VisDebugSetTime("step"))
+    End Sub
+End Class
+
+Public Class WebServiceJobTests
+    <Fact>
+    Public Sub WebServiceLateBindingAndSoapFault()
+        Dim service As New Quotes()
+        Assert.Equal("ELM", service.LateGet("sSymbol"))
+        service.LateSet("sSymbol", "XYZ")
+        Assert.Equal("XYZ", service.sSymbol)
+        Dim fault As SoapException = Assert.Throws(Of SoapException)(Function() Sal.SalThrowSoapFault("bad input"))
+        Assert.Equal("bad input", fault.Message)
+        Assert.Equal(SoapException.ServerFaultCode, fault.Code)
+    End Sub
+End Class
+
+Public Class LocalisedStringJobTests
+    <Fact>
+    Public Sub StringsComeFromTheResource()
+        Assert.Equal("Cancel", Strings.Cancel)
+        Assert.Equal("Apply Changes to All", Strings.cbForAll)
+    End Sub
+End Class
