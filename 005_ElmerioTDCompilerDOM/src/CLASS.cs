@@ -51,7 +51,7 @@ namespace Elmerio.TD.Compiler.DOM
 
         private void EmitDeclaration()
         {
-            CompilationContext.EmitEngine.Add(".class " + (mAccessLevel == VisibilityType.Vpublic ? "public" : "private") + " auto ansi beforefieldinit " + mFullName);
+            CompilationContext.EmitEngine.Add(".class " + (mAccessLevel == AccessLevel.PublicAccess ? "public" : "private") + " auto ansi beforefieldinit " + mFullName);
             // mTrueInheritedClass carries a leading word (such as "class") before the type name;
             // everything after the first space is the bare type used by extends and base .ctor
             // calls.
@@ -167,7 +167,7 @@ namespace Elmerio.TD.Compiler.DOM
             // We also need to include any inherited interfaces.  It is invalid to implement an interface 
             // unless you also implement any of its included interfaces.
 
-            CompilationContext.EmitEngine.Add(".class interface " + (mAccessLevel == VisibilityType.Vpublic ? "public" : "private") + " abstract auto ansi " + Application.Namespace + "." + Utils.GetILSafeValue("I" + mName));
+            CompilationContext.EmitEngine.Add(".class interface " + (mAccessLevel == AccessLevel.PublicAccess ? "public" : "private") + " abstract auto ansi " + Application.Namespace + "." + Utils.GetILSafeValue("I" + mName));
             // Starts at 1 because index 0 is this class's own parallel interface, added first by
             // GetImplementedInterfaces in Analyze; the interface must not implement itself but
             // must list every other interface the class implements.
@@ -563,7 +563,7 @@ namespace Elmerio.TD.Compiler.DOM
         {
             try
             {
-                if (scope == AnalyzeScope.IMPLEMENT)
+                if (scope == AnalyzeScope.Structure)
                 {
                     if ((mType == Datatype.WebService) && CompilationContext.CompileTarget != CompileTarget.AutoServices)
                     {
@@ -711,7 +711,7 @@ namespace Elmerio.TD.Compiler.DOM
 
             foreach (ISALDOM child in mChildren)
             {
-                if (child is Function && child.ExportAccessLevel == VisibilityType.Vpublic)
+                if (child is Function && child.ExportAccessLevel == AccessLevel.PublicAccess)
                 {
                     child.SaveSymbols(actionsNode);
                 }

@@ -239,7 +239,7 @@ namespace Elmerio.TD.Compiler.DOM
                 {
                     if (!((mEmbeddedSource as SALDOMBase).InheritanceInitialized))
                     {
-                        ((mEmbeddedSource as SALDOMBase).InitializeInheritance());
+                        (mEmbeddedSource as SALDOMBase).InitializeInheritance();
                     }
 
                     mTrueInheritedClass = mEmbeddedSource.TrueInheritedClass;
@@ -731,7 +731,7 @@ namespace Elmerio.TD.Compiler.DOM
         /// </summary>
         public override void Analyze(AnalyzeScope scope)
         {
-            if (scope == AnalyzeScope.Shallow)
+            if (scope == AnalyzeScope.Structure)
             {
                 AssignCellType();
 

@@ -1106,7 +1106,7 @@ namespace Elmerio.TD.Compiler.DOM
                     CompilationContext.EmitEngine.Add("  {");
                     CompilationContext.EmitEngine.BeginMethod(Datatype.NoneVoid);
 
-                    CompilationContext.EmitEngine.AddLocalVar(Datatype.Integer, out switchVarIdx);
+                    CompilationContext.EmitEngine.AddLocalVar(Datatype.Integer, ref switchVarIdx);
                     switchVarStr = switchVarIdx.ToString();
                     #endregion
 
@@ -1168,7 +1168,7 @@ namespace Elmerio.TD.Compiler.DOM
                     // Emit Code to end the current method.
                     {
                         int value = 0;
-                        CompilationContext.EmitEngine.EndMethod(out value);
+                        CompilationContext.EmitEngine.EndMethod(ref value);
                         CompilationContext.EmitEngine.Add(
                             "  } // end of method " + this.FullName + "_" + "UserEvent");
                     }
@@ -1363,7 +1363,7 @@ namespace Elmerio.TD.Compiler.DOM
         {
             try
             {
-                if (scope == AnalyzeScope.Errors)
+                if (scope == AnalyzeScope.Structure)
                 {
                     if (mType == Datatype.UnknownControl)
                         CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.InvalidControlType, ErrorSeverity.Error, mhItem, "");
@@ -1417,7 +1417,7 @@ namespace Elmerio.TD.Compiler.DOM
                     // so we don't have to maintain a bunch of X button mouse handling in subclasses
                     if (mClassWithTrueInheritance != -1 && mAccessLevel == AccessLevel.InternalAccess)
                     {
-                        if (mParent.ExportAccessLevel == AccessLevel.Inherited && !(mClasses[0] is ExternalClass))
+                        if (mParent.ExportAccessLevel == AccessLevel.PublicAccess && !(mClasses[0] is ExternalClass))
                             ((ISALDOM)mClasses[0]).ExportAccessLevel = AccessLevel.PublicAccess;
                         // If our class is a totally new class (no base class like Button) make it public so
                         // we can create an instance in the subclass.
@@ -1611,7 +1611,7 @@ namespace Elmerio.TD.Compiler.DOM
                 !(mChildren[i] is Column) &&  // will find these in the contained class
                 mChildren[i].Name == itemName)
             {
-                foundItem = mChildren[i];
+                foundItem = (ISymbol)mChildren[i];
                 return true;
             }
 

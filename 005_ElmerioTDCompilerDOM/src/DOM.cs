@@ -195,14 +195,14 @@ namespace Elmerio.TD.Compiler.DOM
         }
 
         /// <summary>
-        /// Validation runs only in the scoped pass. Errors go to the error engine rather than being
+        /// Validation runs only in the Structure pass. Errors go to the error engine rather than being
         /// thrown.
         /// </summary>
         public override void Analyze(AnalyzeScope scope)
         {
             string err = "";
 
-            if (scope == AnalyzeScope.Scoped)
+            if (scope == AnalyzeScope.Structure)
             {
                 if (mFileName != "")
                 {
@@ -507,7 +507,7 @@ namespace Elmerio.TD.Compiler.DOM
 
         public override void Analyze(AnalyzeScope scope)
         {
-            if (scope == AnalyzeScope.Scoped)
+            if (scope == AnalyzeScope.Structure)
             {
                 if (!mbIsResolved)
                     ResolveConstantValue();

@@ -46,7 +46,7 @@ namespace Elmerio.TD.Compiler.DOM
             // fails to parse, cur keeps its previous number.
             decimal cur = 0;
 
-            if (scope == AnalyzeScope.Local)
+            if (scope == AnalyzeScope.Structure)
             {
                 // Assign the values as required...
                 foreach (Constant c in mChildren)

@@ -124,7 +124,7 @@ namespace Elmerio.TD.Compiler.DOM
 
       private void EmitWrapperFunction()
       {
-         int maxStack;
+         int maxStack = 0;
          String returnType = mType.ToILString("");
          String parameterString = GetFunctionCallDeclarationParameterString();
 
@@ -135,7 +135,7 @@ namespace Elmerio.TD.Compiler.DOM
          CompilationContext.EmitEngine.Add("    .maxstack  32");
          CompilationContext.EmitEngine.BeginMethod(mType);
          EmitWrapperFunctionBody();
-         CompilationContext.EmitEngine.EndMethod(out maxStack);
+         CompilationContext.EmitEngine.EndMethod(ref maxStack);
          CompilationContext.EmitEngine.Add("  } // end of method " + mFullName);
       }
 
@@ -534,7 +534,7 @@ namespace Elmerio.TD.Compiler.DOM
       public override void Analyze(AnalyzeScope scope)
       {
          bool acceptsNull = false;
-         if (scope == AnalyzeScope.eLocal)
+         if (scope == AnalyzeScope.Structure)
          {
             // The alias is the name of the native-call declaration that EmitExternalFunctionCall
             // targets. It must be set before Emit runs.

@@ -75,7 +75,7 @@ namespace Elmerio.TD.Compiler.DOM
         #region Analyze / Emit
         public override void Analyze(AnalyzeScope scope)
         {
-            if (scope == AnalyzeScope.Standard)
+            if (scope == AnalyzeScope.Structure)
             {
                 // An analyze error in one function is skipped so the rest are still analyzed; any
                 // other exception becomes a blocking internal compiler error.

@@ -642,7 +642,7 @@ namespace Elmerio.TD.Compiler.DOM
         {
             // For our own dialog boxes, AutoCreate is forced to "No" whether or not it was set.
             // This happens before base analysis so that the base sees the forced value.
-            if (scope == AnalyzeScope.Ours && mFormType == FormBase.FormTypes.DialogBox)
+            if (scope == AnalyzeScope.Structure && mFormType == FormBase.FormTypes.DialogBox)
             {
                 if (mProperties.IsDefined(PropertyType.AutoCreate))
                 {
@@ -662,7 +662,7 @@ namespace Elmerio.TD.Compiler.DOM
         {
             try
             {
-                CompilationContext.EmitEngine.Add(".class " + (mAccessLevel == AccessLevel.Public ? "public" : "private") + " auto ansi beforefieldinit " + mFullName);
+                CompilationContext.EmitEngine.Add(".class " + (mAccessLevel == AccessLevel.PublicAccess ? "public" : "private") + " auto ansi beforefieldinit " + mFullName);
                 // Drops everything up to and including the first space, so a value such as "class
                 // [A]B" yields "[A]B" for the extends clause.
                 CompilationContext.EmitEngine.Add("       extends " + mTrueInheritedClass.Substring((mTrueInheritedClass.IndexOf(" ") + 1)));

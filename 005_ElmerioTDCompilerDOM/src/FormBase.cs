@@ -1298,7 +1298,7 @@ namespace Elmerio.TD.Compiler.DOM
         public override void Analyze(AnalyzeScope scope)
         {
             int groupIdx = 0;
-            if (scope == AnalyzeScope.Semantic)
+            if (scope == AnalyzeScope.Structure)
             {
                 if (CompilationContext.CompileTarget == CompileTarget.WPF || CompilationContext.CompileTarget == CompileTarget.WinCustomXaml)
                 {
@@ -1427,7 +1427,7 @@ namespace Elmerio.TD.Compiler.DOM
             {
                 if (item is FormBase)
                 {
-                    if (item.ExportAccessLevel == AccessLevel.Public)
+                    if (item.ExportAccessLevel == AccessLevel.PublicAccess)
                         item.SaveSymbols(parentNode);
                 }
             }

@@ -699,7 +699,7 @@ namespace Elmerio.TD.Compiler.DOM
             if (!(mParent is Application))
             {
                 // Leaving out "newslot" makes the CLR override the matching base virtual.
-                // mOverridesBase comes from Analyze(Symbols), so Analyze must run before Emit.
+                // mOverridesBase comes from Analyze(Structure), so Analyze must run before Emit.
                 if (!mOverridesBase) declaration.Append("newslot ");
                 declaration.Append("virtual ");
             }
@@ -1302,7 +1302,7 @@ namespace Elmerio.TD.Compiler.DOM
             ISymbol sym;
 
             // STEP 1. If this is the first time analyzing. Order children and determine the classes for node.
-            if (scope == AnalyzeScope.Symbols)
+            if (scope == AnalyzeScope.Structure)
             {
                 mChildren.Validate();
                 SetParentType();

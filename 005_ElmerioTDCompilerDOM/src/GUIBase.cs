@@ -1423,9 +1423,9 @@ namespace Elmerio.TD.Compiler.DOM
         /// <param name="scope">The scope of the Analyze</param>
         public override void Analyze(AnalyzeScope scope)
         {
-            // Images are checked only in the Xaml pass, and message inheritance only in the Code
+            // Images are checked only in the Structure pass, and message inheritance only in the Code
             // pass; the base analysis runs in every pass.
-            if (scope == AnalyzeScope.Xaml)
+            if (scope == AnalyzeScope.Structure)
             {
                 AnalyzeImageResources();
             } else

@@ -251,7 +251,7 @@ namespace Elmerio.TD.Compiler.DOM
         private void EmitDeclaration()
         {
             CompilationContext.EmitEngine.Add(".class " +
-                ((mAccessLevel == AccessLevel.External) ? "public" : "private") +
+                ((mAccessLevel == AccessLevel.PublicAccess) ? "public" : "private") +
                 " auto ansi beforefieldinit " + mFullName);
 
             // mTrueInheritedClass has the form "class X". Everything after the first space is the
@@ -1638,7 +1638,7 @@ namespace Elmerio.TD.Compiler.DOM
         {
             try
             {
-                if (scope == AnalyzeScope.Class)
+                if (scope == AnalyzeScope.Structure)
                 {
                     for (int i = 0; i < mClasses.Count; i++)
                     {

@@ -61,6 +61,10 @@ namespace Elmerio.TD.Compiler.DOM {
         void LoadSymbols();
         void MarkDirty();
         /// <summary>
+        /// Marks the element as used, for the unused items list.
+        /// </summary>
+        void MarkUsed();
+        /// <summary>
         /// Returns the name of this group
         /// </summary>
         string Name { get; set; }

@@ -346,7 +346,7 @@ namespace Elmerio.TD.Compiler.DOM
             Function createMsgHandler = null;
 
             base.Analyze(scope);
-            if (scope == AnalyzeScope.CodeLevel)
+            if (scope == AnalyzeScope.Structure)
             {
                 foreach (ISALDOM item in mChildren)
                 {

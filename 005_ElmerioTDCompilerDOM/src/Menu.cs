@@ -1289,7 +1289,7 @@ namespace Elmerio.TD.Compiler.DOM
                     mCheckedWhen.Analyze(scope);
                 }
             }
-            else if (scope == AnalyzeScope.Global)
+            else if (scope == AnalyzeScope.Structure)
             {
                 // Check if we are in a project that does not support menus
                 if (CompilationContext.CompileTarget == CompileTarget.WorkFlow ||

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using Elmerio.TD.Compiler.Typhoon;
 using System.Reflection.Emit;
-using Elmerio.TD.Compiler.ResourceProcessor;
 using System.Collections;
 
 namespace Elmerio.TD.Compiler.DOM
@@ -86,7 +85,7 @@ namespace Elmerio.TD.Compiler.DOM
                 tbi.EmitProperties();
 
                 // for buttons, wire up the event handlers
-                if (tbi.Itemtype == NamedToolbarItemType.BUTTON)
+                if (tbi.Itemtype == NamedToolbarItem.ToolbarItemType.Button)
                 {
                     tbi.EmitEventSetup();
                 }
@@ -147,7 +146,7 @@ namespace Elmerio.TD.Compiler.DOM
             {
                 // The cast assumes every child is a NamedToolbarItem, which IsValidChild enforces
                 // on insertion.
-                if ((item as NamedToolbarItem).Itemtype == NamedToolbarItemType.BUTTON)
+                if ((item as NamedToolbarItem).Itemtype == NamedToolbarItem.ToolbarItemType.Button)
                 {
                     (item as NamedToolbarItem).EmitEnabledWhenExpression();
                 }
@@ -167,7 +166,7 @@ namespace Elmerio.TD.Compiler.DOM
                 // Only buttons count; an enabled-when on any other item type never enables the
                 // timer.
                 if (
-                    (child as NamedToolbarItem).Itemtype == NamedToolbarItemType.BUTTON &&
+                    (child as NamedToolbarItem).Itemtype == NamedToolbarItem.ToolbarItemType.Button &&
                     (child as NamedToolbarItem).HasEnabledWhen
                     )
                 {
@@ -210,7 +209,7 @@ namespace Elmerio.TD.Compiler.DOM
 
                 foreach (NamedToolbarItem item in mChildren)
                 {
-                    if (item.Itemtype == NamedToolbarItemType.BUTTON)
+                    if (item.Itemtype == NamedToolbarItem.ToolbarItemType.Button)
                     {
                         item.EmitCode();
                     }

@@ -385,12 +385,12 @@ namespace Elmerio.TD.Compiler.DOM
         #region Analyze and Emit
 
         /// <summary>
-        /// The picture is checked in the Standard pass; the enabled-when expression is analyzed
+        /// The picture is checked in the Structure pass; the enabled-when expression is analyzed
         /// only in the Code pass.
         /// </summary>
         public override void Analyze(AnalyzeScope scope)
         {
-            if (scope == AnalyzeScope.Standard)
+            if (scope == AnalyzeScope.Structure)
                 AnalyzeEmbeddedImage();
 
             else if (scope == AnalyzeScope.Code && mEnabledWhen != null)

@@ -193,9 +193,9 @@ namespace Elmerio.TD.Compiler.DOM
         /// </summary>
         public override void Analyze(AnalyzeScope scope)
         {
-            if (scope == AnalyzeScope.Library)
+            if (scope == AnalyzeScope.Structure)
             {
-                // Reference resolution runs only in the library scope. The base analysis runs for
+                // Reference resolution runs only in the Structure scope. The base analysis runs for
                 // every scope afterwards.
                 SALDOMList ctrlrs = mParent.Parent.Children;
                 int position = 1;

@@ -226,12 +226,12 @@ namespace Elmerio.TD.Compiler.DOM
         }
 
         /// <summary>
-        /// The local checks run only for AnalyzeScope.Local. Children are analyzed for every scope,
+        /// The local checks run only for AnalyzeScope.Structure. Children are analyzed for every scope,
         /// in storage order.
         /// </summary>
         public virtual void Analyze(AnalyzeScope scope)
         {
-            if (scope == AnalyzeScope.Local)
+            if (scope == AnalyzeScope.Structure)
             {
                 ValidateIdentifier(mName);
 
@@ -473,7 +473,7 @@ namespace Elmerio.TD.Compiler.DOM
                     // This is the guard that allows out-of-order initialization. A class that has
                     // already been initialized is not processed again.
                     if (c is SALDOMBase && !((c as SALDOMBase).InheritanceInitialized))
-                        ((c as SALDOMBase).InitializeInheritance());
+                        (c as SALDOMBase).InitializeInheritance();
                 }
 
                 // We use the most derived class as the "direct parent" (for purposes

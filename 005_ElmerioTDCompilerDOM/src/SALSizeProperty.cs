@@ -144,13 +144,13 @@ namespace Elmerio.TD.Compiler.DOM
             Control relativePosControl = parent.RelativePositionControl;
             switch (relativePosControl.Type)
             {
-                case Datatype.Navigator:
+                case Datatype t when t == Datatype.Navigator:
                     // A Navigator's own location of the same axis is subtracted. This relies on
                     // that property already being converted, because int.Parse throws on a null or
                     // non-numeric ILValue.
                     mILValue -= int.Parse(relativePosControl.Properties[this.mPropType].ILValue);
                     break;
-                case Datatype.Tabs:
+                case Datatype t when t == Datatype.Tabs:
                 {
                     // A tiled Tabs control subtracts its margin instead of its location. The
                     // margin is converted on demand if it is still dirty.

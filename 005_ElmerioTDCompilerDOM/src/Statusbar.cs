@@ -1,5 +1,4 @@
 using Elmerio.TD.Compiler.Typhoon;
-using Elmerio.TD.Compiler.Typhoon.Semantic;
 
 namespace Elmerio.TD.Compiler.DOM
 {

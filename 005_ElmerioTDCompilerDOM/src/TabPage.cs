@@ -2,9 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using Elmerio.TD.Compiler.Typhoon;
-using Elmerio.TD.Compiler.Typhoon.Lexical;
-using Elmerio.TD.Compiler.Typhoon.Semantic;
-using Elmerio.TD.Compiler.Typhoon.Syntax;
 using System.IO;
 
 namespace Elmerio.TD.Compiler.DOM
@@ -331,15 +328,15 @@ namespace Elmerio.TD.Compiler.DOM
             return "Tab page DOM object: " + mParent.Name + "->" + mName;
         }
 
-        public override void Analyze(Typhoon.AnalyzeScope scope)
+        public override void Analyze(AnalyzeScope scope)
         {
-            if (scope == Typhoon.AnalyzeScope.Definition)
+            if (scope == AnalyzeScope.Structure)
             {
                 //Properties
-                if (!mProperties.IsDefined(Typhoon.PropertyType.Title))
+                if (!mProperties.IsDefined(PropertyType.Title))
                 {
                     // A page without a title shows its name as title.
-                    mProperties.Add(Typhoon.PropertyType.Title, mName);
+                    mProperties.Add(PropertyType.Title, mName);
                 }
 
                 // A tab page may only have a base class when it references an embedded child by

@@ -221,7 +221,7 @@ namespace Elmerio.TD.Compiler.DOM
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldloc_0, mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void " + Application.WindowsAssembly + "Elmerio.TD.Runtime.Windows.SalTopLevelGrid::set_ColumnHandlers(class " + Application.WindowsAssembly + "Elmerio.TD.Runtime.Windows.SalColumn[])", mhItem);
 
-                CompilationContext.EmitEngine.EndMethod(out nStackSize);
+                CompilationContext.EmitEngine.EndMethod(ref nStackSize);
 
                 CompilationContext.EmitEngine.Add("  }");
                 CompilationContext.EmitEngine.Add("");
@@ -354,7 +354,7 @@ namespace Elmerio.TD.Compiler.DOM
             EmitEndInits();
 
             // End the InitializeComponent method
-            CompilationContext.EmitEngine.EndMethod(out nStackSize);
+            CompilationContext.EmitEngine.EndMethod(ref nStackSize);
             CompilationContext.EmitEngine.Add("  } // end of method " + mName + "::InitializeComponent");
             CompilationContext.EmitEngine.Add("");
         }
@@ -499,9 +499,9 @@ namespace Elmerio.TD.Compiler.DOM
         //------------------------------------------------------------------------------------------
         public override void Analyze(AnalyzeScope scope)
         {
-            // The Quest warning is raised only in the function-scope pass, so it appears once
+            // The Quest warning is raised only in the Structure pass, so it appears once
             // rather than on every pass.
-            if (scope == AnalyzeScope.Function)
+            if (scope == AnalyzeScope.Structure)
             {
                 if (mIsQuestWindow)
                 {

@@ -173,7 +173,7 @@ namespace Elmerio.TD.Compiler.DOM
 			if (mMappedTypeName == "HARRAY" || mMappedTypeName == "NUMBER" || mType == Datatype.DataObject 
 				|| mType == Datatype.FileHandle  || mType == Datatype.Date || mType == Datatype.Object)
 			{
-				CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.InvalidDatatypeExt,
+				CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.InvalidDatatypeExt,
 					ErrorSeverity.Error, mhItem, 
 					mMappedTypeName != "" ? mMappedTypeName : mType.ToSALString());
 			}
@@ -183,13 +183,13 @@ namespace Elmerio.TD.Compiler.DOM
 				if (CompilationContext.CompileSettings.EmitExtWndsAsNoOp)
 				{
 					((ExternalFunction) mParent).EmitAsNoOp = true;
-					CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.ExtDllAnyWindow,
+					CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.ExtDllAnyWindow,
 						ErrorSeverity.Error, mhItem, 
 						mMappedTypeName != "" ? mMappedTypeName : mType.ToSALString());
 				}
 				else
 				{
-					CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.InvalidDatatypeExt,
+					CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.InvalidDatatypeExt,
 						ErrorSeverity.Error, mhItem, 
 						mMappedTypeName != "" ? mMappedTypeName : mType.ToSALString());
 				}
@@ -211,7 +211,7 @@ namespace Elmerio.TD.Compiler.DOM
 				}
 			}
 
-			mMappedType = mType.GetNativeType(mMappedTypeName, mIsByRef, ref mMarshalAttribute, ref useMarshal);
+			mMappedType = mType.GetNativeType(mMappedTypeName, mIsByRef, out mMarshalAttribute, out useMarshal);
 
             // If a member needs marshalling, the enclosing struct is switched to unicode layout,
             // which EmitArgStructures writes as the class charset.
@@ -799,13 +799,13 @@ namespace Elmerio.TD.Compiler.DOM
 		{	
             try
             {
-                if (scope == AnalyzeScope.AnalyzePhase)
+                if (scope == AnalyzeScope.Structure)
                 {
                     if (mArrayDimSize.Count > 0)
                     {
                         if (mArrayDimSize.Count > 3)
                         {
-                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.DimCountExceeded,
+                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.DimCountExceeded,
                                 ErrorSeverity.Error, mhItem, "");
                         }
 
@@ -814,7 +814,7 @@ namespace Elmerio.TD.Compiler.DOM
                             if (mArrayDimSize.Count > 1)
                             {
                                 // Only ranks of one allowed (single dimension)
-                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.OnlyOneDimInObjectArray,
+                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.OnlyOneDimInObjectArray,
                                     ErrorSeverity.Error, mhItem, "");
                             }
 
@@ -823,7 +823,7 @@ namespace Elmerio.TD.Compiler.DOM
                             if (mArrayDimSize[0].Start != 0)
                             {
                                 // Only ranks of zero allowed (offset into array must be zero)
-                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.OnlyZeroLBInObjectArray,
+                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.OnlyZeroLBInObjectArray,
                                     ErrorSeverity.Error, mhItem, "");
                             }
                         }
@@ -832,13 +832,13 @@ namespace Elmerio.TD.Compiler.DOM
                         {
                             if (mArrayDimSize[i].Start == INVALID_DIMENSION || mArrayDimSize[i].End == INVALID_DIMENSION)
                             {
-                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.ArrayDimNotConstExpr,
+                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.ArrayDimNotConstExpr,
                                     ErrorSeverity.Error, mhItem, "");
                             }
 
                             if (mArrayDimSize[i].Start == DYNAMIC_DIMENSION)
                             {
-                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.ArrayDimNotConstExpr,
+                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.ArrayDimNotConstExpr,
                                     ErrorSeverity.Error, mhItem, "");
                             }
 
@@ -848,7 +848,7 @@ namespace Elmerio.TD.Compiler.DOM
                             {
                                 if (mArrayDimSize[i].End == DYNAMIC_DIMENSION)
                                 {
-                                    CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.AllDimsExcDoNotAllowStar,
+                                    CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.AllDimsExcDoNotAllowStar,
                                         ErrorSeverity.Error, mhItem, "");
                                 }
                             }
@@ -860,7 +860,7 @@ namespace Elmerio.TD.Compiler.DOM
                     {
                         if (mType.IsWindow)
                         {
-                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.RefsInLibCausesConvErr,
+                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.RefsInLibCausesConvErr,
                                 ErrorSeverity.Error, mhItem, this.mName);
                         }
                     }
@@ -878,12 +878,12 @@ namespace Elmerio.TD.Compiler.DOM
                     {
                         if (mInitialValue != "OBJ_Null")
                         {
-                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.VarInitNotSupported,
+                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.VarInitNotSupported,
                                 ErrorSeverity.Error, mhItem, "");
                         }
                         else if (mType != Datatype.Object)
                         {
-                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.CanNotInitializeAsNull,
+                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CanNotInitializeAsNull,
                                 ErrorSeverity.Error, mhItem, "");
                         }
                     }
@@ -892,7 +892,7 @@ namespace Elmerio.TD.Compiler.DOM
                     {
                         if (mClasses[0] is ExternalClass && ! ((ExternalClass) mClasses[0]).Implemented)
                         {
-                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.NoImplementationExists,
+                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.NoImplementationExists,
                                 ErrorSeverity.Error, mhItem, mClasses[0].SymbolName);
                         }
 
@@ -903,7 +903,7 @@ namespace Elmerio.TD.Compiler.DOM
                             // Only allow class of same name to be un-initialized
                             if (mInitialValue == "")
                             {
-                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.MustInitializeClassVar,
+                                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.MustInitializeClassVar,
                                     ErrorSeverity.Error, mhItem, new string[] {mParent.Name, mName});
                             }
                         }
@@ -911,7 +911,7 @@ namespace Elmerio.TD.Compiler.DOM
                         if (mAccessLevel == AccessLevel.PublicAccess && mClasses[0] is Class
                             && (mClasses[0] as Class).ExportAccessLevel == AccessLevel.InternalAccess)
                         {
-                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.PubVarOfInternalClass,
+                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.PubVarOfInternalClass,
                                 ErrorSeverity.Error, mhItem, new string[] {this.mName, this.mClasses[0].SymbolName});
                             (mClasses[0] as Class).ExportAccessLevel = AccessLevel.PublicAccess;
                         }
@@ -919,7 +919,7 @@ namespace Elmerio.TD.Compiler.DOM
                         if (mParent is Function && mParent.ExportAccessLevel == AccessLevel.PublicAccess
                             && mClasses[0] is Class && (mClasses[0] as Class).ExportAccessLevel == AccessLevel.InternalAccess)
                         {
-                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, (int)ErrorCode.PubMethodUsesInternalClass,
+                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.PubMethodUsesInternalClass,
                                 ErrorSeverity.Error, mhItem, this.mClasses[0].SymbolName);
                             (mClasses[0] as Class).ExportAccessLevel = AccessLevel.PublicAccess;
                         }

@@ -1,4 +1,3 @@
-using Elmerio.TD.Compiler.Typhoon.Internal;
 
 namespace Elmerio.TD.Compiler.Typhoon
 {
@@ -19,7 +18,20 @@ namespace Elmerio.TD.Compiler.Typhoon
         WindowsAPI,
         WindowsCS,
         WPF,
-        Automation
+        Automation,
+        // The names the assembly tables and the DOM use for the members above.
+        Emulation = Forms,
+        SalWinAPI = WindowsAPI,
+        CompilerLinked = WindowsCS,
+        IaxisEmulation = WPF,
+        Tyobj = Windows,
+        WinSupport = Windows,
+        Win = Windows,
+        WindowsAssemblytype = Windows,
+        TD = Windows,
+        SalCore = System,
+        Wpf = Forms,
+        eAppRuntime = Common
     }
 
     /// <summary>
@@ -30,13 +42,15 @@ namespace Elmerio.TD.Compiler.Typhoon
     {
         V_20,
         V_40,
-        V_4
+        V_4,
+        FourX = V_4
     }
 
     public enum WPFApplicationType
     {
         Desktop,
-        Browser
+        Browser,
+        Normal = Desktop
     }
 
     /// <summary>
@@ -54,10 +68,11 @@ namespace Elmerio.TD.Compiler.Typhoon
     }
 
     /// <summary>
-    /// Numbering starts at 1, so default(OperatorType), which is 0, matches no named operator.
+    /// The operators are numbered from 1; default(OperatorType), 0, is OpNone.
     /// </summary>
     public enum OperatorType 
     {
+        OpNone = 0,
         OpMultiply = 1,
         OpDivide,
         OpAdd,
@@ -76,11 +91,23 @@ namespace Elmerio.TD.Compiler.Typhoon
         OpLTEquals,
         OpGTEquals,
         OpUnaryPlus,
-        OpNew
+        OpNew,
+        // The debugger's names.
+        OP_ADDITION = OpAdd,
+        OP_SUBTRACTION = OpSub,
+        OP_MULTIPLY = OpMultiply,
+        OP_DIVIDE = OpDivide,
+        OP_CONCAT = OpConcat,
+        OP_EQ = OpEquals,
+        OP_NOT_EQ = OpNotEquals,
+        OP_LESS_THAN = OpLessThan,
+        OP_GREATER_THAN = OpGreaterThan,
+        OP_LESS_THAN_OR_EQ = OpLTEquals,
+        OP_GREATER_THAN_OR_EQ = OpGTEquals
     }
 
     /// <summary>
-    /// This also starts at 1, so a zero-initialised StatementType is not a valid statement kind.
+    /// The statement kinds start at 1; a zero-initialised StatementType is None, no statement.
     /// </summary>
     public enum StatementType
     {
@@ -102,7 +129,38 @@ namespace Elmerio.TD.Compiler.Typhoon
         StateError,
         StateWhenException,
         StateEndException,
-        StateReThrow
+        StateReThrow,
+        // Kinds only the DOM uses: constant values, blocks and lines that emit no statement.
+        None = 0,
+        ConstantAssign = 100,
+        AdjustStack,
+        Assignment,
+        ExitCatch,
+        ExitTry,
+        Expression,
+        Goto,
+        NonTerminalCode,
+        TryStatement,
+        // The DOM's and the debugger's names for the kinds above.
+        Call = StateCall,
+        Set = StateSet,
+        While = StateWhile,
+        Loop = StateLoop,
+        If = StateIf,
+        Else = StateElse,
+        ElseIf = StateElseIf,
+        Break = StateBreak,
+        SqlCatch = StateWhen,
+        Return = StateReturn,
+        Select = StateSelect,
+        Case = StateCase,
+        Default = StateDefault,
+        On = StateOn,
+        Comment = StateComment,
+        WhenCatch = StateWhenException,
+        EndCatch = StateEndException,
+        RethrowCatch = StateReThrow,
+        ST_LET = StateSet
     }
 
     /// <summary>
@@ -145,7 +203,44 @@ namespace Elmerio.TD.Compiler.Typhoon
         ToDynamicColumn,
         ToMessageDirect,
         ToMessageIndirect,
-        ToMessageEmbedded       
+        ToMessageEmbedded,
+        // Steps named by the DOM's FindItem and the keywords: Reference.EmitScopeLoad emits them.
+        PushOn,
+        ToEnum,
+        ParentType,
+        ParentObject,
+        Parent,
+        This,
+        Field,
+        DirectField,
+        Class,
+        EmbeddedClass,
+        Delegate,
+        DelegateScoped,
+        ExtentParent,
+        Message,
+        MDIToForm,
+        Scoped,
+        StaticOrFormClass,
+        FunctionParameter,
+        ByValFunctionParameter,
+        ByRefFunctionParameter,
+        FunctionLocalVariable,
+        LoadConstantAddress,
+        cast,
+        // The debugger's names.
+        NONE,
+        ARRAY,
+        CHILDGRID,
+        COMPONENT,
+        EVENTFUNCTION,
+        FUNCTION,
+        GLOBAL,
+        INDEX,
+        MDI,
+        NAMESPACE,
+        PARENT,
+        PARENTWINDOW
     }
  
 }

@@ -43,7 +43,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             DoAdd(new ErrorItem(phase, code, severity, hItem, extraText));
         }
 
-        public void Add(ErrorPhase phase, ErrorCode code, ErrorSeverity severity, int hItem, string[] extraTexts)
+        public void Add(ErrorPhase phase, ErrorCode code, ErrorSeverity severity, int hItem, params string[] extraTexts)
         {
             DoAdd(new ErrorItem(phase, code, severity, hItem, extraTexts));
         }

@@ -1,6 +1,5 @@
 using System;
 using System.Globalization;
-using Elmerio.TD.Common;
 using Elmerio.TD.Compiler.Typhoon;
 
 namespace Elmerio.TD.Compiler.Typhoon
@@ -12,7 +11,12 @@ namespace Elmerio.TD.Compiler.Typhoon
             ExpTypeOp = 1,
             ExpTypeLiteral = 2,
             ExpTypeFunctionCall = 3,
-            ExpTypeReference = 4
+            ExpTypeReference = 4,
+            // The debugger's names.
+            OPERATION = ExpTypeOp,
+            LITERAL = ExpTypeLiteral,
+            FUNCTION = ExpTypeFunctionCall,
+            REFERENCE = ExpTypeReference
         }
 
 		private ExpType meExpressionType;

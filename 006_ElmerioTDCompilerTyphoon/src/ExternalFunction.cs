@@ -23,7 +23,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         bool mAddSqlErrArg = false;
         bool mIsConstructor = false;
         bool mDeprecated = false;
-        Datatype mType = null;
+        Datatype mType = Datatype.NoneVoid;
         string mName = "";
         private string mSymbolName = "";
         private ISymbol mSideLink = null;
@@ -250,8 +250,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                 {
                     case "type":
                         // For functions not marked implemented, the type and parameters are
-                        // skipped, so mType stays null. Members that read mType, such as Signature
-                        // and ReturnSymbol, then throw.
+                        // skipped, so mType stays NoneVoid and the function takes no arguments.
                         if (!mImplemented)
                         {
                             continue;

@@ -334,7 +334,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                             }
                             else {
                                 CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileIncompatibleArgType,
-                                    (mArgInfo[i].ArgType.IsAnyWindow) ? ErrorSeverity.Warning : ErrorSeverity.Warning, mhItem, FunctionRef.BaseText, (i + 1).ToString(), mcArgs[i].ConvertedType.ToString(), mArgInfo[i].ArgType.ToString());
+                                    (mArgInfo[i].ArgType.IsWindow) ? ErrorSeverity.Warning : ErrorSeverity.Warning, mhItem, FunctionRef.BaseText, (i + 1).ToString(), mcArgs[i].ConvertedType.ToString(), mArgInfo[i].ArgType.ToString());
                             }
                         }
                   
@@ -353,7 +353,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                                     }
                                     else {
                                         CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileIncompatibleArgType,
-                                        (mArgInfo[i].ArgType.IsAnyWindow) ? ErrorSeverity.Warning : ErrorSeverity.Warning,
+                                        (mArgInfo[i].ArgType.IsWindow) ? ErrorSeverity.Warning : ErrorSeverity.Warning,
                                         mhItem, FunctionRef.BaseText, (i + 1).ToString(), mcArgs[i].ConvertedType.ToString(), mArgInfo[i].ArgType.ToString());
                                     }
                                 }
@@ -363,7 +363,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
                                 if (mArgInfo[i].ArgType != Datatype.ObjectNative)
                                     CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileIncompatibleArgType,
-                                        (mArgInfo[i].ArgType.IsAnyWindow) ? ErrorSeverity.Warning : ErrorSeverity.Warning, mhItem, FunctionRef.BaseText, (i + 1).ToString(), mcArgs[i].ConvertedType.ToString(), mArgInfo[i].ArgType.ToString());
+                                        (mArgInfo[i].ArgType.IsWindow) ? ErrorSeverity.Warning : ErrorSeverity.Warning, mhItem, FunctionRef.BaseText, (i + 1).ToString(), mcArgs[i].ConvertedType.ToString(), mArgInfo[i].ArgType.ToString());
                             }
                         }
                     }
@@ -376,7 +376,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                         if (mArgInfo[i].ArgType != Datatype.ObjectNative &&
                             mcArgs[i].ConvertedType == Datatype.ObjectNative && mcArgs[i].ConvertedClass != "") {
                             CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileIncompatibleArgType,
-                                        (mArgInfo[i].ArgType.IsAnyWindow) ? ErrorSeverity.Warning : ErrorSeverity.Warning, mhItem, FunctionRef.BaseText, (i + 1).ToString(), mcArgs[i].ConvertedType.ToString(), mArgInfo[i].ArgType.ToString());
+                                        (mArgInfo[i].ArgType.IsWindow) ? ErrorSeverity.Warning : ErrorSeverity.Warning, mhItem, FunctionRef.BaseText, (i + 1).ToString(), mcArgs[i].ConvertedType.ToString(), mArgInfo[i].ArgType.ToString());
                         }
                     }
                 }
@@ -982,7 +982,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                         switch (lastScope.SwitchType) {
                             case ScopeSwitchType.ToLocalObject:
                                 if (HostFunctionSepVars) {
-                                    VariableSymbol local;
+                                    ISymbol local;
                                     local = (mHostFunc as IFunctionSymbol).GetVariableAtPosition(int.Parse(lastScope.ScopeName));
                                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, local.TrueInheritedClass + " " + local.FullName, mhItem);
                                 }

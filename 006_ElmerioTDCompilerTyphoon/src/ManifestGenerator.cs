@@ -312,7 +312,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
                     // Must run before UpdateFileInfo, which needs resolved paths to compute sizes
                     // and hashes.
-                    man.ResolveFiles(this.workingDir, AssemblyUtils.NetbinDirInfo.FullName);
+                    man.ResolveFiles(new string[] { this.workingDir, AssemblyUtils.NetbinDirInfo.FullName });
                     man.UpdateFileInfo();
 
                     if (File.Exists(manifestFile))

@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Reflection.Emit;
-using Elmerio.SAL.CS;
-using Elmerio.TD.Compiler.Minimega.MiniEngineInterface;
 
 
 namespace Elmerio.TD.Compiler.Typhoon 
@@ -481,7 +479,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             else if (mRExpression.ConvertedType == Datatype.ObjectNative && mLExpression.ConvertedType == Datatype.ObjectNative)
             {
                 if (mRExpression.ContainsConstructorCall)
-                    CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileIllegalConstructorUsage, Elmerio.TD.Compiler.ErrorSeverity.Error, mhItem, string.Empty);
+                    CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileIllegalConstructorUsage, ErrorSeverity.Error, mhItem, string.Empty);
 
                 // If the right side has no known class, the cast uses the left variable's declared
                 // class.
@@ -570,12 +568,12 @@ namespace Elmerio.TD.Compiler.Typhoon
                         }
                         else
                         {
-                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, Elmerio.TD.Compiler.ErrorSeverity.Error, mhItem, new string[] { mRExpression.ConvertedClass, mLExpression.ClassName });
+                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, ErrorSeverity.Error, mhItem, new string[] { mRExpression.ConvertedClass, mLExpression.ClassName });
                         }
                     }
                     else
                     {
-                        CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, Elmerio.TD.Compiler.ErrorSeverity.Error, mhItem, new string[] { mRExpression.ConvertedClass, mLExpression.ClassName });
+                        CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, ErrorSeverity.Error, mhItem, new string[] { mRExpression.ConvertedClass, mLExpression.ClassName });
                     }
                 }
             }
@@ -584,7 +582,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             if (!AllowUDVAssignment(leftSymbol, rightSymbol, this.mLExpression.ConvertedType.IsArray,
                 out mCastSymbol, out mDelegateSymbols))
             {
-                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, Elmerio.TD.Compiler.ErrorSeverity.Error, mhItem, new string[] { mRExpression.ConvertedClass, mLExpression.ClassName });
+                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, ErrorSeverity.Error, mhItem, new string[] { mRExpression.ConvertedClass, mLExpression.ClassName });
             }
 
         }
@@ -729,12 +727,12 @@ namespace Elmerio.TD.Compiler.Typhoon
                         }
                         else
                         {
-                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, Elmerio.TD.Compiler.ErrorSeverity.Error, mhItem, new string[] { this.mRExpression.ConvertedClass, this.mLExpression.ClassName });
+                            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, ErrorSeverity.Error, mhItem, new string[] { this.mRExpression.ConvertedClass, this.mLExpression.ClassName });
                         }
                     }
                     else
                     {
-                        CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, Elmerio.TD.Compiler.ErrorSeverity.Error, mhItem, new string[] { this.mRExpression.ConvertedClass, this.mLExpression.ClassName });
+                        CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileSasicConversion, ErrorSeverity.Error, mhItem, new string[] { this.mRExpression.ConvertedClass, this.mLExpression.ClassName });
                     }
                 }
             }

@@ -2,8 +2,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Runtime.CompilerServices;
 using System.Resources;
-using Elmerio.Framework;
-using Elmerio.Framework.Persistence;
 using Elmerio.TD.Compiler.Typhoon.SymbolImporter;
 
 namespace Elmerio.TD.Compiler.Typhoon
@@ -97,7 +95,19 @@ namespace Elmerio.TD.Compiler.Typhoon
         InheritDirect,
         InheritedTooMuch,
         InheritEmbedded,
-        InheritedExternal
+        InheritedExternal,
+        Delegated,
+        Found,
+        MIOC,
+        Self,
+        UserMsg,
+        // The DOM's names for the kinds above.
+        None = NotInherited,
+        NotFound = NotInherited,
+        Regular = InheritDirect,
+        Multiple = InheritedTooMuch,
+        Embedded_Regular = InheritEmbedded,
+        External = InheritedExternal
     }
 
     public interface IGUIClass : IGUISymbol, ISymbol
@@ -144,7 +154,35 @@ namespace Elmerio.TD.Compiler.Typhoon
         EnumerationSymbol,
         ResourceSymbol,
         PropertySymbol,
-		NamedToolbarSymbol
+		NamedToolbarSymbol,
+        ColumnSymbol,
+        ControlSymbol,
+        DelegateSymbol,
+        LibrarySymbol,
+        SystemSymbol,
+        // The DOM's and the debugger's names.
+        Instance = VariableSymbol,
+        Static = StaticVariableSymbol,
+        ByValParameter = ParameterSymbol,
+        ByRefParameter = ParameterByRefSymbol,
+        Constant = ConstantSymbol,
+        Form = WindowSymbol,
+        WINDOW = WindowSymbol,
+        Function = FunctionSymbol,
+        eExternalFunction = FunctionSymbol,
+        Class = ClassSymbol,
+        SymbolClass = ClassSymbol,
+        FN_STATIC_CLASS = ClassSymbol,
+        GUI = GUIClassSymbol,
+        Menu = MenuSymbol,
+        Enumeration = EnumerationSymbol,
+        Resource = ResourceSymbol,
+        Toolbar = NamedToolbarSymbol,
+        Column = ColumnSymbol,
+        Control = ControlSymbol,
+        Delegate = DelegateSymbol,
+        Library = LibrarySymbol,
+        System = SystemSymbol
     }
 
 }

@@ -1,6 +1,5 @@
 using System;
 using Elmerio.TD.Compiler.Typhoon.SymbolImporter;
-using Elmerio.TD.Compiler.Typhoon.Internal;
 
 namespace Elmerio.TD.Compiler.Typhoon.SymbolImporter
 {

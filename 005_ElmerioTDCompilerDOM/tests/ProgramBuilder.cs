@@ -1,0 +1,134 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Reflection;
+using System.Reflection.Emit;
+using Elmerio.TD.Compiler.Typhoon;
+
+namespace Elmerio.TD.Compiler.DOM.Tests
+{
+    /// <summary>
+    /// Builds a program's DOM the way the IDE does: nodes with a parent, a name, a type and an
+    /// outline handle, added to their parent.
+    /// </summary>
+    internal class ProgramBuilder
+    {
+        private static AssemblyBuilder sWindowsAssembly;
+        private int mItem = 1;
+        public readonly Application App;
+
+        /// <summary>
+        /// A new compile whose symbol table holds the runtime's symbols and those of the symbol
+        /// files given.
+        /// </summary>
+        public ProgramBuilder(string name, CompileTarget target, params string[] symbolFiles)
+        {
+            CompilationContext.InitializeContext(target, WPFApplicationType.Desktop);
+            CompilationContext.SymbolTable.Initialize(500);
+            foreach (string symbolFile in symbolFiles)
+                CompilationContext.SymbolTable.ImportSymbolsFromIncludes(symbolFile);
+            CompilationContext.SymbolTable.LoadExternalSymbols();
+            App = new Application();
+            App.Name = name;
+        }
+
+        public int NextItem
+        {
+            get { return mItem; }
+        }
+
+        public Variable Var(ISALDOM parent, string name, Datatype type, bool isParameter, int position)
+        {
+            Variable v = new Variable(parent, position);
+            v.hItem = mItem++;
+            v.Type = type;
+            v.IsParameter = isParameter;
+            v.Name = name;
+            parent.AddChild(v);
+            return v;
+        }
+
+        public Constant Constant(string name, Datatype type, string value)
+        {
+            Constant c = new Constant(App);
+            c.hItem = mItem++;
+            c.Type = type;
+            c.Name = name;
+            c.Value = value;
+            App.AddChild(c);
+            return c;
+        }
+
+        public CodeLine Line(ISALDOM parent, StatementType type, string text)
+        {
+            CodeLine line = new CodeLine(parent);
+            line.hItem = mItem++;
+            line.StatementType = type;
+            line.Text = text;
+            parent.AddChild(line);
+            return line;
+        }
+
+        /// <summary>
+        /// A global function with its parameters and locals (name, type pairs); returns its actions.
+        /// </summary>
+        public CodeBlock Function(string name, Datatype returns, object[] parameters, params object[] locals)
+        {
+            Function f = new Function(App);
+            f.hItem = mItem++;
+            f.Type = returns;
+            f.Name = name;
+            App.AddChild(f);
+            for (int i = 0; i < parameters.Length; i += 2)
+                Var(f, (string)parameters[i], (Datatype)parameters[i + 1], true, i / 2);
+            for (int i = 0; i < locals.Length; i += 2)
+                Var(f, (string)locals[i], (Datatype)locals[i + 1], false, i / 2);
+            CodeBlock actions = new CodeBlock(f);
+            actions.hItem = mItem++;
+            f.AddChild(actions);
+            return actions;
+        }
+
+        /// <summary>
+        /// Global functions take the caller's window (SAL$WinCtx, an ISalWindow of the Windows
+        /// runtime part). That part (012) is not built, so when its assembly cannot be found the
+        /// interface is supplied here; the tests pass null for it.
+        /// </summary>
+        static ProgramBuilder()
+        {
+            AppDomain.CurrentDomain.AssemblyResolve += (sender, e) =>
+            {
+                string windows = AssemblyUtils.GetAssemblyName(RuntimeAssembly.Windows, CompileTarget.Library);
+                if (new AssemblyName(e.Name).Name != windows)
+                    return null;
+                if (sWindowsAssembly == null)
+                {
+                    sWindowsAssembly = AppDomain.CurrentDomain.DefineDynamicAssembly(new AssemblyName(windows), AssemblyBuilderAccess.Run);
+                    sWindowsAssembly.DefineDynamicModule(windows).DefineType("Elmerio.TD.Runtime.Windows.ISalWindow",
+                        TypeAttributes.Public | TypeAttributes.Interface | TypeAttributes.Abstract).CreateType();
+                }
+                return sWindowsAssembly;
+            };
+        }
+
+        /// <summary>
+        /// Writes the IL, assembles it with ilasm and loads the result.
+        /// </summary>
+        public Assembly Assemble(string dir)
+        {
+            Directory.CreateDirectory(dir);
+            string ilFile = Path.Combine(dir, App.Name + ".il");
+            string dllFile = Path.Combine(dir, App.Name + ".dll");
+            App.WriteILFile(ilFile);
+            ProcessStartInfo psi = new ProcessStartInfo("ilasm", "/dll \"/output:" + dllFile + "\" \"" + ilFile + "\"");
+            psi.UseShellExecute = false;
+            psi.RedirectStandardOutput = true;
+            Process ilasm = Process.Start(psi);
+            string output = ilasm.StandardOutput.ReadToEnd();
+            ilasm.WaitForExit();
+            if (ilasm.ExitCode != 0)
+                throw new Exception("ilasm failed:\n" + output + "\n" + File.ReadAllText(ilFile));
+            return Assembly.LoadFrom(dllFile);
+        }
+    }
+}

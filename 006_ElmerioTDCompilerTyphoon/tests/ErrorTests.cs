@@ -1,0 +1,71 @@
+using System.IO;
+using Elmerio.TD.Compiler.Typhoon;
+using Xunit;
+
+namespace Elmerio.TD.Compiler.Typhoon.Tests
+{
+    [Collection("compiler")]
+    public class ErrorTests
+    {
+        private static void AnalyzeLine(TestFunction fcn, int hItem, StatementType type, string text)
+        {
+            Statement stmt = new Statement();
+            stmt.hItem = hItem;
+            stmt.Parse(type, text, new Parser(), fcn);
+            try
+            {
+                stmt.Analyze(fcn, hItem);
+            }
+            catch (AnalyzeException)
+            {
+                // The entry is recorded before the phase is stopped, as the DOM's code lines expect.
+            }
+        }
+
+        [Fact]
+        public void UndefinedVariableAndTypeMismatchAreReportedAndExported()
+        {
+            CompilerTestHost.StartCompile();
+            TestFunction fcn = new TestFunction("Check", Datatype.NoneVoid);
+            fcn.AddParameter("sText", Datatype.String);
+            AnalyzeLine(fcn, 10, StatementType.StateSet, "nMissing = 1");
+            AnalyzeLine(fcn, 11, StatementType.StateSet, "sText = 5 * 2");
+            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileTempNoResources, ErrorSeverity.Default, 12, "");
+
+            ErrorEngine errors = CompilationContext.ErrorEngine;
+            Assert.Equal(3, errors.Count);
+            Assert.Equal(ErrorCode.CompileReferenceUnknown, errors[0].Code);
+            Assert.Equal(ErrorSeverity.Error, errors[0].Severity);
+            Assert.Equal(10, errors[0].hItem);
+            Assert.Equal(ErrorCode.CompileSasicConversion, errors[1].Code);
+            Assert.Equal(ErrorSeverity.Error, errors[1].Severity);
+            Assert.Equal(11, errors[1].hItem);
+            Assert.Equal(ErrorSeverity.Warning, errors[2].Severity);
+            Assert.Equal(2, errors.CountType(ErrorSeverity.AllErrors));
+
+            string file = Path.GetTempFileName();
+            errors.Export(file);
+            string[] exported = File.ReadAllLines(file);
+            Assert.Equal(3, exported.Length);
+            Assert.Equal(((int)ErrorCode.CompileReferenceUnknown).ToString() + "\tError - Undefined symbol: nMissing", exported[0]);
+            Assert.Contains("Cannot convert Number to String", exported[1]);
+
+            errors.CompileMigrationData();
+            Assert.Equal(new[] { ErrorCode.CompileTempNoResources }, errors.MigrationIssueKeys);
+            Assert.Equal(new[] { 12 }, errors.MigrationIssues[ErrorCode.CompileTempNoResources].hItems);
+        }
+
+        [Fact]
+        public void AnErrorAboveWarningStopsThePhaseOfItsKind()
+        {
+            CompilerTestHost.StartCompile();
+            ErrorEngine errors = CompilationContext.ErrorEngine;
+            errors.Add(ErrorPhase.Analyze, ErrorCode.CompileDeprecatedFunction, ErrorSeverity.Default, 1, "SalOld");
+            Assert.Throws<LoadException>(() => errors.Add(ErrorPhase.Load, ErrorCode.CompileDuplicateSymbol, ErrorSeverity.Default, 2, "x"));
+            EmitException emitError = Assert.Throws<EmitException>(() => errors.Add(ErrorPhase.Emit, ErrorCode.EmitFailedILEmission, ErrorSeverity.SevereError, 3, "y"));
+            Assert.Equal(ErrorSeverity.SevereError, emitError.FailureSeverity);
+            Assert.Equal(3, errors.Count);
+            Assert.Equal(ErrorSeverity.Warning, errors[0].Severity);
+        }
+    }
+}
