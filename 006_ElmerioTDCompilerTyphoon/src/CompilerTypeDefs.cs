@@ -240,7 +240,11 @@ namespace Elmerio.TD.Compiler.Typhoon
         MDI,
         NAMESPACE,
         PARENT,
-        PARENTWINDOW
+        PARENTWINDOW,
+        FUNCTION_POINTER,
+        ARRAY_NATIVE_INDEX,
+        INDEX_NATIVE_ARRAYSHIFT,
+        EVENTFUNCTION_MEMBERSHIFT
     }
  
 }

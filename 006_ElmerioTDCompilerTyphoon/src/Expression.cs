@@ -2502,7 +2502,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 			}
 			else if(operand1Type == Datatype.Long || operand2Type == Datatype.Long)
 			{
-				CompilationContext.EmitEngine.AddCodeLine(System.Reflection.Emit.OpCodes.Call, "bool [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalLong::op_GreaterThan(" + operand1Type.ToILString("") + ", " + operand2Type.ToILString("") + ")", mhItem);
+				CompilationContext.EmitEngine.AddCodeLine(System.Reflection.Emit.OpCodes.Call, "bool [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalLong::op_LessThan(" + operand1Type.ToILString("") + ", " + operand2Type.ToILString("") + ")", mhItem);
 			}
 			else 
 			{

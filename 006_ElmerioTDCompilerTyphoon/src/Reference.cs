@@ -23,7 +23,6 @@ namespace Elmerio.TD.Compiler.Typhoon
         {
             None,
             Literal,
-            STRLITERAL,
             Null,
             LocalVariable,
             FunctionParameter,
@@ -43,14 +42,17 @@ namespace Elmerio.TD.Compiler.Typhoon
             MessageParameter,
             SQLErrorParameter,
             WhenSQLErrorParameter,
-            ARG,
-            BASETEXT,
             CLASS_REF_METHOD,
-            PROPERTY,
-            RETURN,
-            SELF,
-            STATIC_FUNCTION,
-            STATIC_PROPERTY
+            // The debugger's names for the kinds above.
+            ARG = FunctionParameter,
+            ARG2 = FunctionByRefParameter,
+            BASETEXT = LocalVariable,
+            PROPERTY = PropertyCall,
+            STATIC_PROPERTY = StaticPropertyCall,
+            STATIC_FUNCTION = GlobalFunction,
+            RETURN = MessageParameter,
+            SELF = ThisSelf,
+            STRLITERAL = Literal
         }
 
         private Reference mQualifier;
@@ -382,7 +384,6 @@ namespace Elmerio.TD.Compiler.Typhoon
             switch (ConvertedReferenceType)
             {
                 case ConvertedRefType.Literal:
-                case ConvertedRefType.STRLITERAL:
                     EmitLiteral();
                     break;
                 case ConvertedRefType.Null:
@@ -413,7 +414,6 @@ namespace Elmerio.TD.Compiler.Typhoon
                         emit.AddCodeLine(OpCodes.Callvirt, "instance " + GetterOf(ConvertedValue), mhItem);
                     break;
                 case ConvertedRefType.ThisSelf:
-                case ConvertedRefType.SELF:
                     emit.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                     break;
             }
