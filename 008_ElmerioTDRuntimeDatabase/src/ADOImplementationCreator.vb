@@ -5,11 +5,11 @@ Public Class ADOImplementationCreator
 
     Shared Function GetImplementation(ByVal type As Database.ProviderType, ByVal invariantName As String) As ADOImplementation
         Select Case type
-            Case ProviderType.OracleClient
+            Case ProviderType.Oracle
                 Return New OracleADOImplementation
-            Case ProviderType.OdbcProvider
+            Case ProviderType.ODBC
                 Return New OdbcADOImplementation
-            Case ProviderType.ODBCStar
+            Case ProviderType.DB2_STARSQL
                 Return New ODBCStarSQLImplementation
             Case ProviderType.SQLBASE
                 Return New SQLBaseADOImplementation
@@ -19,16 +19,16 @@ Public Class ADOImplementationCreator
                 Return New SybaseADOImplementation
 
                 ' we will treat sqlbase and db2  a little different - these are native .net providers and need to be treated a little differently
-            Case ProviderType.OleDb_SQLBase
+            Case ProviderType.SQLBase_OLEDB
                 Return New SqlbaseOleDbADOImplementation
-            Case ProviderType.OleDb_AS400, ProviderType.OleDb_DB2
+            Case ProviderType.DB2_OLEDB
                 Return New Db2OleDbADOImplementation
-            Case ProviderType.OleDb_Access, ProviderType.OleDb_SqlServer, ProviderType.OleDb_Oracle
+            Case ProviderType.SQLServer_OLEDB, ProviderType.Oracle_OLEDB, ProviderType.MSDAORA
                 Return New OleDbADOImplementation
 
             ' Any type without its own implementation also goes to the generic factory lookup.
             ' That constructor throws if invariantName is not registered.
-            Case Elmerio.TD.Runtime.Database.ProviderType.GenericADOProvider
+            Case Elmerio.TD.Runtime.Database.ProviderType.Undefined
                 Return New GenericADOImplementation(invariantName)
 
             Case Else

@@ -38,7 +38,7 @@ Friend Class SalConnectionCollection
         List.Add(aConnection)
     End Sub
 
-    Default Public ReadOnly Property Connection(ByVal strKey As String) As SalConnection
+    Default Public ReadOnly Property Item(ByVal strKey As String) As SalConnection
         Get
             For Each oConn As SalConnection In List
                 ' Session-handle entries match only by their ConnectionKey, never by login

@@ -14,4 +14,15 @@ Public Enum OriginalParamType
     SalArrayOfDecimal = 9
     SalArrayOfDate = 10
     SalArrayOfBoolean = 11
+    ' The names the provider adapters switch on. Where a SalParameter type means the same
+    ' data they share its value.
+    BlobParam = BinaryParam
+    CharParam = StringParam
+    DateParam = SalDateParam
+    IntParam = LongParam
+    IntegerParam = LongParam
+    NumberParam = DecimalParam
+    CurrencyParam = 12
+    FloatParam = 13
+    RealParam = 14
 End Enum

@@ -989,6 +989,8 @@ Public Class SalConnection
 
             End Try
         End If
+        ' Counted like the other connections, so the handle's Disconnect ends and closes it.
+        Uses = 1
     End Sub
 
     Friend Sub New(ByVal newConnectString As String, ByVal provider As ProviderType, ByVal conn As ConnectionDefinition)
@@ -1077,7 +1079,7 @@ Public Class SalConnection
             Case ProviderType.DB2_OLEDB, ProviderType.DB2_STARSQL
                 Me.IsolationLevel = IsolationLevel.RepeatableRead
                 connectString = OmitIniEntry(connectString)
-            Case ProviderType.Informix_OLEDB
+            Case ProviderType.INFORMIX
                 Me.IsolationLevel = IsolationLevel.ReadCommitted
 
             Case ProviderType.ODBC
@@ -1121,13 +1123,13 @@ Public Class SalConnection
 
         Select Case myProviderType
             Case ProviderType.SQLServer_OLEDB
-                Return Wcf.Provider.DBPipe.ProviderType.MSSQLSERVER
+                Return Wcf.Provider.DBPipe.ProviderType.SQLServer
             Case ProviderType.MSDAORA, ProviderType.Oracle
                 Return Wcf.Provider.DBPipe.ProviderType.Oracle
             ' DB2 is carried over the SQLBASE pipe type. Unmapped providers get None.
             Case ProviderType.SQLBase_OLEDB, ProviderType.SQLBase, ProviderType.DB2_OLEDB, ProviderType.DB2_STARSQL
                 Return Wcf.Provider.DBPipe.ProviderType.SQLBASE
-            Case ProviderType.Informix_OLEDB
+            Case ProviderType.INFORMIX
                 Return Wcf.Provider.DBPipe.ProviderType.Informix
             Case ProviderType.ODBC
                 Return Wcf.Provider.DBPipe.ProviderType.ODBC
@@ -1205,7 +1207,7 @@ Public Class SalConnection
                 Case ProviderType.DB2_OLEDB, ProviderType.DB2_STARSQL
                     Me.IsolationLevel = IsolationLevel.RepeatableRead
                     newConnectString = OmitIniEntry(newConnectString)
-                Case ProviderType.Informix_OLEDB
+                Case ProviderType.INFORMIX
                     Me.IsolationLevel = IsolationLevel.ReadCommitted
                 Case ProviderType.ODBC
                     Me.IsolationLevel = IsolationLevel.ReadCommitted

@@ -29,6 +29,12 @@ Friend Structure SalParameter
         End Set
     End Property
 
+    Friend ReadOnly Property OriginalDatatype() As OriginalParamType
+        Get
+            Return myOriginalDatatype
+        End Get
+    End Property
+
     Friend ReadOnly Property Name() As String
         Get
             Return myName

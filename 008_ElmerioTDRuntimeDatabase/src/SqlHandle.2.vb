@@ -22,7 +22,7 @@ Partial Public Class SqlHandle
 
 
 #Region "Public Members"
-    Public Function Connect(ByVal useErrException As Boolean, ByVal forceReservedConnection As Boolean) As Boolean
+    Public Overloads Function Connect(ByVal useErrException As Boolean, ByVal forceReservedConnection As Boolean) As Boolean
         Dim strOldConnectStr As String = String.Empty
 
         Dim prevConn As PreviousConnection = Nothing
@@ -461,6 +461,10 @@ l2:                 retVal = False
             SignalError(handle, 0, e.Message, Nothing, lastKnownError, errorEventOff,
                         "", returnStatus)
         End If
+    End Sub
+
+    Private Sub HandleException(ByVal e As Exception, ByVal useErrException As Boolean, ByVal context As String, ByRef returnStatus As Boolean)
+        HandleException(e, useErrException, context, returnStatus, lastKnownError, errorEventOff, Me)
     End Sub
 
     Public Function CreateStatement(ByVal SalConn As SalConnection) As Boolean

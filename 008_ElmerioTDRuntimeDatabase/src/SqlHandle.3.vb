@@ -82,6 +82,17 @@ Partial Public Class SqlHandle
 
     End Function
 
+    ''' <summary>
+    ''' Drops the procedure's result sets that are still to be fetched, so that fetching ends and
+    ''' OdrGetNextResults reports the end of the results.
+    ''' </summary>
+    Friend Function CloseAllSPResultSets() As Boolean
+        myDataTable = New DataTable
+        myCurrentResultSet = myDataSet.Tables.Count
+        myCurrentRow = -1
+        Return True
+    End Function
+
     '----------------------------------------------------------------------------
     Public Function ExecuteProc(ByVal newStatement As SqlStatement) As Boolean
         ' These overloads default to no into list, no context and no error exception.
@@ -551,7 +562,7 @@ Partial Public Class SqlHandle
             End If
         End If
 
-        Return IsRollbackCommand
+        Return isExecuteRollback
 
     End Function
 

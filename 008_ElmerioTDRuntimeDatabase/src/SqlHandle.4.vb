@@ -683,6 +683,20 @@ Partial Public Class SqlHandle
         Return returnValue
     End Function
 
+    ''' <summary>
+    ''' Reads the arguments of a SQL error message: wParam is the handle, and lParam holds the
+    ''' error number in its low word and the error position in its high word.
+    ''' </summary>
+    Public Shared Function ExtractArgs(ByVal wParam As Object, ByVal lParam As Object, _
+        ByRef hSql As SqlHandle, ByRef nError As SalLong, ByRef nPos As SalLong) As Boolean
+
+        Dim packed As Long = CLng(SalNumber.ToDecimal(lParam))
+        hSql = TryCast(wParam, SqlHandle)
+        nError = New SalLong(packed And &HFFFFL)
+        nPos = New SalLong((packed >> 16) And &HFFFFL)
+        Return hSql IsNot Nothing
+    End Function
+
 #Region " Private Shared Methods "
 
     '

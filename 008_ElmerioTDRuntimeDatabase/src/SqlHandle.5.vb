@@ -276,6 +276,7 @@ Partial Public Class SqlHandle
                     Else
                         Me.shouldAutoCommit = True
                     End If
+                    If myConnection IsNot Nothing Then myConnection.shouldAutoCommit = Me.shouldAutoCommit
 
                     bRet = True
 

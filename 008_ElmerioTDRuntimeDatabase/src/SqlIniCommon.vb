@@ -41,7 +41,7 @@ Friend Class SqlIniCommon
             End If
         End If
 
-        Dim pathVar As String = Environment.GetEnvironmentVariable("path")
+        Dim pathVar As String = Environment.GetEnvironmentVariable("PATH")
         Dim paths() As String = pathVar.Split(New Char() {";"c})
 
         For Each pathEntry As String In paths

@@ -333,7 +333,7 @@ Public Class SqlParser
             ' mean more than a bare procedure name comes before the argument list. The statement
             ' then goes through ParseBinds instead.
             For j = startIndex + 1 To parenStart - 1
-                If (mcTokens(j - 1).TokenType = TokenType.Literal) And (mcTokens(j).TokenType = TokenType.Literal) Then
+                If (mcTokens(j - 1).TokenType = TokenType.TokenIdentifier) And (mcTokens(j).TokenType = TokenType.TokenIdentifier) Then
                     Return False
                 End If
             Next j
@@ -431,7 +431,7 @@ Public Class SqlParser
                     'part of a direct content, push out all bracket values and parse them separately
                     'ie -- 'this hostvar has a #bracketed string#' - the bracketed string can contain an Sql string in it
                     i = FindQuoteEnd(i + 1)
-                ElseIf (mcTokens(i).TokenType = TokenType.Literal) And (currentToken.StartsWith(":") AndAlso Not currentToken.StartsWith(":=")) Then
+                ElseIf (mcTokens(i).TokenType = TokenType.TokenIdentifier) And (currentToken.StartsWith(":") AndAlso Not currentToken.StartsWith(":=")) Then
                     'current position is a bind variable (Bind variables are identified by ":" and ":=" is used for assignment in procedures / functions)
 
                     openParenPos = i
@@ -446,21 +446,21 @@ Public Class SqlParser
                     Select Case provider
                         Case ProviderType.Oracle, ProviderType.Oracle_OLEDB, ProviderType.SQLBase
                             'oracle uses identifiers ":0", ":1" ... for substitution
-                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.Literal Then
+                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.TokenIdentifier Then
                                 sqlStmt = sqlStmt & " :param" & (bindCount + 1).ToString
                             Else
                                 sqlStmt = sqlStmt & ":param" & (bindCount + 1).ToString
                             End If
                         Case ProviderType.SYBASE, ProviderType.SQLServer_SQLCLIENT
                             'SYBASE uses "@variable" for substitution
-                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.Literal Then
+                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.TokenIdentifier Then
                                 sqlStmt = sqlStmt & " @param" & (bindCount + 1).ToString
                             Else
                                 sqlStmt = sqlStmt & "@param" & (bindCount + 1).ToString
                             End If
                         Case Else
                             'everything else uses "?", and SQLServer should use "@" databases...
-                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.Literal Then
+                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.TokenIdentifier Then
                                 sqlStmt = sqlStmt & " ?"
                             Else
                                 sqlStmt = sqlStmt & "?"
@@ -491,7 +491,7 @@ Public Class SqlParser
                         sqlStmt = currentToken
                     Else
                         'set the space bit
-                        If mcTokens(i - 1).TokenType <> TokenType.Identifier Then
+                        If mcTokens(i - 1).TokenType <> TokenType.TokenOperator Then
                             ' When singleSpace is True, the next Literal or DataIdentifier is
                             ' appended with no leading space. It is True only after an Identifier
                             ' other than AND, OR, NOT, ], *=, =*, ) or #. After any other token a
@@ -505,24 +505,24 @@ Public Class SqlParser
                             singleSpace = True
                         End If
 
-                        If mcTokens(i).TokenType = TokenType.Literal Then
+                        If mcTokens(i).TokenType = TokenType.TokenIdentifier Then
                             'internal spaces are ok, but still remove extra start and end spaces.
                             If singleSpace Then
                                 sqlStmt = sqlStmt & currentToken
                             Else
                                 sqlStmt = sqlStmt & " " & currentToken
                             End If
-                        ElseIf (mcTokens(i).TokenType = TokenType.Identifier AndAlso _
+                        ElseIf (mcTokens(i).TokenType = TokenType.TokenOperator AndAlso _
                                 (currentToken.ToUpper = "AND" Or currentToken.ToUpper = "OR" Or _
                                 currentToken.ToUpper = "NOT" Or currentToken = "*=" Or currentToken = "=*")) AndAlso _
-                                (mcTokens(i - 1).TokenType = TokenType.Literal Or mcTokens(i - 1).TokenType = TokenType.DataIdentifier) Then
+                                (mcTokens(i - 1).TokenType = TokenType.TokenIdentifier Or mcTokens(i - 1).TokenType = TokenType.TokenLiteral) Then
                             ' AND, OR, NOT and the outer-join markers get a leading space after a
                             ' value so they do not merge with it.
                             sqlStmt = sqlStmt & " " & currentToken
-                        ElseIf (mcTokens(i).TokenType = TokenType.Identifier) AndAlso (mcTokens(i - 1).TokenType = TokenType.Identifier) Then
+                        ElseIf (mcTokens(i).TokenType = TokenType.TokenOperator) AndAlso (mcTokens(i - 1).TokenType = TokenType.TokenOperator) Then
                             'only all uppercase token that are identifiers should be checked against the reserved words
                             sqlStmt = sqlStmt & " " & currentToken
-                        ElseIf mcTokens(i).TokenType = TokenType.DataIdentifier Then
+                        ElseIf mcTokens(i).TokenType = TokenType.TokenLiteral Then
                             'quote the content
                             If singleSpace Then
                                 ' String data is written back inside quotes; AddIdentifier picks
@@ -565,7 +565,7 @@ Public Class SqlParser
         If AddSpace Then
             spaceStr = " "
         End If
-        If token.DataType = TokenDataType.String Then
+        If token.DataType = TokenDataType.TokenDataString Then
             Dim quote As String
             quote = """"
             If token.SingleQuote Then
@@ -605,7 +605,7 @@ Public Class SqlParser
                     'part of a direct content, push out all bracket values and parse them separately
                     'ie -- 'this hostvar has a #bracketed string#' - the bracketed string can contain an Sql string in it
                     i = FindQuoteEnd(i + 1)
-                ElseIf (mcTokens(i).TokenType = TokenType.Literal) And (currentToken.StartsWith(":") AndAlso Not currentToken.StartsWith(":=")) Then
+                ElseIf (mcTokens(i).TokenType = TokenType.TokenIdentifier) And (currentToken.StartsWith(":") AndAlso Not currentToken.StartsWith(":=")) Then
                     'current position is a bind variable (Bind variables are identified by ":" and ":=" is used for assignment in procedures / functions)
 
                     openParenPos = i
@@ -615,14 +615,14 @@ Public Class SqlParser
                     Select Case provider
                         Case ProviderType.Oracle, ProviderType.Oracle_OLEDB
                             'oracle uses identifiers ":0", ":1" ... for substitution
-                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.Literal Then
+                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.TokenIdentifier Then
                                 sqlStmt = sqlStmt & " :param" & (bindCount + 1).ToString
                             Else
                                 sqlStmt = sqlStmt & ":param" & (bindCount + 1).ToString
                             End If
                         Case Else
                             'everything else uses "?", and SQLServer should use "@" databases...
-                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.Literal Then
+                            If openParenPos > 0 AndAlso mcTokens(openParenPos - 1).TokenType = TokenType.TokenIdentifier Then
                                 sqlStmt = sqlStmt & " ?"
                             Else
                                 sqlStmt = sqlStmt & "?"
@@ -648,7 +648,7 @@ Public Class SqlParser
                         sqlStmt = currentToken
                     Else
                         'set the space bit
-                        If mcTokens(i - 1).TokenType <> TokenType.Identifier Then
+                        If mcTokens(i - 1).TokenType <> TokenType.TokenOperator Then
                             singleSpace = False
                         ElseIf ((mcTokens(i - 1).Text.ToUpper = "AND" OrElse mcTokens(i - 1).Text.ToUpper = "OR" _
                                 OrElse mcTokens(i - 1).Text.ToUpper = "NOT") OrElse (mcTokens(i - 1).Text = "]") Or (mcTokens(i - 1).Text = "*=") Or _
@@ -658,31 +658,31 @@ Public Class SqlParser
                             singleSpace = True
                         End If
 
-                        If mcTokens(i).TokenType = TokenType.Literal Then
+                        If mcTokens(i).TokenType = TokenType.TokenIdentifier Then
                             'internal spaces are ok, but still remove extra start and end spaces.
                             If singleSpace Then
                                 sqlStmt = sqlStmt & currentToken
                             Else
                                 sqlStmt = sqlStmt & " " & currentToken
                             End If
-                        ElseIf (mcTokens(i).TokenType = TokenType.Identifier AndAlso _
+                        ElseIf (mcTokens(i).TokenType = TokenType.TokenOperator AndAlso _
                                 (currentToken.ToUpper = "AND" Or currentToken.ToUpper = "OR" Or _
                                 currentToken.ToUpper = "NOT" Or currentToken = "*=" Or currentToken = "=*")) AndAlso _
-                                (mcTokens(i - 1).TokenType = TokenType.Literal Or mcTokens(i - 1).TokenType = TokenType.DataIdentifier) Then
+                                (mcTokens(i - 1).TokenType = TokenType.TokenIdentifier Or mcTokens(i - 1).TokenType = TokenType.TokenLiteral) Then
                             sqlStmt = sqlStmt & " " & currentToken
-                        ElseIf (mcTokens(i).TokenType = TokenType.Identifier) AndAlso (mcTokens(i - 1).TokenType = TokenType.Identifier) Then
+                        ElseIf (mcTokens(i).TokenType = TokenType.TokenOperator) AndAlso (mcTokens(i - 1).TokenType = TokenType.TokenOperator) Then
                             'only all uppercase token that are identifiers should be checked against the reserved words
                             sqlStmt = sqlStmt & " " & currentToken
                         Else
-                            If mcTokens(i).TokenType = TokenType.DataIdentifier Then
+                            If mcTokens(i).TokenType = TokenType.TokenLiteral Then
                                 If singleSpace Then
-                                    If mcTokens(i).DataType = TokenDataType.String Then
+                                    If mcTokens(i).DataType = TokenDataType.TokenDataString Then
                                         sqlStmt = sqlStmt & "'" & currentToken & "'"
                                     Else
                                         sqlStmt = sqlStmt & currentToken
                                     End If
                                 Else
-                                    If mcTokens(i).DataType = TokenDataType.String Then
+                                    If mcTokens(i).DataType = TokenDataType.TokenDataString Then
                                         sqlStmt = sqlStmt & " '" & currentToken & "'"
                                     Else
                                         sqlStmt = sqlStmt & " " & currentToken
@@ -748,17 +748,17 @@ Public Class SqlParser
                 ' back inside single quotes. The leading space is trimmed afterwards.
                 If paramEnd > position Then
                     Do While position <= paramEnd
-                        If mcTokens(position).TokenType = TokenType.Literal Then
+                        If mcTokens(position).TokenType = TokenType.TokenIdentifier Then
                             If mcTokens(position).Text.StartsWith(":") Then
                                 'strip the identifying ":" from the name
                                 paramValue = paramValue & " " & mcTokens(position).Text.Substring(1)
                             Else
                                 paramValue = paramValue & " " & mcTokens(position).Text
                             End If
-                        ElseIf mcTokens(position).TokenType = TokenType.Identifier Then
+                        ElseIf mcTokens(position).TokenType = TokenType.TokenOperator Then
                             paramValue = paramValue & mcTokens(position).Text
-                        ElseIf mcTokens(position).TokenType = TokenType.DataIdentifier Then
-                            If mcTokens(position).DataType = TokenDataType.String Then
+                        ElseIf mcTokens(position).TokenType = TokenType.TokenLiteral Then
+                            If mcTokens(position).DataType = TokenDataType.TokenDataString Then
                                 paramValue = paramValue & " '" & mcTokens(position).Text & "'"
                             End If
                         End If
@@ -768,15 +768,15 @@ Public Class SqlParser
                     If paramValue.StartsWith(" ") Then paramValue = paramValue.Substring(1)
 
                 Else
-                    If mcTokens(position).TokenType = TokenType.Literal Then
+                    If mcTokens(position).TokenType = TokenType.TokenIdentifier Then
                         If mcTokens(position).Text.StartsWith(":") Then
                             'strip the identifying ":" from the name
                             paramValue = mcTokens(position).Text.Substring(1)
                         Else
                             paramValue = mcTokens(position).Text
                         End If
-                    ElseIf mcTokens(position).TokenType = TokenType.DataIdentifier Then
-                        If mcTokens(position).DataType = TokenDataType.String Then
+                    ElseIf mcTokens(position).TokenType = TokenType.TokenLiteral Then
+                        If mcTokens(position).DataType = TokenDataType.TokenDataString Then
                             paramValue = "'" & mcTokens(position).Text & "'"
                         Else
                             'raw numeric identifier
@@ -831,17 +831,17 @@ Public Class SqlParser
                 paramName = ":param" & (count + 1).ToString
                 If paramEnd > position Then
                     Do While position <= paramEnd
-                        If mcTokens(position).TokenType = TokenType.Literal Then
+                        If mcTokens(position).TokenType = TokenType.TokenIdentifier Then
                             If mcTokens(position).Text.StartsWith(":") Then
                                 'strip the identifying ":" from the name
                                 paramValue = paramValue & " " & mcTokens(position).Text.Substring(1)
                             Else
                                 paramValue = paramValue & " " & mcTokens(position).Text
                             End If
-                        ElseIf mcTokens(position).TokenType = TokenType.Identifier Then
+                        ElseIf mcTokens(position).TokenType = TokenType.TokenOperator Then
                             paramValue = paramValue & mcTokens(position).Text
-                        ElseIf mcTokens(position).TokenType = TokenType.DataIdentifier Then
-                            If mcTokens(position).DataType = TokenDataType.String Then
+                        ElseIf mcTokens(position).TokenType = TokenType.TokenLiteral Then
+                            If mcTokens(position).DataType = TokenDataType.TokenDataString Then
                                 paramValue = paramValue & " '" & mcTokens(position).Text & "'"
                             End If
                         End If
@@ -851,15 +851,15 @@ Public Class SqlParser
                     If paramValue.StartsWith(" ") Then paramValue = paramValue.Substring(1)
 
                 Else
-                    If mcTokens(position).TokenType = TokenType.Literal Then
+                    If mcTokens(position).TokenType = TokenType.TokenIdentifier Then
                         If mcTokens(position).Text.StartsWith(":") Then
                             'strip the identifying ":" from the name
                             paramValue = mcTokens(position).Text.Substring(1)
                         Else
                             paramValue = mcTokens(position).Text
                         End If
-                    ElseIf mcTokens(position).TokenType = TokenType.DataIdentifier Then
-                        If mcTokens(position).DataType = TokenDataType.String Then
+                    ElseIf mcTokens(position).TokenType = TokenType.TokenLiteral Then
+                        If mcTokens(position).DataType = TokenDataType.TokenDataString Then
                             paramValue = "'" & mcTokens(position).Text & "'"
                         Else
                             'raw numeric identifier
@@ -893,7 +893,7 @@ Public Class SqlParser
         loopIt = startPos
         Do While loopIt < mcTokens.Count
             token = DirectCast(mcTokens(loopIt), SalToken)
-            If token.TokenType = TokenType.Literal AndAlso token.Text.StartsWith(":") Then
+            If token.TokenType = TokenType.TokenIdentifier AndAlso token.Text.StartsWith(":") Then
                 bindValue = bindValue & token.Text.Substring(1)
             ElseIf token.Text = "." Then
                 bindValue = bindValue & token.Text

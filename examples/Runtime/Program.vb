@@ -68,5 +68,8 @@ Module Program
         Sal.SalNetCompileAndEvaluate("sCustomer", nError, nErrorPos, nReturn, sReturn, dtReturn, True, contextId)
         Console.WriteLine("Evaluate Set sCustomer = 'Jones', then sCustomer = " & sReturn)
         Console.WriteLine("Late-bound nPrice = " & SalReflection.LateGetEvaluator(order, "nPrice", Nothing, True).ToString())
+
+        ' The database query (Query.vb)
+        Query.Run()
     End Sub
 End Module

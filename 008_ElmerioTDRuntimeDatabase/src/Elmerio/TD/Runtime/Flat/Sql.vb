@@ -63,6 +63,8 @@ Namespace Global.Elmerio.TD.Runtime.Flat
         End Function
 
         Public Shared Function SqlFindIniFile(ByRef arg0 As String) As Boolean
+            arg0 = New SqlIniCommon().GetExistingIniFilename()
+            Return arg0 <> String.Empty
         End Function
 
         Public Shared Function SqlStore(ByVal hSql As SqlHandle, _
@@ -130,6 +132,11 @@ Namespace Global.Elmerio.TD.Runtime.Flat
 #Region " Core Functions "
 
         Public Shared Function CloseAllSPResultSets(ByVal obj As SqlHandle) As Boolean
+            If obj Is Nothing Then
+                SalTrace.WriteLine("Sql", "CloseAllSPResultSets", "Object is null", TraceLevel.Warning)
+                Return False
+            End If
+            Return (obj.CloseAllSPResultSets())
         End Function
 
         ''' <summary>

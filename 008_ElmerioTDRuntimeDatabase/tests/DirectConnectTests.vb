@@ -1,0 +1,20 @@
+''' <summary>Job 6: a connection string handed straight to an ADO.NET provider.</summary>
+Public Class DirectConnectTests
+
+    <Fact>
+    Public Sub ConnectDotNetThroughOdbcFactory()
+        Init()
+        Dim h As New SqlHandle
+        Assert.True(Sql.ConnectDotNet(h, "Driver={PostgreSQL Unicode};Server=127.0.0.1;Port=5432;Database=saltest;Uid=sal;Pwd=sal", "System.Data.Odbc", New SalLong(CInt(ProviderType.Undefined))))
+        MakeItems(h)
+        InsertItem(h, 3, "direct")
+        Dim vars As New SalVars With {.nId = New SalDecimal(3D)}
+        Exec(h, "SELECT name, amount FROM sal_items WHERE id = :nId INTO :sName, :nAmount", vars)
+        Assert.True(Sql.FetchNext(h, New SalLong, vars.Context))
+        Assert.Equal("direct", vars.sName)
+        Assert.Equal(4.5D, vars.nAmount.Value)
+        Sql.Disconnect(h)
+
+        Assert.False(Sql.ConnectDotNet(New SqlHandle, "Driver={PostgreSQL Unicode};Server=127.0.0.1;Port=5432;Database=saltest;Uid=sal;Pwd=wrong", "System.Data.Odbc", New SalLong(0)))
+    End Sub
+End Class

@@ -1,0 +1,45 @@
+''' <summary>
+''' Job 5, the Sybase path: a direct connection of provider type SYBASE goes through the ASE
+''' client stand-in, which hands the work on to ODBC.
+''' </summary>
+Public Class SybaseTests
+
+    <Fact>
+    Public Sub SybaseProcedureReportsItsRows()
+        Init()
+        Dim h As New SqlHandle
+        Assert.True(Sql.ConnectDotNet(h, "Driver={MariaDB Unicode};Server=127.0.0.1;Port=3306;Database=saltest;Uid=sal;Pwd=sal", "", New SalLong(CInt(ProviderType.SYBASE))))
+        Exec(h, "CREATE OR REPLACE PROCEDURE sal_rows(IN n INT) SELECT 4 FROM DUAL WHERE n > 0")
+
+        Dim hasRows As Boolean
+        Assert.True(Syb.ExecuteProcEx(h, New SqlStatement(True, "call sal_rows(1)"), hasRows))
+        Assert.True(hasRows)
+        Assert.True(Syb.ExecuteProcEx(h, New SqlStatement(True, "call sal_rows(0)"), hasRows))
+        Assert.False(hasRows)
+        Sql.Disconnect(h)
+    End Sub
+End Class
+
+''' <summary>
+''' Job 5, the PL/SQL path: it runs only on an Oracle connection, here the Oracle client stand-in
+''' over ODBC to MariaDB, whose compound statements stand for PL/SQL blocks.
+''' </summary>
+Public Class PlsqlTests
+
+    <Fact>
+    Public Sub PlsqlBlockRunsOnOracleConnectionsOnly()
+        Init()
+        Dim h As New SqlHandle
+        Assert.True(Sql.ConnectDotNet(h, "Driver={MariaDB Unicode};Server=127.0.0.1;Port=3306;Database=saltest;Uid=sal;Pwd=sal", "", New SalLong(CInt(ProviderType.Oracle))))
+        MakeItems(h)
+        Assert.True(Sql.OraPLSQLPrepare(h, New SqlStatement(True, "BEGIN NOT ATOMIC INSERT INTO sal_items (id) VALUES (8); INSERT INTO sal_items (id) VALUES (9); END")))
+        Assert.True(Sql.OraPLSQLExecute(h))
+        Assert.Equal(2L, CountItems(h))
+        Sql.Disconnect(h)
+
+        h = Connect(MARIA)
+        Assert.False(Sql.OraPLSQLPrepare(h, New SqlStatement(True, "BEGIN NOT ATOMIC INSERT INTO sal_items (id) VALUES (10); END")))
+        Assert.False(Sql.OraPLSQLExecute(h))
+        Sql.Disconnect(h)
+    End Sub
+End Class
