@@ -89,9 +89,10 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 			Assert.True(gail.GetProperty(id, "get_Name", ref size));
 			gail.GetResultPayload(ref result);
 			Assert.Equal("<Parameter><STRING>ann</STRING></Parameter>", result);
+			Assert.True(gail.SetProperty(id, "set_Shade", "<Parameters><Enum><Value>5</Value><Type>Elmerio.TD.DotNetExplorer.GAIL.Tests.Samples.Color</Type></Enum></Parameters>"));
 			Assert.True(gail.GetProperty(id, "Shade", ref size));
 			gail.GetResultPayload(ref result);
-			Assert.Equal("<Parameter><NUMBER>0</NUMBER></Parameter>", result);
+			Assert.Equal("<Parameter><NUMBER>5</NUMBER></Parameter>", result);
 
 			string error = null;
 			Assert.False(gail.InvokeMethod_Overload1(id, "Nope", "<Parameters></Parameters>", ref size));

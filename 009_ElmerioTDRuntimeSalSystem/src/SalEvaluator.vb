@@ -1101,7 +1101,7 @@ Public Class SalEvaluator
             nReturn = SalNumber.ToSalDecimal(retValue)
             Return evalBaseType
           Case 3 'dates
-            dtReturn = CType(retValue, SalDate)
+            dtReturn = New SalDate(retValue)
             Return evalBaseType
           Case 2 'strings
             strReturn = CType(retValue, String)

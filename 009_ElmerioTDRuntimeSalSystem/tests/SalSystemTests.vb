@@ -10,6 +10,7 @@ Public Class Account
     Public sName As String = "acct"
     Public dtOpened As SalDate = New SalDate(New DateTime(2024, 3, 15))
     Public nLimit As Long = 7
+    Public vStamp As Object = New DateTime(2024, 4, 1)
 
     Public Function Twice(ByVal n As SalDecimal) As SalDecimal
         Return New SalDecimal(n.Value * 2)
@@ -253,6 +254,8 @@ Public Class EvaluationJobTests
         Assert.Equal("acct", strReturn)
         Assert.Equal(SalEvaluator.EVAL_Date, Evaluate("dtOpened", acct, nError, nReturn, strReturn, dtReturn))
         Assert.Equal(New DateTime(2024, 3, 15), dtReturn.Value)
+        Assert.Equal(SalEvaluator.EVAL_Date, Evaluate("vStamp", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(New DateTime(2024, 4, 1), dtReturn.Value)
 
         Assert.Equal(SalEvaluator.EVAL_Set, Evaluate("Set nCount = nLimit + 1", acct, nError, nReturn, strReturn, dtReturn))
         Assert.Equal(8D, acct.nCount.Value)
@@ -299,6 +302,20 @@ Public Class LateBindingJobTests
         Assert.Throws(Of SalReflectionException)(Function() SalReflection.LateGetEvaluator(acct, "nope", Nothing, True))
         Assert.True(SalReflection.ObjIsDerived(acct, GetType(SalFunctionalClass)))
         Assert.Equal("Account", SalReflection.ObjGetType(acct))
+    End Sub
+
+    ''' <summary>
+    ''' A hosted program (a web service) has no entry assembly: a fresh application domain runs it.
+    ''' </summary>
+    <Fact>
+    Public Sub ObjCreateFromStringFindsTheCallersClass()
+        Dim hosted As AppDomain = AppDomain.CreateDomain("hosted", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            hosted.DoCallBack(AddressOf Global.HostedService.Host.CreateLedgers)
+            Assert.Equal("HostedService.Ledger 5 Nothing", hosted.GetData("created"))
+        Finally
+            AppDomain.Unload(hosted)
+        End Try
     End Sub
 
     <Fact>
@@ -375,3 +392,19 @@ Public Class LocalisedStringJobTests
         Assert.Equal("Apply Changes to All", Strings.cbForAll)
     End Sub
 End Class
+
+' The hosted program's own classes: a namespace outside Elmerio.TD.Runtime, as the lookup needs.
+Namespace Global.HostedService
+    Public Class Ledger
+        Inherits SalFunctionalClass
+        Public nTotal As SalDecimal = New SalDecimal(5D)
+    End Class
+
+    Public Class Host
+        Public Shared Sub CreateLedgers()
+            Dim ledger As SalFunctionalClass = Sal.SalObjCreateFromString("Ledger")
+            Dim missing As SalFunctionalClass = Sal.SalObjCreateFromString("NoSuchClass")
+            AppDomain.CurrentDomain.SetData("created", ledger.GetType().FullName & " " & CStr(ledger.LateGet("nTotal").Value) & " " & If(missing Is Nothing, "Nothing", "found"))
+        End Sub
+    End Class
+End Namespace

@@ -163,7 +163,7 @@ Public Structure SalDate
 
 #Region "Arithmetic"
     ''' <summary>
-    ''' The sum of both dates counted as days since 30 December 1899.
+    ''' The sum of both dates counted as days since 30 December 1899 (NULL as zero).
     ''' </summary>
     Public Shared Operator +(ByVal a As SalDate, ByVal b As SalDate) As Decimal
         Return CDec(a.m_Value.ToOADate()) + CDec(b.m_Value.ToOADate())
@@ -192,9 +192,12 @@ Public Structure SalDate
     End Operator
 
     ''' <summary>
-    ''' The days from b to a, with the time as a fraction.
+    ''' The days from b to a, with the time as a fraction; zero when either is NULL.
     ''' </summary>
     Public Shared Operator -(ByVal a As SalDate, ByVal b As SalDate) As Decimal
+        If a.IsNull OrElse b.IsNull Then
+            Return Decimal.Zero
+        End If
         Return CDec((a.m_Value - b.m_Value).TotalDays)
     End Operator
 
@@ -237,6 +240,44 @@ Public Structure SalDate
     End Operator
     Public Shared Operator >=(ByVal a As SalDate, ByVal b As SalDate) As Boolean
         Return a.CompareTo(b) >= 0
+    End Operator
+
+    Public Shared Operator =(ByVal a As SalDate, ByVal b As DateTime) As Boolean
+        Return a = New SalDate(b)
+    End Operator
+    Public Shared Operator <>(ByVal a As SalDate, ByVal b As DateTime) As Boolean
+        Return a <> New SalDate(b)
+    End Operator
+    Public Shared Operator <(ByVal a As SalDate, ByVal b As DateTime) As Boolean
+        Return a < New SalDate(b)
+    End Operator
+    Public Shared Operator >(ByVal a As SalDate, ByVal b As DateTime) As Boolean
+        Return a > New SalDate(b)
+    End Operator
+    Public Shared Operator <=(ByVal a As SalDate, ByVal b As DateTime) As Boolean
+        Return a <= New SalDate(b)
+    End Operator
+    Public Shared Operator >=(ByVal a As SalDate, ByVal b As DateTime) As Boolean
+        Return a >= New SalDate(b)
+    End Operator
+
+    Public Shared Operator =(ByVal a As DateTime, ByVal b As SalDate) As Boolean
+        Return New SalDate(a) = b
+    End Operator
+    Public Shared Operator <>(ByVal a As DateTime, ByVal b As SalDate) As Boolean
+        Return New SalDate(a) <> b
+    End Operator
+    Public Shared Operator <(ByVal a As DateTime, ByVal b As SalDate) As Boolean
+        Return New SalDate(a) < b
+    End Operator
+    Public Shared Operator >(ByVal a As DateTime, ByVal b As SalDate) As Boolean
+        Return New SalDate(a) > b
+    End Operator
+    Public Shared Operator <=(ByVal a As DateTime, ByVal b As SalDate) As Boolean
+        Return New SalDate(a) <= b
+    End Operator
+    Public Shared Operator >=(ByVal a As DateTime, ByVal b As SalDate) As Boolean
+        Return New SalDate(a) >= b
     End Operator
 #End Region
 

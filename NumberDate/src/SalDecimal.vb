@@ -244,6 +244,13 @@ Public Structure SalDecimal
     Public Shared Operator /(ByVal a As Long, ByVal b As SalDecimal) As Decimal
         Return a / b.m_Value
     End Operator
+
+    ''' <summary>
+    ''' The bits that both whole parts have set, as SAL flag tests use it.
+    ''' </summary>
+    Public Shared Operator And(ByVal a As SalDecimal, ByVal b As SalDecimal) As Long
+        Return CLng(Decimal.Truncate(a.m_Value)) And CLng(Decimal.Truncate(b.m_Value))
+    End Operator
 #End Region
 
 #Region "Comparisons"

@@ -15,8 +15,6 @@ Public Structure SalLong
     Public Shared ReadOnly Null As SalLong = CreateNull()
     Public Shared ReadOnly Zero As SalLong = New SalLong(0L)
 
-    Private Shared m_Random As New Random()
-
     Public Sub New(ByVal newValue As Long)
         m_Value = newValue
         m_IsNull = False
@@ -76,10 +74,12 @@ Public Structure SalLong
     End Sub
 
     ''' <summary>
-    ''' Seeds the shared random number generator.
+    ''' Seeds the runtime's random number generator (the one Rnd reads), so that the same seed
+    ''' gives the same numbers again.
     ''' </summary>
     Public Shared Sub RandInit(ByVal seed As Integer)
-        m_Random = New Random(seed)
+        Rnd(-1)
+        Randomize(seed)
     End Sub
 
     ''' <summary>

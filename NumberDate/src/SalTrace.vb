@@ -4,9 +4,9 @@ Option Infer On
 Imports System.IO
 
 ''' <summary>
-''' The runtime's trace. WriteLine always goes to System.Diagnostics.Trace; between
-''' SalStartTrace and SalEndTrace it also goes to the trace file, or, after SalStartTrace(),
-''' to the trace listeners under the event log name.
+''' The runtime's trace. WriteLine always goes to System.Diagnostics.Trace, under the event log
+''' name between SalStartTrace() and SalEndTrace; between SalStartTrace(output, fileName,
+''' clear) and SalEndTrace it also goes to the trace file.
 ''' </summary>
 Public NotInheritable Class SalTrace
 
@@ -38,9 +38,10 @@ Public NotInheritable Class SalTrace
     Public Shared Sub WriteLine(ByVal className As String, ByVal functionName As String, ByVal message As String, ByVal level As TraceLevel)
         Dim line As String = String.Format("{0:yyyy-MM-dd HH:mm:ss.fff} {1} {2}.{3}: {4}", DateTime.Now, level, className, functionName, message)
         SyncLock m_Lock
-            Trace.WriteLine(line)
             If m_UseEventLog Then
                 Trace.WriteLine(line, m_EventLogName)
+            Else
+                Trace.WriteLine(line)
             End If
             If m_Writer IsNot Nothing Then
                 m_Writer.WriteLine(line)

@@ -32,9 +32,15 @@ Public Class NumberDateTests
         Assert.Equal(7L, New SalDecimal(7.9D).ToSalLong().Value)
         Assert.Equal(1D, CType(True, SalDecimal).Value)
         Assert.Equal(1L, CType(True, SalLong).Value)
+        Assert.Equal(1L, New SalDecimal(9D) And 1)
         Assert.True(If(price, True, False))
         Assert.False(If(SalDecimal.Zero, True, False))
         Assert.Equal("4", quantity.ToString())
+
+        SalLong.RandInit(7)
+        Dim first As Single = Rnd()
+        SalLong.RandInit(7)
+        Assert.Equal(first, Rnd())
     End Sub
 
     <Fact>
@@ -77,6 +83,7 @@ Public Class NumberDateTests
 
         Assert.True(unset.IsNull)
         Assert.True((unset + 1L).IsNull)
+        Assert.Equal(0D, noon - unset)
         Assert.True(unset.QuarterBegin().IsNull)
         Assert.True(unset = SalDate.Null)
         Assert.True(unset < noon)

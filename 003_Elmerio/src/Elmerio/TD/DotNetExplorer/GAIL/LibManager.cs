@@ -687,8 +687,13 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 					PropertyInfo propInfo = objectMap.InternalObject.GetType().GetProperty(propertyName);
 
 					object value = null;
+					// an enum comes as its number
+					if (newValue.IsEnum)
+					{
+						value = Enum.ToObject(propInfo.PropertyType, Convert.ToInt32(newValue.Value));
+					}
 					// complex object
-					if (newValue.IsComplexObject)
+					else if (newValue.IsComplexObject)
 					{
 						int objID;
 						// encoded as an object ID in Local class mode
