@@ -49,14 +49,19 @@ namespace Elmerio.TD.Compiler.Debugger
 			// as a plain expression rather than an assignment.
 			if(expression.StartsWith("Set "))
 			{
-				expressionLine.StatementType = StatementType.ST_LET;
+				expressionLine.StatementType = StatementType.StateSet;
 				expression = expression.Substring("Set ".Length);
 			}
 
 			expressionLine.Text = expression;
+			// CodeLine.Analyze records an analysis error and goes on, so the errors it adds are
+			// returned here as the ones it would have thrown.
+			int errorCount = CompilationContext.ErrorEngine.Count;
 			try
 			{
-				expressionLine.Analyze(AnalyzeScope.Expression);
+				expressionLine.Analyze(AnalyzeScope.Code);
+				if(CompilationContext.ErrorEngine.Count > errorCount)
+					return CompilationContext.ErrorEngine.ErrorDescription(CompilationContext.ErrorEngine[errorCount]);
 			}
 			catch(AnalyzeException ex)
 			{
@@ -82,7 +87,7 @@ namespace Elmerio.TD.Compiler.Debugger
 				// throws before any target is touched.
 				string eval = LoadExpression(evalExpression, evalContext);
 			
-				if(expressionLine.StatementType == StatementType.ST_LET)
+				if(expressionLine.StatementType == StatementType.StateSet)
 				{
 					// For an indexed target, LoadReference leaves the comma-joined path and
 					// indices unevaluated, because SetVariable splits them back out to call
@@ -113,16 +118,16 @@ namespace Elmerio.TD.Compiler.Debugger
 			string value = null;
 			switch(expression.ExpressionType)
 			{
-				case Expression.ExpType.FUNCTION:
+				case Expression.ExpType.ExpTypeFunctionCall:
 					value = CallFunction(expression.Singleton as FunctionCall, evalCtx);
 					break;
-				case Expression.ExpType.OPERATION:
+				case Expression.ExpType.ExpTypeOp:
 					value = EvaluateOperation(expression, evalCtx);
 					break;
-				case Expression.ExpType.LITERAL:
+				case Expression.ExpType.ExpTypeLiteral:
 					value = LoadLiteral(expression.Singleton as Literal);
 					break;
-				case Expression.ExpType.REFERENCE:
+				case Expression.ExpType.ExpTypeReference:
 					value = LoadReference(expression.Singleton as Reference, evalCtx);
 					break;
 			}
@@ -143,16 +148,16 @@ namespace Elmerio.TD.Compiler.Debugger
 
 			// The concatenation is wrapped in quotes so that IsLiteralValue treats it as a string
 			// literal when it is nested inside another operation.
-			if(expression.OpType == OperatorType.OP_CONCAT)
+			if(expression.OpType == OperatorType.OpConcat)
 				result = "\"" + op1 + op2 + "\"";
-			else if(expression.OpType == OperatorType.OP_EQ)
+			else if(expression.OpType == OperatorType.OpEquals)
 			{
 				// Equality is ordinal string comparison of the display forms, so "1.0" and "1"
 				// compare unequal.
 				bool eval = (op1 == op2) ? true : false;
 				result = eval.ToString().ToUpper(CultureInfo.InvariantCulture); //Sal expression return true in uppercase
 			}
-			else if(expression.OpType == OperatorType.OP_NOT_EQ)
+			else if(expression.OpType == OperatorType.OpNotEquals)
 			{
 				bool eval = (op1 != op2) ? true : false;
 				result = eval.ToString().ToUpper(CultureInfo.InvariantCulture); 
@@ -168,32 +173,32 @@ namespace Elmerio.TD.Compiler.Debugger
 				{
 					switch(expression.OpType)
 					{
-						case OperatorType.OP_ADDITION:
+						case OperatorType.OpAdd:
 							result = (left + right).ToString();
 							break;
-						case OperatorType.OP_SUBTRACTION:
+						case OperatorType.OpSub:
 							result = (left - right).ToString();
 							break;
-						case OperatorType.OP_MULTIPLY:
+						case OperatorType.OpMultiply:
 							result = (left * right).ToString();
 							break;
-						case OperatorType.OP_DIVIDE:
+						case OperatorType.OpDivide:
 							// A zero divisor throws DivideByZeroException, which
 							// EvaluateExpression returns as the message text.
 							result = (left / right).ToString();
 							break;
-						case OperatorType.OP_LESS_THAN:
+						case OperatorType.OpLessThan:
 							// Comparison results come from bool.ToString ("True"/"False"), unlike
 							// the upper-case results of equality above.
 							result = (left < right).ToString();
 							break;
-						case OperatorType.OP_LESS_THAN_OR_EQ:
+						case OperatorType.OpLTEquals:
 							result = (left <= right).ToString();
 							break;
-						case OperatorType.OP_GREATER_THAN:
+						case OperatorType.OpGreaterThan:
 							result = (left > right).ToString();
 							break;
-						case OperatorType.OP_GREATER_THAN_OR_EQ:
+						case OperatorType.OpGTEquals:
 							result = (left >= right).ToString();
 							break;
 						default:
@@ -330,9 +335,9 @@ namespace Elmerio.TD.Compiler.Debugger
 			Datatype dType = expression.ConvertedType;
 			string value = null;
 			//literals, c# operators can be evaluated as they are
-			if(expression.ExpressionType == Expression.ExpType.OPERATION)
+			if(expression.ExpressionType == Expression.ExpType.ExpTypeOp)
 			{
-				if(expression.OpType == OperatorType.OP_CONCAT && 
+				if(expression.OpType == OperatorType.OpConcat && 
 					varName != null && varName.Length >= 2 &&
 					varName[0] == '"' && varName[varName.Length - 1] == '"')//C# returns string \"str\"
 				{
@@ -343,7 +348,7 @@ namespace Elmerio.TD.Compiler.Debugger
 				else
 					value = varName;
 			}
-			else if(expression.ExpressionType == Expression.ExpType.LITERAL)
+			else if(expression.ExpressionType == Expression.ExpType.ExpTypeLiteral)
 				value = varName;
 			else
 				value = GetStringValue(varName, expression.ConvertedType);
@@ -602,7 +607,7 @@ namespace Elmerio.TD.Compiler.Debugger
 
 			//separated function variables
 			Reference.ConvertedRefType cRefType = reference.ConvertedReferenceType;
-			if(cRefType == Reference.ConvertedRefType.BASETEXT || cRefType == Reference.ConvertedRefType.ARG || cRefType == Reference.ConvertedRefType.ARG2)
+			if(cRefType == Reference.ConvertedRefType.LocalVariable || cRefType == Reference.ConvertedRefType.FunctionParameter || cRefType == Reference.ConvertedRefType.FunctionByRefParameter)
 			{
 				if(reference.HostFunctionSepVars)
 				{
@@ -623,17 +628,17 @@ namespace Elmerio.TD.Compiler.Debugger
 
 				switch(switchInfo.SwitchType)
 				{
-					case ScopeSwitchType.COMPONENT:
+					case ScopeSwitchType.Field:
 						stringBuilder.Append(switchInfo.ScopeName);
 						break;
-					case ScopeSwitchType.FUNCTION_POINTER:
+					case ScopeSwitchType.FunctionLocalVariable:
 					{
 						//need to get function variable that will reference the sal function
 						ISymbol functionSymbol = evalCtx.HostFunction.GetVariableAtPosition(int.Parse(switchInfo.ScopeName));
 						stringBuilder.Append(functionSymbol.SymbolName);
 						break;
 					}
-					case ScopeSwitchType.NAMESPACE:
+					case ScopeSwitchType.Class:
 					{
 						//we only need class name without namespace
 						string nsScopeName = switchInfo.ScopeName;
@@ -644,13 +649,13 @@ namespace Elmerio.TD.Compiler.Debugger
 						stringBuilder.Append(nsScopeName);
 						break;
 					}
-					case ScopeSwitchType.NONE:
+					case ScopeSwitchType.This:
 						stringBuilder.Append("this");
 						break;
-					case ScopeSwitchType.PARENT:
+					case ScopeSwitchType.Parent:
 					{
 						//this is often combined with MDI for NA
-						if(scopeNode.Next != null && scopeNode.Next.Value.SwitchType == ScopeSwitchType.NONE && reference.BaseText == "hWndMDI")
+						if(scopeNode.Next != null && scopeNode.Next.Value.SwitchType == ScopeSwitchType.This && reference.BaseText == "hWndMDI")
 						{
 							//get hwnd of MDI form
 							string mdiCall = AssemblyUtils.GetAssemblyName(RuntimeAssembly.WinSupport) + "!Elmerio.TD.Runtime.Windows.SalManagedForm.GetMDI";
@@ -667,7 +672,7 @@ namespace Elmerio.TD.Compiler.Debugger
 
 						break;
 					}
-					case ScopeSwitchType.MDI:
+					case ScopeSwitchType.MDIToForm:
 					{
 						//get hwnd of MDI form
 						string mdiCall = AssemblyUtils.GetAssemblyName(RuntimeAssembly.WinSupport) + "!Elmerio.TD.Runtime.Windows.SalManagedForm.GetMDI";
@@ -677,7 +682,7 @@ namespace Elmerio.TD.Compiler.Debugger
 						stringBuilder.Append(resultVal);
 						break;
 					}
-					case ScopeSwitchType.PARENTWINDOW:
+					case ScopeSwitchType.ToContextForm:
 					{
 						string windowVal = AssemblyUtils.GetAssemblyName(RuntimeAssembly.WinSupport) + "!Elmerio.TD.Runtime.Windows.SalWindows.GetParentContext";
 						string resultVal = null;
@@ -688,7 +693,7 @@ namespace Elmerio.TD.Compiler.Debugger
 						stringBuilder.Append(resultVal);
 						break;
 					}
-					case ScopeSwitchType.ARRAY_NATIVE_INDEX:
+					case ScopeSwitchType.ToArrayElement:
 					{
 						// Assumes a separator '.' was appended just above, so the builder is not
 						// empty here; indices are then appended as ",i1,i2".
@@ -701,7 +706,7 @@ namespace Elmerio.TD.Compiler.Debugger
 						}
 						break;
 					}
-					case ScopeSwitchType.INDEX_NATIVE_ARRAYSHIFT:
+					case ScopeSwitchType.ToArrayElementObjectNative:
 					{
 						//get expression
 						string[] args = stringBuilder.ToString().Replace("'", "").Split(',');
@@ -716,7 +721,7 @@ namespace Elmerio.TD.Compiler.Debugger
 						stringBuilder.Append(resultVal);
 						break;
 					}
-					case ScopeSwitchType.EVENTFUNCTION_MEMBERSHIFT:
+					case ScopeSwitchType.Delegate:
 					{
 						//gets the local var in event method			
 						string methodInfo = switchInfo.ScopeName;
@@ -735,7 +740,7 @@ namespace Elmerio.TD.Compiler.Debugger
 						stringBuilder.Append(methodInfo);
 						break;
 					}
-					case ScopeSwitchType.CHILDGRID:
+					case ScopeSwitchType.ToLinkedGridForm:
 					{
 						//hwnd of parent, need to eval
 						string parentResolveName = AssemblyUtils.GetAssemblyName(RuntimeAssembly.WinSupport) + "!Elmerio.TD.Runtime.Windows.SalChildGrid.get_ParentForm";
@@ -745,7 +750,7 @@ namespace Elmerio.TD.Compiler.Debugger
 						stringBuilder.Append(resultVal);
 						break;
 					}
-					case ScopeSwitchType.GLOBAL:
+					case ScopeSwitchType.ToGlobal:
 					{
 						stringBuilder.Append(reference.Symbol.SymbolName);
 						break;
@@ -782,7 +787,7 @@ namespace Elmerio.TD.Compiler.Debugger
 			if(reference.IsIndexed)
 			{
 				//ignore inidices from references in lexpressions
-				if( !(evalCtx.EvalStatement.StateType == StatementType.ST_LET && evalCtx.EvalStatement.StateLExpression == reference) )
+				if( !(evalCtx.EvalStatement.StateType == StatementType.StateSet && evalCtx.EvalStatement.StateLExpression == reference) )
 				{
 					string[] args = reflectionString.Split(',');
 					int argCount = args.Length;
@@ -799,8 +804,8 @@ namespace Elmerio.TD.Compiler.Debugger
 
 				switch(reference.ConvertedReferenceType)
 				{
-					case Reference.ConvertedRefType.ARG:
-					case Reference.ConvertedRefType.ARG2:
+					case Reference.ConvertedRefType.FunctionParameter:
+					case Reference.ConvertedRefType.FunctionByRefParameter:
 					{
 						int argCount = 0;
 						// A numeric ConvertedValue is a parameter position in the host function;
@@ -812,7 +817,7 @@ namespace Elmerio.TD.Compiler.Debugger
 
 						break;
 					}
-					case Reference.ConvertedRefType.BASETEXT:
+					case Reference.ConvertedRefType.LocalVariable:
 					{
 						if(!string.IsNullOrEmpty(reflectionString))
 							reflectionString += reference.BaseText;
@@ -821,7 +826,7 @@ namespace Elmerio.TD.Compiler.Debugger
 
 						break;
 					}
-					case Reference.ConvertedRefType.PROPERTY:
+					case Reference.ConvertedRefType.PropertyCall:
 					{
 						string propertyCall = ConvertILFunctionCall(baseText);
 						string resultVal = null;
@@ -829,7 +834,7 @@ namespace Elmerio.TD.Compiler.Debugger
 						reflectionString = resultVal;
 						break;
 					}
-					case Reference.ConvertedRefType.STATIC_PROPERTY:
+					case Reference.ConvertedRefType.StaticPropertyCall:
 					{
 						string propertyCall = ConvertILFunctionCall(baseText);
 						// The static getter is called even when the analysed reference names the
@@ -838,7 +843,7 @@ namespace Elmerio.TD.Compiler.Debugger
 						debugger.EvaluateFunctionCall(propertyCall, 0, new string[0], out reflectionString);
 						break;
 					}
-					case Reference.ConvertedRefType.RETURN:
+					case Reference.ConvertedRefType.MessageParameter:
 					{
 						//only message functions have return values
 						if(evalCtx.HostFunction == null || !evalCtx.HostFunction.IsMessage)
@@ -854,7 +859,7 @@ namespace Elmerio.TD.Compiler.Debugger
 						}
 						break;
 					}
-					case Reference.ConvertedRefType.SELF:
+					case Reference.ConvertedRefType.ThisSelf:
 					{
 						reflectionString = "this";
 						break;
@@ -985,7 +990,7 @@ namespace Elmerio.TD.Compiler.Debugger
 
 			string funcCall = ConvertILFunctionCall(functionCall.FunctionRef.ConvertedValue);
 			
-			if(functionCall.FunctionRef.ConvertedReferenceType != Reference.ConvertedRefType.STATIC_FUNCTION)
+			if(functionCall.FunctionRef.ConvertedReferenceType != Reference.ConvertedRefType.GlobalFunction)
 			{
 				string refScope = LoadReferenceScope(functionCall.FunctionRef, evalCtx);
 				argList.Insert(0, refScope);
