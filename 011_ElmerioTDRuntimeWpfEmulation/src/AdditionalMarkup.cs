@@ -17,6 +17,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         //     The control can grow to fit its contents, but cannot shrink to the smallest
         //     size. The control cannot be resized by the user.
         GrowOnly = 1,
+        // The control keeps the size it is given.
+        No = 2,
     }
 
     /// <summary>
@@ -57,6 +59,10 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         // Summary:
         //     A flat border.
         Flat = 7,
+        Line = 8,
+        RoundedRectangle2D = 9,
+        InsetRectangle3D = 10,
+        SunkenRectangle3D = 11,
     }
 
     // DataGrid
@@ -116,6 +122,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         //     type a value in the display area; a value is selected from the list associated
         //     with the combo box.
         DropDownList = 2,
+        ddList = DropDownList,
     }
     /// <summary>
     /// None is 8, not 0, so default(Corner) is Top.
@@ -140,5 +147,6 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
     {
         Square = 0,
         Round = 1,
+        Corner = 2,
     }
 }

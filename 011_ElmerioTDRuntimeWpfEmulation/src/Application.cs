@@ -13,7 +13,6 @@ using System.Windows.Controls;
 using System.Windows.Resources;
 
 using Elmerio.TD.GraphicsServer;
-using Elmerio.TD.NumberDate;
 using Timer = System.Windows.Threading.DispatcherTimer;
 using ActiproSoftware.Windows.Themes;
 using Elmerio.TD.Runtime.i18n;
@@ -370,9 +369,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                             // "Changed" for combo and text boxes. If a method is missing, the
                             // exception is swallowed and the element keeps only its field binding.
                             element.AddHandler(System.Windows.Controls.Primitives.ButtonBase.ClickEvent, Delegate.CreateDelegate(typeof(RoutedEventHandler), userControl, name + "Click"));
-                        } else if (element is ComboBox) {
+                        } else if (element is System.Windows.Controls.ComboBox) {
                             element.AddHandler(System.Windows.Controls.Primitives.Selector.SelectionChangedEvent, Delegate.CreateDelegate(typeof(RoutedEventHandler), userControl, name + "Changed"));
-                        } else if (element is TextBox) {
+                        } else if (element is System.Windows.Controls.TextBox) {
                             element.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, Delegate.CreateDelegate(typeof(RoutedEventHandler), userControl, name + "Changed"));
                         }
                     } catch { }
@@ -381,8 +380,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             }
             // Only panels, item lists and decorators are walked, so named elements inside other
             // containers, such as a ContentControl's content, are not connected.
-            if (element is Panel) {
-                Panel panel = element as Panel;
+            if (element is System.Windows.Controls.Panel) {
+                System.Windows.Controls.Panel panel = element as System.Windows.Controls.Panel;
                 foreach (UIElement child in panel.Children) {
                     ConnectXaml(userControl, type, child);
                 }

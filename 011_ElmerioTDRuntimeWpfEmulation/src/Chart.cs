@@ -823,7 +823,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         SalNumericArray<SalDecimal> g_Yset = GraphData[mIndex].Point;                    
                         // UpperBound + 1 is the set's length. A set shorter than NumPoints leaves
                         // its remaining points at 0, and a longer one is cut to NumPoints.
-                        langCount = Math.Min(bufLen, (int)g_Yset.UpperBound(0) + 1);
+                        langCount = Math.Min(bufLen, (int)g_Yset.get_UpperBound(0) + 1);
 
                         for (int nIndex = 0; nIndex < langCount; nIndex++)
                         {
@@ -838,7 +838,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         for (int mIndex = 0; mIndex < bufCount; mIndex++)
                         {
                             var XSet = XPosData[mIndex].Point;
-                            langCount = Math.Min(bufLen, XSet.UpperBound(0) + 1);
+                            langCount = Math.Min(bufLen, XSet.get_UpperBound(0) + 1);
 
                             for (int nIndex = 0; nIndex < langCount; nIndex++)
                             {
@@ -867,7 +867,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         for (int mIndex = 0; mIndex < bufCount; mIndex++)
                         {
                             SalArray<string> DLabel_Set = DataLabelText[mIndex].Point;
-                            langCount = Math.Min(bufLen, DLabel_Set.UpperBound(0) + 1);
+                            langCount = Math.Min(bufLen, DLabel_Set.get_UpperBound(0) + 1);
 
                             for (int nIndex = 0; nIndex < langCount; nIndex++)
                             {
@@ -895,7 +895,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     if (OverlayGraph != 0 && OverlayData.Count > 0)
                     {
                         SecondaryYPoints = new double[1, bufLen];
-                        langCount = Math.Min(bufLen, OverlayData.UpperBound(0) + 1);
+                        langCount = Math.Min(bufLen, OverlayData.get_UpperBound(0) + 1);
 
                         for (int nIndex = 0; nIndex < langCount; nIndex++)
                         {

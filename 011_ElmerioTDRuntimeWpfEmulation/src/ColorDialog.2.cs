@@ -30,7 +30,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         }
 
         // Store all ToggleButtons in a list.
-        void AddButtons(Panel panel, bool custom) {
+        void AddButtons(System.Windows.Controls.Panel panel, bool custom) {
             foreach (UIElement elm in panel.Children)
             {
                 if (elm is ToggleButton)

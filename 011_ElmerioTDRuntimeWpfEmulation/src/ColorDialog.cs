@@ -99,9 +99,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         window = Form.ActiveWindow;
       Form.ShowDialog(this, window);
       if (Cancelled == false)
-        return DialogResult.OK;
+        return Emulation.DialogResult.OK;
       else  
-        return DialogResult.Cancel;
+        return Emulation.DialogResult.Cancel;
     }
 
     #endregion

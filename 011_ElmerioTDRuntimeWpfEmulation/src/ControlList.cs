@@ -82,14 +82,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
       if (initialized)
       {
-        Panel panel = null;
+        System.Windows.Controls.Panel panel = null;
 
-        if (owner is Panel)
-          panel = (Panel)owner;
+        if (owner is System.Windows.Controls.Panel)
+          panel = (System.Windows.Controls.Panel)owner;
         else if (owner is Form)
           panel = (owner as Form).FormCanvas;
-        else if (owner is ContentControl && (owner as ContentControl).Content is Panel)
-          panel = (owner as ContentControl).Content as Panel;
+        else if (owner is ContentControl && (owner as ContentControl).Content is System.Windows.Controls.Panel)
+          panel = (owner as ContentControl).Content as System.Windows.Controls.Panel;
 
         if (panel != null)
         {

@@ -81,9 +81,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			// changes it.
 			Form.ShowDialog(this, window);
 			if(Cancelled)
-				return DialogResult.Cancel;
+				return Emulation.DialogResult.Cancel;
 			else
-				return DialogResult.OK;
+				return Emulation.DialogResult.OK;
 		}
 		#endregion // Methods
 

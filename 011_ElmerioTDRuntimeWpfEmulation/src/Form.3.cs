@@ -97,7 +97,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     // calls that follow let handlers react as if the text had been typed.
                     string p = ((dt == null)
                                 ? String.Empty
-                                : ((dateTimePicker.SelectedDateFormat == Microsoft.Windows.Controls.DatePickerFormat.Long)
+                                : ((dateTimePicker.SelectedDateFormat == System.Windows.Controls.DatePickerFormat.Long)
                                    ? dt.Value.ToLongDateString()
                                    : dt.Value.ToShortDateString()));
 

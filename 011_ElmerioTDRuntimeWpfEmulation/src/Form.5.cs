@@ -1054,14 +1054,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation {
 
         public void Print()
         {
-            var dialog = new PrintDialog();
+            var dialog = new System.Windows.Controls.PrintDialog();
             if(dialog.ShowDialog() == true)
             {
                 dialog.PrintVisual(this, Text);
             }
         }
 
-        protected virtual bool ProcessCmdKey(KeyEventArgs arg)
+        protected virtual bool ProcessCmdKey(System.Windows.Input.KeyEventArgs arg)
         {
             return false;
         }

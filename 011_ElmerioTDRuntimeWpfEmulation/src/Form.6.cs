@@ -8,15 +8,9 @@ using System.Windows.Controls.Primitives;
 using System.Windows.Media;
 using System.Collections;
 using System.Diagnostics;
-using Elmerio.TD.Runtime.Wpf.Emulation.AngleGauge;
 using System.Windows.Data;
-using Elmerio.TD.Runtime.Wpf.Emulation.Browser;
-using Elmerio.TD.Runtime.Wpf.Emulation.Bar;
 using Elmerio.TD.Runtime.Wpf.Emulation.DataGrid;
 using System.Windows.Media.Animation;
-using Elmerio.TD.Runtime.Wpf.Emulation.Docking;
-using Elmerio.TD.Runtime.Wpf.Emulation.Emergencies;
-using Elmerio.TD.Runtime.Wpf.Emulation.ColourPicker;
 using ActiproSoftware.Windows.Controls.Docking;
 namespace Elmerio.TD.Runtime.Wpf.Emulation
 {
@@ -34,7 +28,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 if (content == panel)
                 {
                     Size size = ContentSize;
-                    scroller = new MyScroller(enableHorizontal: true, numeric: false, disableKeyboardScroll: false);
+                    scroller = new MyScroller(autoScroll, verticalScroll, horizontalScroll);
                     content = scroller;
                     scroller.Content = panel;
                     // A NaN ContentSize dimension falls back to a 50-pixel minimum so the scroller
@@ -56,7 +50,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 {
                     DockingWindow dockingWindow = content as DockingWindow;
                     Size size2 = ContentSize;
-                    scroller = new MyScroller(enableHorizontal: true, numeric: false, disableKeyboardScroll: false);
+                    scroller = new MyScroller(autoScroll, verticalScroll, horizontalScroll);
                     dockingWindow.Content = scroller;
                     scroller.Content = panel;
                     panel.MinWidth = (double.IsNaN(size2.Width) ? 50.0 : size2.Width);
@@ -73,7 +67,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 binding.Source = this;
                 workspace.SetBinding(Control.BackgroundProperty, binding);
             }
-            childGrid.Add(toolBarDockSite, fill: true);
+            childGrid.Add(toolBarDockSite, isStar: true);
         }
 
         private void ClearParent()
@@ -751,8 +745,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         firstForm = false;
                         IsContentRendered = true;
                         SetBorderStyle();
-                        layoutGrid.Add(this, fill: true);
-                        layoutGrid.Add(CreateStatusBar(), fill: false);
+                        layoutGrid.Add(this, isStar: true);
+                        layoutGrid.Add(CreateStatusBar(), isStar: false);
 
                         AddToMDIWindowMenu();
                         containingForm = CreateDockingForm(layoutGrid);

@@ -12,7 +12,6 @@ using ActiproSoftware.Windows.Controls.Docking;
 using ActiproSoftware.Windows.Controls.Docking.Primitives;
 using ActiproSoftware.Windows.Controls.Docking.Serialization;
 using Telerik.Windows.Controls;
-using Elmerio.TD.Wpf.Common;
 
 namespace Elmerio.TD.Runtime.Wpf.Emulation
 {

@@ -71,7 +71,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			{
 				// Shutdown happens only when the application closes on its last window, this is
 				// the last open standard form, and no startup page is hosting the forms.
-				if ( Application.Current.ShutdownMode == ShutdownMode.OnLastWindowClose &&
+				if ( System.Windows.Application.Current.ShutdownMode == ShutdownMode.OnLastWindowClose &&
 					StandardForm.openCount == 1 &&
 					startupPage == null )
 				{
@@ -82,7 +82,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     {
                         startupWindow.Close();
                     }
-                    Application.Current.Shutdown();
+                    System.Windows.Application.Current.Shutdown();
 				}
 			}
 			catch
@@ -463,7 +463,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             {
                 // A toolbar docked left is kept in the panel with the ordinary children; any other
                 // toolbar is taken out. If there are several, the last one wins.
-                if (element is ToolBar && (element as ToolBar).Dock != Dock.Left)
+                if (element is ToolBar && (element as ToolBar).Dock != DockStyle.Left)
                 {
                     toolbar = element as ToolBar;
                 }
@@ -589,7 +589,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             else
             {
                 // not an MDIContainer or fixed size Form, set up standardLayout + room for docking
-                var dockingWindow = new DockingWindow() { HasTitleBar = false };
+                var dockingWindow = new ToolWindow() { HasTitleBar = false };
                 if (autoScroll || ((verticalScroll && resizable) || (horizontalScroll && resizable)))
                 {
                     contentSize = ContentSize;

@@ -8,9 +8,7 @@ using Elmerio.TD.Common;
 using System.ComponentModel;
 using System.Collections;
 using System.Windows.Controls.Primitives;
-using ActiproSoftware.Windows.Media.Animation;
 using ActiproSoftware.Windows.Controls.Docking;
-using ActiproSoftware.Windows.Media;
 using System.Windows;
 using KeyEventHandler=System.Windows.Input.KeyEventHandler;
 

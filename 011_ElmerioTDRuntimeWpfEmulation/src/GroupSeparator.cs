@@ -14,7 +14,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public GroupSeparator()
         {
             // Uses the Actipro navigation bar expander style when the application provides it.
-            Style = Application.Current.TryFindResource(NavigationBarCommonDictionary.ExpanderStyleKey) as Style;
+            Style = System.Windows.Application.Current.TryFindResource(NavigationBarCommonDictionary.ExpanderStyleKey) as Style;
         }
 
         public string Title

@@ -152,7 +152,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			}
 		}
 
-		protected override void OnPreviewKeyDown(KeyEventArgs arg)
+		protected override void OnPreviewKeyDown(System.Windows.Input.KeyEventArgs arg)
 		{
 			// Return and Escape are handled here only when the editor is not inside a Form.
 			Form parent = Form.FindForm(this) as Form;

@@ -8,7 +8,6 @@ using System.Windows;
 using System.Windows.Data;
 using System.Drawing;
 using System.ComponentModel;
-using Elmerio.TD.Runtime.NumberDate;
 
 
 namespace Elmerio.TD.Runtime.Wpf.Emulation

@@ -6,7 +6,7 @@ using System.Windows.Controls.Primitives;
 using System.Windows.Input;
 using Elmerio.TD.Common;
 using Menu = System.Windows.Controls.Menu;
-using MenuScrollingVisibilityConverter = System.Windows.Controls.Primitives.MenuScrollingVisibilityConverter;
+using MenuScrollingVisibilityConverter = System.Windows.Controls.MenuScrollingVisibilityConverter;
 
 namespace Elmerio.TD.Runtime.Wpf.Emulation
 {

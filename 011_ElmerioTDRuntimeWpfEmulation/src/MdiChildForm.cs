@@ -43,7 +43,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 		internal void AdjustSizeToForm()
 		{
-            if (form.WindowState == WindowState.Normal)
+            if (form.WindowState == FormWindowState.Normal)
             {
                 // The window height is the form height plus 38 for the window chrome, plus the
                 // main menu height (28 if unset) and a visible status bar.

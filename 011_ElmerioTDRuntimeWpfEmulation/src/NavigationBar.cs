@@ -1,5 +1,4 @@
 using Elmerio.TD.Runtime.i18n;
-using Elmerio.TD.Runtime.Wpf.Common;
 
 using ActiproSoftware.Products.Navigation;
 using ActiproSoftware.Windows.Controls.Navigation;

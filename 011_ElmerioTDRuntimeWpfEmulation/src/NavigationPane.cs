@@ -74,7 +74,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             }
             // Set before the new panel is built so the Arrange call at the end is not skipped.
             loaded = true;
-            Panel newPanel;
+            System.Windows.Controls.Panel newPanel;
             if (hasExpanders)
             {
                 newPanel = new LayoutGrid();

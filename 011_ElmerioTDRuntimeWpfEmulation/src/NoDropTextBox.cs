@@ -22,7 +22,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
       Text = text; 
       }
 
-    protected override void OnMouseMove(MouseEventArgs e)
+    protected override void OnMouseMove(System.Windows.Input.MouseEventArgs e)
       {
       try
         {

@@ -62,7 +62,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		/// Makes this button the group's selection whenever it is called, even if it was just
 		/// unchecked.
 		/// </summary>
-		public virtual void OnCheckedChanged(EventArgs arg)
+		public override void OnCheckedChanged(EventArgs arg)
 		{
 			if (OptionButtonGroup != null)
 			{
@@ -975,7 +975,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		#endregion // Implemented IControl
 
 		#region 3. Events
-		public virtual void OnClick(EventArgs e)
+		public override void OnClick(EventArgs e)
 		{}
 
 		public virtual void OnDragDrop(DragEventArgs arg)

@@ -31,7 +31,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             : this()
         {
             ImageSource source = item.ImageSource;
-            Style = Application.Current.TryFindResource(DefaultStyleKey) as Style;
+            Style = System.Windows.Application.Current.TryFindResource(DefaultStyleKey) as Style;
             SplitText = true;
             // Blank placeholder images are used so that items without an icon keep the same size
             // as items with one.
@@ -57,7 +57,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             if (DefaultStyleKey != null)
             {
-                Style = Application.Current.TryFindResource(DefaultStyleKey) as Style;
+                Style = System.Windows.Application.Current.TryFindResource(DefaultStyleKey) as Style;
             }
             // Any theme name that contains "Blue" gets the blue button brush; every other theme
             // gets black.
@@ -104,7 +104,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         #region IMenuItem Members
 
-        internal bool HandleMnemonic(KeyEventArgs args)
+        internal bool HandleMnemonic(System.Windows.Input.KeyEventArgs args)
         {
             if (item.MatchMnemonic(args))
             {

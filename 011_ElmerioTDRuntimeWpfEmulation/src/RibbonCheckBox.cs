@@ -11,7 +11,6 @@ using System.Windows.Media;
 
 using Telerik.Windows.Controls;
 using Elmerio.TD.Common;
-using RibbonControls = Telerik.Windows.Controls.RibbonControls;
 
 
 namespace Elmerio.TD.Runtime.Wpf.Emulation
@@ -33,7 +32,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             : this()
         {
             ImageSource source = item.ImageSource;
-            Style = Application.Current.TryFindResource(DefaultStyleKey) as Style;
+            Style = System.Windows.Application.Current.TryFindResource(DefaultStyleKey) as Style;
             LargeImage = source != null ? source : Ribbon._blank32;
             SmallImage = source != null ? source : Ribbon._blank16;
             this.item = item;
@@ -56,7 +55,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             if (DefaultStyleKey != null)
             {
-                Style = Application.Current.TryFindResource(DefaultStyleKey) as Style;
+                Style = System.Windows.Application.Current.TryFindResource(DefaultStyleKey) as Style;
             }
         }
 
@@ -100,7 +99,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         /// <summary>
         /// Not called from RibbonGroup, which only dispatches mnemonics to RibbonButton.
         /// </summary>
-        internal bool HandleMnemonic(KeyEventArgs args)
+        internal bool HandleMnemonic(System.Windows.Input.KeyEventArgs args)
         {
             if (item.MatchMnemonic(args))
             {

@@ -33,7 +33,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             ImageSource source = item.ImageSource;
             RadContextMenu menu = new RadContextMenu();
-            Style = Application.Current.TryFindResource(DefaultStyleKey) as Style;
+            Style = System.Windows.Application.Current.TryFindResource(DefaultStyleKey) as Style;
             // Set through the IMenuItem Text property, so underscores are stripped. Unlike the
             // other controls, the text is not kept on the menu item.
             Text = item.Text;
@@ -49,7 +49,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             SetBinding(IsEnabledProperty, new Binding("IsEnabled") { Source = item });
             foreach (UIElement child in item.Items)
             {
-                if (child is Separator)
+                if (child is System.Windows.Controls.Separator)
                 {
                     menu.Items.Add(new Telerik.Windows.Controls.Separator());
                 }
@@ -90,7 +90,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             if (DefaultStyleKey != null)
             {
-                Style = Application.Current.TryFindResource(DefaultStyleKey) as Style;
+                Style = System.Windows.Application.Current.TryFindResource(DefaultStyleKey) as Style;
             }
         }
 

@@ -5,7 +5,6 @@ using System.Windows.Controls;
 using System.Windows.Input;
 
 using Telerik.Windows.Controls;
-using RibbonControls = Telerik.Windows.Controls.RibbonControls;
 using Elmerio.TD.Common;
 
 namespace Elmerio.TD.Runtime.Wpf.Emulation
@@ -21,7 +20,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         public RibbonGroup()
         {
-            Style = Application.Current.TryFindResource(DefaultStyleKey) as Style;
+            Style = System.Windows.Application.Current.TryFindResource(DefaultStyleKey) as Style;
             // A single Large variant is registered, so the group has one layout variant.
             Variants.Add(new GroupVariant(this, RibbonGroupVariant.Large, 1));
             ResetTheme();
@@ -84,7 +83,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     }
                     childItem.ForceMnemonicToDisplay();
                 }
-                else if (child is Separator)
+                else if (child is System.Windows.Controls.Separator)
                 {
                     // Only Separator children are copied; any other non-menu child is dropped.
                     AddItem(new Telerik.Windows.Controls.Separator());
@@ -178,7 +177,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         /// Only RibbonButton children are checked; check boxes and drop-downs never react to
         /// mnemonics from here.
         /// </summary>
-        internal bool HandleMnemonics(KeyEventArgs args)
+        internal bool HandleMnemonics(System.Windows.Input.KeyEventArgs args)
         {
             if (panel == null)
             {

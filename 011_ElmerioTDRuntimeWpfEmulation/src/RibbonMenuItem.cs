@@ -25,7 +25,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public RibbonMenuItem(ImageMenuItem item)
             : this()
         {
-            Style = Application.Current.TryFindResource(DefaultStyleKey) as Style;
+            Style = System.Windows.Application.Current.TryFindResource(DefaultStyleKey) as Style;
             this.item = item;
             // Header drops the underscores, but item.Text keeps them for mnemonic matching.
             Header = item.Text.Replace("_", "");
@@ -35,7 +35,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             // ImageMenuItem.
             foreach (UIElement child in item.Items)
             {
-                if (child is Separator)
+                if (child is System.Windows.Controls.Separator)
                 {
                     Items.Add(new Telerik.Windows.Controls.Separator());
                 }
@@ -57,7 +57,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             if (DefaultStyleKey != null)
             {
-                Style = Application.Current.TryFindResource(DefaultStyleKey) as Style;
+                Style = System.Windows.Application.Current.TryFindResource(DefaultStyleKey) as Style;
             }
         }
 

@@ -145,7 +145,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         #region IMenuItem Members
 
-        internal bool HandleMnemonics(KeyEventArgs args)
+        internal bool HandleMnemonics(System.Windows.Input.KeyEventArgs args)
         {
             foreach (RibbonGroup group in Items)
             {
@@ -160,7 +160,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         /// <summary>
         /// Only selects the tab. Dereferences item, so a tab built without a menu item throws here.
         /// </summary>
-        internal bool SelectIfMatchMnemonic(KeyEventArgs args)
+        internal bool SelectIfMatchMnemonic(System.Windows.Input.KeyEventArgs args)
         {
             if (item.MatchMnemonic(args))
             {

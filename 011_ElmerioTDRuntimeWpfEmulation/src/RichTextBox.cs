@@ -64,8 +64,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		private System.Windows.Controls.Button InsertTable;
 		private Popup MyPopup;
 		private MyRichTextBoxPanel container;
-		private ToolBar toolbar;
-		private ToolBar fontToolbar;
+		private System.Windows.Controls.ToolBar toolbar;
+		private System.Windows.Controls.ToolBar fontToolbar;
 		private ToggleButton BoldButton;
 		private ToggleButton ItalicButton;
 		private ToggleButton UnderlineButton;
@@ -1963,7 +1963,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		{
 			TextDataFormat format = astring.StartsWith(@"{\rtf1") ? TextDataFormat.Rtf : TextDataFormat.Text;
 
-			Clipboard.SetText(astring, format);
+			System.Windows.Clipboard.SetText(astring, format);
 			textbox.Paste();
 		}
 
@@ -2508,7 +2508,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 		private void Print(bool interactive)
 		{
-			PrintDialog dialog = new PrintDialog();
+			System.Windows.Controls.PrintDialog dialog = new System.Windows.Controls.PrintDialog();
 
 			if (!interactive || dialog.ShowDialog() == true)
 			{

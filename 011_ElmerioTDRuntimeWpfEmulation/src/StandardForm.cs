@@ -200,7 +200,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             // When only one window remains and it is the startup window, it is closed so an
             // OnLastWindowClose application can shut down.
             openCount--;
-            if (openCount == 1 && Form.StartupWindow != null && Application.Current.ShutdownMode == ShutdownMode.OnLastWindowClose)
+            if (openCount == 1 && Form.StartupWindow != null && System.Windows.Application.Current.ShutdownMode == ShutdownMode.OnLastWindowClose)
             	Form.StartupWindow.Close();
         }
         
@@ -274,7 +274,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 if (parent.Owner.containingForm != null && parent.Owner.containingForm.FormType == ParentFormType.StandardForm)
                     Owner = parent.Owner.containingForm as Window;
                 else
-                    Owner = Application.Current.MainWindow;
+                    Owner = System.Windows.Application.Current.MainWindow;
             }
             
             PreviewKeyDown += parent.HandlePreviewKeyDown;

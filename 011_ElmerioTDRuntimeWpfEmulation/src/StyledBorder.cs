@@ -11,7 +11,6 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
     using System.Windows.Controls;
 
     using Telerik.Windows.Controls;
-    using Telerik.Windows.Controls.Gauge;
 
     using Brushes = System.Windows.Media.Brushes;
     using ColorConverter = System.Drawing.ColorConverter;

@@ -51,7 +51,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             Application.InitializeStyle(this);
             // Assigned through the property so the base style and background are applied at once.
             DisplayStyle = DisplayStyle.None;
-            SetValue(ForegroundProperty, Brushes.Black);
+            SetValue(System.Windows.Documents.TextElement.ForegroundProperty, Brushes.Black);
         }
 
         

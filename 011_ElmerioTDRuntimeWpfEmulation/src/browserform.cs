@@ -200,7 +200,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             base.OnPreviewMouseUp(e);
       }
 
-      protected override void OnPreviewMouseMove(MouseEventArgs e)
+      protected override void OnPreviewMouseMove(System.Windows.Input.MouseEventArgs e)
       {
          Point point = e.GetPosition(this);
 

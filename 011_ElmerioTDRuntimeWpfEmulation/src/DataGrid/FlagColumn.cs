@@ -3,7 +3,6 @@ using System.Windows.Data;
 using System.Windows.Controls;
 using Telerik.Windows.Controls.GridView;
 using Elmerio.TD.Common;
-using Elmerio.TD.Runtime.NumberDate;
 using System.Windows;
 using System.Windows.Media.Imaging;
 

@@ -93,14 +93,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
       #endregion
 
       Items.Add(columns);
-      Items.Add(new Separator());
+      Items.Add(new System.Windows.Controls.Separator());
 
       Items.Add(sortAscItem);
       Items.Add(sortDescItem);
-      Items.Add(new Separator());
+      Items.Add(new System.Windows.Controls.Separator());
       Items.Add(groupByItem);
       Items.Add(showGroupBoxItem);
-      Items.Add(new Separator());
+      Items.Add(new System.Windows.Controls.Separator());
       Items.Add(enableFiltering);
 
       this.Placement = PlacementMode.MousePoint;

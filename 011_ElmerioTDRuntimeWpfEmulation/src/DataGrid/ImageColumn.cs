@@ -243,7 +243,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
           bi.StreamSource = st;
           bi.EndInit();
 
-          ToolTip tt = new ToolTip();
+          System.Windows.Controls.ToolTip tt = new System.Windows.Controls.ToolTip();
 
           Image imgControl = new System.Windows.Controls.Image();
           imgControl.Source = bi;

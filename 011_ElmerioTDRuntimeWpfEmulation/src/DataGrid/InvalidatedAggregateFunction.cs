@@ -1,5 +1,4 @@
 using System.Linq.Expressions;
-using Elmerio.TD.Runtime.Framework;
 using Telerik.Windows.Data;
 
 namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid

@@ -121,7 +121,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
             }
         }
 
-        void HandlePreviewKeyUp( object sender, KeyEventArgs e )
+        void HandlePreviewKeyUp( object sender, System.Windows.Input.KeyEventArgs e )
         {
             // Escape restores the opening text before closing, so the Closed handler sees no
             // difference and reports nothing.

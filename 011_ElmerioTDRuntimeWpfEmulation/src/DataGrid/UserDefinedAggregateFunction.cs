@@ -1,6 +1,5 @@
 using System.Data;
 using System.Linq.Expressions;
-using Elmerio.TD.Runtime.Framework;
 using Telerik.Windows.Data;
 namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
 {
