@@ -11,5 +11,9 @@ Public Interface IMessageable
     ''' </summary>
     Sub FireClassEvent(ByRef MsgEventArgs As SalSystem.WindowsMsgEventArgs)
     Sub FireUserEvent(ByRef MsgEventArgs As SalSystem.WindowsMsgEventArgs)
+    ''' <summary>
+    ''' The handle of the native window that shows the window, for messages SendMsg passes on.
+    ''' </summary>
+    ReadOnly Property hwnd() As Integer
 End Interface
 End Namespace

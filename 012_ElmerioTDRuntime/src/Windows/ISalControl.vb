@@ -9,6 +9,10 @@ Public Interface ISalControl
     Inherits Elmerio.TD.Runtime.SalSystem.IVarLookupControl
 
     Function ClearField() As Boolean
+    ''' <summary>
+    ''' Set when the user changed the value since the program last cleared it.
+    ''' </summary>
+    Property IsEdited() As Boolean
     Function VisWinSetTabOrder(InsertAfterControl As ISalControl) As Boolean
     ''' <summary>
     ''' strText is ByRef, so the text comes back through it.

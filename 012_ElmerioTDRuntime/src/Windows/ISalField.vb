@@ -21,6 +21,11 @@ Public Interface ISalField
     Function ValidateField(intValidate As Long) As Boolean
     Function StrToField(strValue As String, blnFormat As Boolean) As Boolean
     Function SetMaxDataLength(lngLength As Long) As Boolean
+    Property MaxDataLength() As Long
+    ReadOnly Property DataType() As Long
+    Property Format() As SalFormat.Format
+    Property InputMask() As String
+    Property Picture() As String
 End Interface
 
 End Namespace

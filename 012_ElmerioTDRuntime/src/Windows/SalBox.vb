@@ -8,7 +8,7 @@ Imports System.Windows
 Namespace Windows
 Public Class SalBox
     Inherits GroupBox
-    Implements ISalWindow
+    Implements ISalWindow, IMessageable
 
     Private m_AltRoot As ISalWindow
 
@@ -95,7 +95,7 @@ Public Class SalBox
     End Function
 
 
-    Public Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
+    Public Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Long) As Boolean
     End Function
 
     Public Function CursorSetFile(ByVal sFile As String, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSetFile
@@ -323,7 +323,7 @@ Public Class SalBox
     Public Function StatusSetText(ByVal Text As String) As Boolean Implements ISalWindow.StatusSetText
     End Function
 
-    Public Overrides Property Text() As String
+    Public Overrides Property Text() As String Implements ISalWindow.Text
         Get
             Return MyBase.Text
         End Get

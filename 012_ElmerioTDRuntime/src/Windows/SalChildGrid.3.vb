@@ -224,7 +224,7 @@ Namespace Windows
     ''' Type 1 applies the cursor at once and keeps it as the normal cursor. Types 2 and 3 are only
     ''' stored as the drag and no-drag cursors. Other types are traced and return False.
     ''' </summary>
-    Public Function CursorSet(curResource As System.Windows.Input.Cursor, lngType As Long) As Boolean Implements ISalWindow.CursorSet
+    Public Function CursorSet(curResource As System.Windows.Input.Cursor, lngType As Long) As Boolean
 
       Dim bSuccess As Boolean = False
 
@@ -361,7 +361,7 @@ Namespace Windows
 
 #Region "ISalWindow Dropfile Members"
 
-    Public Function DropFilesAcceptFiles(bAccept As Boolean) As Boolean Implements Windows.ISalWindow.DropFilesAcceptFiles
+    Public Function DropFilesAcceptFiles(bAccept As Boolean) As Boolean Implements ISalControl.DropFilesAcceptFiles
       Me.AllowDrop = bAccept
       Return True
     End Function
@@ -376,7 +376,7 @@ Namespace Windows
     ''' <param name="memberName"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetFromAnyForm(memberName As String) As Object Implements ISalGrid.GetFromAnyForm
+    Public Function GetFromAnyForm(memberName As String) As Object Implements IVarLookupTopLevel.GetFromAnyForm
 
       ' Reads from the row at CurrentRowNum only. The first column whose name matches exactly
       ' wins, and no match gives Nothing.
@@ -401,7 +401,7 @@ Namespace Windows
     ''' <param name="memberName"></param>
     ''' <param name="memberValue"></param>
     ''' <remarks></remarks>
-    Public Sub SetOnAnyForm(memberName As String, memberValue As Object) Implements ISalGrid.SetOnAnyForm
+    Public Sub SetOnAnyForm(memberName As String, memberValue As Object) Implements IVarLookupTopLevel.SetOnAnyForm
 
       ' A name that matches no column leaves the row unchanged without an error.
       Dim rw As DataRow = DataTable.Rows(CurrentRowNum)
@@ -502,18 +502,18 @@ Namespace Windows
 
 #End Region
 
-    Public Function ClearField() As Boolean Implements ISalWindow.ClearField
+    Public Function ClearField() As Boolean Implements ISalControl.ClearField
 
       Return True
 
     End Function
 
-    Public Function VisWinSetTabOrder(insertAfterControl As ISalControl) As Boolean Implements ISalWindow.VisWinSetTabOrder
+    Public Function VisWinSetTabOrder(insertAfterControl As ISalControl) As Boolean Implements ISalControl.VisWinSetTabOrder
 
 
     End Function
 
-    Public Function DisableControlAndLabel() As Boolean Implements ISalWindow.DisableControlAndLabel
+    Public Function DisableControlAndLabel() As Boolean Implements ISalControl.DisableControlAndLabel
 
       Me.Enabled = False
 
@@ -526,7 +526,7 @@ Namespace Windows
 
     End Function
 
-    Public Function EnableControlAndLabel() As Boolean Implements ISalWindow.EnableControlAndLabel
+    Public Function EnableControlAndLabel() As Boolean Implements ISalControl.EnableControlAndLabel
 
       Me.Enabled = True
 
@@ -539,7 +539,7 @@ Namespace Windows
 
     End Function
 
-    Public Function HideControlAndLabel() As Boolean Implements ISalWindow.HideControlAndLabel
+    Public Function HideControlAndLabel() As Boolean Implements ISalControl.HideControlAndLabel
 
       ' An already hidden grid returns False and leaves its label as it is.
       If Not MyBase.Visible Then
@@ -556,7 +556,7 @@ Namespace Windows
 
     End Function
 
-    Public Sub InitializeLabel() Implements ISalWindow.InitializeLabel
+    Public Sub InitializeLabel() Implements ISalControl.InitializeLabel
 
       ' Without a label name nothing is looked up. If no Label among the siblings matches, the
       ' current Label is kept.
@@ -579,7 +579,7 @@ Namespace Windows
 
     End Sub
 
-    Public Function ShowControlAndLabel() As Boolean Implements ISalWindow.ShowControlAndLabel
+    Public Function ShowControlAndLabel() As Boolean Implements ISalControl.ShowControlAndLabel
 
       MyBase.Show()
 
@@ -591,20 +591,20 @@ Namespace Windows
 
     End Function
 
-    Public Function GetControlLabelText(ByRef strText As String, Length As Long) As Long Implements ISalWindow.GetControlLabelText
+    Public Function GetControlLabelText(ByRef strText As String, Length As Long) As Long Implements ISalControl.GetControlLabelText
 
       Return 1
 
     End Function
 
-    Public Function SetControlLabelText(strText As String) As Boolean Implements ISalWindow.SetControlLabelText
+    Public Function SetControlLabelText(strText As String) As Boolean Implements ISalControl.SetControlLabelText
       If (m_lblMyLabel IsNot Nothing) Then
         m_lblMyLabel.Text = strText
       End If
       Return True
     End Function
 
-    Public Function GetWindowLabel() As ISalWindow Implements ISalWindow.GetWindowLabel
+    Public Function GetWindowLabel() As ISalWindow Implements ISalControl.GetWindowLabel
       ' The label is exposed as a window only when statics are treated as windows.
       If SalManagedForm.bStaticsAsWindows AndAlso TypeOf Me.Label Is ISalWindow Then
         Return CType(Me.Label, ISalWindow)
@@ -983,7 +983,7 @@ Namespace Windows
 
 #Region "Draw Method"
 
-    Friend Sub DrawGrid(p As System.Drawing.Point, ByRef g As System.Drawing.Graphics, formToPrint As ISalTopLevelWindow, ByRef bPrintingSucceeded As Boolean) Implements ISalControl.DrawForPrinting
+    Friend Sub DrawGrid(p As System.Drawing.Point, ByRef g As System.Drawing.Graphics, formToPrint As ISalTopLevelWindow, ByRef bPrintingSucceeded As Boolean)
 
     End Sub
 
@@ -991,7 +991,7 @@ Namespace Windows
 
 #Region "ISalGrid Properties"
 
-    Friend ReadOnly Property Col() As Integer Implements ISalGrid.Col
+    Friend ReadOnly Property Col() As Integer
       Get
         Return CurrentColumnIdx
       End Get

@@ -21,7 +21,7 @@ Namespace Windows
     Partial Public Class SalChildGrid
         Inherits Elmerio.TD.Runtime.Wpf.Emulation.DataGrid.ExtendedDataGrid
         Implements IMessageable, ISalParentWindow, ISalGrid, Elmerio.TD.Runtime.SalSystem.IVarLookupTopLevel, ISalDragDrop
-        Public Function Column(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumn
+        Public Function Column(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumn Implements ISalGrid.Column
             Dim i As Integer
             For i = 0 To Me.Columns.Count - 1
                 ' Matching ignores case and the first hit wins. Grid column 0 maps to no handler,
@@ -33,7 +33,7 @@ Namespace Windows
             Next i
             Return Nothing
         End Function
-        Public Function ColumnDate(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumnDate
+        Public Function ColumnDate(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumnDate Implements ISalGrid.ColumnDate
             ' A column of another handler type makes CType throw InvalidCastException instead of
             ' returning Nothing.
             If Not Column(strColumnName) Is Nothing Then
@@ -42,7 +42,7 @@ Namespace Windows
                 Return Nothing
             End If
         End Function
-        Public Function ColumnDecimal(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumnDecimal
+        Public Function ColumnDecimal(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumnDecimal Implements ISalGrid.ColumnDecimal
 
             If Not Column(strColumnName) Is Nothing Then
                 Return CType(Column(strColumnName), SalColumnDecimal)
@@ -50,21 +50,21 @@ Namespace Windows
                 Return Nothing
             End If
         End Function
-        Public Function ColumnLong(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumnLong
+        Public Function ColumnLong(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumnLong Implements ISalGrid.ColumnLong
             If Not Column(strColumnName) Is Nothing Then
                 Return CType(Column(strColumnName), SalColumnLong)
             Else
                 Return Nothing
             End If
         End Function
-        Public Function ColumnString(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumnString
+        Public Function ColumnString(ByVal strColumnName As String) As Elmerio.TD.Runtime.Windows.SalColumnString Implements ISalGrid.ColumnString
             If Not Column(strColumnName) Is Nothing Then
                 Return CType(Column(strColumnName), SalColumnString)
             Else
                 Return Nothing
             End If
         End Function
-        Public Function ColumnAverage(ByVal intColumn As Long, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Decimal
+        Public Function ColumnAverage(ByVal intColumn As Long, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Decimal Implements ISalGrid.ColumnAverage
             Dim Counter As Long = 0
             Dim decTotal As Decimal
             Dim lngCurrRow As Long = CurrentRowNum
@@ -117,7 +117,7 @@ Namespace Windows
         ''' Valid numbers run from 1 to Columns.Count - 1; 0, negatives and larger numbers give
         ''' Nothing. For example, ColumnHandler(3) reads slot 2.
         ''' </summary>
-        Public Property ColumnHandler(ByVal lngColumn As Long) As Elmerio.TD.Runtime.Windows.SalColumn
+        Default Public Property ColumnHandler(ByVal lngColumn As Long) As Elmerio.TD.Runtime.Windows.SalColumn Implements ISalGrid.ColumnHandler
             Get
                 If lngColumn > 0 AndAlso lngColumn < Me.Columns.Count Then
                     m_intColIndex = CInt(lngColumn) - 1
@@ -134,7 +134,7 @@ Namespace Windows
                 Me.m_SalColumnHandler(selectIndex) = Value
             End Set
         End Property
-        Public Function ColumnSum(ByVal intColumn As Long, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Decimal
+        Public Function ColumnSum(ByVal intColumn As Long, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Decimal Implements ISalGrid.ColumnSum
             Dim intRow As Integer
             Dim decTotal As Decimal
             Dim decValue As Decimal
@@ -183,7 +183,7 @@ Namespace Windows
             End Try
             Return decTotal
         End Function
-        Public Function CopyRows(ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean
+        Public Function CopyRows(ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean Implements ISalGrid.CopyRows
             Dim intCol As Integer
             Dim intRow As Integer
             Dim strText As String
@@ -216,14 +216,14 @@ Namespace Windows
                 Return False
             End If
         End Function
-        Public Function CreateColumn(ByVal intColumnPos As Long, ByVal intDispWidth As Decimal, ByVal intMaxChars As Long, ByVal strTitle As String) As Long
+        Public Function CreateColumn(ByVal intColumnPos As Long, ByVal intDispWidth As Decimal, ByVal intMaxChars As Long, ByVal strTitle As String) As Long Implements ISalGrid.CreateColumn
 
 
             ' Forwards with data type 5, a string column. The title and maximum-length arguments
             ' are in a different order in the two functions.
             Return CreateColumnEx(intColumnPos, intDispWidth, strTitle, intMaxChars, 5)
         End Function
-        Public Function CreateColumnEx(ByVal intColumnPos As Long, ByVal intDispWidth As Decimal, ByVal strTitle As String, ByVal intMaxChars As Long, ByVal nDataType As Long) As Long
+        Public Function CreateColumnEx(ByVal intColumnPos As Long, ByVal intDispWidth As Decimal, ByVal strTitle As String, ByVal intMaxChars As Long, ByVal nDataType As Long) As Long Implements ISalGrid.CreateColumnEx
             Dim g As Integer
             Dim iCount As Integer
             Dim NewDataColumn As New System.Data.DataColumn
@@ -308,7 +308,7 @@ Namespace Windows
                 m_bColChangedByCode = False
             End Try
         End Function
-        Public Function CreateColumnFromClass(ByVal strClassName As String, ByVal colPos As Integer) As Elmerio.TD.Runtime.SalSystem.ISalWindow
+        Public Function CreateColumnFromClass(ByVal strClassName As String, ByVal colPos As Integer) As ISalWindow Implements ISalGrid.CreateColumnFromClass
             Dim colDataType As Type
             Dim myColumn As IDataGridColumn
             Dim colClassType As Type = Elmerio.TD.Runtime.Flat.Sal.GetFunctionalClassType(strClassName)
@@ -412,7 +412,7 @@ Namespace Windows
             End If
             Return Nothing
         End Function
-        Public Function DefineRowHeader(ByVal strTitle As String, ByVal intWidth As Long, ByVal intFlags As Long, ByVal hCol As SalColumn) As Boolean
+        Public Function DefineRowHeader(ByVal strTitle As String, ByVal intWidth As Long, ByVal intFlags As Long, ByVal hCol As SalColumn) As Boolean Implements ISalGrid.DefineRowHeader
             Dim bWidthSet As Boolean
             RowHeaderFlags = CInt(intFlags)
             ' Only bit 8 together with a positive width shows the row header; every other case
@@ -453,11 +453,11 @@ Namespace Windows
             Me.Rebind()
             DefineRowHeader = True
         End Function
-        Public Function DefineSplitWindow(ByVal rowsInLowerHalf As Long, ByVal bDragAdjust As Boolean) As Boolean
+        Public Function DefineSplitWindow(ByVal rowsInLowerHalf As Long, ByVal bDragAdjust As Boolean) As Boolean Implements ISalGrid.DefineSplitWindow
             ' Always returns False and changes nothing.
             Return False
         End Function
-        Public Function DeleteRow(ByVal intRow As Elmerio.TD.Runtime.SalSystem.SalLong, ByVal intFlag As Long) As Boolean
+        Public Function DeleteRow(ByVal intRow As Elmerio.TD.Runtime.SalSystem.SalLong, ByVal intFlag As Long) As Boolean Implements ISalGrid.DeleteRow
             Dim lngCurrentRow As Integer = CInt(intRow.Value)
             If lngCurrentRow >= 0 AndAlso lngCurrentRow < DataTable.Rows.Count Then
                 ' The index addresses the default view, so under a sort or filter it picks a row
@@ -470,7 +470,7 @@ Namespace Windows
                 Return False
             End If
         End Function
-        Public Function DeleteSelected(ByVal objDBHandle As Elmerio.TD.Runtime.Database.SqlHandle) As Boolean
+        Public Function DeleteSelected(ByVal objDBHandle As Elmerio.TD.Runtime.Database.SqlHandle) As Boolean Implements ISalGrid.DeleteSelected
 
             Dim lngCurr As Integer
             Dim i As Integer
@@ -513,7 +513,7 @@ Namespace Windows
             Return True
         End Function
 
-        Public Function DestroyColumns() As Boolean
+        Public Function DestroyColumns() As Boolean Implements ISalGrid.DestroyColumns
 
             Dim lngCurrentColumn As Integer
             Dim lngColumnIndex As Integer
@@ -559,7 +559,7 @@ Namespace Windows
             ReDim m_SalColumnHandler(-1)
             Return True
         End Function
-        Public Function DoDeletes(ByVal objDBHandle As Elmerio.TD.Runtime.Database.SqlHandle, ByVal intFlagOn As Long) As Boolean
+        Public Function DoDeletes(ByVal objDBHandle As Elmerio.TD.Runtime.Database.SqlHandle, ByVal intFlagOn As Long) As Boolean Implements ISalGrid.DoDeletes
 
             Dim lngCurr As Long
             Dim i As Long
@@ -594,7 +594,7 @@ Namespace Windows
             SetFocusRow(CurrentRowNum)
             Return True
         End Function
-        Public Function DoInserts(ByVal objDBHandle As Elmerio.TD.Runtime.Database.SqlHandle, ByVal bClearFlag As Boolean) As Boolean
+        Public Function DoInserts(ByVal objDBHandle As Elmerio.TD.Runtime.Database.SqlHandle, ByVal bClearFlag As Boolean) As Boolean Implements ISalGrid.DoInserts
             Dim lngCurrentRow As Integer
             Dim objContext As New SalContext(Me)
             Dim bStatus As Boolean = False
@@ -623,7 +623,7 @@ Namespace Windows
 
             DoInserts = bStatus
         End Function
-        Public Function DoUpdates(ByVal objDBHandle As Elmerio.TD.Runtime.Database.SqlHandle, ByVal bClearFlag As Boolean) As Boolean
+        Public Function DoUpdates(ByVal objDBHandle As Elmerio.TD.Runtime.Database.SqlHandle, ByVal bClearFlag As Boolean) As Boolean Implements ISalGrid.DoUpdates
 
             Dim objContext As New SalContext(Me)
 
@@ -657,7 +657,7 @@ Namespace Windows
             DoUpdates = bStatus
         End Function
 
-        Public Function FetchRow(ByVal intRow As Long) As Long
+        Public Function FetchRow(ByVal intRow As Long) As Long Implements ISalGrid.FetchRow
             FetchRow = 0
 
             ' For rows 0 to RowCount - 1, the function moves the current row and returns 1. At or

@@ -224,7 +224,7 @@ Namespace Windows
         ''' selection alone. 0 and 1 move the selection by one and return the new index. Other
         ''' values return -1.
         ''' </summary>
-        Public Function SetRow(ByVal intRowPos As Int64) As Int64
+        Public Function SetRow(ByVal intRowPos As Int64) As Int64 Implements ISalGrid.SetRow
             Select Case intRowPos
                 Case 3
                     Me.SelectedIndex = 0
@@ -251,7 +251,7 @@ Namespace Windows
         ''' make the result True; other bits are stored but report False. Clearing always returns
         ''' True. Bit 2 is mirrored into the selection in both directions.
         ''' </summary>
-        Public Function SetRowFlags(ByVal intRow As Int64, ByVal intFlags As Int64, ByVal bSet As Boolean) As Boolean
+        Public Function SetRowFlags(ByVal intRow As Int64, ByVal intFlags As Int64, ByVal bSet As Boolean) As Boolean Implements ISalGrid.SetRowFlags
             Dim returnValue As Boolean
             Dim rowIndex As Int32
             If Not IsValidRowNumber(intRow) Then Return False
@@ -304,7 +304,7 @@ Namespace Windows
 #Region "Geometry and Attributes"
 
         ' 25254
-        Public Function SetRowHeight(ByVal newPercent As Int64) As Boolean
+        Public Function SetRowHeight(ByVal newPercent As Int64) As Boolean Implements ISalGrid.SetRowHeight
             ' The height at the first call becomes the base, and later percentages scale that base
             ' rather than the current height. With a base of 20, 150 gives 30 and a following 50
             ' gives 10, not 15.
@@ -319,7 +319,7 @@ Namespace Windows
         ''' when set and extended when cleared. Bit 2 controls column reordering, bit 1 column
         ''' resizing, and bit 2048 grid lines. Setting bit 65536 hides the column headers.
         ''' </summary>
-        Public Function SetTableFlags(ByVal intFlags As Int64, ByVal bSet As Boolean) As Boolean
+        Public Function SetTableFlags(ByVal intFlags As Int64, ByVal bSet As Boolean) As Boolean Implements ISalGrid.SetTableFlags
             Dim tmpFlags As Int32
             If bSet Then
                 TableFlags = TableFlags Or CType(intFlags, Int32)
@@ -374,7 +374,7 @@ Namespace Windows
         ''' is never sorted. nOrder 1 sorts ascending and 0 descending. Any other value leaves the
         ''' sort unchanged but still returns True.
         ''' </summary>
-        Public Function SortRows(ByVal nColumnID As Int64, ByVal nOrder As Int64) As Boolean
+        Public Function SortRows(ByVal nColumnID As Int64, ByVal nOrder As Int64) As Boolean Implements ISalGrid.SortRows
             Dim bFound As Boolean = False
             Dim intRow As Int32
             If Me.Discardable = True Then
@@ -445,7 +445,7 @@ Namespace Windows
         ''' sort string, which removes sorting from the view. Any nOrder other than 0 builds an
         ''' ascending string.
         ''' </summary>
-        Public Function SortRowsMultiColumn(ByVal columnIDs() As Int64, ByVal nOrder As Int64) As Boolean
+        Public Function SortRowsMultiColumn(ByVal columnIDs() As Int64, ByVal nOrder As Int64) As Boolean Implements ISalGrid.SortRowsMultiColumn
             If Me.Discardable = True Then
                 Return False
             End If
@@ -486,7 +486,7 @@ Namespace Windows
 
         End Function
 #Region "Table Data"
-        Public Function TableDataSource() As DataTable
+        Public Function TableDataSource() As DataTable Implements ISalGrid.TableDataSource
             If Me.DataTable IsNot Nothing Then
                 Return Me.DataTable
             Else
@@ -498,7 +498,7 @@ Namespace Windows
         ''' The row must lie in 0..RowCount-1. With a column, the scroll targets that column's
         ''' display index.
         ''' </summary>
-        Public Function TblScroll(ByVal intRow As Int64, ByVal hCol As SalColumn, ByVal intTBLScroll As Int64) As Boolean
+        Public Function TblScroll(ByVal intRow As Int64, ByVal hCol As SalColumn, ByVal intTBLScroll As Int64) As Boolean Implements ISalGrid.TblScroll
             If intRow < 0 OrElse intRow >= Me.RowCount Then
                 Return False
             End If
@@ -513,7 +513,7 @@ Namespace Windows
         ''' <summary>
         ''' Nothing sets every column to automatic width.
         ''' </summary>
-        Public Function VisTblAutoSizeColumn(ByVal hCol As SalColumn) As Boolean
+        Public Function VisTblAutoSizeColumn(ByVal hCol As SalColumn) As Boolean Implements ISalGrid.VisTblAutoSizeColumn
             Dim col As SalColumn
             If hCol Is Nothing Then
                 For Each col In Me.MyColumns
@@ -530,14 +530,14 @@ Namespace Windows
 
 #Region "Column Data Colors and fonts"
         ' Ed 826
-        Public Function VisTblSetColColor(ByVal intCol As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean
+        Public Function VisTblSetColColor(ByVal intCol As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean Implements ISalGrid.VisTblSetColColor
             Dim fcolor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(foreColor, 0)
             Dim bcolor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(backColor, 0)
             Return MyBase.SetColumnColor(CType(intCol, Int32), fcolor, bcolor)
         End Function
 
         ' Ed 828
-        Public Function VisTblGetColColor(ByVal intCol As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean
+        Public Function VisTblGetColColor(ByVal intCol As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean Implements ISalGrid.VisTblGetColColor
             Dim dotForeColor As System.Drawing.Color
             Dim dotBackColor As System.Drawing.Color
             Dim returnValue As Boolean = MyBase.GetColumnColor(CType(intCol, Int32), dotForeColor, dotBackColor)
@@ -546,14 +546,14 @@ Namespace Windows
             Return returnValue
         End Function
         ' Ed 829
-        Public Function VisTblSetColHdrColor(ByVal intCol As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean
+        Public Function VisTblSetColHdrColor(ByVal intCol As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean Implements ISalGrid.VisTblSetColHdrColor
             Dim fcolor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(foreColor, 0)
             Dim bcolor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(backColor, 0)
             Return MyBase.SetColumnHeaderColor(CType(intCol, Int32), fcolor, bcolor)
         End Function
 
         ' Ed 830
-        Public Function VisTblGetColHdrColor(ByVal intCol As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean
+        Public Function VisTblGetColHdrColor(ByVal intCol As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean Implements ISalGrid.VisTblGetColHdrColor
             Dim dotForeColor As System.Drawing.Color
             Dim dotBackColor As System.Drawing.Color
             Dim returnValue As Boolean = MyBase.GetColumnHeaderColor(CType(intCol, Int32), dotForeColor, dotBackColor)
@@ -563,7 +563,7 @@ Namespace Windows
         End Function
 
 #End Region
-        Public Function VisTblSetRowColor(ByVal intRow As Int64, ByVal intColor As Int64) As Boolean
+        Public Function VisTblSetRowColor(ByVal intRow As Int64, ByVal intColor As Int64) As Boolean Implements ISalGrid.VisTblSetRowColor
             If Not IsValidRowNumber(intRow) Then Return False
             Dim rowColor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(intColor, 0)
             MyBase.SetRowColor(CType(intRow, Int32), rowColor)
@@ -571,7 +571,7 @@ Namespace Windows
         End Function
 
         ' Ed 827 VisTblSetRowColorEx
-        Public Function VisTblSetRowColorEx(ByVal intRow As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean
+        Public Function VisTblSetRowColorEx(ByVal intRow As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean Implements ISalGrid.VisTblSetRowColorEx
             If Not IsValidRowNumber(intRow) Then Return False
             Dim dotForeColor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(foreColor, 0)
             Dim dotBackColor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(backColor, 0)
@@ -580,7 +580,7 @@ Namespace Windows
         End Function
 
         ' Ed 870
-        Public Function VisTblGetRowColor(ByVal intRow As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean
+        Public Function VisTblGetRowColor(ByVal intRow As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean Implements ISalGrid.VisTblGetRowColor
             If Not IsValidRowNumber(intRow) Then Return False
             Dim dotForeColor As System.Drawing.Color
             Dim dotBackColor As System.Drawing.Color
@@ -594,24 +594,24 @@ Namespace Windows
         ''' Row header colours are stored as the cell colours of column 0, so they share one setting
         ''' with that cell.
         ''' </summary>
-        Public Function VisTblSetRowHdrColor(ByVal intRow As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean
+        Public Function VisTblSetRowHdrColor(ByVal intRow As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean Implements ISalGrid.VisTblSetRowHdrColor
             Return VisTblSetCellColor(intRow, 0, foreColor, backColor)
         End Function
 
-        Public Function VisTblGetRowHdrColor(ByVal intRow As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean
+        Public Function VisTblGetRowHdrColor(ByVal intRow As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean Implements ISalGrid.VisTblGetRowHdrColor
             Return VisTblGetCellColor(intRow, 0, foreColor, backColor)
         End Function
 
-        Public Function VisTblSetRowFont(ByVal intRow As Int64, ByVal fontFlag As Int64) As Boolean
+        Public Function VisTblSetRowFont(ByVal intRow As Int64, ByVal fontFlag As Int64) As Boolean Implements ISalGrid.VisTblSetRowFont
             Return False
         End Function
 
-        Public Function VisTblGetRowFont(ByVal intRow As Int64) As Int64
+        Public Function VisTblGetRowFont(ByVal intRow As Int64) As Int64 Implements ISalGrid.VisTblGetRowFont
             Return 0
         End Function
 
         ' Ed 832 VisTblSetCellColor
-        Public Function VisTblSetCellColor(ByVal intRow As Int64, ByVal intCol As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean
+        Public Function VisTblSetCellColor(ByVal intRow As Int64, ByVal intCol As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean Implements ISalGrid.VisTblSetCellColor
             If Not IsValidRowNumber(intRow) Then Return False
             Dim dotForeColor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(foreColor, 0)
             Dim dotBackColor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(backColor, 0)
@@ -620,7 +620,7 @@ Namespace Windows
         End Function
 
         ' Ed 833 VisTblGetCellColor
-        Public Function VisTblGetCellColor(ByVal intRow As Int64, ByVal intCol As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean
+        Public Function VisTblGetCellColor(ByVal intRow As Int64, ByVal intCol As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean Implements ISalGrid.VisTblGetCellColor
             If Not IsValidRowNumber(intRow) Then Return False
             Dim dotForeColor As System.Drawing.Color
             Dim dotBackColor As System.Drawing.Color
@@ -630,11 +630,11 @@ Namespace Windows
             Return True
         End Function
 
-        Public Function VisTblSetCellFont(ByVal intRow As Int64, ByVal intCol As Int64, ByVal fontFlag As Int64) As Boolean
+        Public Function VisTblSetCellFont(ByVal intRow As Int64, ByVal intCol As Int64, ByVal fontFlag As Int64) As Boolean Implements ISalGrid.VisTblSetCellFont
             Return False
         End Function
 
-        Public Function VisTblGetCellFont(ByVal intRow As Int64, ByVal intCol As Int64) As Int64
+        Public Function VisTblGetCellFont(ByVal intRow As Int64, ByVal intCol As Int64) As Int64 Implements ISalGrid.VisTblGetCellFont
             Return 0
         End Function
 
@@ -647,7 +647,7 @@ Namespace Windows
         ''' A null column returns -1 before anything is fetched, but a negative start row is
         ''' rejected only after the fill.
         ''' </summary>
-        Public Function VisTblFindNumber(ByVal intStartRow As Int64, ByVal hWndColumn As SalColumn, ByVal intNumber As Decimal) As Int64
+        Public Function VisTblFindNumber(ByVal intStartRow As Int64, ByVal hWndColumn As SalColumn, ByVal intNumber As Decimal) As Int64 Implements ISalGrid.VisTblFindNumber
             If hWndColumn Is Nothing Then
                 Return -1
             End If
@@ -767,7 +767,7 @@ Namespace Windows
         ''' Returns the first matching row and selects it, or returns -1. With no column given,
         ''' every column from 1 up is searched and column 0 is left out.
         ''' </summary>
-        Public Function VisTblFindString(ByVal startRow As Int64, ByVal hWndColumn As SalColumn, ByVal strString As String) As Int64
+        Public Function VisTblFindString(ByVal startRow As Int64, ByVal hWndColumn As SalColumn, ByVal strString As String) As Int64 Implements ISalGrid.VisTblFindString
             Dim rowNum As Integer = CType(startRow, Int32)
             Dim startCol As Integer
             Dim endCol As Integer
@@ -843,7 +843,7 @@ Namespace Windows
 #End Region
 
 #Region "Image"
-        Public Function VisTblSetRowPicture(ByVal intflags As Int64, ByVal hPic As Int32) As Boolean
+        Public Overloads Function VisTblSetRowPicture(ByVal intflags As Int64, ByVal hPic As Int32) As Boolean Implements ISalGrid.VisTblSetRowPicture
             Return VisTblSetRowPicture(intflags, SalResource.GetResource(hPic))
         End Function
 #End Region

@@ -15,31 +15,6 @@ Partial Public Class SalChildGrid
 
 #End Region
 
-#Region "Events"
-
-    Public Event Activate As ActivateEventHandler
-    Public Event CacheFull As CacheFullEventHandler
-    Public Event CaptionDoubleClick As CaptionDoubleClickEventHandler
-    Public Event Create As CreateEventHandler
-    Public Event CreateComplete As CreateCompleteEventHandler
-    Public Event ColumnSelectClick As ColumnSelectClickEventHandler
-    Public Event Clicked As ClickedEventHandler
-    Public Event CornerClick As CornerClickEventHandler
-    Public Event CornerDoubleClick As CornerDoubleClickEventHandler
-    Public Event DoubleClicked As DoubleClickedEventHandler
-    Public Event DroppingDown As DroppingDownEventHandler
-    Public Event EndCellTab As EndCellTabEventHandler
-    Public Event FetchedRow As FetchedRowEventHandler
-    Public Event FetchRowDone As FetchRowDoneEventHandler
-    Public Event FetchDone As FetchDoneEventHandler
-    Public Event Destroy As DestroyEventHandler
-    Public Event KillFocus As KillFocusEventHandler
-    Public Event ReportStart As ReportStartEventHandler
-    Public Event ReportFetchInit As ReportFetchInitEventHandler
-    Public Event ReportFetchNext As ReportFetchNextEventHandler
-
-#End Region
-
 #Region "Properties"
 
 #End Region
@@ -49,7 +24,7 @@ Partial Public Class SalChildGrid
     ''' + 4) sets both the new and edited pictures. Bits other than 4, 8, 32 and 128 to 2048 are
     ''' ignored. Returns True only if hPic is not Nothing and at least one known bit is set.
     ''' </summary>
-    Overloads Function VisTblSetRowPicture(ByVal intflags As Long, ByVal hPic As Object) As Boolean
+    Overloads Function VisTblSetRowPicture(ByVal intflags As Long, ByVal hPic As Object) As Boolean Implements ISalGrid.VisTblSetRowPicture
         Dim bSuccess As Boolean = False
 
         If Not hPic Is Nothing Then
@@ -95,7 +70,7 @@ Partial Public Class SalChildGrid
     ''' intRow indexes DefaultView, so it reflects the current sort. Returns Nothing for an invalid
     ''' row or a Nothing column, and an empty string for DBNull.
     ''' </summary>
-    Function VisTblGetCell(ByVal intRow As Long, ByVal hWndColumn As SalColumn) As String
+    Function VisTblGetCell(ByVal intRow As Long, ByVal hWndColumn As SalColumn) As String Implements ISalGrid.VisTblGetCell
         ' Retrieves the contents of a cell in a Grid control.
 
         Dim i As Integer
@@ -126,7 +101,7 @@ Partial Public Class SalChildGrid
     ''' The grid is refreshed only when a picture was set and bit 1 of nFlags is on. Other nFlags
     ''' bits are ignored.
     ''' </summary>
-    Function MTblSetRowFlagImage(ByVal nRowFlag As Long, ByVal nImage As Object, ByVal nFlags As Long) As Boolean
+    Function MTblSetRowFlagImage(ByVal nRowFlag As Long, ByVal nImage As Object, ByVal nFlags As Long) As Boolean Implements ISalGrid.MTblSetRowFlagImage
         ' Sets pictures shown in the gutter for specified row flags.
         ' Returns TRUE on success, FALSE on failure
         '
@@ -162,7 +137,7 @@ Partial Public Class SalChildGrid
     ''' using each column's binding path. Nothing entries are skipped. If every entry is Nothing,
     ''' the sort is cleared.
     ''' </summary>
-    Function MTblSort(ByVal hWndACols As Elmerio.TD.Runtime.SalSystem.SalArray(Of SalColumn), ByVal naColSortFlags As Elmerio.TD.Runtime.SalSystem.SalNumericArray(Of Long)) As Boolean
+    Function MTblSort(ByVal hWndACols As Elmerio.TD.Runtime.SalSystem.SalArray(Of SalColumn), ByVal naColSortFlags As Elmerio.TD.Runtime.SalSystem.SalNumericArray(Of Long)) As Boolean Implements ISalGrid.MTblSort
         ' Sorts a grid based on the values in specified column(s).
         ' NOTE: Columns are sorted in sequence, so the order in which
         ' the columns appear in the hWndACols array is important.
@@ -224,7 +199,7 @@ Partial Public Class SalChildGrid
     ''' <summary>
     ''' Exports every row, with no flag filtering.
     ''' </summary>
-    Function WriteXMLandSchema(ByVal sPath As String, ByVal bFrontEnd As Boolean, ByVal nWriteTypes As Long) As Boolean
+    Function WriteXMLandSchema(ByVal sPath As String, ByVal bFrontEnd As Boolean, ByVal nWriteTypes As Long) As Boolean Implements ISalGrid.WriteXMLandSchema
         Return WriteXMLandSchemaEx(sPath, bFrontEnd, nWriteTypes, 0, 0)
     End Function
 
@@ -233,7 +208,7 @@ Partial Public Class SalChildGrid
     ''' logs a warning and returns False. ".xml" is appended unless the path already ends with it;
     ''' the check is case-sensitive, so "data.XML" becomes "data.XML.xml".
     ''' </summary>
-    Function WriteXMLandSchemaEx(ByVal sPath As String, ByVal bFrontEnd As Boolean, ByVal nWriteTypes As Long, ByVal nFlagsOn As Long, ByVal nFlagsOff As Long) As Boolean
+    Function WriteXMLandSchemaEx(ByVal sPath As String, ByVal bFrontEnd As Boolean, ByVal nWriteTypes As Long, ByVal nFlagsOn As Long, ByVal nFlagsOff As Long) As Boolean Implements ISalGrid.WriteXMLandSchemaEx
         Dim bSuccess As Boolean = False
         Dim col As SalColumn
         Dim nLength As Integer

@@ -24,12 +24,12 @@ Namespace Windows
         End Function
 
         Public Function Populate(ByVal DBHandle As SqlHandle, ByVal SqlQuery As SqlStatement, _
- ByVal intFillMethod As Int64, ByVal hContext As SalContext) As Boolean
+ ByVal intFillMethod As Int64, ByVal hContext As SalContext) As Boolean Implements ISalGrid.Populate
             Return Populate(DBHandle, SqlQuery, intFillMethod, hContext, False)
         End Function
 
         Public Function Populate(ByVal DBHandle As SqlHandle, ByVal SqlQuery As SqlStatement, _
-ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
+ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Implements ISalGrid.Populate
             Return Me.Populate(DBHandle, SqlQuery, intFillMethod, New SalContext(Me, CType(Me, Salsystem.IVarLookupWindow)), useErrException)
         End Function
 
@@ -38,7 +38,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' fill that executed, even when more blocks are still pending.
         ''' </summary>
         Public Function Populate(ByVal DBHandle As SqlHandle, ByVal SqlQuery As SqlStatement, _
-        ByVal intFillMethod As Int64, ByVal hContext As SalContext, ByVal useErrException As Boolean) As Boolean
+        ByVal intFillMethod As Int64, ByVal hContext As SalContext, ByVal useErrException As Boolean) As Boolean Implements ISalGrid.Populate
             Dim i As Integer
             Dim iRowCount As SalLong
             Dim bColumnsCreated As Boolean
@@ -320,7 +320,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' <summary>
         ''' Columns are matched by reference, and -1 is returned for Nothing or an unknown handle.
         ''' </summary>
-        Public Function QueryColumnID(ByVal hCol As SalColumn) As Int64
+        Public Function QueryColumnID(ByVal hCol As SalColumn) As Int64 Implements ISalGrid.QueryColumnID
             Dim i As Integer
 
             QueryColumnID = -1
@@ -340,12 +340,12 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' This is the display position, which can differ from the column ID once columns are
         ''' reordered.
         ''' </summary>
-        Public Function QueryColumnPos(ByVal hCol As SalColumn) As Int64
+        Public Function QueryColumnPos(ByVal hCol As SalColumn) As Int64 Implements ISalGrid.QueryColumnPos
             Return GetDisplayIndex(hCol.ColumnId)
         End Function
 
         Public Function QueryColumnWidth _
- (ByVal hCol As SalColumn, ByRef dblWidth As Salsystem.SalDecimal) As Boolean
+ (ByVal hCol As SalColumn, ByRef dblWidth As Salsystem.SalDecimal) As Boolean Implements ISalGrid.QueryColumnWidth
             Dim i As Int64
 
             If Not (hCol Is Nothing) Then
@@ -360,18 +360,18 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
             Return False
         End Function
 
-        Public Function QueryContext() As Int64
+        Public Function QueryContext() As Int64 Implements ISalGrid.QueryContext
 
             Return CurrentRowNum
         End Function
 
-        Public Overloads Function QueryFocus(ByRef intRow As Salsystem.SalDecimal, ByRef hCol As SalColumn) As Boolean
+        Public Overloads Function QueryFocus(ByRef intRow As Salsystem.SalDecimal, ByRef hCol As SalColumn) As Boolean Implements ISalGrid.QueryFocus
             hCol = GetColumnWindow(Col, 1)
             intRow = CInt(SelectedIndex) ' An VB system Integer is lost if passed by reference as Int64.
             Return True
         End Function
 
-        Public Overloads Function QueryFocus(ByRef intRow As Salsystem.SalLong, ByRef hCol As SalColumn) As Boolean
+        Public Overloads Function QueryFocus(ByRef intRow As Salsystem.SalLong, ByRef hCol As SalColumn) As Boolean Implements ISalGrid.QueryFocus
             intRow.Value = SelectedIndex
             hCol = GetColumnWindow(Col, 1)
 
@@ -381,7 +381,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' <summary>
         ''' An invalid row and a missing flag both give False.
         ''' </summary>
-        Public Function QueryRowFlags(ByVal intRow As Int64, ByVal intFlags As Int64) As Boolean
+        Public Function QueryRowFlags(ByVal intRow As Int64, ByVal intFlags As Int64) As Boolean Implements ISalGrid.QueryRowFlags
 
             If Not IsValidRowNumber(intRow) Then
                 Return False
@@ -396,7 +396,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Function QueryRowHeader(ByRef strTitle As String, ByVal intMaxTitle As Int64, _
-            ByRef intWidth As Salsystem.SalLong, ByRef intFlags As Salsystem.SalLong, ByRef hCol As SalColumn) As Boolean
+            ByRef intWidth As Salsystem.SalLong, ByRef intFlags As Salsystem.SalLong, ByRef hCol As SalColumn) As Boolean Implements ISalGrid.QueryRowHeader
 
             ' The row header title and width are read from column 0.
             strTitle = DataTable.Columns(0).Caption
@@ -421,7 +421,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Overloads Function QueryScroll(ByRef nPosition As Salsystem.SalDecimal, ByRef nMinRange As Salsystem.SalLong, _
-        ByRef nMaxRange As Salsystem.SalLong) As Boolean
+        ByRef nMaxRange As Salsystem.SalLong) As Boolean Implements ISalGrid.QueryScroll
             Dim temp As SalLong
             temp.Value = CLng(nPosition.Value)
             QueryScroll = QueryScroll(temp, nMinRange, nMaxRange)
@@ -430,7 +430,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Overloads Function QueryScroll(ByRef nPosition As Salsystem.SalDecimal, ByRef nMinRange As Salsystem.SalLong, _
-        ByRef nMaxRange As Salsystem.SalDecimal) As Boolean
+        ByRef nMaxRange As Salsystem.SalDecimal) As Boolean Implements ISalGrid.QueryScroll
             Dim nPos As SalLong
             Dim nMax As SalLong
             nPos.Value = CLng(nPosition.Value)
@@ -442,7 +442,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Overloads Function QueryScroll(ByRef nPosition As Salsystem.SalDecimal, ByRef nMinRange As Salsystem.SalDecimal, _
-        ByRef nMaxRange As Salsystem.SalLong) As Boolean
+        ByRef nMaxRange As Salsystem.SalLong) As Boolean Implements ISalGrid.QueryScroll
 
             Dim nMin As SalLong
             Dim nPos As SalLong
@@ -455,7 +455,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Overloads Function QueryScroll(ByRef nPosition As Salsystem.SalLong, ByRef nMinRange As Salsystem.SalDecimal, _
-        ByRef nMaxRange As Salsystem.SalDecimal) As Boolean
+        ByRef nMaxRange As Salsystem.SalDecimal) As Boolean Implements ISalGrid.QueryScroll
             Dim temp As SalLong
             temp.Value = CLng(nMaxRange.Value)
             Dim nMin As SalLong
@@ -467,7 +467,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Overloads Function QueryScroll(ByRef nPosition As Salsystem.SalLong, ByRef nMinRange As Salsystem.SalLong, _
-        ByRef nMaxRange As Salsystem.SalDecimal) As Boolean
+        ByRef nMaxRange As Salsystem.SalDecimal) As Boolean Implements ISalGrid.QueryScroll
             Dim nMax As SalLong
             nMax.Value = nMax.Value
             QueryScroll = QueryScroll(nPosition, nMinRange, nMax)
@@ -476,7 +476,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Overloads Function QueryScroll(ByRef nPosition As Salsystem.SalDecimal, ByRef nMinRange As Salsystem.SalDecimal, _
-        ByRef nMaxRange As Salsystem.SalDecimal) As Boolean
+        ByRef nMaxRange As Salsystem.SalDecimal) As Boolean Implements ISalGrid.QueryScroll
             Dim temp As SalLong
             temp.Value = CLng(nMaxRange.Value)
             Dim nMin As SalLong
@@ -496,7 +496,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' minimum unchanged.
         ''' </summary>
         Public Overloads Function QueryScroll(ByRef nPosition As Salsystem.SalLong, ByRef nMinRange As Salsystem.SalLong, _
-        ByRef nMaxRange As Salsystem.SalLong) As Boolean
+        ByRef nMaxRange As Salsystem.SalLong) As Boolean Implements ISalGrid.QueryScroll
 
             If RowCount > 0 Then
                 nPosition.Value = FirstVisibileRowIdx
@@ -512,7 +512,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
 
 
         Public Function QuerySplitWindow(ByRef intRowsLowerHalf As Salsystem.SalDecimal, ByRef bDragAdjust As Boolean) _
-            As Boolean
+            As Boolean Implements ISalGrid.QuerySplitWindow
 
         End Function
 
@@ -520,7 +520,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' This is True when any of the given flags is set, not only when all are. For example,
         ''' flags 3 with only flag 1 set gives True.
         ''' </summary>
-        Public Function QueryTableFlags(ByVal intFlags As Int64) As Boolean
+        Public Function QueryTableFlags(ByVal intFlags As Int64) As Boolean Implements ISalGrid.QueryTableFlags
             If (TableFlags And intFlags) <> 0 Then
                 QueryTableFlags = True
             Else
@@ -533,7 +533,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' not clipped to the row count.
         ''' </summary>
         Public Overloads Function QueryVisibleRange _
-        (ByRef intRangeMin As Salsystem.SalLong, ByRef intRangeMax As Salsystem.SalDecimal) As Boolean
+        (ByRef intRangeMin As Salsystem.SalLong, ByRef intRangeMax As Salsystem.SalDecimal) As Boolean Implements ISalGrid.QueryVisibleRange
 
             intRangeMin.Value = FirstVisibileRowIdx
             intRangeMax.Value = FirstVisibileRowIdx + (VisibleRowCount - 1)
@@ -542,7 +542,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Overloads Function QueryVisibleRange _
-        (ByRef intRangeMin As Salsystem.SalDecimal, ByRef intRangeMax As Salsystem.SalLong) As Boolean
+        (ByRef intRangeMin As Salsystem.SalDecimal, ByRef intRangeMax As Salsystem.SalLong) As Boolean Implements ISalGrid.QueryVisibleRange
 
             intRangeMin.Value = FirstVisibileRowIdx
             intRangeMax.Value = FirstVisibileRowIdx + (VisibleRowCount - 1)
@@ -551,7 +551,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Overloads Function QueryVisibleRange _
-        (ByRef intRangeMin As Salsystem.SalDecimal, ByRef intRangeMax As Salsystem.SalDecimal) As Boolean
+        (ByRef intRangeMin As Salsystem.SalDecimal, ByRef intRangeMax As Salsystem.SalDecimal) As Boolean Implements ISalGrid.QueryVisibleRange
 
             intRangeMin.Value = FirstVisibileRowIdx
             intRangeMax.Value = FirstVisibileRowIdx + (VisibleRowCount - 1)
@@ -560,7 +560,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Overloads Function QueryVisibleRange _
-        (ByRef intRangeMin As Salsystem.SalLong, ByRef intRangeMax As Salsystem.SalLong) As Boolean
+        (ByRef intRangeMin As Salsystem.SalLong, ByRef intRangeMax As Salsystem.SalLong) As Boolean Implements ISalGrid.QueryVisibleRange
 
             intRangeMin.Value = FirstVisibileRowIdx
             intRangeMax.Value = FirstVisibileRowIdx + (VisibleRowCount - 1)
@@ -602,7 +602,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' Only IDs from 1 to Columns.Count - 1 are accepted, so column 0 is rejected. The text
         ''' goes into the current context row.
         ''' </summary>
-        Public Overloads Function SetColumnText(ByVal intColumnID As Int64, ByVal strText As String) As Boolean
+        Public Overloads Function SetColumnText(ByVal intColumnID As Int64, ByVal strText As String) As Boolean Implements ISalGrid.SetColumnText
             Dim c As SalColumn
             Dim maxDataLength As Int64
 
@@ -663,7 +663,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' An invalid row returns False and leaves the context unchanged. The flags are cleared in
         ''' Finally whatever happens, and exceptions are only traced.
         ''' </summary>
-        Public Function SetContext(ByVal intRow As Int64) As Boolean
+        Public Function SetContext(ByVal intRow As Int64) As Boolean Implements ISalGrid.SetContext
 
             m_blnContextRowInUse = True
             RowSetContextNoMsg = True
@@ -760,7 +760,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         End Function
 
         Public Function SetFocusCell(ByVal intRow As Int64, ByVal hCol As SalColumn, _
-            ByVal intEditMin As Int64, ByVal intEditMax As Int64) As Boolean
+            ByVal intEditMin As Int64, ByVal intEditMax As Int64) As Boolean Implements ISalGrid.SetFocusCell
             Dim index As Integer = CType(QueryColumnPos(hCol), Integer)
             FocusOnCell(intRow, index)
 
@@ -786,7 +786,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean
         ''' <summary>
         ''' For example, with 5 columns the accepted values are 0 to 4.
         ''' </summary>
-        Public Function SetLockedColumns(ByVal columnsToLock As Int64) As Boolean
+        Public Function SetLockedColumns(ByVal columnsToLock As Int64) As Boolean Implements ISalGrid.SetLockedColumns
             'Check Param
             If columnsToLock < 0 OrElse columnsToLock > (Columns.Count - 1) Then
                 Return False

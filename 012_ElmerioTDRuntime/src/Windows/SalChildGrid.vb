@@ -361,7 +361,7 @@ Namespace Windows
             m_AltRoot = newRoot
         End Sub
 
-        Public Property LinesPerRow() As Integer
+        Public Property LinesPerRow() As Integer Implements ISalGrid.LinesPerRow
             Get
                 Return MyBase.LinesPerRow
             End Get
@@ -465,7 +465,7 @@ Namespace Windows
         ''' The frozen count includes the flag column, so LockedColumns 2 freezes 3 grid columns,
         ''' and a FrozenColumnCount of 0 reads back as -1.
         ''' </summary>
-        Public Property LockedColumns() As Long
+        Public Property LockedColumns() As Long Implements ISalGrid.LockedColumns
             Get
                 Return FrozenColumnCount - 1
             End Get

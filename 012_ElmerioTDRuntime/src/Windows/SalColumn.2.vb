@@ -11,7 +11,7 @@ Partial Public Class SalColumn
 	Implements ISalField, IMessageable, ISalList, ISalCheckable, IVarLookupColumn
 	' Member variables
 
-	Public Function GetParentGrid() As IVarLookupParent
+	Public Function GetParentGrid() As IVarLookupParent Implements IVarLookupColumn.GetParentGrid
 		Try
 			' Returns Nothing when the grid does not implement IVarLookupParent.
 			If TypeOf m_MySalGrid Is IVarLookupParent Then
@@ -398,7 +398,7 @@ Partial Public Class SalColumn
         End Set
     End Property
 
-	Public Property ExtendedFormat() As String Implements ISalField.ExtendedFormat
+	Public Property ExtendedFormat() As String
 		Get
 			If Me.m_intFormat = SalFormat.Format.FMT_Picture Then
                 Return Me.Picture
@@ -554,7 +554,7 @@ Partial Public Class SalColumn
         End Set
     End Property
 
-    Public Property IsEdited() As Boolean Implements ISalField.IsEdited
+    Public Property IsEdited() As Boolean Implements ISalControl.IsEdited
         Get
             Return Me.m_MySalGrid.QueryColumnEditFlag(Me.m_MySalGrid.SelectedIndex, ColumnIndex)
         End Get

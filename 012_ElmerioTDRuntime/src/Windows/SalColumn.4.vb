@@ -214,7 +214,7 @@ Public ReadOnly Property SalProperties() As SalPropertyCollection
     ''' The Label of this column
     ''' </summary>
     ''' <remarks></remarks>
-    Public Property Label As Wpf.Emulation.Label Implements SalSystem.IVarLookupColumn.Label
+    Public Property Label As Wpf.Emulation.Label
         Get
             Return m_lblMyLabel
         End Get
@@ -223,7 +223,7 @@ Public ReadOnly Property SalProperties() As SalPropertyCollection
         End Set
     End Property
 
-    Public Property LabelName As String Implements SalSystem.IVarLookupColumn.LabelName
+    Public Property LabelName As String
         Get
             Return m_labelName
         End Get
@@ -253,6 +253,9 @@ Public ReadOnly Property SalProperties() As SalPropertyCollection
         Center = 4
         Full = 5
         General = 3
+        Near = Left
+        Far = Right
+        Justify = Full
     End Enum
 
     ''' <summary>
@@ -289,7 +292,7 @@ Public ReadOnly Property SalProperties() As SalPropertyCollection
     End Property
 
 
-    Public Property MaxDataLength() As Long
+    Public Property MaxDataLength() As Long Implements ISalField.MaxDataLength
         Get
             Return m_maxDataLength
 

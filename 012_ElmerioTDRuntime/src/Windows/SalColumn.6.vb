@@ -300,7 +300,7 @@ Namespace Windows
         End Sub
 
         'not implemnted
-        Friend ReadOnly Property hwnd() As Integer
+        Friend ReadOnly Property hwnd() As Integer Implements IMessageable.hwnd
             Get
                 ' Every read writes a warning trace, so reading this in a loop floods the trace.
                 SalTrace.WriteLine("SalColumn", "hwnd", "Property is not implemented for this class.", TraceLevel.Warning)

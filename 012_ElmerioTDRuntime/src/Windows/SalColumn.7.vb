@@ -15,15 +15,6 @@ Partial Public Class SalColumn
 
 #End Region
 
-   <Flags>
-   Public Enum Justification As Integer
-      General = 1
-      Far = 2
-      Near = 3
-      Center = 4
-      Justify = 5
-   End Enum
-
 #Region "Format event handling"
    ''' <summary>
    ''' Performs data formatting for DateTime vals

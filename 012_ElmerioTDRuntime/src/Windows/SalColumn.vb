@@ -323,7 +323,7 @@ Namespace Windows
         ' Window Class Methods
         ' ==========================================================================
         '
-        Public Function WindowClassName() As String
+        Public Function WindowClassName() As String Implements ISalWindow.WindowClassName
             ' When an alternate root is set, its type name is reported in place of this class's
             ' name.
             If m_AltRoot Is Nothing Then
@@ -332,15 +332,15 @@ Namespace Windows
             Return DirectCast(m_AltRoot, Object).GetType().Name
         End Function
 
-        Public Function BringWindowToTop() As Boolean
+        Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
             Return False
         End Function
 
-        Public Function Center() As Boolean
+        Public Function Center() As Boolean Implements ISalWindow.Center
             Return True
         End Function
 
-        Public ReadOnly Property ControlType() As Long
+        Public ReadOnly Property ControlType() As Long Implements ISalWindow.ControlType
             Get
                 Return SalConstants.ControlType.COLUMN
             End Get
@@ -350,7 +350,7 @@ Namespace Windows
         ''' Button columns use IsEnabled, while all others map to the inverse of IsReadOnly. With no
         ''' grid column the getter returns False and the setter does nothing.
         ''' </summary>
-        Public Property Enabled() As Boolean
+        Public Property Enabled() As Boolean Implements ISalWindow.Enabled
             Get
                 Dim bRet As Boolean
                 If Not (m_MySalColumn Is Nothing) Then
@@ -379,7 +379,7 @@ Namespace Windows
         ''' <summary>
         ''' When the font size is fractional, the conversion to Long rounds it.
         ''' </summary>
-        Public Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalLong) As Boolean Implements ISalUIElement.FontGet
+        Public Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalLong) As Boolean Implements ISalWindow.FontGet
             FontName = m_MySalColumn.Font.Name
             Size.Value = CType(m_MySalColumn.Font.Size, Long)
             EnhancementFlags.Value = SalWindows.FontGet(m_MySalColumn.Font.Bold, m_MySalColumn.Font.Italic, m_MySalColumn.Font.Strikeout, m_MySalColumn.Font.Underline)
@@ -389,21 +389,21 @@ Namespace Windows
         ''' The SalDecimal overloads all route through the SalLong version, so the values written
         ''' back are always whole numbers.
         ''' </summary>
-        Public Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalUIElement.FontGet
+        Public Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalWindow.FontGet
             Dim ret As Boolean
             Dim flags As SalLong = EnhancementFlags.ToSalLong
             ret = FontGet(FontName, Size, flags)
             EnhancementFlags = flags.ToSalDecimal
             Return ret
         End Function
-        Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalLong) As Boolean Implements ISalUIElement.FontGet
+        Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalLong) As Boolean Implements ISalWindow.FontGet
             Dim ret As Boolean
             Dim lngSize As SalLong = Size.ToSalLong
             ret = FontGet(FontName, lngSize, EnhancementFlags)
             Size = lngSize.ToSalDecimal
             Return ret
         End Function
-        Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalUIElement.FontGet
+        Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalWindow.FontGet
             Dim ret As Boolean
             Dim flags As SalLong
             Dim lngSize As SalLong = Size.ToSalLong
@@ -416,20 +416,20 @@ Namespace Windows
         ''' <summary>
         ''' Success only means a font object was produced; the column's font is replaced either way.
         ''' </summary>
-        Public Function FontSet(ByVal FontName As String, ByVal Size As Long, ByVal EnhancementFlags As Long) As Boolean Implements ISalUIElement.FontSet
+        Public Function FontSet(ByVal FontName As String, ByVal Size As Long, ByVal EnhancementFlags As Long) As Boolean Implements ISalWindow.FontSet
             m_MySalColumn.Font = SalWindows.FontSet(FontName, Size, EnhancementFlags)
             Return Not (m_MySalColumn.Font Is Nothing)
         End Function
 
-        Public Function FormUnitsToPixels(ByVal FormUnits As Decimal, ByVal bVertical As Boolean) As Long
+        Public Function FormUnitsToPixels(ByVal FormUnits As Decimal, ByVal bVertical As Boolean) As Long Implements ISalWindow.FormUnitsToPixels
             Return 0
         End Function
 
-        Public Function GetLocation(ByRef X As SalDecimal, ByRef Y As SalDecimal) As Boolean Implements ISalUIElement.GetLocation
+        Public Function GetLocation(ByRef X As SalDecimal, ByRef Y As SalDecimal) As Boolean Implements ISalWindow.GetLocation
             Return False
         End Function
 
-        Public Function GetNextChild(ByVal lngTypeMask As Long) As ISalWindow
+        Public Function GetNextChild(ByVal lngTypeMask As Long) As ISalWindow Implements ISalWindow.GetNextChild
             ' Only the COLUMN bit of the mask is tested. The next child is looked up by index
             ' through the grid's column handler.
             If (lngTypeMask And SalConstants.ControlType.COLUMN) = SalConstants.ControlType.COLUMN Then
@@ -441,11 +441,11 @@ Namespace Windows
             End If
         End Function
 
-        Public Function GetSize(ByRef Width As SalDecimal, ByRef Height As SalDecimal) As Boolean Implements ISalUIElement.GetSize
+        Public Function GetSize(ByRef Width As SalDecimal, ByRef Height As SalDecimal) As Boolean Implements ISalWindow.GetSize
             Return True
         End Function
 
-        Public Function GetState() As Long
+        Public Function GetState() As Long Implements ISalWindow.GetState
             If m_MySalColumn.IsVisible Then
                 Return 5
             End If
@@ -457,7 +457,7 @@ Namespace Windows
         ''' the length after cutting: "12345.67" with Length 5 gives "12345" and returns 5. Length
         ''' must not be negative, or Substring throws.
         ''' </summary>
-        Public Function GetText(ByRef sText As String, ByVal Length As Long) As Long
+        Public Function GetText(ByRef sText As String, ByVal Length As Long) As Long Implements ISalWindow.GetText
             sText = GetFormattedText(CurrentCellValue, Me.m_intFormat)
             If sText.Length > Length Then
                 sText = sText.Substring(0, CInt(Length))
@@ -465,12 +465,12 @@ Namespace Windows
             Return sText.Length
         End Function
 
-        Public Function Invalidate() As Boolean
+        Public Function Invalidate() As Boolean Implements ISalWindow.Invalidate
             'Not planning to implement this function
             Return True
         End Function
 
-        Public Function MoveObject(ByVal X As Decimal, ByVal Y As Decimal) As Boolean
+        Public Function MoveObject(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalWindow.MoveObject
             Return False
         End Function
 
@@ -500,15 +500,15 @@ Namespace Windows
             End Get
         End Property
 
-        Public Function PixelsToFormUnits(ByVal NumPixels As Long, ByVal bVertical As Boolean) As Decimal
+        Public Function PixelsToFormUnits(ByVal NumPixels As Long, ByVal bVertical As Boolean) As Decimal Implements ISalWindow.PixelsToFormUnits
             Return 0
         End Function
 
-        Public Function PutFocus() As Boolean
+        Public Function PutFocus() As Boolean Implements ISalWindow.PutFocus
             Return True
         End Function
 
-        Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalUIElement.SetLocation
+        Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalWindow.SetLocation
             Return False
         End Function
 
@@ -516,7 +516,7 @@ Namespace Windows
         ''' Only the width is applied. It is converted from form units against the grid's form, and
         ''' the height is ignored.
         ''' </summary>
-        Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean Implements ISalUIElement.SetSize
+        Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean Implements ISalWindow.SetSize
             m_MySalColumn.ColumnWidth = CInt(SalWindows.FormUnitsToPixels(Width, False, m_MySalGrid.FindForm))
             Return True
         End Function
@@ -533,7 +533,7 @@ Namespace Windows
         ''' <summary>
         ''' Unlike SetSize, the value is assigned as given with no unit conversion.
         ''' </summary>
-        Public Sub SetWidth(ByVal newWidth As Long) Implements ISalUIElement.SetWidth
+        Public Sub SetWidth(ByVal newWidth As Long)
             m_MySalColumn.ColumnWidth = newWidth
         End Sub
 
@@ -622,7 +622,7 @@ Namespace Windows
             End Set
         End Property
 
-        Public Property ToolTip() As String Implements Elmerio.TD.Runtime.SalSystem.ISalUIElement.ToolTip
+        Public Property ToolTip() As String
             Get
                 Return String.Empty
             End Get
@@ -631,11 +631,11 @@ Namespace Windows
             End Set
         End Property
 
-        Public Function Update() As Boolean Implements ISalUIElement.Update
+        Public Function Update() As Boolean Implements ISalWindow.Update
             Return True
         End Function
 
-        Public Property Visible() As Boolean
+        Public Property Visible() As Boolean Implements ISalWindow.Visible
             Get
                 Return m_MySalColumn.IsVisible
             End Get
@@ -677,11 +677,11 @@ Namespace Windows
             End Set
         End Property
 
-        Public Function VisWinGetText() As String Implements ISalUIElement.VisWinGetText
+        Public Function VisWinGetText() As String Implements ISalWindow.VisWinGetText
             Return m_MySalColumn.HeaderText
         End Function
 
-        Public Function VisWinSetFlags(ByVal WinFlags As Long, ByVal bState As Boolean) As Boolean Implements ISalUIElement.VisWinSetFlags
+        Public Function VisWinSetFlags(ByVal WinFlags As Long, ByVal bState As Boolean) As Boolean Implements ISalWindow.VisWinSetFlags
             ' Only one flag value is handled per call. A combined mask such as 3 matches no case
             ' and changes nothing, yet the call still returns True.
             Select Case WinFlags
@@ -733,7 +733,7 @@ Namespace Windows
         ''' Builds the mask from the stored flags. Required plus display only gives 1 Or 16 = 17.
         ''' Bit 16 follows m_DisplayOnly, so setting Enabled to False does not set it.
         ''' </summary>
-        Public Function VisWinGetFlags() As Long Implements ISalUIElement.VisWinGetFlags
+        Public Function VisWinGetFlags() As Long Implements ISalWindow.VisWinGetFlags
             Dim ret As Long
             If Me.m_Required Then
                 ret = 1
@@ -757,15 +757,15 @@ Namespace Windows
             Return ret
         End Function
 
-        Public Function VisWinSetStyle(ByVal nStyle As Long, ByVal bState As Boolean) As Boolean Implements ISalUIElement.VisWinSetStyle
+        Public Function VisWinSetStyle(ByVal nStyle As Long, ByVal bState As Boolean) As Boolean Implements ISalWindow.VisWinSetStyle
             Return False
         End Function
 
-        Public Function WindowGetProperty(ByVal Name As String, ByRef Value As String) As Boolean
+        Public Function WindowGetProperty(ByVal Name As String, ByRef Value As String) As Boolean Implements ISalWindow.WindowGetProperty
             Return SalWindows.GetSalProperty(m_SalProperties, Name, Value)
         End Function
 
-        Public Function CursorSet(ByVal curResource As Object, ByVal lngType As Long) As Boolean
+        Public Function CursorSet(ByVal curResource As Object, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
             SalTrace.WriteLine("SalColumn", "CursorSet", "Function not implemented.", TraceLevel.Warning)
             Return True
         End Function
@@ -775,12 +775,12 @@ Namespace Windows
             Return True
         End Function
 
-        Public Function CursorClear(ByVal lngType As Long) As Boolean
+        Public Function CursorClear(ByVal lngType As Long) As Boolean Implements ISalWindow.CursorClear
             SalTrace.WriteLine("SalColumn", "CursorClear", "Function not implemented.", TraceLevel.Warning)
             Return True
         End Function
 
-        Public Function CursorSetFile(ByVal sFile As String, ByVal lngType As Long) As Boolean
+        Public Function CursorSetFile(ByVal sFile As String, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSetFile
             SalTrace.WriteLine("SalColumn", "CursorSetFile", "Function not implemented.", TraceLevel.Warning)
             Return True
         End Function
@@ -799,7 +799,7 @@ Namespace Windows
         ''' IVarLookupParent. It returns Nothing when none is found or the walk throws, and the
         ''' error is only traced.
         ''' </summary>
-        Public Function GetParent() As IVarLookupParent
+        Public Function GetParent() As IVarLookupParent Implements IVarLookupWindow.GetParent
             Dim parentControl As IControl
             Try
                 If TypeOf m_MySalGrid.ParentControl Is IVarLookupParent Then

@@ -8,7 +8,7 @@ Namespace Windows
         Inherits SalColumn
         Implements Elmerio.TD.Runtime.SalSystem.IVarLookupFieldString
         'private data
-        Private m_StringType As StringType
+        Private m_StringType As Wpf.Emulation.StringType
 
 #Region " Set up empty objectreference etc"
         ''' <summary>
@@ -43,11 +43,11 @@ Namespace Windows
         ''' <summary>
         ''' gets or set the string type of this column
         ''' </summary>
-        Public Property StringType() As StringType
+        Public Property StringType() As Wpf.Emulation.StringType
             Get
                 Return m_StringType
             End Get
-            Set(ByVal Value As StringType)
+            Set(ByVal Value As Wpf.Emulation.StringType)
                 m_StringType = Value
             End Set
         End Property
@@ -72,7 +72,7 @@ Namespace Windows
         ''' </summary>
         ''' <value>the new value</value>
         ''' <returns>the current value</returns>
-        Public Property Value() As String Implements SalSystem.IVarLookupFieldString.Value
+        Public Property Value() As String
             Get
                 ' With a mask that is not kept locally, the stripped text is returned at once and
                 ' the checkbox mapping below is skipped.
@@ -283,7 +283,7 @@ Namespace Windows
         ''' gets a string independent from the datatype of the column.
         ''' Returns Nothing if the object can not be retrieved
         ''' </remarks>
-        Public Function GetObjectValue() As Object Implements SalSystem.IVarLookupField.GetObjectValue
+        Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
             Try
                 ' Reads Value, so masked text comes back stripped, while SetObjectValue writes
                 ' through NullableValue. Failures are traced as warnings and Nothing is returned.
@@ -302,7 +302,7 @@ Namespace Windows
         ''' <remarks>
         ''' errors are written to the trace
         ''' </remarks>
-        Public Sub SetObjectValue(ByVal oValue As Object) Implements SalSystem.IVarLookupField.SetObjectValue
+        Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
             Try
                 ' A Nothing input stays Nothing and the setter turns it into empty text. A value
                 ' CType cannot convert throws before the setter runs, so nothing is written and
@@ -321,7 +321,7 @@ Namespace Windows
         ''' Gets the value of the current field
         ''' </summary>
         ''' <returns>the value of the current cell of this field</returns>
-        Public Function GetValue() As String
+        Public Function GetValue() As String Implements IVarLookupFieldString.GetValue
             ' Goes through NullableValue, so masked text keeps its mask.
             Return NullableValue
         End Function
@@ -330,7 +330,7 @@ Namespace Windows
         ''' Sets the value of the current field
         ''' </summary>
         ''' <param name="value">the value the field will be set to</param>
-        Public Sub SetValue(ByVal value As String)
+        Public Sub SetValue(ByVal value As String) Implements IVarLookupFieldString.SetValue
             NullableValue = value
         End Sub
 #End Region
@@ -371,7 +371,7 @@ Namespace Windows
         ''' <summary>
         ''' Gets or set the value of the cell in the current row.
         ''' </summary>
-        Public Property Value() As Long Implements SalSystem.IVarLookupFieldLong.Value
+        Public Property Value() As Long
             Get
                 ' An empty current cell reads as 0, not Null. Emptiness is tested on CellText but
                 ' StrippedText is parsed. NumberStyles.Any accepts group separators, a currency
@@ -505,7 +505,7 @@ Namespace Windows
 #End Region
 
 #Region " GetObjectValue, SetObjectValue "
-        Public Function GetObjectValue() As Object Implements SalSystem.IVarLookupField.GetObjectValue
+        Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
 
             Try
                 ' Returns a boxed SalLong, which is SalLong.Null for an empty cell; on a parse
@@ -518,7 +518,7 @@ Namespace Windows
             End Try
         End Function
 
-        Public Sub SetObjectValue(ByVal oValue As Object) Implements SalSystem.IVarLookupField.SetObjectValue
+        Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
             Try
                 ' Conversion is left to the SalLong constructor; if it throws, nothing is assigned
                 ' and the failure is only traced as an error.
@@ -531,11 +531,11 @@ Namespace Windows
 #End Region
 
 #Region " Unity (SALStrings) Interface "
-        Public Function GetValue() As Elmerio.TD.Runtime.SalSystem.SalLong
+        Public Function GetValue() As Elmerio.TD.Runtime.SalSystem.SalLong Implements IVarLookupFieldLong.GetValue
             Return NullableValue
         End Function
 
-        Public Sub SetValue(ByVal value As Elmerio.TD.Runtime.SalSystem.SalLong)
+        Public Sub SetValue(ByVal value As Elmerio.TD.Runtime.SalSystem.SalLong) Implements IVarLookupFieldLong.SetValue
             NullableValue = value
         End Sub
 
@@ -582,7 +582,7 @@ Namespace Windows
         ''' <remarks>
         ''' if the Format FMT_Percentage is used, the value must be between 0..1
         ''' </remarks>
-        Public Property Value() As Decimal Implements SalSystem.IVarLookupFieldDecimal.Value
+        Public Property Value() As Decimal
             Get
                 ' Forwards to NullableValue, so checkbox mapping and percentage scaling apply;
                 ' what a Null cell yields depends on SalDecimal.Value.
@@ -780,7 +780,7 @@ Namespace Windows
         ''' the string value of this decimal
         ''' </summary>
         ''' <remarks>for Elmerio SALStrings interface support</remarks>
-        Public ReadOnly Property StringValue() As String Implements SalSystem.IVarLookupFieldDecimal.StringValue
+        Public ReadOnly Property StringValue() As String
             Get
                 ' How a Null value is rendered is decided by SalDecimal.ToString.
                 Return Me.NullableValue.ToString
@@ -794,7 +794,7 @@ Namespace Windows
         ''' Returns the value of the currently selected cell in the current format.
         ''' </summary>
         ''' <returns>the value as a SalDecimal, Nothing on error</returns>
-        Public Function GetObjectValue() As Object Implements SalSystem.IVarLookupField.GetObjectValue
+        Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
             Try
                 Return Me.NullableValue
             Catch ex As Exception
@@ -808,7 +808,7 @@ Namespace Windows
         ''' Sets The value of the currently selected cell. The value is expected in the current format.
         ''' </summary>
         ''' <param name="oValue">the new value</param>
-        Public Sub SetObjectValue(ByVal oValue As Object) Implements SalSystem.IVarLookupField.SetObjectValue
+        Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
             Try
                 Me.NullableValue = New Elmerio.TD.Runtime.SalSystem.SalDecimal((oValue))
             Catch ex As Exception
@@ -819,11 +819,11 @@ Namespace Windows
 
 #Region " Unity (SALStrings) Interface "
 
-        Public Function GetValue() As Elmerio.TD.Runtime.SalSystem.SalDecimal
+        Public Function GetValue() As Elmerio.TD.Runtime.SalSystem.SalDecimal Implements IVarLookupFieldDecimal.GetValue
             Return NullableValue
         End Function
 
-        Public Sub SetValue(ByVal value As Elmerio.TD.Runtime.SalSystem.SalDecimal)
+        Public Sub SetValue(ByVal value As Elmerio.TD.Runtime.SalSystem.SalDecimal) Implements IVarLookupFieldDecimal.SetValue
             NullableValue = value
         End Sub
 #End Region

@@ -295,7 +295,7 @@ Partial Public Class SalComboBox
 #End Region
 
 
-    Friend ReadOnly Property hwnd As Integer
+    Friend ReadOnly Property hwnd() As Integer Implements IMessageable.hwnd
         Get
             Return CType(Handle, IntPtr).ToInt32()
         End Get
@@ -306,7 +306,7 @@ Partial Public Class SalComboBox
     ''' GetObjectValue returns the value of the object
     ''' </summary>
     ''' --------------------------------------------------------------------------------
-    Public Function GetObjectValue() As Object Implements ISalField.GetObjectValue
+    Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
         ' Any exception from the Value getter is logged as a warning and Nothing is returned, so
         ' callers never see it.
         Try
@@ -323,7 +323,7 @@ Partial Public Class SalComboBox
     '''   Sets the value of the text to the passed object
     ''' </summary>
     ''' --------------------------------------------------------------------------------
-    Public Sub SetObjectValue(ByVal oValue As Object) Implements ISalField.SetObjectValue
+    Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
 
         ' CStr throws for values it cannot convert. That error, like any error from the setter, is
         ' logged at Error level and not rethrown.
@@ -386,7 +386,7 @@ Partial Public Class SalComboBox
     ''' in varName. If the variable specified in varName is not found, Nothing is
     ''' returned. varName is not case sensitive.</remarks>
     ''' --------------------------------------------------------------------------------
-    Public Function LateGet(ByVal varName As String) As Object
+    Public Function LateGet(ByVal varName As String) As Object Implements IVariableLookup.LateGet
         ' Unlike the overload with the flag, a name that is not found gives Nothing instead of an
         ' error.
         Return Me.LateGet(varName, False)
@@ -404,7 +404,7 @@ Partial Public Class SalComboBox
     ''' not found.</remarks>
     ''' --------------------------------------------------------------------------------
     Public Function LateGet(ByVal varName As String, _
-                            ByVal errorOnNotFound As Boolean) As Object
+                            ByVal errorOnNotFound As Boolean) As Object Implements IVariableLookup.LateGet
         Dim _value As Object = Nothing
 
         ' When the helper reports failure, Nothing is returned whatever it left in _value. Whether
@@ -427,7 +427,7 @@ Partial Public Class SalComboBox
     ''' the value specified in newValue.</remarks>
     ''' --------------------------------------------------------------------------------
     Public Sub LateSet(ByVal varName As String, _
-                       ByVal newValue As Object)
+                       ByVal newValue As Object) Implements IVariableLookup.LateSet
         ' Unlike the overload with the flag, a name that is not found is not reported.
         Me.LateSet(varName, newValue, False)
     End Sub
@@ -446,7 +446,7 @@ Partial Public Class SalComboBox
     ''' --------------------------------------------------------------------------------
     Public Sub LateSet(ByVal varName As String, _
                        ByVal newValue As Object, _
-                       ByVal errorOnNotFound As Boolean)
+                       ByVal errorOnNotFound As Boolean) Implements IVariableLookup.LateSet
         Dim _value As Object = newValue
 
         SalReflection.LateSetHelper(Me, varName, _value, errorOnNotFound)

@@ -112,7 +112,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Overloads Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalLong) As Boolean
+  Public Overloads Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalLong) As Boolean Implements ISalWindow.FontGet
     Try
       FontName = Me.Font.Name
       ' CLng rounds the font size half to even, so 8.5 gives 8 and 9.5 gives 10.
@@ -125,7 +125,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Overloads Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalLong) As Boolean
+  Public Overloads Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalLong) As Boolean Implements ISalWindow.FontGet
     Try
       ' The caller's Decimal is replaced with the rounded whole size, so a 10.5 font comes back as
       ' 10.
@@ -139,7 +139,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Overloads Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalDecimal) As Boolean
+  Public Overloads Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalWindow.FontGet
     Try
       ' The caller's Decimal flags are replaced with the value converted back from the Long
       ' result.
@@ -153,7 +153,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Overloads Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalDecimal) As Boolean
+  Public Overloads Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalWindow.FontGet
     Try
       Dim LongSize As SalLong = Size.ToSalLong()
       Dim LongEnhancementFlags As SalLong = EnhancementFlags.ToSalLong()
@@ -323,7 +323,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Function VisWinGetText() As String
+  Public Function VisWinGetText() As String Implements ISalWindow.VisWinGetText
     Try
       Return MyBase.Text
     Catch e As Exception
@@ -332,7 +332,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Function VisWinGetFlags() As Long
+  Public Function VisWinGetFlags() As Long Implements ISalWindow.VisWinGetFlags
     Dim lngRetVal As Long
     ' Each set flag is ORed into one mask. Required plus display-only gives 1 Or 16 = 17.
     If m_Required = True Then lngRetVal = 1 ' RTYP_FLG_REQUIRED
@@ -344,7 +344,7 @@ Partial Public Class SalComboBox
     Return lngRetVal
   End Function
 
-  Public Overloads Function VisWinSetFlags(ByVal WinFlags As Long, ByVal bState As Boolean) As Boolean
+  Public Overloads Function VisWinSetFlags(ByVal WinFlags As Long, ByVal bState As Boolean) As Boolean Implements ISalWindow.VisWinSetFlags
     Try
       ' Only a single flag value matches a Case. A combined value such as 17 (1 Or 16) changes
       ' nothing, yet the method still returns True.
@@ -377,7 +377,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Function FormUnitsToPixels(ByVal FormUnits As Decimal, ByVal bVertical As Boolean) As Long
+  Public Function FormUnitsToPixels(ByVal FormUnits As Decimal, ByVal bVertical As Boolean) As Long Implements ISalWindow.FormUnitsToPixels
     Try
       Return SalWindows.FormUnitsToPixels(FormUnits, bVertical, Me)
     Catch e As Exception
@@ -385,7 +385,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Function PixelsToFormUnits(ByVal NumPixels As Long, ByVal bVertical As Boolean) As Decimal
+  Public Function PixelsToFormUnits(ByVal NumPixels As Long, ByVal bVertical As Boolean) As Decimal Implements ISalWindow.PixelsToFormUnits
     Try
       Return SalWindows.PixelsToFormUnits(NumPixels, bVertical, Me)
     Catch e As Exception
@@ -393,7 +393,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Function StatusGetText(ByRef Text As String, ByVal MaxLen As Long) As Long
+  Public Function StatusGetText(ByRef Text As String, ByVal MaxLen As Long) As Long Implements ISalWindow.StatusGetText
     Dim StatusText As String = String.Empty
 
     ' This call sits outside the Try, so whatever it throws reaches the caller. If it returns
@@ -417,7 +417,7 @@ Partial Public Class SalComboBox
     End Try
   End Function
 
-  Public Function StatusSetText(ByVal Text As String) As Boolean
+  Public Function StatusSetText(ByVal Text As String) As Boolean Implements ISalWindow.StatusSetText
     Dim bStatus As Boolean = False
     Dim ParentForm As Form = SalManagedForm.GetParentForm(Me)
 
@@ -458,7 +458,7 @@ Partial Public Class SalComboBox
     End If
   End Function
 
-  Public Overloads Function CursorSet(ByVal curResource As Cursor, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
+  Public Overloads Function CursorSet(ByVal curResource As Cursor, ByVal lngType As Long) As Boolean
     ' Sets cursor for given Window.
     Dim bRetVal As Boolean = False
 
@@ -544,7 +544,7 @@ Partial Public Class SalComboBox
     Return bRetVal
   End Function
 
-  Public Overloads Function CursorSet(ByVal bytes As Byte(), ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
+  Public Overloads Function CursorSet(ByVal bytes As Byte(), ByVal lngType As Long) As Boolean
     Dim bRetVal As Boolean = False
 
     If bytes Is Nothing Then

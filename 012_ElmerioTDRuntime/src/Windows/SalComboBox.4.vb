@@ -30,7 +30,7 @@ Partial Public Class SalComboBox
     ''' </summary>
     Private m_labelName As String
 
-    Public Property IsEdited() As Boolean
+    Public Property IsEdited() As Boolean Implements ISalControl.IsEdited
         Get
             Return m_bEdited
         End Get

@@ -142,7 +142,7 @@ Namespace Windows
         ''' puts it back, so "^99:99" round-trips while m_strMask holds "99:99". Nothing or empty
         ''' clears the mask.
         ''' </summary>
-        Public Property InputMask() As String
+        Public Property InputMask() As String Implements ISalField.InputMask
 
             Get
                 If KeepMaskLocal Then
@@ -177,7 +177,7 @@ Namespace Windows
         ''' in place. While no picture was ever set, the Nothing field compares equal to
         ''' String.Empty in VB, so the getter returns an empty string.
         ''' </summary>
-        Public Property Picture() As String
+        Public Property Picture() As String Implements ISalField.Picture
 
             Get
                 If m_strPicture <> String.Empty Then
@@ -200,7 +200,7 @@ Namespace Windows
 
             End Set
         End Property
-        Public Property Format() As SalFormat.Format
+        Public Property Format() As SalFormat.Format Implements ISalField.Format
 
             Get
                 Return SalFormat.Format.FMT_Unformatted
@@ -214,7 +214,7 @@ Namespace Windows
         ''' MaxLength. A value outside the Integer range makes CInt throw, which is logged and
         ''' leaves MaxLength unchanged.
         ''' </summary>
-        Public Property MaxDataLength() As Long
+        Public Property MaxDataLength() As Long Implements ISalField.MaxDataLength
 
             Get
                 If MyBase.MaxLength = 0 Then
@@ -236,7 +236,7 @@ Namespace Windows
                 End Try
             End Set
         End Property
-        Public Overridable ReadOnly Property DataType() As Long
+        Public Overridable ReadOnly Property DataType() As Long Implements ISalField.DataType
 
             Get
                 Return If(StringType = StringType.LongStringType, 7L, 5L)
@@ -413,179 +413,6 @@ Namespace Windows
             ' Uses the raw Text rather than StrippedText, so any mask literals in the text are
             ' part of what IsNumeric sees.
             Return IsNumeric(Me.Text)
-        End Function
-
-        ''' <summary>
-        ''' Removes literal mask characters from the text, position by position. Where the mask has
-        ''' a placeholder (X ! a A 9 n N) the text character is kept; elsewhere it is kept only if
-        ''' it differs from the mask literal. Example: mask "99:99" and text "12:34" give "1234".
-        ''' The mask is indexed by text position, so the text must not be longer than the mask.
-        ''' Nothing for either argument throws; an empty mask returns False and leaves the text
-        ''' untouched; otherwise the result is True.
-        ''' </summary>
-        Friend Shared Function StripMask(ByRef MaskedText As String, ByVal Mask As String) As Boolean
-            'If the mask or maskedtext are nothing throw exception. Should never happen though.
-
-            If Mask Is Nothing OrElse MaskedText Is Nothing Then
-                Throw New NullReferenceException("Mask and Masked Text must have a value")
-            End If
-
-            If Mask = String.Empty Then
-                Return False
-            End If
-
-            Dim result As Boolean = False
-            Dim intMaxLength As Integer = Len(MaskedText)
-            Dim sb As New StringBuilder(intMaxLength)
-            Dim chMask, chMTC As Char
-            For i As Integer = 0 To intMaxLength - 1
-                result = False  'set this now because if we go thru the loop we will have an error.
-                chMask = Mask(i)
-                chMTC = MaskedText(i)
-
-                Select Case chMask
-
-                    Case "X"c, "!"c, "a"c, "A"c, "9"c, "n"c, "N"c
-
-                        sb.Append(chMTC)
-
-                    Case Else
-
-                        If chMask <> chMTC Then
-                            sb.Append(chMTC)
-                            'result will be false but we are 'supposed' to keep going...
-                        End If
-
-                End Select
-
-            Next
-
-            MaskedText = sb.ToString()
-            Return True
-
-        End Function
-        ''' <summary>
-        ''' Rebuilds masked text by walking the mask. Placeholder positions consume text characters
-        ''' and skip any that do not fit the placeholder. Literal positions always emit the mask
-        ''' character and consume a text character only when it is that same literal. Example: mask
-        ''' "99:99" gives "12:34" for text "1234" and also for "12:34". Output stops as soon as the
-        ''' text runs out, so it can be shorter than the mask. An empty or Nothing mask returns
-        ''' False and leaves the text as it was.
-        ''' </summary>
-        Friend Shared Function ApplyMask(ByRef MaskedText As String, ByVal Mask As String) As Boolean
-            'Tries to apply the mask to the MaskedText If the MaskedText is  selected text, 
-            'then it will try to replace the selected text with the new text.
-            'i.e. let's say you are entering a time. The mask is __:__ but when you enter it, 
-            'it is entered as  '::   '.  For the visual representation of the text it doesn't matter, 
-            'but when it is saved, (i.e. the FieldToStr function) 
-            'the mask is stripped and the last value of the string is used and it is invalid.
-
-            Dim strOriginalText As String = MaskedText
-            Dim intMTL As Integer = Len(strOriginalText)
-            Dim intTextPos As Integer = 0
-            Dim intMaskLen As Integer
-            If Mask <> "" Then
-                intMaskLen = Len(Mask)
-            Else
-                'we can not mask unmaskable!
-                Return False
-            End If
-
-            Dim sb As New StringBuilder(intMaskLen)
-            Dim chMC, chV As Char
-
-            For intMaskPos As Integer = 0 To intMaskLen - 1
-                ' The text index is capped at the mask length as well as the text length, so extra
-                ' input is dropped: mask "99:99" with "123456" still yields "12:34".
-                If intTextPos >= intMaskLen Then
-                    Exit For
-                End If
-
-                If intTextPos >= intMTL Then Exit For
-
-                chMC = Mask(intMaskPos)
-
-                Select Case chMC
-
-                    Case "X"c, "!"c, "a"c, "A"c, "9"c, "n"c, "N"c
-
-                        'while we haven't found it keep looking
-                        'loop thru the unmasked text until we find a match or end of untexted text.
-                        While intTextPos < intMaskLen AndAlso intTextPos < intMTL
-
-                            chV = strOriginalText.Chars(intTextPos)
-
-                            ' chV is passed by reference, so the "!", "A" and "N" placeholders
-                            ' append the upper-cased character.
-                            If IsValidCharForMask(chV, chMC) Then
-                                sb.Append(chV) 'only movin' on...
-                                intTextPos += 1
-                                Exit While
-                            End If
-
-                            intTextPos += 1
-
-                        End While
-
-                    Case Else
-
-                        sb.Append(chMC)
-                        ' Reached only while intTextPos is below the text length, which is checked
-                        ' above, so this index is in range.
-                        If chMC = strOriginalText.Chars(intTextPos) Then
-                            'only increment the textpos if we match.
-                            intTextPos += 1
-                        End If
-
-                End Select
-
-            Next
-
-            MaskedText = sb.ToString()
-            Return True
-
-        End Function
-        ''' <summary>
-        ''' Maps each placeholder to the characters it accepts: X any, ! any (upper-cased), a
-        ''' letter, A letter (upper-cased), 9 digit, n letter or digit, N letter or digit
-        ''' (upper-cased). Any other mask character rejects. TextChar is ByRef so the upper-casing
-        ''' reaches the caller.
-        ''' </summary>
-        Private Shared Function IsValidCharForMask(ByRef TextChar As Char, ByVal MaskChar As Char) As Boolean
-            'Return true if it is valid.  Alphabetics can be modified to uppercase if needed.
-            Select Case MaskChar
-                Case "X"c
-                    Return True
-                Case "!"c ' 'Optional, convert the letter to uppercase 
-                    TextChar = System.Char.ToUpper(TextChar)
-                    Return True
-                Case "a"c
-                    Return System.Char.IsLetter(TextChar)
-                Case "A"c
-
-                    If System.Char.IsLetter(TextChar) Then
-                        TextChar = System.Char.ToUpper(TextChar)
-                        Return True
-                    Else
-                        Return False
-                    End If
-                Case "9"c
-                    Return System.Char.IsDigit(TextChar)
-
-                Case "n"c
-                    Return System.Char.IsLetterOrDigit(TextChar)
-
-                Case "N"c
-                    If System.Char.IsLetterOrDigit(TextChar) Then
-                        TextChar = System.Char.ToUpper(TextChar)
-                        Return True
-                    Else
-                        Return False
-                    End If
-
-                Case Else
-                    Return False
-            End Select
         End Function
 
         ' provides the input Mask based on .Net's masking

@@ -33,6 +33,7 @@ Partial Public Class SalComboBox
     Protected m_strMask As String
     Protected m_FieldKeepMask As Boolean
     Protected m_Country As SalFormat.Country
+    Private m_AltRoot As ISalWindow
 
     Private m_strStatusText As String
     ''' <summary>
@@ -40,7 +41,6 @@ Partial Public Class SalComboBox
     ''' </summary>
     Private m_lastSelectedIndex As Integer
 
-    Friend Shared Property KeepMask() As Boolean
 #End Region
     Public Overrides Sub OnDragOver(ByVal arg As Elmerio.TD.Runtime.Wpf.Emulation.DragEventArgs)
         MyBase.OnDragOver(arg)
@@ -91,11 +91,11 @@ Partial Public Class SalComboBox
         SalWindows.dragSource = Nothing
         SalWindows.ClearAutoDragTimer()
 
-        If e.Button = MouseButtons.Left Then
+        If e.Button = Wpf.Emulation.MouseButtons.Left Then
             If e.Clicks = 1 Then
                 SalWindows.SendMsg(Me, 514L, SalWindows.GetMouseButtonUpMessageWParam(e), Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
             End If
-        ElseIf e.Button = MouseButtons.Right Then
+        ElseIf e.Button = Wpf.Emulation.MouseButtons.Right Then
             If e.Clicks = 1 Then
                 SalWindows.SendMsg(Me, 8264L, e.X, e.Y)
             End If
@@ -104,7 +104,7 @@ Partial Public Class SalComboBox
 
     Public Overrides Sub OnMouseDown(ByVal e As Elmerio.TD.Runtime.Wpf.Emulation.MouseEventArgs)
         MyBase.OnMouseDown(e)
-        If e.Button = MouseButtons.Left Then
+        If e.Button = Wpf.Emulation.MouseButtons.Left Then
             If e.Clicks = 1 Then
                 SalWindows.SendMsg(Me, 513L, SalWindows.GetMouseButtonDownMessageWParam(e), Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
             End If
@@ -123,7 +123,7 @@ Partial Public Class SalComboBox
                 SalWindows.StartAutoDragTimer(Me)
             End If
 
-        ElseIf e.Button = MouseButtons.Right Then
+        ElseIf e.Button = Wpf.Emulation.MouseButtons.Right Then
             If e.Clicks = 1 Then
                 SalWindows.SendMsg(Me, 516L, SalWindows.GetMouseButtonDownMessageWParam(e), Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
             End If
@@ -650,7 +650,7 @@ Partial Public Class SalComboBox
 
     <Browsable(False)> _
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Property Value() As String Implements Elmerio.TD.Runtime.SalSystem.IVarLookupFieldString.Value, Elmerio.TD.Runtime.SalSystem.IVarLookupControlString.Value
+    Public Property Value() As String
         Get
             Return Me.Text
         End Get
@@ -669,7 +669,7 @@ Partial Public Class SalComboBox
 
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
     <Browsable(False)> _
-    Public Property NullableValue() As String Implements Elmerio.TD.Runtime.SalSystem.IVarLookupFieldString.NullableValue, Elmerio.TD.Runtime.SalSystem.IVarLookupControlString.NullableValue
+    Public Property NullableValue() As String
         Get
             Return Me.Text
         End Get

@@ -10,7 +10,7 @@ Imports System.Drawing
 Namespace Windows
 
     Public Class SalDirTreeListBox
-        Inherits Wpf.Emulation.SalTreeView
+        Inherits SalTreeView
 
 #Region "Constant Definitions"
 

@@ -93,7 +93,7 @@ Public Class SalGeneralWindow
     ''' <summary>
     ''' Always 0, so code that needs a real handle gets none from this class.
     ''' </summary>
-    Friend ReadOnly Property hwnd() As Integer
+    Friend ReadOnly Property hwnd() As Integer Implements IMessageable.hwnd
         Get
             Return 0
         End Get
@@ -272,7 +272,7 @@ Public Class SalGeneralWindow
     Public Function CursorClear(ByVal lngType As Long) As Boolean Implements ISalWindow.CursorClear
     End Function
 
-    Public Function CursorSet(ByVal curResource As Byte(), ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
+    Public Function CursorSet(ByVal curResource As Byte(), ByVal lngType As Long) As Boolean
     End Function
 
     Public Function CursorSet(ByVal curResource As Object, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet

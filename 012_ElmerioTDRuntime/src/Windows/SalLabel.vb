@@ -5,7 +5,7 @@ Imports System.Windows
 Namespace Windows
 Public Class SalLabel
     Inherits Wpf.Emulation.Label
-    Implements ISalWindow
+    Implements ISalWindow, IMessageable, IVariableLookup
 
 
     Private m_AltRoot As ISalWindow
@@ -19,18 +19,18 @@ Public Class SalLabel
     End Sub
 
 
-    Public Function LateGet(ByVal varName As String) As Object Implements IMessageable.LateGet
+    Public Function LateGet(ByVal varName As String) As Object Implements IVariableLookup.LateGet
         Return Nothing
     End Function
 
-    Public Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object Implements IMessageable.LateGet
+    Public Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object Implements IVariableLookup.LateGet
         Return Nothing
     End Function
 
-    Public Sub LateSet(ByVal varName As String, ByVal newValue As Object) Implements IMessageable.LateSet
+    Public Sub LateSet(ByVal varName As String, ByVal newValue As Object) Implements IVariableLookup.LateSet
     End Sub
 
-    Public Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean) Implements IMessageable.LateSet
+    Public Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean) Implements IVariableLookup.LateSet
     End Sub
 
     Friend Sub FireClassEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireClassEvent
@@ -42,18 +42,18 @@ Public Class SalLabel
     Friend Sub FireUserEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireUserEvent
     End Sub
 
-    Friend ReadOnly Property hwnd() As Integer Implements ISalWindow.hwnd
+    Friend ReadOnly Property hwnd() As Integer Implements IMessageable.hwnd
         Get
             Return Handle.ToInt32
         End Get
     End Property
 
 
-    Public Function BringWindowToTop() As Boolean
+    Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
         Me.BringToFront()
     End Function
 
-    Public Function Center() As Boolean
+    Public Function Center() As Boolean Implements ISalWindow.Center
         ' Centring uses the form's initial size, not its current one, so a resized form gives the
         ' same position. With InitialWidth 400 and Width 101, CInt rounds 149.5 to the even value,
         ' giving 150. FindForm must return a Form or the cast throws.
@@ -63,22 +63,22 @@ Public Class SalLabel
         Return True
     End Function
 
-    Public Function ContextMenuSetPopup(ByVal menuName As SalContextMenu, ByVal flags As Long) As Boolean
+    Public Function ContextMenuSetPopup(ByVal menuName As SalContextMenu, ByVal flags As Long) As Boolean Implements ISalWindow.ContextMenuSetPopup
 
     End Function
 
 
-    Public ReadOnly Property ControlType() As Long
+    Public ReadOnly Property ControlType() As Long Implements ISalWindow.ControlType
         Get
             Return 2048
         End Get
     End Property
 
-    Public Function CursorClear(ByVal lngType As Long) As Boolean
+    Public Function CursorClear(ByVal lngType As Long) As Boolean Implements ISalWindow.CursorClear
 
     End Function
 
-    Public Function CursorSet(ByVal curResource As Object, ByVal lngType As Long) As Boolean
+    Public Function CursorSet(ByVal curResource As Object, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
 
     End Function
 
@@ -86,12 +86,12 @@ Public Class SalLabel
 
     End Function
 
-    Public Function CursorSetFile(ByVal sFile As String, ByVal lngType As Long) As Boolean
+    Public Function CursorSetFile(ByVal sFile As String, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSetFile
 
     End Function
 
 
-    Public Shadows Property Enabled() As Boolean
+    Public Shadows Property Enabled() As Boolean Implements ISalWindow.Enabled
         Get
             Return MyBase.Enabled
         End Get
@@ -100,7 +100,7 @@ Public Class SalLabel
         End Set
     End Property
 
-    Public Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalLong) As Boolean
+    Public Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalLong) As Boolean Implements ISalWindow.FontGet
         FontName = Me.Font.Name
         ' CLng rounds fractional sizes to the nearest whole number, with halves going to even: 8.5
         ' gives 8 and 9.5 gives 10.
@@ -115,7 +115,7 @@ Public Class SalLabel
     ''' These overloads convert the SalDecimal arguments to SalLong and call the SalLong version.
     ''' They then write the results back so the ByRef caller receives them.
     ''' </summary>
-    Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalLong) As Boolean
+    Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalLong) As Boolean Implements ISalWindow.FontGet
         Dim bResult As Boolean
         Dim args1 As SalLong = Size.ToSalLong
 
@@ -127,7 +127,7 @@ Public Class SalLabel
 
     End Function
 
-    Public Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalDecimal) As Boolean
+    Public Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalWindow.FontGet
         Dim bResult As Boolean
         Dim args2 As SalLong = EnhancementFlags.ToSalLong
 
@@ -140,7 +140,7 @@ Public Class SalLabel
     End Function
 
 
-    Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalDecimal) As Boolean
+    Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalWindow.FontGet
         Dim bResult As Boolean
         Dim args1 As SalLong = Size.ToSalLong
         Dim args2 As SalLong = EnhancementFlags.ToSalLong
@@ -154,7 +154,7 @@ Public Class SalLabel
 
     End Function
 
-    Public Function FontSet(ByVal FontName As String, ByVal Size As Long, ByVal EnhancementFlags As Long) As Boolean
+    Public Function FontSet(ByVal FontName As String, ByVal Size As Long, ByVal EnhancementFlags As Long) As Boolean Implements ISalWindow.FontSet
         Me.Font = SalWindows.FontSet(FontName, Size, EnhancementFlags)
 
         ' Success means the font built by SalWindows.FontSet was not Nothing.
@@ -169,7 +169,7 @@ Public Class SalLabel
         Return True
     End Function
 
-    Public Function MoveObject(ByVal X As Decimal, ByVal Y As Decimal) As Boolean
+    Public Function MoveObject(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalWindow.MoveObject
         ' X and Y are offsets added to the current position, unlike SetLocation, which places the
         ' label absolutely.
         Dim x_offset As Integer = CInt(SalWindows.FormUnitsToPixels(X, False, Me.FindForm))
@@ -185,30 +185,30 @@ Public Class SalLabel
 
     End Sub
 
-    Public Function FormUnitsToPixels(ByVal FormUnits As Decimal, ByVal bVertical As Boolean) As Long
+    Public Function FormUnitsToPixels(ByVal FormUnits As Decimal, ByVal bVertical As Boolean) As Long Implements ISalWindow.FormUnitsToPixels
         Return SalWindows.FormUnitsToPixels(FormUnits, bVertical, Me.FindForm)
     End Function
 
-    Public Function GetItemName(ByRef strItemName As String) As Boolean
+    Public Function GetItemName(ByRef strItemName As String) As Boolean Implements ISalWindow.GetItemName
         strItemName = Me.Name
         Return True
     End Function
 
-    Public Function GetLocation(ByRef X As SalDecimal, ByRef Y As SalDecimal) As Boolean
+    Public Function GetLocation(ByRef X As SalDecimal, ByRef Y As SalDecimal) As Boolean Implements ISalWindow.GetLocation
         X.Value = SalWindows.PixelsToFormUnits(CLng(Me.Left), False, Me.FindForm)
         Y.Value = SalWindows.PixelsToFormUnits(CLng(Me.Top), True, Me.FindForm)
 
         Return True
     End Function
 
-    Public Function GetNextChild(ByVal lngTypeMask As Long) As ISalWindow
+    Public Function GetNextChild(ByVal lngTypeMask As Long) As ISalWindow Implements ISalWindow.GetNextChild
         ' With no ISalParentWindow ancestor, parentForm is Nothing and the next call throws
         ' NullReferenceException.
         Dim parentForm As ISalParentWindow = CType(Form.GetAncestorOfType(Me, GetType(ISalParentWindow)), ISalParentWindow)
         Return parentForm.GetNextChildHelper(Me, lngTypeMask)
     End Function
 
-    Public Function GetSize(ByRef Width As SalDecimal, ByRef Height As SalDecimal) As Boolean
+    Public Function GetSize(ByRef Width As SalDecimal, ByRef Height As SalDecimal) As Boolean Implements ISalWindow.GetSize
         Width.Value = SalWindows.PixelsToFormUnits(CLng(Wpf.Emulation.Utils.GetWidth(Me)), False, Me.FindForm)
         Height.Value = SalWindows.PixelsToFormUnits(CLng(Wpf.Emulation.Utils.GetHeight(Me)), True, Me.FindForm)
 
@@ -216,7 +216,7 @@ Public Class SalLabel
 
     End Function
 
-    Public Function GetState() As Long
+    Public Function GetState() As Long Implements ISalWindow.GetState
         ' Only visibility affects the result. The enabled state is not considered.
         If Me.Visible Then
             Return 5
@@ -225,7 +225,7 @@ Public Class SalLabel
         Return 2
     End Function
 
-    Public Function GetText(ByRef strText As String, ByVal Length As Long) As Long
+    Public Function GetText(ByRef strText As String, ByVal Length As Long) As Long Implements ISalWindow.GetText
         ' The result may be shorter than Length when the text is shorter. A Length of 0 yields an
         ' empty string, and a negative Length makes Strings.Left throw.
         strText = Strings.Left(Me.Text, CInt(Length))
@@ -246,16 +246,16 @@ Public Class SalLabel
     End Property
 
 
-    Public Function PixelsToFormUnits(ByVal NumPixels As Long, ByVal bVertical As Boolean) As Decimal
+    Public Function PixelsToFormUnits(ByVal NumPixels As Long, ByVal bVertical As Boolean) As Decimal Implements ISalWindow.PixelsToFormUnits
         Return SalWindows.PixelsToFormUnits(NumPixels, bVertical, Me.FindForm)
     End Function
 
-    Public Function PutFocus() As Boolean
+    Public Function PutFocus() As Boolean Implements ISalWindow.PutFocus
 
     End Function
 
 
-    Public Function SalColorGet(ByVal salColorIndex As Long) As Long
+    Public Function SalColorGet(ByVal salColorIndex As Long) As Long Implements ISalWindow.SalColorGet
         ' Only indexes 5 and 8 map to real colours. Every other index, including 100 and 101,
         ' reports 0.
         Select Case salColorIndex
@@ -278,7 +278,7 @@ Public Class SalLabel
 
     End Function
 
-    Public Function SalColorSet(ByVal salColorIndex As Long, ByVal salColor As Long) As Boolean
+    Public Function SalColorSet(ByVal salColorIndex As Long, ByVal salColor As Long) As Boolean Implements ISalWindow.SalColorSet
         ' Only indexes 5 and 8 change a colour and return True. Any other index leaves the colours
         ' unchanged and returns False.
         Select Case salColorIndex
@@ -303,7 +303,7 @@ Public Class SalLabel
 
     End Function
 
-    Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean
+    Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalWindow.SetLocation
         Try
             ' Coordinates are absolute form units, converted against the form that FindForm
             ' returns. A docked toolbar then shifts the result: with Y converting to 40 pixels and
@@ -340,7 +340,7 @@ Public Class SalLabel
 
     End Function
 
-    Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean
+    Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean Implements ISalWindow.SetSize
 
         ' Unlike SetLocation, no toolbar offset is applied here, and conversion errors are not
         ' caught.
@@ -350,15 +350,15 @@ Public Class SalLabel
         Return True
     End Function
 
-    Public Function StatusGetText(ByRef Text As String, ByVal MaxLen As Long) As Long
+    Public Function StatusGetText(ByRef Text As String, ByVal MaxLen As Long) As Long Implements ISalWindow.StatusGetText
 
     End Function
 
-    Public Function StatusSetText(ByVal Text As String) As Boolean
+    Public Function StatusSetText(ByVal Text As String) As Boolean Implements ISalWindow.StatusSetText
 
     End Function
 
-    Public Overrides Property Text() As String
+    Public Overrides Property Text() As String Implements ISalWindow.Text
         Get
             Return MyBase.Text
         End Get
@@ -367,7 +367,7 @@ Public Class SalLabel
         End Set
     End Property
 
-    Public Function TrackPopupMenu(ByVal menuName As SalContextMenu, ByVal flags As Long, ByVal xPos As Long, ByVal yPos As Long) As Boolean
+    Public Function TrackPopupMenu(ByVal menuName As SalContextMenu, ByVal flags As Long, ByVal xPos As Long, ByVal yPos As Long) As Boolean Implements ISalWindow.TrackPopupMenu
 
     End Function
 
@@ -386,19 +386,19 @@ Public Class SalLabel
         End Set
     End Property
 
-    Public Function VisWinGetFlags() As Long
+    Public Function VisWinGetFlags() As Long Implements ISalWindow.VisWinGetFlags
 
     End Function
 
-    Public Function VisWinGetText() As String
+    Public Function VisWinGetText() As String Implements ISalWindow.VisWinGetText
         Return Me.Text
     End Function
 
-    Public Function VisWinSetFlags(ByVal WinFlags As Long, ByVal bState As Boolean) As Boolean
+    Public Function VisWinSetFlags(ByVal WinFlags As Long, ByVal bState As Boolean) As Boolean Implements ISalWindow.VisWinSetFlags
 
     End Function
 
-    Public Function VisWinSetStyle(ByVal Style As Long, ByVal bState As Boolean) As Boolean
+    Public Function VisWinSetStyle(ByVal Style As Long, ByVal bState As Boolean) As Boolean Implements ISalWindow.VisWinSetStyle
         Try
             Select Case Style
                 Case Else
@@ -420,7 +420,7 @@ Public Class SalLabel
 
     End Function
 
-    Public Function WindowClassName() As String
+    Public Function WindowClassName() As String Implements ISalWindow.WindowClassName
         ' When an alternate root is set, the label reports that root's class name instead of its
         ' own.
         If (m_AltRoot Is Nothing) Then
@@ -430,7 +430,7 @@ Public Class SalLabel
         End If
     End Function
 
-    Public Function WindowGetProperty(ByVal Name As String, ByRef Value As String) As Boolean
+    Public Function WindowGetProperty(ByVal Name As String, ByRef Value As String) As Boolean Implements ISalWindow.WindowGetProperty
 
     End Function
 

@@ -288,7 +288,7 @@ Namespace Windows
 #End Region
 #Region "Sal Platform Independent"
 
-        Friend ReadOnly Property hwnd() As Int32
+        Friend ReadOnly Property hwnd() As Int32 Implements IMessageable.hwnd
             Get
                 Return Me.Handle.ToInt32()
             End Get
@@ -305,7 +305,7 @@ Namespace Windows
         ''' up through each ancestor. It returns Nothing when no ancestor qualifies, when there is
         ''' no parent, or when the walk throws.
         ''' </summary>
-        Public Function GetParent() As SalSystem.IVarLookupParent
+        Public Function GetParent() As SalSystem.IVarLookupParent Implements IVarLookupWindow.GetParent
             Try
                 If TypeOf (Me.ParentControl) Is SalSystem.IVarLookupParent Then Return Me.ParentControl
                 If Me.ParentControl IsNot Nothing Then
@@ -331,11 +331,11 @@ Namespace Windows
         ''' <summary>
         ''' Lookup failure is not reported as an error here; an unknown name returns Nothing.
         ''' </summary>
-        Public Function LateGet(ByVal varName As String) As Object
+        Public Function LateGet(ByVal varName As String) As Object Implements IVariableLookup.LateGet
             Return LateGet(varName, False)
         End Function
 
-        Public Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object
+        Public Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object Implements IVariableLookup.LateGet
             Dim returnValue As Object = Nothing
             ' The helper reports success through its return value and the result through
             ' returnValue. On failure, Nothing is returned even if returnValue was set.
@@ -351,11 +351,11 @@ Namespace Windows
         ''' <summary>
         ''' Writing to an unknown name is not reported as an error through this overload.
         ''' </summary>
-        Public Sub LateSet(ByVal varName As String, ByVal newValue As Object)
+        Public Sub LateSet(ByVal varName As String, ByVal newValue As Object) Implements IVariableLookup.LateSet
             LateSet(varName, newValue, False)
         End Sub
 
-        Public Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean)
+        Public Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean) Implements IVariableLookup.LateSet
             SalReflection.LateSetHelper(Me, varName, newValue, errorOnNotFound)
         End Sub
 #End Region
@@ -393,7 +393,7 @@ Namespace Windows
         '
         ' Returns:
         '     The class name of the element.
-        Public Function WindowClassName() As String
+        Public Function WindowClassName() As String Implements ISalWindow.WindowClassName
             Try
                 ' When an alternate root is set, its type name is reported instead of this
                 ' control's own type name.

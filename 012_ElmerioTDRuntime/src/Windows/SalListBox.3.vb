@@ -40,7 +40,7 @@ Namespace Windows
       ''' <summary>
       ''' Bring a window in front of the other windows.
       ''' </summary>
-      Public Function BringWindowToTop() As Boolean
+      Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
          Try
             Me.BringToFront()
          Catch ex As Exception

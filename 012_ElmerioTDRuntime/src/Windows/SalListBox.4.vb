@@ -32,11 +32,10 @@ Partial Public Class SalListBox
     ''' <param name="curResource">The cursor to use.</param>
     ''' <param name="lngType">The state in which to use the new cursor. </param>
     ''' <returns>TRUE on success.</returns>
-    Public Function CursorSet(ByVal curResource As Cursor, ByVal lngType As Long) As Boolean _
-    Implements ISalControl.CursorSet
+    Public Function CursorSet(ByVal curResource As Cursor, ByVal lngType As Long) As Boolean
         Dim bRet As Boolean = False
         If curResource Is Nothing Then
-            SalSystem.SalTrace.WriteLine("SalListBox", "CursorSet", "Argument 'curResource As Cursor' is null", Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "CursorSet", "Argument 'curResource As Cursor' is null", TraceLevel.Error)
         Else
             ' Type 1 is applied to the control at once and also kept as the normal cursor. Types 2
             ' and 3 are only stored, and the control's cursor is not changed.
@@ -52,7 +51,7 @@ Partial Public Class SalListBox
                     m_NoDragCursor = curResource
                     bRet = True
                 Case Else
-                    SalSystem.SalTrace.WriteLine("SalTextBox", "CursorSet", "Incorrect value given for second argument 'lngType'", Diagnostics.TraceLevel.Warning)
+                    SalSystem.SalTrace.WriteLine("SalTextBox", "CursorSet", "Incorrect value given for second argument 'lngType'", TraceLevel.Warning)
             End Select
         End If
         Return bRet
@@ -72,7 +71,7 @@ Partial Public Class SalListBox
                 m_NoDragCursor = Nothing
                 bRet = True
             Case Else
-                SalSystem.SalTrace.WriteLine("SalTextBox", "CursorClear", "Incorrect value given for argument 'lngType'", Diagnostics.TraceLevel.Warning)
+                SalSystem.SalTrace.WriteLine("SalTextBox", "CursorClear", "Incorrect value given for argument 'lngType'", TraceLevel.Warning)
         End Select
         Return bRet
     End Function
@@ -90,7 +89,7 @@ Partial Public Class SalListBox
         Dim bRet As Boolean = False
         ' A null or empty path is rejected before the Cursor constructor is called.
         If sFile Is Nothing OrElse sFile = String.Empty Then
-            SalSystem.SalTrace.WriteLine("SalListBox", "CursorSetFile", "Argument 'sFile As String' is null", Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "CursorSetFile", "Argument 'sFile As String' is null", TraceLevel.Error)
             Return bRet
         End If
 
@@ -98,7 +97,7 @@ Partial Public Class SalListBox
         Try
             resource = New Cursor(sFile)
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "CursorSetFile", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "CursorSetFile", "Exception occured: " & ex.Message, TraceLevel.Error)
         End Try
         ' If the file could not be loaded, resource stays Nothing, no cursor field changes, and
         ' False is returned.
@@ -115,7 +114,7 @@ Partial Public Class SalListBox
                     m_NoDragCursor = resource
                     bRet = True
                 Case Else
-                    SalSystem.SalTrace.WriteLine("SalTextBox", "CursorSetFile", "Incorrect value given for argument 'lngType'", Diagnostics.TraceLevel.Warning)
+                    SalSystem.SalTrace.WriteLine("SalTextBox", "CursorSetFile", "Incorrect value given for argument 'lngType'", TraceLevel.Warning)
             End Select
         End If
         Return bRet
@@ -127,19 +126,18 @@ Partial Public Class SalListBox
     ''' <param name="bytes">The content of a cursor file.</param>
     ''' <param name="lngType">The state in which to use the new cursor. </param>
     ''' <returns>TRUE on success.</returns>
-    Public Function CursorSet(ByVal bytes As Byte(), ByVal lngType As Long) As Boolean _
-    Implements ISalControl.CursorSet
+    Public Function CursorSet(ByVal bytes As Byte(), ByVal lngType As Long) As Boolean
         Dim bRet As Boolean = False
         Dim resource As Cursor = Nothing
         Dim stream As Stream
         If bytes Is Nothing Then
-            SalSystem.SalTrace.WriteLine("SalPicture", "CursorSetFile", "Argument 'byte array is null", Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalPicture", "CursorSetFile", "Argument 'byte array is null", TraceLevel.Error)
         Else
             Try
                 stream = New MemoryStream(bytes)
                 resource = New Cursor(stream)
             Catch ex As Exception
-                SalSystem.SalTrace.WriteLine("SalPicture", "CursorSetFile", ex.Message, Diagnostics.TraceLevel.Error)
+                SalSystem.SalTrace.WriteLine("SalPicture", "CursorSetFile", ex.Message, TraceLevel.Error)
                 resource = Nothing
             End Try
             ' Bytes that do not form a valid cursor leave resource as Nothing, so no state changes
@@ -157,7 +155,7 @@ Partial Public Class SalListBox
                         m_NoDragCursor = resource
                         bRet = True
                     Case Else
-                        SalSystem.SalTrace.WriteLine("SalTextBox", "CursorSetFile", "Incorrect value given for argument 'lngType'", Diagnostics.TraceLevel.Warning)
+                        SalSystem.SalTrace.WriteLine("SalTextBox", "CursorSetFile", "Incorrect value given for argument 'lngType'", TraceLevel.Warning)
                 End Select
             End If
         End If
@@ -174,7 +172,7 @@ Partial Public Class SalListBox
         Return True
     End Function
 
-    Public Property IsEdited() As Boolean
+    Public Property IsEdited() As Boolean Implements ISalControl.IsEdited
         Get
             Return m_bEdited
         End Get
@@ -212,7 +210,7 @@ Partial Public Class SalListBox
                 Return Me.SelectedIndex
             End If
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "VisListSetFocusIndex", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "VisListSetFocusIndex", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return -1
         End Try
     End Function
@@ -237,7 +235,7 @@ Partial Public Class SalListBox
                 Return Me.SelectedIndex
             End If
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "VisListGetFocusIndex", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "VisListGetFocusIndex", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return -1
         End Try
     End Function
@@ -255,7 +253,7 @@ Partial Public Class SalListBox
                 Return Me.SelectedIndices.Count
             End If
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return -1
         End Try
     End Function
@@ -302,11 +300,11 @@ Partial Public Class SalListBox
                 End If
             End If
         Catch ex As ArgumentOutOfRangeException
-            SalSystem.SalTrace.WriteLine("SalListBox", "VisListFindString", "The index was greater than the count of items in the collection OR the index was less than zero.", Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "VisListFindString", "The index was greater than the count of items in the collection OR the index was less than zero.", TraceLevel.Error)
         Catch ex As NullReferenceException
-            SalSystem.SalTrace.WriteLine("SalListBox", "VisListFindString", "Null Reference Exception.", Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "VisListFindString", "Null Reference Exception.", TraceLevel.Error)
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "VisListFindString", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "VisListFindString", "Exception occured: " & ex.Message, TraceLevel.Error)
         End Try
         Return returnValue
     End Function
@@ -322,10 +320,10 @@ Partial Public Class SalListBox
                 Return String.Empty
             End If
         Catch ex As ArgumentOutOfRangeException
-            SalSystem.SalTrace.WriteLine("SalListBox", "VisListGetText", "The specified index was outside the range of valid values.", Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "VisListGetText", "The specified index was outside the range of valid values.", TraceLevel.Error)
             Return String.Empty
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "VisListGetText", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "VisListGetText", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return String.Empty
         End Try
     End Function
@@ -368,7 +366,7 @@ Partial Public Class SalListBox
                 Return True
             End If
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "VisWinSetTabOrder", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "VisWinSetTabOrder", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function
@@ -396,7 +394,7 @@ Partial Public Class SalListBox
             End If
             Return strText.Length
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "GetControlLabelText", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "GetControlLabelText", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return 0
         End Try
     End Function
@@ -414,7 +412,7 @@ Partial Public Class SalListBox
             End If
             Return True
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "SetControlLabelText", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "SetControlLabelText", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function
@@ -438,7 +436,7 @@ Partial Public Class SalListBox
                 Return False
             End If
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "HideControlAndLabel", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "HideControlAndLabel", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function
@@ -476,7 +474,7 @@ Partial Public Class SalListBox
             End If
             Return True
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "ShowControlAndLabel", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "ShowControlAndLabel", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function
@@ -494,7 +492,7 @@ Partial Public Class SalListBox
             End If
             Return True
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "DisableControlAndLabel", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "DisableControlAndLabel", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function
@@ -513,7 +511,7 @@ Partial Public Class SalListBox
             End If
             Return True
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "EnableControlAndLabel", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "EnableControlAndLabel", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function
@@ -624,10 +622,10 @@ Partial Public Class SalListBox
                 returnValue = False
             End If
         Catch ex As ArgumentOutOfRangeException
-            SalSystem.SalTrace.WriteLine("SalListBox", "SetMultiSelect", "The specified index was outside the range of valid values.", Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "SetMultiSelect", "The specified index was outside the range of valid values.", TraceLevel.Error)
             Me.m_bIndexChangedByCode = False
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "SetMultiSelect", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "SetMultiSelect", "Exception occured: " & ex.Message, TraceLevel.Error)
             Me.m_bIndexChangedByCode = False
         End Try
         Return returnValue
@@ -659,7 +657,7 @@ Partial Public Class SalListBox
                 Return False
             End If
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function
@@ -686,7 +684,7 @@ Partial Public Class SalListBox
                 Return False
             End If
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function
@@ -713,7 +711,7 @@ Partial Public Class SalListBox
                 Return False
             End If
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function
@@ -741,7 +739,7 @@ Partial Public Class SalListBox
                 Return False
             End If
         Catch ex As Exception
-            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, Diagnostics.TraceLevel.Error)
+            SalSystem.SalTrace.WriteLine("SalListBox", "GetMultiSelect", "Exception occured: " & ex.Message, TraceLevel.Error)
             Return False
         End Try
     End Function

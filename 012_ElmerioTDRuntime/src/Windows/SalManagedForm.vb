@@ -201,7 +201,7 @@ Namespace Windows
       End Get
     End Property
 
-    Public Shadows Property Enabled() As Boolean
+    Public Shadows Property Enabled() As Boolean Implements ISalWindow.Enabled
       Get
         Return mEnabled
       End Get
@@ -318,7 +318,7 @@ Namespace Windows
     End Sub
 
     ' Set Location of a control within a form
-    Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean
+    Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalWindow.SetLocation
         Return Me.SetLocation(X, Y, Me)
     End Function
 
@@ -361,7 +361,7 @@ Namespace Windows
     End Function
 
 
-    Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean
+    Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean Implements ISalWindow.SetSize
         Return Me.SetSize(Width, Height, Me)
     End Function
 

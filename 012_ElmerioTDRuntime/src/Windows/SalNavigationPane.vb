@@ -602,7 +602,7 @@ Namespace Windows
 #Region "ISalWindow Members"
         'Order members in the same as in Emulation API Developer Guide
 
-        ReadOnly Property hwnd() As Integer Implements ISalWindow.hwnd
+        ReadOnly Property hwnd() As Integer Implements IMessageable.hwnd
             Get
                 SalTrace.WriteLine("SalNavigationPane", "hwnd", "Method not implemented", TraceLevel.Warning)
             End Get
@@ -639,7 +639,7 @@ Namespace Windows
             SalTrace.WriteLine("SalNavigationPane", "CursorSetFile", "Method not implemented", TraceLevel.Warning)
         End Function
 
-        Public Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Int64) As Boolean Implements ISalWindow.CursorSet
+        Public Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Int64) As Boolean
 
         End Function
 

@@ -35,7 +35,7 @@ Partial Public Class SalQuickGraph
     ''' <param name="MsgEventArgs">The event arguments that describe the user-defined event being 
     ''' sent.</param>
     '''-----------------------------------------------------------------------------
-    Public Shadows Sub FireUserEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements ISalControl.FireUserEvent
+    Public Shadows Sub FireUserEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireUserEvent
         ' Routes a message number to its On* handler. A number below WM_USER that is not listed
         ' here is dropped without any handler running.
         Select Case MsgEventArgs.Message
@@ -199,7 +199,7 @@ Partial Public Class SalQuickGraph
 
     End Sub
 
-    Public ReadOnly Property hwnd() As Integer Implements ISalControl.hwnd
+    Public ReadOnly Property hwnd() As Integer Implements IMessageable.hwnd
         Get
             Return CInt(Me.Handle)
         End Get
@@ -829,11 +829,11 @@ Partial Public Class SalQuickGraph
         SalTrace.WriteLine("SalQuickGraph", "CursorSet", "Method not implemented", TraceLevel.Warning)
     End Function
 
-    Public Function CursorSet(ByVal curResource As System.Windows.Input.Cursor, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
+    Public Function CursorSet(ByVal curResource As System.Windows.Input.Cursor, ByVal lngType As Long) As Boolean
         SalTrace.WriteLine("SalQuickGraph", "CursorSet", "Method not implemented", TraceLevel.Warning)
     End Function
 
-    Public Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
+    Public Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Long) As Boolean
         SalTrace.WriteLine("SalQuickGraph", "CursorSet", "Method not implemented", TraceLevel.Warning)
     End Function
 

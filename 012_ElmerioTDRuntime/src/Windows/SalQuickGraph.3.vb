@@ -15,11 +15,11 @@ Namespace Windows
         ''' </summary>
         Private m_tileToParent As Boolean
 
-        Public Function CursorClear(lngType As Long) As Boolean
+        Public Function CursorClear(lngType As Long) As Boolean Implements ISalWindow.CursorClear
             SalTrace.WriteLine("SalQuickGraph", "CursorClear", "Method not implemented", TraceLevel.Warning)
         End Function
 
-        Public Function CursorSetFile(sFile As String, lngType As Long) As Boolean
+        Public Function CursorSetFile(sFile As String, lngType As Long) As Boolean Implements ISalWindow.CursorSetFile
             SalTrace.WriteLine("SalQuickGraph", "CursorSetFile", "Method not implemented", TraceLevel.Warning)
         End Function
 
@@ -44,7 +44,7 @@ Namespace Windows
         ''' Defaults errorOnNotFound to False, so a name that cannot be resolved yields Nothing
         ''' rather than being treated as an error.
         ''' </summary>
-        Public Overloads Function LateGet(varName As String) As Object Implements ITaskVariableLookup.LateGet
+        Public Overloads Function LateGet(varName As String) As Object Implements IVariableLookup.LateGet
             Return LateGet(varName, False)
         End Function
 
@@ -53,7 +53,7 @@ Namespace Windows
         ''' a failed lookup to Nothing, so callers cannot tell a missing variable from one that
         ''' holds Nothing.
         ''' </summary>
-        Public Overloads Function LateGet(varName As String, errorOnNotFound As Boolean) As Object Implements ITaskVariableLookup.LateGet
+        Public Overloads Function LateGet(varName As String, errorOnNotFound As Boolean) As Object Implements IVariableLookup.LateGet
             Dim result As Object = Nothing
             ' When the helper reports failure, any value left in result is ignored.
             If SalReflection.LateGetHelper(Me, varName, result, errorOnNotFound) Then
@@ -66,11 +66,11 @@ Namespace Windows
         ''' <summary>
         ''' Defaults errorOnNotFound to False, in step with the one-argument LateGet.
         ''' </summary>
-        Public Overloads Sub LateSet(varName As String, newValue As Object) Implements ITaskVariableLookup.LateSet
+        Public Overloads Sub LateSet(varName As String, newValue As Object) Implements IVariableLookup.LateSet
             LateSet(varName, newValue, False)
         End Sub
 
-        Public Overloads Sub LateSet(varName As String, newValue As Object, errorOnNotFound As Boolean) Implements ITaskVariableLookup.LateSet
+        Public Overloads Sub LateSet(varName As String, newValue As Object, errorOnNotFound As Boolean) Implements IVariableLookup.LateSet
 
             ' Resolution and assignment are left entirely to the helper. This overload adds
             ' nothing beyond passing the flag through.

@@ -22,7 +22,7 @@ Imports System.Windows.Input
 Namespace Windows
 Partial Public Class SalQuickGraph
     Inherits Wpf.Emulation.Panel
-    Implements ISalControl, ISalDragDrop
+    Implements ISalControl, ISalDragDrop, IMessageable
     Implements IDockingControl
 
     '*****************************************************************************************

@@ -6,7 +6,7 @@ Partial Public Class SalQuickGraph
     ''' Runs the control's default handler for a message. Codes below 16384 that are not listed here
     ''' fall through with no effect.
     ''' </summary>
-    Public Sub FireClassEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements ISalControl.FireClassEvent
+    Public Sub FireClassEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireClassEvent
 
         Select Case MsgEventArgs.Message
             Case 4097
@@ -126,7 +126,7 @@ Partial Public Class SalQuickGraph
     ''' Without both, it either raises an event with no default handler or gets a default handler
     ''' with no event.
     ''' </summary>
-    Public Sub FireNativeEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements ISalControl.FireNativeEvent
+    Public Sub FireNativeEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
 
         ' Only the first matching Case runs, so each code raises at most one event.
         Select Case MsgEventArgs.Message

@@ -74,7 +74,7 @@ Namespace Windows
 
             If m_strMask <> System.String.Empty Then
                 str = Me.Text
-                If SalFormat.ApplyMask(str, m_strMask, m_lastKeyCode) Then
+                If SalFormat.ApplyMask(str, m_strMask) Then
                     ' If the masked result equals the last accepted text after a user edit, the
                     ' keystroke was rejected, so the user hears a beep.
                     If str = m_strExistingText AndAlso Not m_bProgramChangingText Then Beep()
@@ -328,7 +328,7 @@ Namespace Windows
                 Else
                     Dim str As String = MyBase.Text
                     ' If StripMask reports failure, the raw text is returned unchanged.
-                    If Elmerio.TD.Runtime.Windows.SalFormat.StripMask(str, m_strMask) Then
+                    If SalFormat.StripMask(str, m_strMask) Then
                         Return str
                     Else
                         Return MyBase.Text
@@ -346,7 +346,7 @@ Namespace Windows
                     Return MyBase.Text
                 Else
                     Dim str As String = MyBase.Text
-                    If Elmerio.TD.Runtime.Windows.SalFormat.StripMask(str, m_strMask) Then
+                    If SalFormat.StripMask(str, m_strMask) Then
                         Return str
                     Else
                         Return MyBase.Text
@@ -366,7 +366,7 @@ Namespace Windows
         ''' <summary>
         ''' Gets the first parent control that implements the IVarLookupParent interface, or Nothing if none exists.
         ''' </summary>
-        Public Function GetParent() As SalSystem.IVarLookupParent Implements SalSystem.IVarLookup.GetParent
+        Public Function GetParent() As SalSystem.IVarLookupParent Implements IVarLookupWindow.GetParent
             ' The direct parent is checked first, then the walk continues up the ancestors. If the
             ' lookup throws, the error is traced and Nothing is returned.
             Try
@@ -388,11 +388,11 @@ Namespace Windows
         ''' <summary>
         ''' Defaults to not raising when the name is missing.
         ''' </summary>
-        Public Function LateGet(ByVal varName As String) As Object Implements SalSystem.ILateBound.LateGet
+        Public Function LateGet(ByVal varName As String) As Object Implements IVariableLookup.LateGet
             Return LateGet(varName, False)
         End Function
 
-        Public Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object Implements SalSystem.ILateBound.LateGet
+        Public Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object Implements IVariableLookup.LateGet
             Dim value As Object = Nothing
             ' A missing name and a variable holding Nothing both return Nothing unless
             ' errorOnNotFound is set.
@@ -405,11 +405,11 @@ Namespace Windows
         ''' <summary>
         ''' Defaults to not raising when the name is missing.
         ''' </summary>
-        Public Sub LateSet(ByVal varName As String, ByVal newValue As Object) Implements SalSystem.ILateBound.LateSet
+        Public Sub LateSet(ByVal varName As String, ByVal newValue As Object) Implements IVariableLookup.LateSet
             LateSet(varName, newValue, False)
         End Sub
 
-        Public Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean) Implements SalSystem.ILateBound.LateSet
+        Public Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean) Implements IVariableLookup.LateSet
             SalSystem.SalReflection.LateSetHelper(Me, varName, newValue, errorOnNotFound)
         End Sub
 #End Region

@@ -208,13 +208,13 @@ Partial Public Class SalRichTextBox
   ''' 3) Percent
   ''' 4) Picture
   ''' </remarks>
-  Protected Overridable Sub FormatData(ByVal Val As Decimal)
+  Protected Overridable Overloads Sub FormatData(ByVal Val As Decimal)
     ' Treats the value as not being set, so PercentNormal divides percent values by 100 before
     ' display.
     FormatData(Val, False)
   End Sub
 
-  Protected Overridable Sub FormatData(ByVal Val As Decimal, SettingValue As Boolean)
+  Protected Overridable Overloads Sub FormatData(ByVal Val As Decimal, SettingValue As Boolean)
     Try
       Select Case m_intFormat
         Case SalFormat.Format.FMT_Number

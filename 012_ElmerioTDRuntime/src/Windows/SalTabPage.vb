@@ -11,7 +11,7 @@ Namespace Windows
     ''' </summary>
     Public Class SalTabPage
         Inherits Elmerio.TD.Runtime.Wpf.Emulation.TabPage
-        Implements ISalParentWindow, Elmerio.TD.Runtime.SalSystem.IVarLookupControl
+        Implements ISalParentWindow, Elmerio.TD.Runtime.SalSystem.IVarLookupControl, IMessageable
 
 #Region " Data "
         ''' <summary>
@@ -394,7 +394,7 @@ Namespace Windows
             SalTrace.WriteLine("SalToolbar", "MoveObject", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
         End Function
 
-        Public Sub OnTick(ByVal sender As Object, ByVal e As EventArgs)
+        Public Sub OnTick(ByVal sender As Object, ByVal e As EventArgs) Implements ISalWindow.OnTick
             SalTrace.WriteLine("SalToolbar", "OnTick", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
         End Sub
 
@@ -647,12 +647,12 @@ Namespace Windows
             Return 0
         End Function
 
-        Public Shadows Function VisWinGetHandle(ByVal sContext As String, ByVal nWindowType As Long) As Elmerio.TD.Runtime.SalSystem.ISalWindow Implements ISalParentWindow.VisWinGetHandle
+        Public Shadows Function VisWinGetHandle(ByVal sContext As String, ByVal nWindowType As Long) As ISalWindow Implements ISalParentWindow.VisWinGetHandle
             SalTrace.WriteLine("SalToolbar", "VisWinGetHandle", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
             Return Nothing
         End Function
 
-        Public Shadows Function VisWinIsRequiredFieldNull() As Elmerio.TD.Runtime.SalSystem.ISalWindow Implements ISalParentWindow.VisWinIsRequiredFieldNull
+        Public Shadows Function VisWinIsRequiredFieldNull() As ISalWindow Implements ISalParentWindow.VisWinIsRequiredFieldNull
             SalTrace.WriteLine("SalToolbar", "VisWinIsRequiredFieldNull", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
             Return Nothing
         End Function

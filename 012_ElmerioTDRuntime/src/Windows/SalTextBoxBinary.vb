@@ -18,7 +18,7 @@ Public Class SalTextBoxBinary
     ''' </summary>
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property Value() As Object Implements SalSystem.ISalTypeValue.Value
+    Public Property Value() As Object
         Get
             Return m_TextBoxBinary
         End Get
@@ -29,7 +29,7 @@ Public Class SalTextBoxBinary
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property NullableValue() As Object Implements SalSystem.ISalTypeValue.NullableValue
+    Public Property NullableValue() As Object
         Get
             Return m_TextBoxBinary
         End Get
@@ -50,7 +50,7 @@ Public Class SalTextBoxBinary
 
 #Region "Operations"
 
-    Public Function GetObjectValue() As Object Implements Elmerio.TD.Runtime.SalSystem.IVariant.GetObjectValue
+    Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
         Try
             Return Value
         Catch ex As Exception
@@ -59,7 +59,7 @@ Public Class SalTextBoxBinary
         End Try
     End Function
 
-    Public Sub SetObjectValue(ByVal oValue As Object) Implements Elmerio.TD.Runtime.SalSystem.IVariant.SetObjectValue
+    Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
         Try
             Value = oValue
         Catch ex As Exception

@@ -142,7 +142,7 @@ Public Class SalTextBoxDate
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property Value() As DateTime Implements SalSystem.IVarLookupFieldDate.Value
+    Public Property Value() As DateTime
         Get
             Return ParseDate(Text, m_strPicture, SalFormat.GetFormatProvider(Country), Globalization.DateTimeStyles.NoCurrentDateDefault)
         End Get
@@ -166,7 +166,7 @@ Public Class SalTextBoxDate
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property NullableValue() As SalSystem.SalDate Implements SalSystem.IVarLookupFieldDate.NullableValue
+    Public Property NullableValue() As SalSystem.SalDate
         Get
             If Text = String.Empty Then
                 Return SalDate.Null
@@ -196,7 +196,7 @@ Public Class SalTextBoxDate
 
 #Region "Operations"
 
-    Public Function GetObjectValue() As Object Implements SalSystem.IVariant.GetObjectValue
+    Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
         Try
             Return NullableValue
         Catch ex As Exception
@@ -205,7 +205,7 @@ Public Class SalTextBoxDate
         End Try
     End Function
 
-    Public Sub SetObjectValue(ByVal oValue As Object) Implements SalSystem.IVariant.SetObjectValue
+    Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
         Try
             NullableValue = New SalSystem.SalDate(oValue)
         Catch ex As System.Exception

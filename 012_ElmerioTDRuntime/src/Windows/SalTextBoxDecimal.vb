@@ -12,7 +12,7 @@ Public Class SalTextBoxDecimal
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property Value() As Decimal Implements SalSystem.IVarLookupFieldDecimal.Value
+    Public Property Value() As Decimal
         Get
             ' Reads the formatted text back through UnformatDecimal. Unlike NullableValue, this
             ' passes empty text on as it is.
@@ -25,7 +25,7 @@ Public Class SalTextBoxDecimal
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property NullableValue() As SalSystem.SalDecimal Implements SalSystem.IVarLookupFieldDecimal.NullableValue
+    Public Property NullableValue() As SalSystem.SalDecimal
         Get
             ' This check runs before Value, so UnformatDecimal is never given empty text from
             ' here. Empty text means null, not zero.
@@ -55,7 +55,7 @@ Public Class SalTextBoxDecimal
 
 #Region "Operations"
 
-    Public Function GetObjectValue() As Object Implements SalSystem.IVariant.GetObjectValue
+    Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
         Try
             Return NullableValue
         Catch ex As Exception
@@ -64,7 +64,7 @@ Public Class SalTextBoxDecimal
         End Try
     End Function
 
-    Public Sub SetObjectValue(ByVal oValue As Object) Implements SalSystem.IVariant.SetObjectValue
+    Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
         Try
             ' If the SalDecimal constructor fails, the error is logged at Error level and the text
             ' is left unchanged.

@@ -13,7 +13,7 @@ Public Class SalTextBoxLong
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property Value() As Long Implements SalSystem.IVarLookupFieldLong.Value
+    Public Property Value() As Long
         Get
             ' Empty text reads as 0, so Value cannot tell an empty field from zero. NullableValue
             ' returns SalLong.Null instead.
@@ -30,7 +30,7 @@ Public Class SalTextBoxLong
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property NullableValue() As SalSystem.SalLong Implements SalSystem.IVarLookupFieldLong.NullableValue
+    Public Property NullableValue() As SalSystem.SalLong
         Get
             If Text = String.Empty Then Return SalLong.Null
             Return New SalLong(Long.Parse(StrippedText, Globalization.NumberStyles.Any, SalFormat.GetFormatProvider(Country)))
@@ -53,7 +53,7 @@ Public Class SalTextBoxLong
 
 #Region "Operations"
 
-    Public Function GetObjectValue() As Object Implements SalSystem.IVariant.GetObjectValue
+    Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
         Try
             Return NullableValue
         Catch ex As Exception
@@ -63,7 +63,7 @@ Public Class SalTextBoxLong
         End Try
     End Function
 
-    Public Sub SetObjectValue(ByVal oValue As Object) Implements SalSystem.IVariant.SetObjectValue
+    Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
         Try
             NullableValue = New SalSystem.SalLong(oValue)
         Catch ex As System.Exception

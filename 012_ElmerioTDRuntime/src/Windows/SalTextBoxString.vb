@@ -25,7 +25,7 @@ Public Class SalTextBoxString
         End Set
     End Property
 
-    Public Function GetObjectValue() As Object Implements SalSystem.IVariant.GetObjectValue
+    Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
         Try
             Return Value
         Catch ex As Exception
@@ -34,7 +34,7 @@ Public Class SalTextBoxString
         End Try
     End Function
 
-    Public Sub SetObjectValue(ByVal oValue As Object) Implements SalSystem.IVariant.SetObjectValue
+    Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
         Try
             ' An object with no string conversion throws here. It is logged at Error level and the
             ' text stays as it was.
@@ -47,7 +47,7 @@ Public Class SalTextBoxString
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property Value() As String Implements SalSystem.IVarLookupFieldString.Value
+    Public Property Value() As String
         Get
             Try
                 ' A failure while reading Text gives an empty string here, whereas NullableValue
@@ -64,7 +64,7 @@ Public Class SalTextBoxString
 
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Property NullableValue() As String Implements SalSystem.IVarLookupFieldString.NullableValue
+    Public Property NullableValue() As String
         Get
             Return Text
         End Get
@@ -77,7 +77,7 @@ Public Class SalTextBoxString
         Get
             ' Returns 7 for the long string type and 5 otherwise. The Picture setter depends on
             ' this value.
-            If StringType = Windows.StringType.LongStringType Then Return 7
+            If StringType = Wpf.Emulation.StringType.LongStringType Then Return 7
             Return 5
         End Get
     End Property

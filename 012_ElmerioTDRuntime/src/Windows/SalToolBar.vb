@@ -14,6 +14,7 @@ Namespace Windows
 		Inherits Elmerio.TD.Runtime.Wpf.Emulation.ToolBar
         Implements ISalParentWindow
         Implements IVarLookupControl
+        Implements IMessageable
 
         Private ControlsTabStopDictionary As Dictionary(Of System.Windows.Forms.Control, Boolean)
 
@@ -187,7 +188,7 @@ Namespace Windows
         ''' <summary>
         ''' Only message 4097 is handled. Other messages pass through without effect.
         ''' </summary>
-        Public Shadows Sub FireClassEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IVarLookup.FireClassEvent
+        Public Shadows Sub FireClassEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireClassEvent
 			Select Case MsgEventArgs.Message
 				Case 4097 'Create
 					OnCreate(MsgEventArgs)
@@ -198,7 +199,7 @@ Namespace Windows
 		''' Create subscribers see message 4097 first. Setting Processed to True on the args skips
 		''' FireClassEvent, and therefore OnCreate.
 		''' </summary>
-		Public Sub FireNativeEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IVarLookup.FireNativeEvent
+		Public Sub FireNativeEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
 			Select Case MsgEventArgs.Message
 				Case 4097 'Create
 					RaiseEvent Create(MsgEventArgs)
@@ -208,7 +209,7 @@ Namespace Windows
 			End If
 		End Sub
 
-		Public Sub FireUserEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IVarLookup.FireUserEvent
+		Public Sub FireUserEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireUserEvent
 			SalTrace.WriteLine("SalToolbar", "FireUserEvent", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
 
 		End Sub
@@ -216,7 +217,7 @@ Namespace Windows
         ''' <summary>
         ''' Always returns 0.
         ''' </summary>
-        Public ReadOnly Property hwnd() As Integer Implements ISalWindow.hwnd
+        Public ReadOnly Property hwnd() As Integer Implements IMessageable.hwnd
             Get
                 SalTrace.WriteLine("SalToolbar", "hwnd", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
             End Get
@@ -263,7 +264,7 @@ Namespace Windows
             SalTrace.WriteLine("SalToolbar", "CursorSetFile", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
         End Function
 
-        Public Overloads Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
+        Public Overloads Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Long) As Boolean
 
         End Function
 
@@ -315,7 +316,7 @@ Namespace Windows
             SalTrace.WriteLine("SalToolbar", "GetLocation", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
         End Function
 
-        Public Function GetNextChild(ByVal lngTypeMask As Long) As ISalWindow Implements IVarLookup.GetNextChild
+        Public Function GetNextChild(ByVal lngTypeMask As Long) As ISalWindow Implements ISalWindow.GetNextChild
             SalTrace.WriteLine("SalToolbar", "GetNextChild", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
             Return Nothing
         End Function
@@ -324,31 +325,31 @@ Namespace Windows
         ''' Converts the pixel size into form units of the containing form. The Boolean argument
         ''' selects the vertical axis for Height.
         ''' </summary>
-        Public Function GetSize(ByRef Width As SalDecimal, ByRef Height As SalDecimal) As Boolean Implements IVarLookup.GetSize
+        Public Function GetSize(ByRef Width As SalDecimal, ByRef Height As SalDecimal) As Boolean Implements ISalWindow.GetSize
             Width.Value = SalWindows.PixelsToFormUnits(CLng(Elmerio.TD.Runtime.Wpf.Emulation.Utils.GetWidth(Me)), False, FindForm)
             Height.Value = SalWindows.PixelsToFormUnits(CLng(Elmerio.TD.Runtime.Wpf.Emulation.Utils.GetHeight(Me)), True, FindForm)
             Return True
         End Function
 
-        Public Function GetState() As Long Implements IVarLookup.GetState
+        Public Function GetState() As Long Implements ISalWindow.GetState
 			SalTrace.WriteLine("SalToolbar", "GetState", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
 
 		End Function
 
-		Public Function GetText(ByRef Text As String, ByVal MaxLength As Long) As Long Implements IVarLookup.GetText
+		Public Function GetText(ByRef Text As String, ByVal MaxLength As Long) As Long Implements ISalWindow.GetText
 			SalTrace.WriteLine("SalToolbar", "GetText", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
 
 		End Function
-        Public Function Invalidate() As Boolean Implements IVarLookup.Invalidate
+        Public Function Invalidate() As Boolean Implements ISalWindow.Invalidate
             SalTrace.WriteLine("SalToolbar", "Invalidate1", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
         End Function
 
-        Public Function MoveObject(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements IVarLookup.MoveObject
+        Public Function MoveObject(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalWindow.MoveObject
 			SalTrace.WriteLine("SalToolbar", "MoveObject", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
 
 		End Function
 
-		Public Sub OnTick(ByVal sender As Object, ByVal e As EventArgs) Implements IVarLookup.OnTick
+		Public Sub OnTick(ByVal sender As Object, ByVal e As EventArgs) Implements ISalWindow.OnTick
 			SalTrace.WriteLine("SalToolbar", "OnTick", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
 		End Sub
 
@@ -356,7 +357,7 @@ Namespace Windows
         ''' Nothing when the direct parent is not an ISalParentWindow. The members below cast this
         ''' to SalManagedForm.
         ''' </summary>
-        Public ReadOnly Property ParentForm As ISalParentWindow
+        Public ReadOnly Property ParentForm As ISalParentWindow Implements ISalWindow.ParentForm
             Get
                 If TypeOf ParentControl Is ISalParentWindow Then
                     Return DirectCast(ParentControl, Elmerio.TD.Runtime.Windows.ISalParentWindow)
@@ -386,11 +387,11 @@ Namespace Windows
 
         End Function
 
-        Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements IVarLookup.SetLocation
+        Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalWindow.SetLocation
             SalTrace.WriteLine("SalToolbar", "SetLocation", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
         End Function
 
-        Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean Implements IVarLookup.SetSize
+        Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean Implements ISalWindow.SetSize
             SalTrace.WriteLine("SalToolbar", "SetSize", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
 
         End Function
@@ -474,7 +475,7 @@ Namespace Windows
         End Function
 
 
-		Public Function GetMDI() As Elmerio.TD.Runtime.SalSystem.IVarLookupMDI Implements Elmerio.TD.Runtime.SalSystem.IVarLookupControl.GetMDI
+		Public Function GetMDI() As Elmerio.TD.Runtime.SalSystem.IVarLookupMDI Implements IVarLookupParent.GetMDI
 			SalTrace.WriteLine("SalToolbar", "GetMDI", "Method not implemented", System.Diagnostics.TraceLevel.Warning)
 			Return Nothing
 		End Function

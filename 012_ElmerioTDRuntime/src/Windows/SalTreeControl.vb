@@ -38,6 +38,7 @@ Namespace Windows
         ''' </summary>
         Private m_startPoint As System.Windows.Point
         Private m_isDragging As Boolean = False
+        Private ReadOnly m_imageIndices As New Dictionary(Of String, Integer)
 #End Region
 #End Region
 

@@ -7,7 +7,7 @@ Namespace Windows
 
     Partial Public Class SalTreeView
         Inherits Wpf.Emulation.TreeView
-        Implements Elmerio.TD.Runtime.Automation.ISalTreeView, Elmerio.TD.Runtime.Automation.ISalList, Automation.IMessageable
+        Implements ISalTreeView, ISalList, IMessageable
 
         Public Const ITEM_IsSelected As Long = 67108864
         Public Const ITEM_IsParent As Long = 1073741824
@@ -28,7 +28,7 @@ Namespace Windows
 
 #Region "ISalList implementation"
 
-        Public Function VisListGetValue(ByVal nIdx As Long) As Long Implements Automation.ISalList.VisListGetValue
+        Public Function VisListGetValue(ByVal nIdx As Long) As Long Implements ISalList.VisListGetValue
             Try
                 Dim anode As Wpf.Emulation.TreeNode
                 anode = FindNode(nIdx)
@@ -46,16 +46,16 @@ Namespace Windows
             End Try
         End Function
 
-        Public Function VisListClearSelection() As Boolean Implements Automation.ISalList.VisListClearSelection
+        Public Function VisListClearSelection() As Boolean Implements ISalList.VisListClearSelection
             Me.SelectedNode = Nothing
         End Function
 
 
-        Public Function VisListDeleteSelected() As Long Implements Automation.ISalList.VisListDeleteSelected
+        Public Function VisListDeleteSelected() As Long Implements ISalList.VisListDeleteSelected
 
         End Function
 
-        Public Function VisListGetFlags(ByVal nIdx As Long) As Long Implements Automation.ISalList.VisListGetFlags
+        Public Function VisListGetFlags(ByVal nIdx As Long) As Long Implements ISalList.VisListGetFlags
             Dim nRet As Long = 0
             Dim hItem As Wpf.Emulation.TreeNode = FindNode(nIdx)
             ' A node hidden under a collapsed ancestor reports -1, the same as an index that
@@ -93,7 +93,7 @@ Namespace Windows
             Return nRet
         End Function
 
-        Public Function VisListInsertColor(ByVal nIdx As Long, ByVal newText As String, ByVal newColor As Long) As Long Implements Automation.ISalList.VisListInsertColor
+        Public Function VisListInsertColor(ByVal nIdx As Long, ByVal newText As String, ByVal newColor As Long) As Long Implements ISalList.VisListInsertColor
             If (nIdx < 0) Then Return -1
             Dim aNode As Wpf.Emulation.TreeNode
             Try
@@ -125,7 +125,7 @@ Namespace Windows
             End Try
         End Function
 
-        Public Function VisListAddColor(ByVal newText As String, ByVal newColor As Long) As Long Implements Automation.ISalList.VisListAddColor
+        Public Function VisListAddColor(ByVal newText As String, ByVal newColor As Long) As Long Implements ISalList.VisListAddColor
             Try
                 Dim aSalTreeItem As SalTreeItem = CType(CreateTreeItem(CType(newText, Boolean)), SalTreeItem)
                 aSalTreeItem.ForeColor = SalWindows.SalColorToDotNetColor(newColor, 8)
@@ -139,32 +139,32 @@ Namespace Windows
             End Try
         End Function
 
-        Public Function VisListAddPicture(ByVal sText As String, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32) As Long Implements Automation.ISalList.VisListAddPicture
+        Public Function VisListAddPicture(ByVal sText As String, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32) As Long Implements ISalList.VisListAddPicture
             Return Nothing
         End Function
 
-        Public Function VisListAddPictureValue(ByVal sText As String, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32, ByVal value As Long) As Long Implements Automation.ISalList.VisListAddPictureValue
+        Public Function VisListAddPictureValue(ByVal sText As String, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32, ByVal value As Long) As Long Implements ISalList.VisListAddPictureValue
             Return Nothing
         End Function
 
-        Public Function VisListGetPicture(ByVal index As Long, ByRef hPicNormal As System.Int32, ByRef hPicSelect As System.Int32) As Boolean Implements Automation.ISalList.VisListGetPicture
+        Public Function VisListGetPicture(ByVal index As Long, ByRef hPicNormal As System.Int32, ByRef hPicSelect As System.Int32) As Boolean Implements ISalList.VisListGetPicture
             Return Nothing
         End Function
 
-        Public Function VisListInsertPicture(ByVal index As Long, ByVal sText As String, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32) As Long Implements Automation.ISalList.VisListInsertPicture
+        Public Function VisListInsertPicture(ByVal index As Long, ByVal sText As String, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32) As Long Implements ISalList.VisListInsertPicture
             Return Nothing
         End Function
 
-        Public Function VisListInsertPictureValue(ByVal index As Long, ByVal sText As String, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32, ByVal value As Long) As Long Implements Automation.ISalList.VisListInsertPictureValue
+        Public Function VisListInsertPictureValue(ByVal index As Long, ByVal sText As String, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32, ByVal value As Long) As Long Implements ISalList.VisListInsertPictureValue
             Return Nothing
         End Function
 
-        Public Function VisListSetPicture(ByVal index As Long, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32) As Long Implements Automation.ISalList.VisListSetPicture
+        Public Function VisListSetPicture(ByVal index As Long, ByVal hPicNormal As System.Int32, ByVal hPicSelect As System.Int32) As Long Implements ISalList.VisListSetPicture
             Return Nothing
         End Function
 
 
-        Public Function VisListScroll(ByVal nIdx As Long) As Long Implements Automation.ISalList.VisListScroll
+        Public Function VisListScroll(ByVal nIdx As Long) As Long Implements ISalList.VisListScroll
             Try
                 Dim anode As Wpf.Emulation.TreeNode
                 anode = FindNode(nIdx)
@@ -208,7 +208,7 @@ Namespace Windows
             End Try
         End Function
 
-        Public Function VisListSetText(ByVal nIdx As Long, ByVal newText As String) As Long Implements Automation.ISalList.VisListSetText
+        Public Function VisListSetText(ByVal nIdx As Long, ByVal newText As String) As Long Implements ISalList.VisListSetText
             Dim aTreeViewItem As Wpf.Emulation.TreeNode
             Try
 
@@ -222,7 +222,7 @@ Namespace Windows
             End Try
         End Function
 
-        Public Function VisListSetValue(ByVal nIdx As Long, ByVal newValue As Long) As Long Implements Automation.ISalList.VisListSetValue
+        Public Function VisListSetValue(ByVal nIdx As Long, ByVal newValue As Long) As Long Implements ISalList.VisListSetValue
             Try
                 Dim hItem As Wpf.Emulation.TreeNode = FindNode(nIdx)
                 If hItem Is Nothing Then Return -1
@@ -246,7 +246,7 @@ Namespace Windows
             End Try
         End Function
 
-        Public Function VisListGetDropDownState() As Boolean Implements Automation.ISalList.VisListGetDropDownState
+        Public Function VisListGetDropDownState() As Boolean Implements ISalList.VisListGetDropDownState
             Return False
         End Function
 

@@ -46,7 +46,7 @@ Namespace Windows
 
         End Function
 
-        Public Function LoadChild(ByVal hItemParent As Long, ByVal hPicNormal As Long, ByVal hPicSelect As Long, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long Implements ISalTreeView.LoadChild
+        Public Function LoadChild(ByVal hItemParent As Long, ByVal hPicNormal As Long, ByVal hPicSelect As Long, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long
 
             Dim treeItem As SalTreeItem = CreateTreeItem(sText, False)
             Dim parentItem As SalTreeItem
@@ -562,7 +562,7 @@ Namespace Windows
             Return True
         End Function
 
-        Public Function SetPicture(ByVal nIndex As Long, ByVal hPicNormal As Object, ByVal hPicSelect As Object) As Long Implements ISalTreeView.SetPicture
+        Public Function SetPicture(ByVal nIndex As Long, ByVal hPicNormal As Object, ByVal hPicSelect As Object) As Long
             Try
                 Dim hitem As TreeNode = FindNode(nIndex)
 

@@ -377,7 +377,7 @@ Namespace Windows
             Return String.Empty
         End Function
 
-        Public Function VisListFindNodeNumber(nIdx As Long) As Long Implements ISalTreeView.VisListFindNodeNumber
+        Public Function VisListFindNodeNumber(nIdx As Long) As Long
             Dim tni As SalTreeItem = DirectCast(VisListFindNode(nIdx), SalTreeItem)
             ' -1 is returned for an index outside the flattened tree.
             If tni Is Nothing Then
@@ -637,13 +637,13 @@ Namespace Windows
             Return DirectCast(MyBase.SelectedNode.Parent, TreeNode)
         End Function
 
-        Public Function VisListGetTreeView(ndTreeNode As TreeNode) As SalTreeView Implements ISalTreeView.VisListGetTreeView
+        Public Function VisListGetTreeView(ndTreeNode As TreeNode) As SalTreeView
             Return GetTreeView(ndTreeNode)
 
         End Function
 
 
-        Public Function VisListLoadChildNumber(hItemParent As Long, hPicNormal As Object, hPicSelect As Object, sText As String, nValue As Long, nItemFlags As Long) As Long Implements ISalTreeView.VisListLoadChildNumber
+        Public Function VisListLoadChildNumber(hItemParent As Long, hPicNormal As Object, hPicSelect As Object, sText As String, nValue As Long, nItemFlags As Long) As Long
             ' The cast relies on VisListLoadChild returning the SalTreeItem made by
             ' CreateTreeItem, which carries the node number.
             Return DirectCast(VisListLoadChild(m_items(hItemParent), hPicNormal, hPicSelect, sText, nValue, nItemFlags), SalTreeItem).NodeNumber
@@ -672,7 +672,7 @@ Namespace Windows
             Return tni
         End Function
         Public Function VisListLoadChildren(hItemParent As Long, hPicNormal As Object, hPicSelect As Object,
-                                                sText As StringArray, nValue As SalLongArray, nItemFlags As SalLongArray) As Long Implements ISalTreeView.VisListLoadChildren
+                                                sText As StringArray, nValue As SalLongArray, nItemFlags As SalLongArray) As Long
             Return VisListLoadChildren(DirectCast(m_items(hItemParent), TreeNode), hPicNormal, hPicSelect, sText, nValue, nItemFlags)
 
         End Function
@@ -684,17 +684,6 @@ Namespace Windows
 #Region " Properties "
 
 
-        ''' <summary>
-        ''' This is bit 26, 67108864. It is OR-ed into reported flags when the item is selected, so
-        ''' it never collides with the expanded bit.
-        ''' </summary>
-        Public Const ITEM_IsSelected As Long = &H4000000
-        ''' <summary>
-        ''' The L suffix makes this a positive 64-bit value, 2147483648. Without it the literal
-        ''' would be an Integer, -2147483648, and widening it to Long would set every upper bit as
-        ''' well.
-        ''' </summary>
-        Public Const ITEM_IsExpanded As Long = &H80000000L
 #End Region
 
 

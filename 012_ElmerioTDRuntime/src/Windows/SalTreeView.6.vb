@@ -272,7 +272,7 @@ Partial Public Class SalTreeView
         Return retval
     End Function
 
-    Public Function VisListLoadChildren(hItemParent As Long, hPicNormal As Object, hPicSelect As Object, sText As SalArray(Of String), nValue As SalNumericArray(Of SalLong), nItemFlags As SalNumericArray(Of SalLong)) As Long Implements ISalTreeView.VisListLoadChildren
+    Public Function VisListLoadChildren(hItemParent As Long, hPicNormal As Object, hPicSelect As Object, sText As SalArray(Of String), nValue As SalNumericArray(Of SalLong), nItemFlags As SalNumericArray(Of SalLong)) As Long
         ' The handle must be a key in m_items. The IDictionary indexer throws KeyNotFoundException
         ' for a missing key.
         Return VisListLoadChildren(m_items(hItemParent), hPicNormal, hPicSelect, sText, nValue, nItemFlags)
@@ -336,11 +336,11 @@ Partial Public Class SalTreeView
 
 
 
-    Public Function VisListLoadOutLine(ByVal sBlob As String) As Long Implements ISalTreeView.VisListLoadOutLine
+    Public Function VisListLoadOutLine(ByVal sBlob As String) As Long
 
     End Function
 
-    Public Function VisListLoadSibling(ByVal hItemBefore As Long, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long Implements ISalTreeView.VisListLoadSibling
+    Public Function VisListLoadSibling(ByVal hItemBefore As Long, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long
 
     End Function
 
@@ -348,7 +348,7 @@ Partial Public Class SalTreeView
 
     End Function
 
-    Public Function VisListPromote(ByVal nIndex As Long, ByVal hPicNormal As Integer, ByVal hpicSelect As Integer) As Boolean Implements ISalTreeView.VisListPromote
+    Public Function VisListPromote(ByVal nIndex As Long, ByVal hPicNormal As Integer, ByVal hpicSelect As Integer) As Boolean
         Return VisListPromote(nIndex, SalResource.GetResource(hPicNormal), SalResource.GetResource(hpicSelect))
     End Function
 
@@ -379,7 +379,7 @@ Partial Public Class SalTreeView
         Return False
     End Function
 
-    Public Function VisListSetFlags(ByVal hItem As Long, ByVal nItemFlags As Long, ByVal bSet As Boolean) As Boolean Implements ISalTreeView.VisListSetFlags
+    Public Function VisListSetFlags(ByVal hItem As Long, ByVal nItemFlags As Long, ByVal bSet As Boolean) As Boolean
         Return VisListSetFlags(m_items(hItem), nItemFlags, bSet)
     End Function
 
@@ -437,7 +437,7 @@ Partial Public Class SalTreeView
         Return True
     End Function
 
-    Public Function VisListSetItemColor(ByVal hItem As Long, ByVal ncolor As Long) As Boolean Implements ISalTreeView.VisListSetItemColor
+    Public Function VisListSetItemColor(ByVal hItem As Long, ByVal ncolor As Long) As Boolean
         Return VisListSetItemColor(m_items(hItem), ncolor)
     End Function
 
@@ -451,7 +451,7 @@ Partial Public Class SalTreeView
         Return True
     End Function
 
-    Public Function VisListSetItemData(ByVal hItem As Integer, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long Implements ISalTreeView.VisListSetItemData
+    Public Function VisListSetItemData(ByVal hItem As Integer, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long
         Return VisListSetItemData(m_items(hItem), sText, nValue, nItemFlags)
     End Function
 
@@ -475,7 +475,7 @@ Partial Public Class SalTreeView
         Return retval
     End Function
 
-    Public Function VisListSetItemFlags(ByVal hItem As Long, ByVal nItemFlags As Long, ByVal bState As Boolean) As Boolean Implements ISalTreeView.VisListSetItemFlags
+    Public Function VisListSetItemFlags(ByVal hItem As Long, ByVal nItemFlags As Long, ByVal bState As Boolean) As Boolean
         Return VisListSetItemFlags(m_items(hItem), nItemFlags, bState)
     End Function
 
@@ -520,11 +520,11 @@ Partial Public Class SalTreeView
         Return True
     End Function
 
-    Public Function VisListSetItemFont(ByVal hItem As Integer, ByVal nFont As Long) As Boolean Implements ISalTreeView.VisListSetItemFont
+    Public Function VisListSetItemFont(ByVal hItem As Integer, ByVal nFont As Long) As Boolean
         Return VisListSetItemFont(m_items(hItem), nFont)
     End Function
 
-    Public Function VisListSetItemFont(ByVal hItem As Long, ByVal nFont As Long) As Boolean Implements ISalTreeView.VisListSetItemFont
+    Public Function VisListSetItemFont(ByVal hItem As Long, ByVal nFont As Long) As Boolean
         Return VisListSetItemFont(m_items(hItem), nFont)
     End Function
 
@@ -536,32 +536,32 @@ Partial Public Class SalTreeView
         ' A combined code such as 10 matches no case, and the function returns the default False.
         Select Case nFont
             Case 8
-                curFont = New Font(CStr(FontStyle.Bold), FontStyle.Bold)
+                curFont = New Font(CStr(Drawing.FontStyle.Bold), Drawing.FontStyle.Bold)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 1
-                curFont = New Font(CStr(FontStyle.Regular), FontStyle.Regular)
+                curFont = New Font(CStr(Drawing.FontStyle.Regular), Drawing.FontStyle.Regular)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 2
-                curFont = New Font(CStr(FontStyle.Italic), FontStyle.Italic)
+                curFont = New Font(CStr(Drawing.FontStyle.Italic), Drawing.FontStyle.Italic)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 0
-                curFont = New Font(CStr(FontStyle.Regular), FontStyle.Regular)
+                curFont = New Font(CStr(Drawing.FontStyle.Regular), Drawing.FontStyle.Regular)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 16
-                curFont = New Font(CStr(FontStyle.Strikeout), FontStyle.Strikeout)
+                curFont = New Font(CStr(Drawing.FontStyle.Strikeout), Drawing.FontStyle.Strikeout)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 4
-                curFont = New Font(CStr(FontStyle.Underline), FontStyle.Underline)
+                curFont = New Font(CStr(Drawing.FontStyle.Underline), Drawing.FontStyle.Underline)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
@@ -569,7 +569,7 @@ Partial Public Class SalTreeView
 
     End Function
 
-    Public Function VisListSetItemPicture(ByVal hItem As Long, ByVal hPicNormal As Object, ByVal hPicSelect As Object) As Boolean Implements ISalTreeView.VisListSetItemPicture
+    Public Function VisListSetItemPicture(ByVal hItem As Long, ByVal hPicNormal As Object, ByVal hPicSelect As Object) As Boolean
         Return VisListSetItemPicture(m_items(hItem), hPicNormal, hPicSelect)
     End Function
 
@@ -587,7 +587,7 @@ Partial Public Class SalTreeView
 
     End Function
 
-    Public Function VisListSetItemText(ByVal hItem As Long, ByVal sText As String) As Boolean Implements ISalTreeView.VisListSetItemText
+    Public Function VisListSetItemText(ByVal hItem As Long, ByVal sText As String) As Boolean
         Return VisListSetItemText(m_items(hItem), sText)
     End Function
 
@@ -599,7 +599,7 @@ Partial Public Class SalTreeView
         Return True
     End Function
 
-    Public Function VisListSetItemValue(ByVal hItem As Long, ByVal nValue As Long) As Boolean Implements ISalTreeView.VisListSetItemValue
+    Public Function VisListSetItemValue(ByVal hItem As Long, ByVal nValue As Long) As Boolean
         Return VisListSetItemValue(m_items(hItem), nValue)
     End Function
 

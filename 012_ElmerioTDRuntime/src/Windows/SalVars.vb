@@ -81,7 +81,7 @@ Public Class SalColumnDate
     ''' Raises an exception for null date
     ''' </summary>
     ''' <remarks></remarks>
-    Public Overloads Property Value() As Date Implements SalSystem.IVarLookupFieldDate.Value
+    Public Overloads Property Value() As Date
         Get
             ' This getter never throws to the caller. Empty text, an unparseable string or an
             ' exception while reading the cell all yield Date.MinValue with a trace warning,
@@ -117,7 +117,7 @@ Public Class SalColumnDate
     ''' <param name="rowIdx">The zero-based index of the row to retrieve.</param>
     ''' <returns>The value at row Idx or SalDate.Null</returns>
     ''' <remarks>Value for the row is returned as (local culture) date string, so formatting is supposed to have been applied</remarks>
-    Public Overloads ReadOnly Default Property Value(ByVal rowIdx As Long) As Date
+    Public Overloads ReadOnly Property Value(ByVal rowIdx As Long) As Date
         Get
             ' Reads the cell text of rowIdx directly, so the current row is not moved.
             ' Out-of-range indexes, empty text and parse errors all end as Date.MinValue. The
@@ -150,7 +150,7 @@ Public Class SalColumnDate
     End Property
 
 
-    Public Property NullableValue() As SalSystem.SalDate Implements SalSystem.IVarLookupFieldDate.NullableValue
+    Public Property NullableValue() As SalSystem.SalDate
         Get
             ' While the cell is being edited, the uncommitted editor text is parsed. A half-typed
             ' or unparseable entry therefore reads as SalDate.Null rather than as the previous
@@ -190,7 +190,7 @@ Public Class SalColumnDate
         End Set
     End Property
 
-    Public ReadOnly Property NullableValue(ByVal rowIdx As Long) As SalSystem.SalDate Implements SalSystem.IVarLookupFieldDate.NullableValue
+    Public ReadOnly Property NullableValue(ByVal rowIdx As Long) As SalSystem.SalDate
 
         Get
             ' Out-of-range indexes and empty cell text both give SalDate.Null rather than an
@@ -234,7 +234,7 @@ Public Class SalColumnDate
     ''' Failures are traced and Nothing is returned, so callers receive Nothing rather than an
     ''' exception.
     ''' </summary>
-    Public Function GetObjectValue() As Object Implements SalSystem.IVarLookupField.GetObjectValue
+    Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
         Try
             Return Me.NullableValue
         Catch ex As Exception
@@ -242,7 +242,7 @@ Public Class SalColumnDate
             Return Nothing
         End Try
     End Function
-    Public Sub SetObjectValue(ByVal oValue As Object) Implements SalSystem.IVarLookupField.SetObjectValue
+    Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
         Try
             ' Errors from the SalDate constructor or the setter are logged at Error level and not
             ' rethrown. If the constructor fails, the cell keeps its old value.
@@ -323,7 +323,7 @@ Public Class SalColumnBinary
 
 #Region "IVarLookupField"
 
-    Public Function GetObjectValue() As Object Implements SalSystem.IVarLookupField.GetObjectValue
+    Public Function GetObjectValue() As Object Implements IVarLookupFieldValue.GetObjectValue
         Try
             Return Me.NullableValue
         Catch ex As Exception
@@ -332,7 +332,7 @@ Public Class SalColumnBinary
         End Try
     End Function
 
-    Public Sub SetObjectValue(ByVal oValue As Object) Implements SalSystem.IVarLookupField.SetObjectValue
+    Public Sub SetObjectValue(ByVal oValue As Object) Implements IVarLookupFieldValue.SetObjectValue
         Try
             ' Goes through Value, which raises SetValueByCode exactly as NullableValue does.
             Me.Value = oValue
@@ -415,7 +415,7 @@ End Class
 ''' <remarks></remarks>
 Public Class SalLine
     Inherits Emulation.Line
-    Implements ISalWindow
+    Implements ISalWindow, IMessageable, IVariableLookup
 
 
     Private mDirection As LineDirection = LineDirection.Horizontal
@@ -459,7 +459,7 @@ Public Class SalLine
     ' This property applies to: Control, Dialog, Edit, Graphical, Line, Rect, Static, VisWin.
     <System.ComponentModel.Browsable(False)> _
  <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Shadows Property BackColor() As Color Implements ISalWindow.BackColor
+    Public Shadows Property BackColor() As Color
         Get
             Return MyBase.BackColor
         End Get
@@ -471,7 +471,7 @@ Public Class SalLine
     ' appear colored as though shades of gray
     <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
     <System.ComponentModel.Browsable(False)> _
-    Public Shadows Property BorderStyle() As Emulation.BorderStyle Implements ISalWindow.BorderStyle
+    Public Shadows Property BorderStyle() As Emulation.BorderStyle
         Get
             ' Always FixedSingle; assigned values are ignored.
             Return Emulation.BorderStyle.FixedSingle
@@ -499,7 +499,7 @@ Public Class SalLine
     ' This property applies to: Control, Dialog, Edit, Graphical, Line, Rect, Static, VisWin.
     <System.ComponentModel.Browsable(False)> _
  <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Shadows Property ForeColor() As Color Implements ISalWindow.ForeColor
+    Public Shadows Property ForeColor() As Color
         Get
             Return MyBase.ForeColor
         End Get
@@ -512,7 +512,7 @@ Public Class SalLine
     ' This property applies to: Control, Dialog, Edit, Form, Graphical, Line, Rect, Static, VisWin.
     <System.ComponentModel.Browsable(False)> _
 <System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
-    Public Shadows Property Size() As Drawing.Size Implements ISalWindow.Size
+    Public Shadows Property Size() As Drawing.Size
         Get
             ' CShort limits each dimension to the Short range and rounds half to even, so 100.5
             ' becomes 100 and 101.5 becomes 102. A NaN or out-of-range value throws
@@ -543,7 +543,7 @@ Public Class SalLine
     ''' <param name="varName">The name of the control to get the property value from</param>
     ''' <returns>The value of the specified control</returns>
     ''' <remarks></remarks>
-    Function LateGet(ByVal varName As String) As Object Implements ISalWindow.LateGet
+    Function LateGet(ByVal varName As String) As Object Implements IVariableLookup.LateGet
         Return Nothing
     End Function
 
@@ -554,7 +554,7 @@ Public Class SalLine
     ''' <param name="errorOnNotFound">Indicator to throw an exception if the value was not found</param>
     ''' <returns>The value of the specified control</returns>
     ''' <remarks></remarks>
-    Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object Implements ISalWindow.LateGet
+    Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object Implements IVariableLookup.LateGet
         Return Nothing
     End Function
 
@@ -565,7 +565,7 @@ Public Class SalLine
     ''' <param name="varName">The name of the control to set the property on</param>
     ''' <param name="newValue">The new value the property should take</param>
     ''' <remarks></remarks>
-    Sub LateSet(ByVal varName As String, ByVal newValue As Object) Implements ISalWindow.LateSet
+    Sub LateSet(ByVal varName As String, ByVal newValue As Object) Implements IVariableLookup.LateSet
 
     End Sub
 
@@ -577,7 +577,7 @@ Public Class SalLine
     ''' <param name="newValue">The new value the property should take</param>
     ''' <param name="errorOnNotFound">Indicator to throw an exception if the value was not found</param>
     ''' <remarks></remarks>
-    Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean) Implements ISalWindow.LateSet
+    Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean) Implements IVariableLookup.LateSet
 
     End Sub
 
@@ -586,7 +586,7 @@ Public Class SalLine
     ''' </summary>
     ''' <param name="MsgEventArgs">The original message that triggered the notification</param>
     ''' <remarks></remarks>
-    Friend Sub FireClassEvent(ByRef MsgEventArgs As SalSystem.WindowsMsgEventArgs) Implements ISalWindow.FireClassEvent
+    Friend Sub FireClassEvent(ByRef MsgEventArgs As SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireClassEvent
     End Sub
 
     ''' <summary>
@@ -594,7 +594,7 @@ Public Class SalLine
     ''' </summary>
     ''' <param name="MsgEventArgs">The original message that triggered the notification</param>
     ''' <remarks></remarks>
-    Friend Sub FireNativeEvent(ByRef MsgEventArgs As SalSystem.WindowsMsgEventArgs) Implements ISalWindow.FireNativeEvent
+    Friend Sub FireNativeEvent(ByRef MsgEventArgs As SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
     End Sub
 
 
@@ -603,11 +603,11 @@ Public Class SalLine
     ''' </summary>
     ''' <param name="MsgEventArgs">The message data for the user event</param>
     ''' <remarks></remarks>
-    Friend Sub FireUserEvent(ByRef MsgEventArgs As SalSystem.WindowsMsgEventArgs) Implements ISalWindow.FireUserEvent
+    Friend Sub FireUserEvent(ByRef MsgEventArgs As SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireUserEvent
 
     End Sub
 
-    Friend ReadOnly Property hwnd() As Integer Implements ISalWindow.hwnd
+    Friend ReadOnly Property hwnd() As Integer Implements IMessageable.hwnd
         Get
             ' IntPtr.ToInt32 throws OverflowException when the handle does not fit in 32 bits.
             Return Handle.ToInt32
@@ -654,7 +654,7 @@ Public Class SalLine
     Public ReadOnly Property ControlType() As Long Implements ISalWindow.ControlType
         Get
             ' Always OI_VIS, whether or not an alternative root is set.
-            Return SalSystem.SalSystemConstants.OI_VIS
+            Return SalWindows.TYPE_Line
         End Get
     End Property
 
@@ -683,7 +683,7 @@ Public Class SalLine
     End Function
 
     Public Function CursorSet(ByVal curResource() As Byte,
-                          ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
+                          ByVal lngType As Long) As Boolean
         ' Only writes a trace warning; True is returned although the cursor is left unchanged.
         SalSystem.SalTrace.WriteLine("SalMDI", "CursorSet", "Function not implemented.", TraceLevel.Warning)
         Return True
@@ -1047,9 +1047,9 @@ Public Class SalLine
             If Me.ParentControl IsNot Nothing Then
                 For Each obj As Emulation.IControl In Me.ParentControl.Controls
                     If TypeOf obj Is SalToolbar Then
-                        If DirectCast(obj, ISalToolbar).Dock = Emulation.DockStyle.Top Then
+                        If DirectCast(obj, SalToolbar).Dock = Emulation.DockStyle.Top Then
                             Me.Top += obj.Height
-                        ElseIf DirectCast(obj, ISalToolbar).Dock = Emulation.DockStyle.Left Then
+                        ElseIf DirectCast(obj, SalToolbar).Dock = Emulation.DockStyle.Left Then
                             Me.Left += obj.Width
                         End If
                     End If
@@ -1190,12 +1190,11 @@ Public Class SalLine
     ''' </summary>
     ''' <returns>This function returns TRUE if any update to the style flags for the specified object was successful. The function returns FALSE if unsuccessful, and in these cases GetLastError sets a SAL error identifier that indicates the type of error. </returns>
     ''' <remarks>This function sets or clears style flags for an object. Specify the object, the window style to set/clear, and a value that indicates if the style should be set or cleared. Style flags for windows are set during the creation of the window, and window style flags are typically left unchanged thereafter. This SAL function is provided to allow temporary modifications to specific style flags that are attributes of transient UI states for the window. An example is the ES_READONLY style flag for Edit, which might be attibuted to a state where updates are allowed only to certain fields in a database record and not others. ES_READONLY is set or cleared to indicate if updates are allowed.</remarks>
-    Public Function VisWinSetStyle(ByVal Style As Long, ByVal bState As Boolean) As Boolean
+    Public Function VisWinSetStyle(ByVal Style As Long, ByVal bState As Boolean) As Boolean Implements ISalWindow.VisWinSetStyle
 
         ' Every style falls into Case Else, so nothing is changed, only a trace is written, and
         ' the result is the default False. The trace names the style when
-        ' SalWindows.GetVisWinSetStyle returns a name for it. This method is not part of
-        ' ISalWindow.
+        ' SalWindows.GetVisWinSetStyle returns a name for it.
         Try
             Select Case Style
                 Case Else

@@ -134,14 +134,14 @@ Partial Public Class SalVisDropDownTreeView
     End Sub
 
 
-    Friend ReadOnly Property hwnd() As Integer
+    Friend ReadOnly Property hwnd() As Integer Implements IMessageable.hwnd
         Get
             ' In a 64-bit process, a handle value outside the Int32 range makes ToInt32 throw
             ' OverflowException.
             Return CType(Me.Handle, IntPtr).ToInt32()
         End Get
     End Property
-    Public Function GetParent() As IVarLookupParent Implements IVarLookupParent.GetParent
+    Public Function GetParent() As IVarLookupParent Implements IVarLookupControl.GetParent
         Try
             Return VisDropDownTreeView.GetParent()
         Catch e As Exception
@@ -150,25 +150,25 @@ Partial Public Class SalVisDropDownTreeView
         End Try
         Return Nothing
     End Function
-    Public Overloads Function LateGet(ByVal varName As String) As Object Implements IVarLookupParent.LateGet
+    Public Overloads Function LateGet(ByVal varName As String) As Object Implements IVarLookupControl.LateGet
         Return VisDropDownTreeView.LateGet(varName, False)
     End Function
-    Public Overloads Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object Implements IVarLookupParent.LateGet
+    Public Overloads Function LateGet(ByVal varName As String, ByVal errorOnNotFound As Boolean) As Object Implements IVarLookupControl.LateGet
         Return VisDropDownTreeView.LateGet(varName, errorOnNotFound)
     End Function
 
-    Public Overloads Sub LateSet(ByVal varName As String, ByVal newValue As Object) Implements IVarLookupParent.LateSet
+    Public Overloads Sub LateSet(ByVal varName As String, ByVal newValue As Object) Implements IVarLookupControl.LateSet
         VisDropDownTreeView.LateSet(varName, newValue, False)
     End Sub
     ''' <summary>
     ''' Unlike the two-argument overload, which writes to the inner tree, this one resolves varName
     ''' against this panel itself.
     ''' </summary>
-    Public Overloads Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean) Implements IVarLookupParent.LateSet
+    Public Overloads Sub LateSet(ByVal varName As String, ByVal newValue As Object, ByVal errorOnNotFound As Boolean) Implements IVarLookupControl.LateSet
         SalReflection.LateSetHelper(Me, varName, newValue, errorOnNotFound)
     End Sub
 
-    Public Function WindowClassName() As String
+    Public Function WindowClassName() As String Implements ISalWindow.WindowClassName
         Return VisDropDownTreeView.WindowClassName()
     End Function
 
@@ -176,18 +176,18 @@ Partial Public Class SalVisDropDownTreeView
     ''' The panel is brought to front, but the result is always False, so callers can't read success
     ''' from it.
     ''' </summary>
-    Public Function BringWindowToTop() As Boolean
+    Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
 
         Me.BringToFront()
         Return False
 
     End Function
-    Public Function StatusGetText(ByRef Text As String, ByVal MaxLen As Long) As Long
+    Public Function StatusGetText(ByRef Text As String, ByVal MaxLen As Long) As Long Implements ISalWindow.StatusGetText
 
         Return VisDropDownTreeView.StatusGetText(Text, MaxLen)
 
     End Function
-    Public Function StatusSetText(ByVal Text As String) As Boolean
+    Public Function StatusSetText(ByVal Text As String) As Boolean Implements ISalWindow.StatusSetText
 
         Return VisDropDownTreeView.StatusSetText(Text)
 
@@ -196,7 +196,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' Only NullReferenceException is caught and turned into False; any other exception propagates
     ''' to the caller.
     ''' </summary>
-    Public Function ContextMenuSetPopup(ByVal menuName As Elmerio.TD.Runtime.Windows.SalContextMenu, ByVal flags As Long) As Boolean
+    Public Function ContextMenuSetPopup(ByVal menuName As Elmerio.TD.Runtime.Windows.SalContextMenu, ByVal flags As Long) As Boolean Implements ISalWindow.ContextMenuSetPopup
         Try
             Return VisDropDownTreeView.ContextMenuSetPopup(menuName, flags)
         Catch ex As NullReferenceException
@@ -205,7 +205,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function TrackPopupMenu(ByVal menuName As SalContextMenu, ByVal flags As Long, ByVal xPos As Long, ByVal yPos As Long) As Boolean
+    Public Function TrackPopupMenu(ByVal menuName As SalContextMenu, ByVal flags As Long, ByVal xPos As Long, ByVal yPos As Long) As Boolean Implements ISalWindow.TrackPopupMenu
 
         ' Passes this panel rather than the inner tree, so the menu is positioned relative to the
         ' panel.
@@ -218,7 +218,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' FindForm. CInt rounds halves to even: (601 - 200) / 2 = 200.5 gives 200, while (603 - 200) /
     ''' 2 = 201.5 gives 202.
     ''' </summary>
-    Public Function Center() As Boolean
+    Public Function Center() As Boolean Implements ISalWindow.Center
 
         Me.Left = CInt((Me.FindForm().InitialWidth - DirectCast(Me, FrameworkElement).Width) / 2)
         Me.Top = CInt((Me.FindForm().InitialHeight - DirectCast(Me, FrameworkElement).Height) / 2)
@@ -270,7 +270,7 @@ Partial Public Class SalVisDropDownTreeView
         Me.cmbControl.Font = SalWindows.FontSet(FontName, Size, EnhancementFlags)
         Return Me.Font IsNot Nothing
     End Function
-    Public Function FormUnitsToPixels(ByVal FormUnits As Decimal, ByVal bVertical As Boolean) As Long
+    Public Function FormUnitsToPixels(ByVal FormUnits As Decimal, ByVal bVertical As Boolean) As Long Implements ISalWindow.FormUnitsToPixels
 
         Return SalWindows.FormUnitsToPixels(FormUnits, bVertical, Me.FindForm())
 
@@ -278,11 +278,11 @@ Partial Public Class SalVisDropDownTreeView
     ''' <summary>
     ''' Returns the inner tree's name, not the panel's, and always reports success.
     ''' </summary>
-    Public Overloads Function GetItemName(ByRef strItemName As String) As Boolean
+    Public Overloads Function GetItemName(ByRef strItemName As String) As Boolean Implements ISalWindow.GetItemName
         strItemName = DirectCast(Me.VisDropDownTreeView, FrameworkElement).Name
         Return True
     End Function
-    Public Function GetLocation(ByRef X As Elmerio.TD.Runtime.SalSystem.SalDecimal, ByRef Y As Elmerio.TD.Runtime.SalSystem.SalDecimal) As Boolean
+    Public Function GetLocation(ByRef X As Elmerio.TD.Runtime.SalSystem.SalDecimal, ByRef Y As Elmerio.TD.Runtime.SalSystem.SalDecimal) As Boolean Implements ISalWindow.GetLocation
         Try
             ' Position comes from the panel's Left/Top but is converted against the inner tree's
             ' form. Any exception is logged and yields False.
@@ -294,7 +294,7 @@ Partial Public Class SalVisDropDownTreeView
             Return False
         End Try
     End Function
-    Public Function GetNextChild(ByVal lngTypeMask As Long) As ISalWindow
+    Public Function GetNextChild(ByVal lngTypeMask As Long) As ISalWindow Implements ISalWindow.GetNextChild
         Try
             ' If the ancestor lookup yields Nothing, the next call throws. That exception is
             ' caught below, and the method returns Nothing.
@@ -306,7 +306,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function GetSize(ByRef Width As Elmerio.TD.Runtime.SalSystem.SalDecimal, ByRef Height As Elmerio.TD.Runtime.SalSystem.SalDecimal) As Boolean
+    Public Function GetSize(ByRef Width As Elmerio.TD.Runtime.SalSystem.SalDecimal, ByRef Height As Elmerio.TD.Runtime.SalSystem.SalDecimal) As Boolean Implements ISalWindow.GetSize
 
         ' Unlike GetLocation, there is no try here, so conversion errors reach the caller.
         Width.Value = SalWindows.PixelsToFormUnits(Utils.GetWidth(DirectCast(Me, FrameworkElement)), False, Me.FindForm())
@@ -326,7 +326,7 @@ Partial Public Class SalVisDropDownTreeView
         End If
 
     End Function
-    Public Function GetText(ByRef Text As String, ByVal Length As Long) As Long
+    Public Function GetText(ByRef Text As String, ByVal Length As Long) As Long Implements ISalWindow.GetText
         Try
             ' Reads the inner tree's Text, whereas the Text property uses the combo box. For
             ' example, "Branch" with Length 3 gives "Bra" and returns 3. A negative Length, or one
@@ -346,7 +346,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' Moves relative to the current position. X and Y are offsets in form units, not an absolute
     ''' location.
     ''' </summary>
-    Public Function MoveObject(ByVal X As Decimal, ByVal Y As Decimal) As Boolean
+    Public Function MoveObject(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalWindow.MoveObject
         Dim iX As Integer
         Dim iY As Integer
 
@@ -388,7 +388,7 @@ Partial Public Class SalVisDropDownTreeView
 
         End Get
     End Property
-    Public Function PixelsToFormUnits(ByVal NumPixels As Long, ByVal bVertical As Boolean) As Decimal
+    Public Function PixelsToFormUnits(ByVal NumPixels As Long, ByVal bVertical As Boolean) As Decimal Implements ISalWindow.PixelsToFormUnits
         Return SalWindows.PixelsToFormUnits(NumPixels, bVertical, Me.FindForm())
     End Function
     Public Function PutFocus() As Boolean Implements ISalTreeView.PutFocus
@@ -435,7 +435,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' them. For example, if Y maps to 40 px and a top-docked toolbar is 28 px high, Top ends at
     ''' 68.
     ''' </summary>
-    Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean
+    Public Function SetLocation(ByVal X As Decimal, ByVal Y As Decimal) As Boolean Implements ISalWindow.SetLocation
         Dim control As IControl
         Try
             Me.Left = CInt(SalWindows.FormUnitsToPixels(X, False, Me.FindForm()))
@@ -462,7 +462,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean
+    Public Function SetSize(ByVal Width As Decimal, ByVal Height As Decimal) As Boolean Implements ISalWindow.SetSize
 
         Try
             ' Only the panel is sized here. CInt rounds any fractional pixel count to the nearest
@@ -488,7 +488,7 @@ Partial Public Class SalVisDropDownTreeView
             cmbControl.Text = Value
         End Set
     End Property
-    Public Function Update() As Boolean
+    Public Function Update() As Boolean Implements ISalWindow.Update
 
         DirectCast(Me.VisDropDownTreeView, Elmerio.TD.Runtime.Wpf.Emulation.TreeView).Update()
         Return True
@@ -515,7 +515,7 @@ Partial Public Class SalVisDropDownTreeView
             Return False
         End Try
     End Function
-    Public Function VisWinGetFlags() As Long
+    Public Function VisWinGetFlags() As Long Implements ISalWindow.VisWinGetFlags
         Try
             Return VisDropDownTreeView.VisWinGetFlags()
         Catch e As Exception
@@ -640,7 +640,7 @@ Partial Public Class SalVisDropDownTreeView
     End Function
 
 
-    Public Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Long) As Boolean Implements ISalTreeView.CursorSet
+    Public Function CursorSet(ByVal curResource() As Byte, ByVal lngType As Long) As Boolean
         Try
             Return VisDropDownTreeView.CursorSet(curResource, lngType)
         Catch e As Exception
@@ -658,7 +658,7 @@ Partial Public Class SalVisDropDownTreeView
 
 
 
-    Public Property IsEdited() As Boolean Implements ISalTreeView.IsEdited
+    Public Property IsEdited() As Boolean Implements ISalControl.IsEdited
         Get
             Return VisDropDownTreeView.IsEdited
         End Get

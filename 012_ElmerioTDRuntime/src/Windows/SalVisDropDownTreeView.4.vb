@@ -13,7 +13,7 @@ Partial Public Class SalVisDropDownTreeView
     '*  ISalTreeView Members
     '********************************************************************************
 
-    Public Function Demote(nIndex As Long, hPicNormal As Object, hpicSelect As Object) As Boolean Implements ISalTreeView.Demote
+    Public Function Demote(nIndex As Long, hPicNormal As Object, hpicSelect As Object) As Boolean
         ' Failures follow one rule across the class: trace the message at Error level, then return
         ' False for Boolean results, -1 for Long results and Nothing for node results. Callers
         ' must check the return value, because no exception escapes.
@@ -25,7 +25,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function Promote(nIndex As Long, hPicNormal As Object, hpicSelect As Object) As Boolean Implements ISalTreeView.Promote
+    Public Function Promote(nIndex As Long, hPicNormal As Object, hpicSelect As Object) As Boolean
         Try
             Return VisDropDownTreeView.Promote(nIndex, hPicNormal, hpicSelect)
         Catch e As Exception
@@ -37,7 +37,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' <summary>
     ''' -1 marks failure. Any other value comes straight from the inner view.
     ''' </summary>
-    Public Function EnumChildren(hItem As TreeNode, hItems As TreeNodeArray) As Long Implements ISalTreeView.EnumChildren
+    Public Function EnumChildren(hItem As TreeNode, hItems As TreeNodeArray) As Long
         Try
             Return VisDropDownTreeView.EnumChildren(hItem, hItems)
         Catch e As Exception
@@ -60,7 +60,7 @@ Partial Public Class SalVisDropDownTreeView
     End Function
 
 
-    Public Function EnumDescendents(hItem As TreeNode, hItems As TreeNodeArray) As Long Implements ISalTreeView.EnumDescendents
+    Public Function EnumDescendents(hItem As TreeNode, hItems As TreeNodeArray) As Long
         Try
             Return VisDropDownTreeView.EnumDescendents(hItem, hItems)
         Catch e As Exception
@@ -82,7 +82,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function Expand(nIndex As Long) As Boolean Implements ISalTreeView.Expand
+    Public Function Expand(nIndex As Long) As Boolean
         Try
             Return VisDropDownTreeView.Expand(nIndex)
         Catch e As Exception
@@ -91,7 +91,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function ExpandDescendents(nIndex As Long) As Boolean Implements ISalTreeView.ExpandDescendents
+    Public Function ExpandDescendents(nIndex As Long) As Boolean
         Try
             Return VisDropDownTreeView.ExpandDescendents(nIndex)
         Catch e As Exception
@@ -100,17 +100,17 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function FreeChild(hItem As TreeNode) As Boolean Implements ISalTreeView.FreeChild
+    Public Function FreeChild(hItem As TreeNode) As Boolean
         SalSystem.SalTrace.WriteLine("SalVisDropDownTreeView", "FreeChild", "Function not currently implemented.", TraceLevel.Warning)
         Return False
     End Function
 
-    Public Function FreeDescendents(hItem As TreeNode) As Boolean Implements ISalTreeView.FreeDescendents
+    Public Function FreeDescendents(hItem As TreeNode) As Boolean
         SalSystem.SalTrace.WriteLine("SalVisDropDownTreeView", "FreeDescendents", "Function not currently implemented.", TraceLevel.Warning)
         Return False
     End Function
 
-    Public Function GetItemColor2(hItem As TreeNode) As Long Implements ISalTreeView.GetItemColor2
+    Public Function GetItemColor2(hItem As TreeNode) As Long
         Try
             Return VisDropDownTreeView.GetItemColor2(hItem)
         Catch e As Exception
@@ -141,7 +141,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' sText, nValue and nItemFlags are ByRef outputs filled by the inner view. When False comes
     ''' back from the Catch, they hold whatever was written before the exception.
     ''' </summary>
-    Public Function GetItemData(hItem As TreeNode, ByRef sText As String, ByRef nValue As SalSystem.SalLong, ByRef nItemFlags As SalSystem.SalLong) As Boolean Implements ISalTreeView.GetItemData
+    Public Function GetItemData(hItem As TreeNode, ByRef sText As String, ByRef nValue As SalSystem.SalLong, ByRef nItemFlags As SalSystem.SalLong) As Boolean
         Try
             Return VisDropDownTreeView.GetItemData(hItem, sText, nValue, nItemFlags)
         Catch e As Exception
@@ -150,7 +150,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function GetItemFlags(hItem As TreeNode) As Long Implements ISalTreeView.GetItemFlags
+    Public Function GetItemFlags(hItem As TreeNode) As Long
         Try
             Return VisDropDownTreeView.GetItemFlags(hItem)
         Catch e As Exception
@@ -158,7 +158,7 @@ Partial Public Class SalVisDropDownTreeView
             Return -1
         End Try
     End Function
-    Public Function GetFlags(hItem As TreeNode) As Long Implements ISalTreeView.GetFlags
+    Public Function GetFlags(hItem As TreeNode) As Long
         Try
             Return VisDropDownTreeView.GetFlags(hItem)
         Catch e As Exception
@@ -187,7 +187,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' This is the only forwarding member without a Try block, so any exception from FindNode
     ''' reaches the caller untraced.
     ''' </summary>
-    Public Function GetItemHandle(nIndex As Long) As TreeNode Implements ISalTreeView.GetItemHandle
+    Public Function GetItemHandle(nIndex As Long) As TreeNode
         Return FindNode(nIndex)
     End Function
 
@@ -218,7 +218,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' A Nothing hItem skips the Try body and returns 0, the Long default, not -1. Only an
     ''' exception from FindNodeIdx gives -1.
     ''' </summary>
-    Public Function GetItemIndex(hItem As TreeNode) As Long Implements ISalTreeView.GetItemIndex
+    Public Function GetItemIndex(hItem As TreeNode) As Long
         Try
             If hItem IsNot Nothing Then
                 Return Me.FindNodeIdx(hItem)
@@ -234,7 +234,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' hPicNormal and hPicSelect are ByRef outputs. When False is returned from the Catch, their
     ''' contents are not reset.
     ''' </summary>
-    Public Function GetItemPicture(hItem As TreeNode, ByRef hPicNormal As Object, ByRef hPicSelect As Object) As Boolean Implements ISalTreeView.GetItemPicture
+    Public Function GetItemPicture(hItem As TreeNode, ByRef hPicNormal As Object, ByRef hPicSelect As Object) As Boolean
         Try
             Return VisDropDownTreeView.GetItemPicture(hItem, hPicNormal, hPicSelect)
         Catch e As Exception
@@ -276,7 +276,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' A Nothing node returns Nothing before any member access, so the Catch only handles failures
     ''' inside NextNode.
     ''' </summary>
-    Public Function GetNextSibling(hItem As TreeNode) As TreeNode Implements ISalTreeView.GetNextSibling
+    Public Function GetNextSibling(hItem As TreeNode) As TreeNode
         Try
             If hItem Is Nothing Then Return Nothing
             Return hItem.NextNode
@@ -286,7 +286,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function GetParent(hItem As TreeNode) As TreeNode Implements ISalTreeView.GetParent
+    Public Function GetParent(hItem As TreeNode) As TreeNode
         Try
             If hItem Is Nothing Then Return Nothing
             If hItem.ParentNode IsNot Nothing Then
@@ -313,7 +313,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' <summary>
     ''' A Nothing node returns Nothing before any member access, as in GetNextSibling.
     ''' </summary>
-    Public Function GetPrevSibling(hItem As TreeNode) As TreeNode Implements ISalTreeView.GetPrevSibling
+    Public Function GetPrevSibling(hItem As TreeNode) As TreeNode
         Try
             If hItem Is Nothing Then Return Nothing
             Return hItem.PrevNode
@@ -323,7 +323,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function GetRoot() As TreeNode Implements ISalTreeView.GetRoot
+    Public Function GetRoot() As TreeNode
         Try
             Return VisDropDownTreeView.GetRoot()
         Catch e As Exception
@@ -354,7 +354,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' Nothing is returned both on failure and for any Nothing result from the inner view. Either
     ''' way, the caller must test the returned node before using it.
     ''' </summary>
-    Public Function LoadChild(hItemParent As TreeNode, hPicNormal As Object, hPicSelect As Object, sText As String, nValue As Long, nItemFlags As Long) As TreeNode Implements ISalTreeView.LoadChild
+    Public Function LoadChild(hItemParent As TreeNode, hPicNormal As Object, hPicSelect As Object, sText As String, nValue As Long, nItemFlags As Long) As TreeNode
         Try
             Return VisDropDownTreeView.LoadChild(hItemParent, hPicNormal, hPicSelect, sText, nValue, nItemFlags)
         Catch e As Exception
@@ -363,7 +363,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function LoadChildren(hItemParent As TreeNode, hPicNormal As Object, hPicSelect As Object, sText As SalSystem.StringArray, nValue As SalSystem.SalLongArray, nItemFlags As SalSystem.SalLongArray) As Long Implements ISalTreeView.LoadChildren
+    Public Function LoadChildren(hItemParent As TreeNode, hPicNormal As Object, hPicSelect As Object, sText As SalSystem.StringArray, nValue As SalSystem.SalLongArray, nItemFlags As SalSystem.SalLongArray) As Long
         Try
             Return VisDropDownTreeView.LoadChildren(hItemParent, hPicNormal, hPicSelect, sText, nValue, nItemFlags)
         Catch e As Exception
@@ -389,7 +389,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' hItemBefore is passed unchanged. Placement relative to it is decided by the inner view.
     ''' </summary>
     Public Function LoadSibling(hItemBefore As TreeNode, hPicNormal As Object, hPicSelect As Object,
-                           sText As String, nValue As Long, nItemFlags As Long) As TreeNode Implements ISalTreeView.LoadSibling
+                           sText As String, nValue As Long, nItemFlags As Long) As TreeNode
         Try
             Return VisDropDownTreeView.LoadSibling(hItemBefore, hPicNormal, hPicSelect, sText, nValue, nItemFlags)
         Catch e As Exception
@@ -398,7 +398,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function SetFlags(hItem As TreeNode, nItemFlags As Long, bSet As Boolean) As Boolean Implements ISalTreeView.SetFlags
+    Public Function SetFlags(hItem As TreeNode, nItemFlags As Long, bSet As Boolean) As Boolean
         Try
             Return VisDropDownTreeView.SetFlags(hItem, nItemFlags, bSet)
         Catch e As Exception
@@ -407,7 +407,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function SetIndent(nIndent As Long) As Boolean Implements ISalTreeView.SetIndent
+    Public Function SetIndent(nIndent As Long) As Boolean
         Try
             Return VisDropDownTreeView.SetIndent(nIndent)
         Catch e As Exception
@@ -416,7 +416,7 @@ Partial Public Class SalVisDropDownTreeView
         End Try
     End Function
 
-    Public Function SetItemColor2(hItem As TreeNode, ncolor As Long) As Boolean Implements ISalTreeView.SetItemColor2
+    Public Function SetItemColor2(hItem As TreeNode, ncolor As Long) As Boolean
         Try
             Return VisDropDownTreeView.SetItemColor2(hItem, ncolor)
         Catch e As Exception
@@ -441,7 +441,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' <summary>
     ''' This returns Long, unlike the Boolean setters, so its failure value is -1.
     ''' </summary>
-    Public Function SetItemData(hItem As TreeNode, sText As String, nValue As Long, nItemFlags As Long) As Long Implements ISalTreeView.SetItemData
+    Public Function SetItemData(hItem As TreeNode, sText As String, nValue As Long, nItemFlags As Long) As Long
         Try
             Return VisDropDownTreeView.SetItemData(hItem, sText, nValue, nItemFlags)
         Catch e As Exception
@@ -449,7 +449,7 @@ Partial Public Class SalVisDropDownTreeView
             Return -1
         End Try
     End Function
-    Public Function SetItemFlags(hItem As TreeNode, nItemFlags As Long, bState As Boolean) As Boolean Implements ISalTreeView.SetItemFlags
+    Public Function SetItemFlags(hItem As TreeNode, nItemFlags As Long, bState As Boolean) As Boolean
         Try
             Return VisDropDownTreeView.SetItemFlags(hItem, nItemFlags, bState)
         Catch e As Exception
@@ -505,7 +505,7 @@ Partial Public Class SalVisDropDownTreeView
     End Function
 
 
-    Public Function SetItemPicture(hItem As TreeNode, hPicNormal As Object, hPicSelect As Object) As Boolean Implements ISalTreeView.SetItemPicture
+    Public Function SetItemPicture(hItem As TreeNode, hPicNormal As Object, hPicSelect As Object) As Boolean
         Try
             Return VisDropDownTreeView.SetItemPicture(hItem, hPicNormal, hPicSelect)
         Catch e As Exception

@@ -24,7 +24,7 @@ Namespace Windows
         ''' writes an Error trace and returns a default (0, False, Nothing or -1) instead of
         ''' throwing.
         ''' </summary>
-        Public Function GetItemValue(hItem As TreeNode) As Long Implements ISalTreeView.GetItemValue
+        Public Function GetItemValue(hItem As TreeNode) As Long
             Try
                 Return VisDropDownTreeView.GetItemValue(hItem)
             Catch ex As Exception
@@ -34,7 +34,7 @@ Namespace Windows
 
         End Function
 
-        Public Function SetItemValue(hItem As TreeNode, nValue As Long) As Boolean Implements ISalTreeView.SetItemValue
+        Public Function SetItemValue(hItem As TreeNode, nValue As Long) As Boolean
             Try
                 Return VisDropDownTreeView.SetItemValue(hItem, nValue)
             Catch ex As Exception
@@ -44,7 +44,7 @@ Namespace Windows
 
         End Function
 
-        Public Function ShowOutline(nLevel As Long) As Boolean Implements ISalTreeView.ShowOutline
+        Public Function ShowOutline(nLevel As Long) As Boolean
             Try
                 Return VisDropDownTreeView.ShowOutline(nLevel)
             Catch ex As Exception
@@ -117,7 +117,7 @@ Namespace Windows
         ''' <summary>
         ''' hItem is passed through unchanged to the inner search. Failure returns Nothing.
         ''' </summary>
-        Public Function FindItemValue(hItem As TreeNode, nValue As Long) As TreeNode Implements ISalTreeView.FindItemValue
+        Public Function FindItemValue(hItem As TreeNode, nValue As Long) As TreeNode
             Try
                 Return VisDropDownTreeView.FindItemValue(hItem, nValue)
             Catch ex As Exception
@@ -127,7 +127,7 @@ Namespace Windows
 
         End Function
 
-        Public Function MoveDown(nIndex As Long) As Boolean Implements ISalTreeView.MoveDown
+        Public Function MoveDown(nIndex As Long) As Boolean
             Try
                 Return VisDropDownTreeView.MoveDown(nIndex)
             Catch ex As Exception
@@ -137,7 +137,7 @@ Namespace Windows
 
         End Function
 
-        Public Function MoveUp(nIndex As Long) As Boolean Implements ISalTreeView.MoveUp
+        Public Function MoveUp(nIndex As Long) As Boolean
             Try
                 Return VisDropDownTreeView.MoveUp(nIndex)
             Catch ex As Exception
@@ -151,7 +151,7 @@ Namespace Windows
         ''' Unlike most members here there is no Try, so an exception while loading reaches the
         ''' caller untraced.
         ''' </summary>
-        Public Function LoadOutline(outline As Byte()) As Long Implements ISalTreeView.LoadOutline
+        Public Function LoadOutline(outline As Byte()) As Long
             Return VisDropDownTreeView.LoadOutline(outline)
         End Function
 
@@ -159,7 +159,7 @@ Namespace Windows
         ''' No Try here either. outline is ByRef, so an array assigned to it by the inner call
         ''' reaches the caller.
         ''' </summary>
-        Public Function SaveOutline(ByRef outline As Byte()) As Long Implements ISalTreeView.SaveOutline
+        Public Function SaveOutline(ByRef outline As Byte()) As Long
             Return VisDropDownTreeView.SaveOutline(outline)
         End Function
 
@@ -206,7 +206,7 @@ Namespace Windows
             Return VisListDemote(nIndex, SalResource.GetResource(hPicNormal), SalResource.GetResource(hpicSelect))
         End Function
 
-        Public Function VisListDemote(nIndex As Long, hPicNormal As Object, hpicSelect As Object) As Boolean Implements ISalTreeView.VisListDemote
+        Public Function VisListDemote(nIndex As Long, hPicNormal As Object, hpicSelect As Object) As Boolean
             Try
                 Return VisDropDownTreeView.VisListDemote(nIndex, hPicNormal, hpicSelect)
             Catch ex As Exception
@@ -219,7 +219,7 @@ Namespace Windows
         ''' <summary>
         ''' hItems is ByRef, so an array the inner call assigns replaces the caller's.
         ''' </summary>
-        Public Function VisListEnumChildren(hItem As Long, ByRef hItems As SalArray(Of Long)) As Long Implements ISalTreeView.VisListEnumChildren
+        Public Function VisListEnumChildren(hItem As Long, ByRef hItems As SalArray(Of Long)) As Long
             Try
                 Return VisDropDownTreeView.VisListEnumChildren(hItem, hItems)
             Catch ex As Exception
@@ -229,7 +229,7 @@ Namespace Windows
 
         End Function
 
-        Public Function VisListEnumChildren(hItem As TreeNode, ByRef hItems As TreeNodeArray) As Long Implements ISalTreeView.VisListEnumChildren
+        Public Function VisListEnumChildren(hItem As TreeNode, ByRef hItems As TreeNodeArray) As Long
             Try
                 Return VisDropDownTreeView.VisListEnumChildren(hItem, hItems)
             Catch ex As Exception
@@ -238,7 +238,7 @@ Namespace Windows
             End Try
         End Function
 
-        Public Function VisListEnumChildren(hItem As TreeNode, ByRef hItems As SalArray(Of TreeNode)) As Long Implements ISalTreeView.VisListEnumChildren
+        Public Function VisListEnumChildren(hItem As TreeNode, ByRef hItems As SalArray(Of TreeNode)) As Long
             Try
                 Return VisDropDownTreeView.VisListEnumChildren(hItem, hItems)
 
@@ -253,7 +253,7 @@ Namespace Windows
         ''' hItems is passed ByVal here and in the overloads below. Changes made to the array object
         ''' reach the caller, but an array the callee assigns in its place would not.
         ''' </summary>
-        Public Function VisListEnumDescendents(hItem As Long, hItems As SalArray(Of Long)) As Long Implements ISalTreeView.VisListEnumDescendents
+        Public Function VisListEnumDescendents(hItem As Long, hItems As SalArray(Of Long)) As Long
             Try
                 Return VisDropDownTreeView.VisListEnumDescendents(hItem, hItems)
 
@@ -264,7 +264,7 @@ Namespace Windows
 
         End Function
 
-        Public Function VisListEnumDescendents(hItem As TreeNode, hItems As TreeNodeArray) As Long Implements ISalTreeView.VisListEnumDescendents
+        Public Function VisListEnumDescendents(hItem As TreeNode, hItems As TreeNodeArray) As Long
             Try
                 Return VisDropDownTreeView.VisListEnumDescendents(hItem, hItems)
 
@@ -275,7 +275,7 @@ Namespace Windows
 
         End Function
 
-        Public Function VisListEnumDescendents(hItem As TreeNode, hItems As SalArray(Of TreeNode)) As Long Implements ISalTreeView.VisListEnumDescendents
+        Public Function VisListEnumDescendents(hItem As TreeNode, hItems As SalArray(Of TreeNode)) As Long
             Try
                 Return VisDropDownTreeView.VisListEnumDescendents(hItem, hItems)
             Catch ex As Exception
@@ -345,7 +345,7 @@ Namespace Windows
             Return True
         End Function
 
-        Public Function VisListFreeChild(hItem As TreeNode) As Boolean Implements ISalTreeView.VisListFreeChild
+        Public Function VisListFreeChild(hItem As TreeNode) As Boolean
             Return True
         End Function
 
@@ -356,7 +356,7 @@ Namespace Windows
             Return True
         End Function
 
-        Public Function VisListFreeDescendents(hItem As TreeNode) As Boolean Implements ISalTreeView.VisListFreeDescendents
+        Public Function VisListFreeDescendents(hItem As TreeNode) As Boolean
             Return True
         End Function
 
@@ -372,7 +372,7 @@ Namespace Windows
         ''' Read from the node itself rather than through the inner control. BackColor is converted
         ''' together with KnownColor.Control, and a null node returns 0 without any call.
         ''' </summary>
-        Public Function VisListGetItemColor(hItem As TreeNode) As Long Implements ISalTreeView.VisListGetItemColor
+        Public Function VisListGetItemColor(hItem As TreeNode) As Long
             If hItem IsNot Nothing Then
                 Return SalWindows.DotNetColorToSalColor(hItem.BackColor, System.Drawing.KnownColor.Control)
             End If
@@ -384,7 +384,7 @@ Namespace Windows
         ''' sText, nValue and nItemFlags are outputs. If an exception is thrown, they keep whatever
         ''' was assigned before it, so read them only when True is returned.
         ''' </summary>
-        Public Function VisListGetItemData(hItem As Long, ByRef sText As String, ByRef nValue As SalLong, ByRef nItemFlags As SalLong) As Boolean Implements ISalTreeView.VisListGetItemData
+        Public Function VisListGetItemData(hItem As Long, ByRef sText As String, ByRef nValue As SalLong, ByRef nItemFlags As SalLong) As Boolean
             Try
                 Return VisDropDownTreeView.VisListGetItemData(hItem, sText, nValue, nItemFlags)
             Catch ex As Exception
@@ -394,7 +394,7 @@ Namespace Windows
 
         End Function
 
-        Public Function VisListGetItemData(hItem As TreeNode, ByRef sText As String, ByRef nValue As SalLong, ByRef nItemFlags As SalLong) As Boolean Implements ISalTreeView.VisListGetItemData
+        Public Function VisListGetItemData(hItem As TreeNode, ByRef sText As String, ByRef nValue As SalLong, ByRef nItemFlags As SalLong) As Boolean
             Try
                 Return VisDropDownTreeView.VisListGetItemData(hItem, sText, nValue, nItemFlags)
             Catch ex As Exception
@@ -415,7 +415,7 @@ Namespace Windows
             End Try
         End Function
 
-        Public Function VisListGetItemFlags(hItem As TreeNode) As Long Implements ISalTreeView.VisListGetItemFlags
+        Public Function VisListGetItemFlags(hItem As TreeNode) As Long
             Try
                 Return VisDropDownTreeView.VisListGetItemFlags(hItem)
             Catch ex As Exception
@@ -436,7 +436,7 @@ Namespace Windows
         ''' <summary>
         ''' Read straight from NodeFont, so no trace is written. A null node returns Nothing.
         ''' </summary>
-        Public Function VisListGetItemFont(hItem As TreeNode) As System.Drawing.Font Implements ISalTreeView.VisListGetItemFont
+        Public Function VisListGetItemFont(hItem As TreeNode) As System.Drawing.Font
             If hItem IsNot Nothing Then
                 Return hItem.NodeFont
             End If
@@ -468,7 +468,7 @@ Namespace Windows
         ''' <summary>
         ''' Returning Nothing from a Long function yields 0, so a null node returns 0.
         ''' </summary>
-        Public Function VisListGetItemIndex(hItem As TreeNode) As Long Implements ISalTreeView.VisListGetItemIndex
+        Public Function VisListGetItemIndex(hItem As TreeNode) As Long
             If hItem IsNot Nothing Then
                 Return hItem.Index
             End If
@@ -488,7 +488,7 @@ Namespace Windows
             End Try
         End Function
 
-        Public Function VisListGetItemPicture(hItem As TreeNode, ByRef hPicNormal As Object, ByRef hPicSelect As Object) As Boolean Implements ISalTreeView.VisListGetItemPicture
+        Public Function VisListGetItemPicture(hItem As TreeNode, ByRef hPicNormal As Object, ByRef hPicSelect As Object) As Boolean
             Try
                 Return VisDropDownTreeView.VisListGetItemPicture(hItem, hPicNormal, hPicSelect)
             Catch ex As Exception
@@ -509,7 +509,7 @@ Namespace Windows
         ''' <summary>
         ''' Read straight from the node. A null node returns String.Empty.
         ''' </summary>
-        Public Function VisListGetItemText(hItem As TreeNode) As String Implements ISalTreeView.VisListGetItemText
+        Public Function VisListGetItemText(hItem As TreeNode) As String
             If hItem IsNot Nothing Then
                 Return hItem.Text
             End If
@@ -528,7 +528,7 @@ Namespace Windows
         ''' <summary>
         ''' Nothing converts to 0 for Long, so a null node reports level 0.
         ''' </summary>
-        Public Function VisListGetLevel(hItem As TreeNode) As Long Implements ISalTreeView.VisListGetLevel
+        Public Function VisListGetLevel(hItem As TreeNode) As Long
             If hItem IsNot Nothing Then
                 Return hItem.Level
             End If
@@ -579,7 +579,7 @@ Namespace Windows
         ''' Read straight from the node's NextNode. A null node returns Nothing rather than
         ''' throwing.
         ''' </summary>
-        Public Function VisListGetNextSibling(hItem As TreeNode) As TreeNode Implements ISalTreeView.VisListGetNextSibling
+        Public Function VisListGetNextSibling(hItem As TreeNode) As TreeNode
             If hItem Is Nothing Then
                 Return Nothing
             End If
@@ -590,7 +590,7 @@ Namespace Windows
         ''' Forwarded to the inner control, unlike the sibling lookups, so a failure is traced and
         ''' returns Nothing.
         ''' </summary>
-        Public Function VisListGetParent(hItem As TreeNode) As TreeNode Implements ISalTreeView.VisListGetParent
+        Public Function VisListGetParent(hItem As TreeNode) As TreeNode
             Try
                 Return VisDropDownTreeView.VisListGetParent(hItem)
             Catch ex As Exception
@@ -602,7 +602,7 @@ Namespace Windows
         ''' <summary>
         ''' Read straight from PrevNode. A null node returns Nothing rather than throwing.
         ''' </summary>
-        Public Function VisListGetPrevSibling(hItem As TreeNode) As TreeNode Implements ISalTreeView.VisListGetPrevSibling
+        Public Function VisListGetPrevSibling(hItem As TreeNode) As TreeNode
             If hItem Is Nothing Then
                 Return Nothing
             End If

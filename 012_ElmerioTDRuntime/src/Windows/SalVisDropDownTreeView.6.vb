@@ -31,7 +31,7 @@ Namespace Windows
         ''' Like the wrappers below, this passes the call to the inner tree. Any exception is
         ''' written to SalTrace and replaced by a neutral result instead of reaching the caller.
         ''' </summary>
-        Public Function VisListGetRoot() As Emulation.TreeNode Implements ISalTreeView.VisListGetRoot
+        Public Function VisListGetRoot() As Emulation.TreeNode
             Dim realRoot As Emulation.TreeNode
             Try
                 realRoot = Me.VisDropDownTreeView.VisListGetRoot()
@@ -45,7 +45,7 @@ Namespace Windows
         Public Shared Function VisListGetTreeView(ByVal ndTreeNode As Emulation.TreeNode) As SalTreeView
             Return SalTreeView.GetTreeView(ndTreeNode)
         End Function
-        Public Function VisListLoadChild(ByVal hItemParent As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Emulation.TreeNode Implements ISalTreeView.VisListLoadChild
+        Public Function VisListLoadChild(ByVal hItemParent As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Emulation.TreeNode
             Dim child As Emulation.TreeNode
             Try
                 child = Me.VisDropDownTreeView.VisListLoadChild(hItemParent, hPicNormal, hPicSelect, sText, nValue, nItemFlags)
@@ -80,7 +80,7 @@ Namespace Windows
             End Try
             Return lastNum
         End Function
-        Public Function VisListLoadChildren(ByVal hItemParent As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As SalSystem.StringArray, ByVal nValue As SalSystem.SalLongArray, ByVal nItemFlags As SalSystem.SalLongArray) As Long Implements ISalTreeView.VisListLoadChildren
+        Public Function VisListLoadChildren(ByVal hItemParent As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As SalSystem.StringArray, ByVal nValue As SalSystem.SalLongArray, ByVal nItemFlags As SalSystem.SalLongArray) As Long
             Dim lastNum As Long
             Try
                 lastNum = Me.VisDropDownTreeView.VisListLoadChildren(hItemParent, hPicNormal, hPicSelect, sText, nValue, nItemFlags)
@@ -100,7 +100,7 @@ Namespace Windows
             End Try
             Return lastNum
         End Function
-        Public Function VisListLoadChildren(ByVal hItemParent As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As SalArray(Of String), ByVal nValue As SalNumericArray(Of SalLong), ByVal nItemFlags As SalNumericArray(Of SalLong)) As Long Implements ISalTreeView.VisListLoadChildren
+        Public Function VisListLoadChildren(ByVal hItemParent As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As SalArray(Of String), ByVal nValue As SalNumericArray(Of SalLong), ByVal nItemFlags As SalNumericArray(Of SalLong)) As Long
             Dim lastNum As Long
             Try
                 lastNum = Me.VisDropDownTreeView.VisListLoadChildren(hItemParent, hPicNormal, hPicSelect, sText, nValue, nItemFlags)
@@ -110,14 +110,14 @@ Namespace Windows
             End Try
             Return lastNum
         End Function
-        Public Function VisListLoadOutLine(ByVal sBlob As String) As Long Implements ISalTreeView.VisListLoadOutline
+        Public Function VisListLoadOutLine(ByVal sBlob As String) As Long
             SalTrace.WriteLine("SalVisDropDownTreeView", "VisListLoadOutLine", "Function Not Implemented For SalTreeView", TraceLevel.Warning)
 
         End Function
         Public Function VisListLoadSibling(ByVal hItemBefore As Long, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long
             SalTrace.WriteLine("SalVisDropDownTreeView", "VisListLoadOutLine", "Function Not Implemented For SalTreeView", TraceLevel.Warning)
         End Function
-        Public Function VisListLoadSibling(ByVal hItemBefore As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long Implements ISalTreeView.VisListLoadSibling
+        Public Function VisListLoadSibling(ByVal hItemBefore As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long
             SalTrace.WriteLine("SalVisDropDownTreeView", "VisListLoadOutLine", "Function Not Implemented For SalTreeView", TraceLevel.Warning)
         End Function
         Public Function VisListPromote(ByVal nIndex As Long, ByVal hPicNormal As Integer, ByVal hpicSelect As Integer) As Boolean
@@ -147,7 +147,7 @@ Namespace Windows
             End Try
             Return result
         End Function
-        Public Function VisListSetFlags(ByVal hItem As Emulation.TreeNode, ByVal nItemFlags As Long, ByVal bSet As Boolean) As Boolean Implements ISalTreeView.VisListSetFlags
+        Public Function VisListSetFlags(ByVal hItem As Emulation.TreeNode, ByVal nItemFlags As Long, ByVal bSet As Boolean) As Boolean
             Dim result As Boolean
             Try
                 result = Me.VisDropDownTreeView.VisListSetFlags(hItem, nItemFlags, bSet)
@@ -174,7 +174,7 @@ Namespace Windows
             End Try
             Return result
         End Function
-        Public Function VisListSetItemColor(ByVal hItem As Emulation.TreeNode, ByVal ncolor As Long) As Boolean Implements ISalTreeView.VisListSetItemColor
+        Public Function VisListSetItemColor(ByVal hItem As Emulation.TreeNode, ByVal ncolor As Long) As Boolean
             ' Nothing is refused with False before any color conversion. Only the node's BackColor
             ' changes.
             If (hItem Is Nothing) Then
@@ -197,7 +197,7 @@ Namespace Windows
             End Try
             Return result
         End Function
-        Public Function VisListSetItemData(ByVal hItem As Emulation.TreeNode, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long Implements ISalTreeView.VisListSetItemData
+        Public Function VisListSetItemData(ByVal hItem As Emulation.TreeNode, ByVal sText As String, ByVal nValue As Long, ByVal nItemFlags As Long) As Long
             Dim result As Long
             Try
                 result = Me.VisDropDownTreeView.VisListSetItemData(hItem, sText, nValue, nItemFlags)
@@ -217,7 +217,7 @@ Namespace Windows
             End Try
             Return result
         End Function
-        Public Function VisListSetItemFlags(ByVal hItem As Emulation.TreeNode, ByVal nItemFlags As Long, ByVal bState As Boolean) As Boolean Implements ISalTreeView.VisListSetItemFlags
+        Public Function VisListSetItemFlags(ByVal hItem As Emulation.TreeNode, ByVal nItemFlags As Long, ByVal bState As Boolean) As Boolean
             Dim result As Boolean
             Try
                 result = Me.VisDropDownTreeView.VisListSetItemFlags(hItem, nItemFlags, bState)
@@ -238,7 +238,7 @@ Namespace Windows
             Return Me.VisListSetItemFont(CType(Me.VisDropDownTreeView.GetTreeItem(CInt(hItem)), Emulation.TreeNode), nFont)
         End Function
 
-        Public Function VisListSetItemFont(ByVal hItem As Emulation.TreeNode, ByVal nFont As Long) As Boolean Implements ISalTreeView.VisListSetItemFont
+        Public Function VisListSetItemFont(ByVal hItem As Emulation.TreeNode, ByVal nFont As Long) As Boolean
             Dim result As Boolean
             Try
                 result = Me.VisDropDownTreeView.VisListSetItemFont(hItem, nFont)
@@ -258,7 +258,7 @@ Namespace Windows
             End Try
             Return result
         End Function
-        Public Function VisListSetItemPicture(ByVal hItem As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object) As Boolean Implements ISalTreeView.VisListSetItemPicture
+        Public Function VisListSetItemPicture(ByVal hItem As Emulation.TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object) As Boolean
             Dim result As Boolean
             Try
                 result = Me.VisDropDownTreeView.VisListSetItemPicture(hItem, hPicNormal, hPicSelect)
@@ -278,7 +278,7 @@ Namespace Windows
             End Try
             Return result
         End Function
-        Public Function VisListSetItemText(ByVal hItem As Emulation.TreeNode, ByVal sText As String) As Boolean Implements ISalTreeView.VisListSetItemText
+        Public Function VisListSetItemText(ByVal hItem As Emulation.TreeNode, ByVal sText As String) As Boolean
             ' Nothing is refused with False. Otherwise the text is written straight to the node
             ' without going through the inner tree.
             If (hItem Is Nothing) Then
@@ -298,7 +298,7 @@ Namespace Windows
             End Try
             Return result
         End Function
-        Public Function VisListSetItemValue(ByVal hItem As Emulation.TreeNode, ByVal nValue As Long) As Boolean Implements ISalTreeView.VisListSetItemValue
+        Public Function VisListSetItemValue(ByVal hItem As Emulation.TreeNode, ByVal nValue As Long) As Boolean
             Dim result As Boolean
             Try
                 result = Me.VisDropDownTreeView.VisListSetItemValue(hItem, nValue)
@@ -324,7 +324,7 @@ Namespace Windows
         ''' <summary>
         ''' Plain storage: setting it does not select or highlight a node in the tree.
         ''' </summary>
-        Public Property hItem() As Emulation.TreeNode Implements ISalTreeView.hItem
+        Public Property hItem() As Emulation.TreeNode
             Get
                 Return Me.m_hItem
             End Get

@@ -3,12 +3,11 @@ Imports Elmerio.TD.Runtime.Wpf.Emulation
 Imports System.Windows.Interop
 Imports Elmerio.TD.Runtime.Automation
 Imports System.Windows.Input
-Imports Elmerio.TD.Runtime.Wpf.Emulation.Interfaces
 
 Namespace Windows
 Partial Public Class SalVisDropDownTreeView
     Inherits SizeablePanel
-    Implements ISalTreeView, ISalList
+    Implements ISalTreeView, ISalList, IMessageable
 
     ''' <summary>
     ''' The combo part and the tree part are kept at the same width as the panel in DoSizeChanged.
@@ -52,7 +51,7 @@ Partial Public Class SalVisDropDownTreeView
         SalManagedForm.NextControlToGetFocus = Me
     End Sub
 
-    Public Overridable Sub OnAfterSelect(ByVal e As Elmerio.TD.Runtime.Wpf.Emulation.TreeViewEventArgs) Implements Elmerio.TD.Runtime.Wpf.Emulation.Interfaces.ISalTreeView.OnAfterSelect
+    Public Overridable Sub OnAfterSelect(ByVal e As Elmerio.TD.Runtime.Wpf.Emulation.TreeViewEventArgs)
         OnAfterSelect(e)
         ' While m_bOnCreate is set, one selection is swallowed and the flag is cleared, so that
         ' selection sends no click message.
@@ -299,7 +298,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' Maps each incoming message code to its matching event. Codes not listed here raise nothing.
     ''' Any message still not marked Processed afterwards is passed on to FireClassEvent.
     ''' </summary>
-    Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements Wpf.Emulation.Interfaces.IMessageable.FireNativeEvent
+    Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
         Select Case MsgEventArgs.Message
             Case &H1001
                 ' Create is raised before the directory tree is filled. A handler that marks the

@@ -25,9 +25,6 @@ Partial Public Class VisListBox
     ''' These flags are also read by Files as attribute selectors: &amp;H20 archive files, &amp;H10
     ''' folders, &amp;H4000 drives, &amp;H2000 queued and &amp;H8000 exclusive.
     ''' </summary>
-    Public Const LBS_ShowPicCenter As Long = &H20&
-    Public Const LBS_ShowSelectText As Long = &H10&
-    Public Const LBS_ShowSelectTextPicture As Long = &H4000&
     Public Const LBS_ShowNoSelect As Long = &H2000&
     Public Const LBS_ShowSelectBkgd As Long = &H8000&
 

@@ -296,7 +296,7 @@ Namespace Windows
     End Function
 
     ''' <summary> This function appends a picture and string data to the end of a list </summary>
-    Function AddPicture(ByVal strText As String, ByVal picNormal As Integer, ByVal picSelect As Integer) As Long
+    Function AddPicture(ByVal strText As String, ByVal picNormal As Integer, ByVal picSelect As Integer) As Long Implements ISalList.VisListAddPicture
       Return AddPicture(strText, SalResource.GetResource(picNormal), SalResource.GetResource(picSelect))
     End Function
 
@@ -314,7 +314,7 @@ Namespace Windows
 
 
     ''' <summary> This function appends one item to the end of a list box, displaying a picture, a string and carrying a value associated with the item's string </summary>
-    Function AddPictureValue(ByVal strText As String, ByVal picNormal As Integer, ByVal picSelect As Integer, ByVal itemValue As Long) As Long
+    Function AddPictureValue(ByVal strText As String, ByVal picNormal As Integer, ByVal picSelect As Integer, ByVal itemValue As Long) As Long Implements ISalList.VisListAddPictureValue
       Return AddPictureValue(strText, SalResource.GetResource(picNormal), SalResource.GetResource(picSelect), itemValue)
     End Function
 
@@ -332,7 +332,7 @@ Namespace Windows
     End Function
 
     ''' <summary> This function adds a new line of data and the associated bitmap, just inserts it </summary>
-    Function InsertPicture(ByVal index As Long, ByVal strText As String, ByVal picNormal As Integer, ByVal picSelect As Integer) As Long
+    Function InsertPicture(ByVal index As Long, ByVal strText As String, ByVal picNormal As Integer, ByVal picSelect As Integer) As Long Implements ISalList.VisListInsertPicture
       Return InsertPicture(index, strText, SalResource.GetResource(picNormal), SalResource.GetResource(picSelect))
     End Function
 
@@ -363,7 +363,7 @@ Namespace Windows
     End Function
 
     ''' <summary> This function inserts one item in a list box, displaying a picture, a string and carrying a value associated with the item's string </summary>
-    Function InsertPictureValue(ByVal index As Long, ByVal strText As String, ByVal picNormal As Integer, ByVal picSelect As Integer, ByVal itemValue As Long) As Long
+    Function InsertPictureValue(ByVal index As Long, ByVal strText As String, ByVal picNormal As Integer, ByVal picSelect As Integer, ByVal itemValue As Long) As Long Implements ISalList.VisListInsertPictureValue
       Return InsertPictureValue(index, strText, SalResource.GetResource(picNormal), SalResource.GetResource(picSelect), itemValue)
     End Function
 
@@ -395,7 +395,7 @@ Namespace Windows
     End Function
 
     ''' <summary> This function changes pictures and text at a specific index </summary>
-    Function SetPicture(ByVal index As Long, ByVal picNormal As Integer, ByVal picSelect As Integer) As Long
+    Function SetPicture(ByVal index As Long, ByVal picNormal As Integer, ByVal picSelect As Integer) As Long Implements ISalList.VisListSetPicture
       Return SetPicture(index, SalResource.GetResource(picNormal), SalResource.GetResource(picSelect))
     End Function
 

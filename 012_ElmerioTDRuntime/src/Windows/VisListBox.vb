@@ -12,7 +12,6 @@ Namespace Windows
 #Region "Field and Constant Declarations"
 
         'Our internal fields and constants    
-        Private mBehaviorType As VisListBox.VisListType
 
 
         'Fields that serve as placeholders for certain VPP Emulation methods.
@@ -20,7 +19,6 @@ Namespace Windows
         Public nIndex As Long
 
         'Styles
-        Public Const LBS_KillFocusNoSelect As Long = 512
 
         ''' <summary>
         ''' Raised from FireNativeEvent for messages 8257, 8248, 8237 and 8247.

@@ -73,7 +73,7 @@ Partial Public Class SalRichTextBox
         Text = String.Empty
         Return (True)
     End Function
-	Public Property IsEdited As Boolean
+	Public Property IsEdited As Boolean Implements ISalControl.IsEdited
 		Get
 			IsEdited = m_bEdited
 		End Get
@@ -245,7 +245,7 @@ Partial Public Class SalRichTextBox
         End If
     End Function
 
-	Public Property InputMask() As String
+	Public Property InputMask() As String Implements ISalField.InputMask
 		Get
 			'If the mask is being kept local it will have ^ appended to it
 			If KeepMaskLocal Then
@@ -298,7 +298,7 @@ Partial Public Class SalRichTextBox
 			Me.MaxLength = m_strMask.Length
 		End Set
 	End Property
-	Public Property Picture() As String
+	Public Overridable Property Picture() As String Implements ISalField.Picture
 		Get
 			'Return the picture
 			If Not m_strPicture = String.Empty Then
@@ -359,7 +359,7 @@ Partial Public Class SalRichTextBox
 			m_strPicture = Value
 		End Set
 	End Property
-	Public Property Format() As SalFormat.Format
+	Public Property Format() As SalFormat.Format Implements ISalField.Format
 		Get
 			'Return the format
 			Format = m_intFormat
@@ -423,7 +423,7 @@ Partial Public Class SalRichTextBox
         End Select
     End Sub
 
-    Public Property MaxDataLength() As Long
+    Public Property MaxDataLength() As Long Implements ISalField.MaxDataLength
 		Set(ByVal strValue As Long)
 			Try
 				m_maxDataLength = strValue
@@ -443,7 +443,7 @@ Partial Public Class SalRichTextBox
 			Return (m_maxDataLength)
 		End Get
 	End Property
-	Public Overridable ReadOnly Property DataType() As Long
+	Public Overridable ReadOnly Property DataType() As Long Implements ISalField.DataType
 		Get
 			' Typed fields override this; the date and decimal branches in this class depend on
 			' it.

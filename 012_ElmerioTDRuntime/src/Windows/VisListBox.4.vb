@@ -16,7 +16,6 @@ Partial Public Class VisListBox
 #Region "Types Properties And Variables"
 
     Public Const LBS_DragSelect As Long = 16777216
-    Public Const LBS_NoAutoResize As Long = 67108864
 
     Public Delegate Sub ActivateFormEventHandler(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Delegate Sub AnyEditEventHandler(ByVal WindowsMsgArgs As WindowsMsgEventArgs)

@@ -25,7 +25,7 @@ Namespace Windows
         ''' lazy set-range. On a match that row is selected and returned. Otherwise -1 is returned
         ''' and the last row is selected when there are at least two rows.
         ''' </summary>
-        Public Function FindDateTime(ByVal intStartRow As Long, ByVal hWndColumn As SalColumn, ByVal dtDateTime As DateTime) As Long
+        Public Function FindDateTime(ByVal intStartRow As Long, ByVal hWndColumn As SalColumn, ByVal dtDateTime As DateTime) As Long Implements ISalGrid.FindDateTime
             Dim found As Boolean
             Dim colIndex As Integer
             Dim lastCol As Integer
@@ -131,7 +131,7 @@ Namespace Windows
         ''' Converts to Long, delegates to the SalLong overload and writes the result back, so both
         ''' overloads search the same way.
         ''' </summary>
-        Public Function FindNextRow(ByRef intRow As SalDecimal, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean
+        Public Function FindNextRow(ByRef intRow As SalDecimal, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean Implements ISalGrid.FindNextRow
             Dim result As Boolean
             Dim lngRow As SalLong
             lngRow.Value = CLng(intRow.Value)
@@ -146,7 +146,7 @@ Namespace Windows
         ''' begins at row 0 instead of intRow + 1. For example, intRow 4 with RowCount 10 tests rows
         ''' 5 through 9. On failure intRow is left unchanged.
         ''' </summary>
-        Public Function FindNextRow(ByRef intRow As SalLong, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean
+        Public Function FindNextRow(ByRef intRow As SalLong, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean Implements ISalGrid.FindNextRow
             Dim result As Boolean = False
             Dim inRange As Boolean
             Dim lngRow As Long = intRow.Value
@@ -182,7 +182,7 @@ Namespace Windows
         ''' <summary>
         ''' Converts to Long and back around the SalLong overload, as FindNextRow does.
         ''' </summary>
-        Public Function FindPrevRow(ByRef intRow As SalDecimal, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean
+        Public Function FindPrevRow(ByRef intRow As SalDecimal, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean Implements ISalGrid.FindPrevRow
             Dim result As Boolean
             Dim lngRow As SalLong
             lngRow.Value = CLng(intRow.Value)
@@ -195,7 +195,7 @@ Namespace Windows
         ''' Mirror of FindNextRow going backward. A start value of 2147483632 begins at the last
         ''' row, so with RowCount 10 the first row tested is 9. On failure intRow is left unchanged.
         ''' </summary>
-        Public Function FindPrevRow(ByRef intRow As SalLong, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean
+        Public Function FindPrevRow(ByRef intRow As SalLong, ByVal intFlagsOn As Long, ByVal intFlagsOff As Long) As Boolean Implements ISalGrid.FindPrevRow
             Dim result As Boolean = False
             Dim inRange As Boolean
             Dim lngRow As Long = intRow.Value
@@ -227,7 +227,7 @@ Namespace Windows
         ''' numbers return False with empty text. A Nothing handler returns False and leaves strText
         ''' as it was.
         ''' </summary>
-        Public Function GetColumnText(ByVal lngColumnNum As Long, ByRef strText As String) As Boolean
+        Public Function GetColumnText(ByVal lngColumnNum As Long, ByRef strText As String) As Boolean Implements ISalGrid.GetColumnText
             Dim col As SalColumn
             If lngColumnNum = 0 Then
                 strText = String.Empty
@@ -277,7 +277,7 @@ Namespace Windows
         ''' cases strTitle is not assigned. lngMaxLength only acts as a zero test, and the title is
         ''' not cut to it.
         ''' </summary>
-        Public Function GetColumnTitle(ByVal hCol As SalColumn, ByRef strTitle As String, ByVal lngMaxLength As Long) As Long
+        Public Function GetColumnTitle(ByVal hCol As SalColumn, ByRef strTitle As String, ByVal lngMaxLength As Long) As Long Implements ISalGrid.GetColumnTitle
             Dim titleLength As Long
             Dim colPos As Integer
             If lngMaxLength = 0 Then
@@ -298,7 +298,7 @@ Namespace Windows
         ''' every column has DisplayIndex -1. Any other flag, a miss or an exception returns
         ''' Nothing.
         ''' </summary>
-        Public Function GetColumnWindow(ByVal intColumn As Long, ByVal intFlags As Long) As SalColumn
+        Public Function GetColumnWindow(ByVal intColumn As Long, ByVal intFlags As Long) As SalColumn Implements ISalGrid.GetColumnWindow
             Dim lastCol As Integer
             Dim noneDisplayed As Boolean
             Dim colIndex As Integer
@@ -330,15 +330,15 @@ Namespace Windows
             Return Nothing
         End Function
 
-        Public Function GetGrid() As SalChildGrid
+        Public Function GetGrid() As SalChildGrid Implements ISalGrid.GetGrid
             Return Me
         End Function
 
-        Public Sub PrintPreview()
+        Public Sub PrintPreview() Implements ISalGrid.PrintPreview
             Preview()
         End Sub
 
-        Public Sub PrintIt()
+        Public Sub PrintIt() Implements ISalGrid.PrintIt
             Preview()
         End Sub
 
@@ -348,7 +348,7 @@ Namespace Windows
         ''' return 2147483633. On an empty grid only 0, 1 and 2147483632 are accepted, and any other
         ''' value sets intRow to -1.
         ''' </summary>
-        Public Function InsertRow(ByVal intRow As SalLong) As Long
+        Public Function InsertRow(ByVal intRow As SalLong) As Long Implements ISalGrid.InsertRow
             Dim result As Long
             Try
                 Dim newRow As DataRow
@@ -421,12 +421,12 @@ Namespace Windows
             Return result
         End Function
 
-        Public Function KillEdit() As Boolean
+        Public Function KillEdit() As Boolean Implements ISalGrid.KillEdit
             CommitEdit()
             Return True
         End Function
 
-        Public Function KillFocused() As Boolean
+        Public Function KillFocused() As Boolean Implements ISalGrid.KillFocused
             Return True
         End Function
 
@@ -435,7 +435,7 @@ Namespace Windows
         ''' hit on the flag column adds 256 when the row is -1 and replaces the flags with 256
         ''' otherwise. A hit on a data column adds 1024 and sets hCol.
         ''' </summary>
-        Public Function ObjectsFromPoint(ByVal intX As Long, ByVal intY As Long, ByRef intRow As SalDecimal, ByRef hCol As ISalWindow, ByRef intFlags As SalDecimal) As Boolean
+        Public Function ObjectsFromPoint(ByVal intX As Long, ByVal intY As Long, ByRef intRow As SalDecimal, ByRef hCol As ISalWindow, ByRef intFlags As SalDecimal) As Boolean Implements ISalGrid.ObjectsFromPoint
             Dim column As IDataGridColumn
             Dim rowIndex As Integer
             Dim flags As Long = 0
@@ -476,7 +476,7 @@ Namespace Windows
         ''' DBNull, and other cells are converted by the type of the column's handler. Returns False
         ''' when the clipboard holds no text.
         ''' </summary>
-        Public Function PasteRows() As Boolean
+        Public Function PasteRows() As Boolean Implements ISalGrid.PasteRows
             Dim result As Boolean
             Dim newRow As DataRow
             Dim cells As String()
@@ -530,7 +530,7 @@ Namespace Windows
         End Function
 
         'Populates the grid with values read from an XML file
-        Public Function PopulateFromXML(ByVal file As String, ByVal rootNode As String, ByVal isTableNode As Boolean, ByVal useSchema As Boolean) As Boolean
+        Public Function PopulateFromXML(ByVal file As String, ByVal rootNode As String, ByVal isTableNode As Boolean, ByVal useSchema As Boolean) As Boolean Implements ISalGrid.PopulateFromXML
             Dim failed As Boolean
             Dim numRowsPopulated As Integer
             Dim bCheckBoxFlag As Boolean
