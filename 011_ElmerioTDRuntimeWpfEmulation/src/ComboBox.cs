@@ -22,6 +22,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public event System.EventHandler Click;
         public event System.EventHandler TextChanged;
         public event System.EventHandler KeyDown;
+        public new event EventHandler<KeyEventArgs> PreviewKeyDown;
         
         #endregion
         
@@ -172,6 +173,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     textbox.MaxLength = this.maxLength;
                 }
             }
+        }
+
+        /// <summary>Hands the WPF preview key event on to PreviewKeyDown handlers as a KeyEventArgs.</summary>
+        protected override void OnPreviewKeyDown(System.Windows.Input.KeyEventArgs e)
+        {
+            base.OnPreviewKeyDown(e);
+            if (this.PreviewKeyDown != null)
+                this.PreviewKeyDown(this, new KeyEventArgs(e, this));
         }
 
         private void TextBoxKeyDown(object sender, System.Windows.Input.KeyEventArgs e)

@@ -26,6 +26,19 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             set { BorderThickness = new Thickness(value); }
         }
 
+        private DisplayStyle displayStyle = DisplayStyle.Standard;
+
+        /// <summary>The frame drawn around the box: None leaves the frame out, every other style draws it with at least one pixel.</summary>
+        public DisplayStyle DisplayStyle
+        {
+            get { return displayStyle; }
+            set
+            {
+                displayStyle = value;
+                BorderThickness = new Thickness(value == DisplayStyle.None ? 0 : Math.Max(1, LineThickness));
+            }
+        }
+
         /// <summary>There is no native window, so the handle is zero.</summary>
         public IntPtr Handle { get { return IntPtr.Zero; } }
 

@@ -57,7 +57,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
     /// <param name="index">The zero based index</param>
     /// <param name="element">The element to insert</param>
     /// <param name="isStar">Indicates whether this element is partitioned in the star (*) column or not</param>
-    public void Insert(int index, FrameworkElement element, bool isStar)
+    public void Insert(int index, FrameworkElement element, bool isStar = true)
     {
       var def = new RowDefinition();
 

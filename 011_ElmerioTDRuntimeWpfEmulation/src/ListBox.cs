@@ -41,9 +41,19 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             }
         }
 
-        public int AddItem(object item)
+        /// <summary>
+        /// Plain values are wrapped in a SortableListBoxItem so Sorted can compare them.
+        /// </summary>
+        protected virtual void AddItem(object val)
         {
-            return Items.Add(item);
+            if (val is SortableListBoxItem)
+            {
+                Items.Add(val);
+                return;
+            }
+            SortableListBoxItem item = new SortableListBoxItem();
+            item.Content = val;
+            Items.Add(item);
         }
 
         public void SetSelected(int index, bool value)

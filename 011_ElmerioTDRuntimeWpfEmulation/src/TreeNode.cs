@@ -45,6 +45,39 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         public TreeNode(string text) : this() { Text = text; }
 
+        /// <summary>A node whose Name (any text, such as a path) differs from the label it shows.</summary>
+        public TreeNode(string name, string text) : this(text) { Name = name; }
+
+        /// <summary>The key of the node; unlike an element name it may be any text.</summary>
+        public new string Name { get; set; }
+
+        /// <summary>Whether this node shows a check box.</summary>
+        public bool CheckBoxes
+        {
+            get { return checkBox.Visibility == Visibility.Visible; }
+            set { checkBox.Visibility = value ? Visibility.Visible : Visibility.Collapsed; }
+        }
+
+        public string ToolTipText
+        {
+            get { return ToolTip as string; }
+            set { ToolTip = string.IsNullOrEmpty(value) ? null : value; }
+        }
+
+        public bool Enabled
+        {
+            get { return IsEnabled; }
+            set { IsEnabled = value; }
+        }
+
+        /// <summary>Shows the label italic, bold and underlined as the flags say.</summary>
+        public void SetFontFlags(bool italic, bool bold, bool underline)
+        {
+            textBlock.FontStyle = italic ? FontStyles.Italic : FontStyles.Normal;
+            textBlock.FontWeight = bold ? FontWeights.Bold : FontWeights.Normal;
+            textBlock.TextDecorations = underline ? System.Windows.TextDecorations.Underline : null;
+        }
+
         public string Text
         {
             get { return textBlock.Text; }
@@ -106,9 +139,6 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         }
 
         public ItemCollection Nodes { get { return Items; } }
-
-        /// <summary>The parent node; null for a root node.</summary>
-        public new TreeNode Parent { get { return ParentNode; } }
 
         public TreeNode ParentNode { get { return ItemsControl.ItemsControlFromItemContainer(this) as TreeNode ?? base.Parent as TreeNode; } }
 

@@ -53,6 +53,12 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
     public delegate void KeyEventHandler(object sender, KeyEventArgs e);
 
+    /// <summary>A point no press gives: marks that no drag start point is held.</summary>
+    public static readonly System.Windows.Point InvalidPoint = new System.Windows.Point(double.MinValue, double.MinValue);
+
+    /// <summary>Set when the program has asked for the focus index, so a promotion may act on the focused node.</summary>
+    public bool VisListGetFocusIndx { get; set; }
+
     public event EventHandler AfterSelect;
     public event EventHandler NodeMouseDoubleClick;
     public event KeyEventHandler KeyPress;

@@ -68,12 +68,59 @@ namespace Telerik.Windows.Data
     }
 
     public class AggregateFunctionCollection : Collection<AggregateFunction> { }
+
+    /// <summary>A function over the values of one member of the items, nulls left out; null when no value is left.</summary>
+    public abstract class EnumerableSelectorAggregateFunction : AggregateFunction
+    {
+        /// <summary>The member the values are read from; the grid sets it to the column's member when empty.</summary>
+        public string SourceField { get; set; }
+
+        protected abstract object Aggregate(IEnumerable<decimal> values);
+
+        public override System.Linq.Expressions.Expression CreateAggregateExpression(System.Linq.Expressions.Expression enumerableExpression)
+        {
+            return System.Linq.Expressions.Expression.Call(System.Linq.Expressions.Expression.Constant(this),
+                typeof(EnumerableSelectorAggregateFunction).GetMethod("Over", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic),
+                enumerableExpression);
+        }
+
+        private object Over(IEnumerable items)
+        {
+            var values = new List<decimal>();
+            foreach (object item in items)
+            {
+                object value = item is System.Data.DataRowView ? ((System.Data.DataRowView)item)[SourceField]
+                    : TypeDescriptor.GetProperties(item)[SourceField]?.GetValue(item);
+                if (value != null && value != DBNull.Value)
+                    values.Add(Convert.ToDecimal(value));
+            }
+            return values.Count == 0 ? null : Aggregate(values);
+        }
+    }
+
+    public class SumFunction : EnumerableSelectorAggregateFunction
+    {
+        protected override object Aggregate(IEnumerable<decimal> values) { return System.Linq.Enumerable.Sum(values); }
+    }
+
+    public class AverageFunction : EnumerableSelectorAggregateFunction
+    {
+        protected override object Aggregate(IEnumerable<decimal> values) { return System.Linq.Enumerable.Average(values); }
+    }
+
+    public class MinFunction : EnumerableSelectorAggregateFunction
+    {
+        protected override object Aggregate(IEnumerable<decimal> values) { return System.Linq.Enumerable.Min(values); }
+    }
+
+    public class MaxFunction : EnumerableSelectorAggregateFunction
+    {
+        protected override object Aggregate(IEnumerable<decimal> values) { return System.Linq.Enumerable.Max(values); }
+    }
 }
 
 namespace Telerik.Windows.Controls
 {
-    public enum GridLinesVisibility { None, Horizontal, Vertical, Both }
-
     public enum SortingState { None, Ascending, Descending }
 
     [Flags]
@@ -190,6 +237,8 @@ namespace Telerik.Windows.Controls
 
 namespace Telerik.Windows.Controls.GridView
 {
+    public enum GridLinesVisibility { None, Horizontal, Vertical, Both }
+
     [Flags]
     public enum GridViewTabStop { None = 0, Skip = None, Cell = 1, CellContent = 2, CellInEditMode = 4, USE_CELL_FOR_REGULAR_NAVIGATION = 8, Stop = Cell | CellContent }
 
@@ -226,12 +275,15 @@ namespace Telerik.Windows.Controls.GridView
     public class GridViewCellBase : ContentControl
     {
         public GridViewColumn Column { get; set; }
-        public GridViewColumn DataColumn { get { return Column; } }
+        public GridViewBoundColumnBase DataColumn { get { return Column as GridViewBoundColumnBase; } }
     }
 
     public class GridViewHeaderCell : GridViewCellBase { }
 
     public class GridViewColumnHeader : GridViewHeaderCell { }
+
+    /// <summary>The cell under a column that shows its aggregate results.</summary>
+    public class GridViewFooterCell : GridViewCellBase { }
 
     /// <summary>A data cell: shows its column's cell element, or the edit element while edited.</summary>
     public class GridViewCell : GridViewCellBase
@@ -328,6 +380,7 @@ namespace Telerik.Windows.Controls.GridView
         public double RowHeight { get; set; }
         public bool IsReadOnly { get; set; }
         public GridLinesVisibility GridLinesVisibility { get; set; } = GridLinesVisibility.Both;
+        public SelectionMode SelectionMode { get; set; } = SelectionMode.Single;
 
         /// <summary>The values of the aggregate functions of every column, over the items.</summary>
         public Dictionary<AggregateFunction, object> AggregateResults { get; } = new Dictionary<AggregateFunction, object>();
@@ -339,7 +392,13 @@ namespace Telerik.Windows.Controls.GridView
             var items = ItemsSource as IEnumerable ?? Items;
             foreach (var column in Columns)
                 foreach (var function in column.AggregateFunctions)
+                {
+                    var selector = function as EnumerableSelectorAggregateFunction;
+                    var bound = column as GridViewBoundColumnBase;
+                    if (selector != null && string.IsNullOrEmpty(selector.SourceField) && bound != null && bound.DataMemberBinding != null)
+                        selector.SourceField = bound.DataMemberBinding.Path.Path;
                     AggregateResults[function] = function.Calculate(items);
+                }
         }
 
         public event EventHandler<GridViewCellValidatingEventArgs> CellValidating;

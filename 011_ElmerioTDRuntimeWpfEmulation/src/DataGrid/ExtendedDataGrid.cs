@@ -518,6 +518,41 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
             FocusInternal();
         }
 
+        /// <summary>The cell element of the row number and column number; null when it is not shown.</summary>
+        public GridViewCell GetCell(int row, int col)
+        {
+            object item = RowItem(row);
+            if (item == null || col < 0 || col >= Columns.Count) return null;
+            foreach (var cell in Utils.FindVisualChildren<GridViewCell>(this))
+                if (cell.Column == Columns[col] && cell.ParentRow != null && cell.ParentRow.Item == item)
+                    return cell;
+            return null;
+        }
+
+        /// <summary>Scrolls the row number into view, and the column at the display index when it is 0 or more.</summary>
+        public void ScrollIntoView(int row, int displayIndex)
+        {
+            var viewer = Utils.FindVisualChild<ScrollViewer>(this);
+            if (viewer == null || !IsValidRowNumber(row)) return;
+            int first = FirstVisibileRowIdx;
+            if (row < first)
+                viewer.ScrollToVerticalOffset(row * RowHeightOrDefault);
+            else if (row >= first + VisibleRowCount)
+                viewer.ScrollToVerticalOffset((row - VisibleRowCount + 1) * RowHeightOrDefault);
+            if (displayIndex < 0) return;
+            double left = 0;
+            foreach (var column in Columns)
+                if (column.IsVisible && column.DisplayIndex < displayIndex)
+                    left += column.ActualWidth;
+            if (left < viewer.HorizontalOffset || left > viewer.HorizontalOffset + viewer.ViewportWidth)
+                viewer.ScrollToHorizontalOffset(left);
+        }
+
+        public void ScrollIntoView(int row)
+        {
+            ScrollIntoView(row, -1);
+        }
+
         public void FocusOnRow(int row)
         {
             SelectedIndex = row;
@@ -648,6 +683,35 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
         }
 
         public void Show() { Visibility = Visibility.Visible; }
+        public void Hide() { Visibility = Visibility.Collapsed; }
+
+        /// <summary>Shows the visible columns and the rows of the grid as a table in the print preview window.</summary>
+        public void Preview()
+        {
+            var table = new System.Windows.Documents.Table { CellSpacing = 0 };
+            var group = new System.Windows.Documents.TableRowGroup();
+            var columns = new List<GridViewColumn>();
+            foreach (var column in Columns)
+                if (column.IsVisible)
+                    columns.Add(column);
+            columns.Sort((a, b) => a.DisplayIndex.CompareTo(b.DisplayIndex));
+            var header = new System.Windows.Documents.TableRow { FontWeight = FontWeights.Bold };
+            foreach (var column in columns)
+            {
+                table.Columns.Add(new System.Windows.Documents.TableColumn());
+                header.Cells.Add(new System.Windows.Documents.TableCell(new System.Windows.Documents.Paragraph(new System.Windows.Documents.Run(Convert.ToString(column.Header)))));
+            }
+            group.Rows.Add(header);
+            for (int row = 0; row < RowCount; row++)
+            {
+                var line = new System.Windows.Documents.TableRow();
+                foreach (var column in columns)
+                    line.Cells.Add(new System.Windows.Documents.TableCell(new System.Windows.Documents.Paragraph(new System.Windows.Documents.Run(Convert.ToString(GetCellValue(column, row))))));
+                group.Rows.Add(line);
+            }
+            table.RowGroups.Add(group);
+            PrintPreviewWindow.Show(null, new System.Windows.Documents.FlowDocument(table));
+        }
 
         #endregion
 

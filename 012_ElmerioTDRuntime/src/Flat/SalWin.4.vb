@@ -920,9 +920,12 @@ Namespace Flat
 			End If
 
 			Dim elmerio_object As SalWPFHost = DirectCast(handle, SalWPFHost)
-			' value is assigned only by GetDateProperty, so a guard failure leaves the caller's
+			' value is assigned only when GetDateProperty succeeds, so a failure leaves the caller's
 			' SalDate as it was.
-			Return elmerio_object.GetDateProperty(name, value)
+			Dim result As Date
+			If Not elmerio_object.GetDateProperty(name, result) Then Return False
+			value = result
+			Return True
 		End Function
 
 
@@ -953,7 +956,7 @@ Namespace Flat
 			Dim elmerio_object As SalWPFHost = DirectCast(handle, SalWPFHost)
 			' The SalDate goes to SetDateProperty as is. No conversion to text is made here,
 			' unlike the Boolean setter.
-			Return elmerio_object.SetDateProperty(name, value)
+			Return elmerio_object.SetDateProperty(name, value.Value)
 		End Function
 
 

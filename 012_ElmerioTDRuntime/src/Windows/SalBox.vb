@@ -165,8 +165,8 @@ Public Class SalBox
     End Function
 
     Public Function GetLocation(ByRef X As SalDecimal, ByRef Y As SalDecimal) As Boolean Implements ISalWindow.GetLocation
-        X.Value = SalWindows.PixelsToFormUnits(Me.Left, False, MyBase.FindForm())
-        Y.Value = SalWindows.PixelsToFormUnits(Me.Top, True, MyBase.FindForm())
+        X.Value = SalWindows.PixelsToFormUnits(CLng(Me.Left), False, MyBase.FindForm())
+        Y.Value = SalWindows.PixelsToFormUnits(CLng(Me.Top), True, MyBase.FindForm())
         Return True
     End Function
 

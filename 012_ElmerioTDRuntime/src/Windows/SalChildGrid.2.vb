@@ -45,7 +45,7 @@ Partial Public Class SalChildGrid
          If (nFlags And intFlags) <> 0 Then Return True
       End If     ' did we get any DB flags?
       If (intFlags And SalConst.SalRowFlag.Selected) <> 0 Then
-         Return Me.SelectedRows.Contains(row)
+         Return Me.SelectedRows.Contains(rowIdx)
       End If
       Return False
    End Function

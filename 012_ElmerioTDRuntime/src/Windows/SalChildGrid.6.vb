@@ -714,7 +714,7 @@ Namespace Windows
 
             Dim rows As DataRowCollection = Me.DataTable.Rows
 
-            For col = startCol To endCol
+            For col As Integer = startCol To endCol
                 Dim gridColumn As Object = Me.Columns(col)
                 ' DBNull in a check box or radio button column compares as the unchecked text.
                 ' Other values compare as the checked or unchecked text of their boolean value.

@@ -352,7 +352,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
                 i = QueryColumnPos(hCol)
                 If i <> -1 Then
                     ' The width is read by column index and converted from pixels to form units.
-                    dblWidth.Value = PixelsToFormUnits(CLng(DirectCast(columns(hCol.ColumnIndex), Common.IDataGridColumn).ColumnWidth), False, FindForm())
+                    dblWidth.Value = SalWindows.PixelsToFormUnits(CLng(DirectCast(columns(hCol.ColumnIndex), Common.IDataGridColumn).ColumnWidth), False, FindForm())
                     Return True
                 End If
             End If

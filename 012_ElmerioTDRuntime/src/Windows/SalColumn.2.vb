@@ -311,7 +311,7 @@ Partial Public Class SalColumn
             m_MySalGrid.SetCellValue(CType(m_MySalColumn, Telerik.Windows.Controls.GridViewColumn), m_MySalGrid.CurrentRowNum, objValue)
         End Set
     End Property
-    Friend Property CellValue(ByVal rowIdx As Integer) As Object
+    Default Friend Property CellValue(ByVal rowIdx As Integer) As Object
         Get
             Return Me.m_MySalColumn.GetCellValue(rowIdx)
         End Get

@@ -188,6 +188,28 @@ Partial Public Class SalColumn
    Protected Overridable Sub FormatChange()
    End Sub
 
+   ''' <summary>
+   ''' Called after the current cell's text changed, as a text field's text change: the format
+   ''' change runs and the column's mask is applied to the text, which is written back by code.
+   ''' </summary>
+   Protected Sub TextChange()
+      If m_bChangingText Then Return
+      FormatChange()
+      If m_strMask = String.Empty Then Return
+      Dim str As String = Me.Text
+      If SalFormat.ApplyMask(str, m_strMask) Then
+         If str <> Me.Text Then
+            Dim origSkipEventFlag As Boolean = SetValueByCode
+            m_bChangingText = True
+            SetValueByCode = True
+            FormatData(str)
+            SetValueByCode = origSkipEventFlag
+            m_bChangingText = False
+         End If
+         m_strExistingText = str
+      End If
+   End Sub
+
    Private Sub DefineColumn(colType As Type)
       ' Asking for the type the column already has does nothing, so its current settings are kept.
       If m_MySalColumn.[GetType]().Equals(colType) Then

@@ -2200,7 +2200,7 @@ Namespace Windows
                             Dim sal_rb As RadioButton = DirectCast(vc, RadioButton)
                             rect = New Rectangle(pt.X, pt.Y, 12, 12)
                             Dim rbstate As Forms.ButtonState
-                            If sal_rb.Checked Then
+                            If sal_rb.IsChecked Then
                                 rbstate = Forms.ButtonState.Checked
                             Else
                                 rbstate = Forms.ButtonState.Normal
@@ -2212,7 +2212,7 @@ Namespace Windows
                             Dim sal_cb As CheckBox = DirectCast(vc, CheckBox)
                             Dim rectCb As Rectangle = New Rectangle(pt.X, pt.Y, 13, 13)
                             Dim cbState As Forms.ButtonState
-                            If sal_cb.Checked Then
+                            If sal_cb.IsChecked Then
                                 cbState = Forms.ButtonState.Checked
                             Else
                                 cbState = Forms.ButtonState.Normal

@@ -485,7 +485,7 @@ Namespace Windows
 
             ' Unlike OnGotFocus, nothing here catches exceptions, so a failed SendMsg reaches the
             ' caller and LastControlWithFocus is not updated.
-            SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 8, New SalNumber(hwnd))
+            SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 8, hwnd, SalMsgParam.Zero)
             ' When focus has moved to the navigation bar itself, the pending NextControlToGetFocus
             ' is reported instead of the bar. Otherwise the current focus owner is reported, or
             ' zero when there is none.

@@ -268,7 +268,7 @@ Namespace Windows
             ' form, so the same value can give different pixel widths on different forms. CInt
             ' then rounds half to even, so a pixel value of 12.5 becomes 12 and 13.5 becomes 14. A
             ' result outside the Integer range throws OverflowException.
-            Graph.__Graph.SetChartAxisYLabelWidth(CInt(SalWindows.FormUnitsToPixels(width, , Graph.ParentForm)))
+            Graph.__Graph.SetChartAxisYLabelWidth(CInt(SalWindows.FormUnitsToPixels(width, False, Graph.ParentForm)))
             Return True
 
         End Function
@@ -610,7 +610,7 @@ Namespace Windows
         Private Overloads Shared Function ToDoubleArray(ByVal value As SalNumericArray(Of SalDecimal)) As Double()
 
             If (value IsNot Nothing) AndAlso (value.Count > 0) Then
-                Dim len As Integer = value.UpperBound
+                Dim len As Integer = value.UpperBound(0)
                 ' The VB bound is inclusive, so the array has UpperBound + 1 slots. For example,
                 ' an UpperBound of 4 gives five doubles, indexed 0 through 4, one for each SAL
                 ' element.
@@ -641,7 +641,7 @@ Namespace Windows
         Private Overloads Shared Function ToStringArray(ByVal value As SalArray(Of String)) As String()
 
             If (value IsNot Nothing) AndAlso (value.Count > 0) Then
-                Dim len As Integer = value.UpperBound
+                Dim len As Integer = value.UpperBound(0)
                 ' Inclusive bound again: UpperBound 2 gives three strings.
                 Dim a(len) As String
                 Dim i As Integer

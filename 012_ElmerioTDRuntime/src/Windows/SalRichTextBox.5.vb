@@ -352,21 +352,20 @@ Partial Public Class SalRichTextBox
   Public Shadows Function VisWinSetMeter(ByVal percentValue As Integer) As Long
     Return -1
   End Function
-  Public Function SALRTFTextCopy() As String
+  Public Function TextCopy(ByRef text As String, ByVal startLine As Long) As Long
     Try
-      MyBase.Copy()
-      ' Always returns an empty string, whether or not the copy succeeded. Failures show only in
-      ' the trace.
-      Return ""
+      ' The selection is copied to the clipboard; its text comes back in text, its length as result.
+      text = MyBase.Copy()
+      Return Len(text)
     Catch ex As Exception
-      SalTrace.WriteLine("SalRichTextBox", "SALRTFTextCopy", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
-      Return ""
+      SalTrace.WriteLine("SalRichTextBox", "TextCopy", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
+      Return 0
     End Try
   End Function
 
-  Public Function SalRTFTextPaste() As Long
+  Public Function TextPaste(ByVal text As String) As Long
     Try
-      MyBase.Paste()
+      MyBase.Paste(text)
       ' Returns 1 on success and 0 after an exception.
       Return 1
     Catch ex As Exception
@@ -375,16 +374,16 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFTextFind(text As String) As Integer
+  Public Function TextFind(ByVal text As String, ByVal range As Long, ByVal flags As Long) As Long
     Try
-      Return MyBase.Find(text)
+      Return MyBase.Find(text, 1, CInt(flags))
     Catch ex As Exception
       SalTrace.WriteLine("SalRichTextBox", "SalRTFTextFind", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
       Return 0
     End Try
   End Function
 
-  Public Function SalRTFTextFindNext() As Integer
+  Public Function TextFindNext() As Long
     Try
       Return MyBase.FindNext()
     Catch ex As Exception
@@ -393,16 +392,17 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFTextGetAlignment() As String
+  Public Function TextGetAlignment() As Long
     Try
-      Return MyBase.SelectionAlignment
+      ' The alignment is given as the HorizontalAlignment value that ParagraphSetAlignment takes.
+      Return CLng([Enum].Parse(GetType(System.Windows.Forms.HorizontalAlignment), MyBase.SelectionAlignment))
     Catch ex As Exception
       SalTrace.WriteLine("SalRichTextBox", "SalRTFTextGetAlignment", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
       Return Nothing
     End Try
   End Function
 
-  Public Function SalRTFTextGetSpacing() As Integer
+  Public Function TextGetSpacing() As Long
     Try
       ' The spacing is converted with CInt, which rounds a fractional value to the nearest
       ' integer.
@@ -413,26 +413,21 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFTextGetColor() As String
+  Public Function TextGetColor() As Long
     Try
-      ' The colour comes back as the string produced by GetRGB. Any failure returns Nothing rather
-      ' than an empty string.
-      Return Elmerio.TD.Runtime.Wpf.Emulation.Utils.GetRGB(MyBase.SelectionForeground)
+      ' The colour comes back as a Sal colour, like the text colour of SalColorGet.
+      Dim c As System.Windows.Media.Color = MyBase.SelectionForeground
+      Return SalWindows.DotNetColorToSalColor(System.Drawing.Color.FromArgb(c.A, c.R, c.G, c.B), 8)
     Catch ex As Exception
-      SalTrace.WriteLine("SalRichTextBox", "SalRTFTextGetColor", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
-      Return Nothing
+      SalTrace.WriteLine("SalRichTextBox", "TextGetColor", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
+      Return 0
     End Try
   End Function
 
-  Public Function SalRTFTextSetColor(color As String) As Boolean
+  Public Function TextSetColor(ByVal color As Long) As Boolean
     Try
-
-      ' Split color into RGB values.
-      Dim r As Byte = Byte.Parse(color.Substring(1, 2), System.Globalization.NumberStyles.HexNumber)
-      Dim g As Byte = Byte.Parse(color.Substring(3, 2), System.Globalization.NumberStyles.HexNumber)
-      Dim b As Byte = Byte.Parse(color.Substring(5, 2), System.Globalization.NumberStyles.HexNumber)
-
-      MyBase.SelectionForeground = System.Windows.Media.Color.FromRgb(r, g, b)
+      Dim c As System.Drawing.Color = SalWindows.SalColorToDotNetColor(color, 8)
+      MyBase.SelectionForeground = System.Windows.Media.Color.FromArgb(c.A, c.R, c.G, c.B)
 
       Return True
     Catch ex As Exception
@@ -497,18 +492,19 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFTextGetStyle() As String
+  ' The screen style (0) lays text out for the display, the printer style (1) device-independently.
+  Public Function TextGetStyle() As Long
     Try
-      Return MyBase.SelectionFontFamily
+      Return If(TextOptions.GetTextFormattingMode(Me) = TextFormattingMode.Display, 0, 1)
     Catch ex As Exception
-      SalTrace.WriteLine("SalRichTextBox", "SalRTFTextGetStyle", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
-      Return Nothing
+      SalTrace.WriteLine("SalRichTextBox", "TextGetStyle", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
+      Return 0
     End Try
   End Function
 
-  Public Function SalRTFTextSetStyle(font As String) As Boolean
+  Public Function TextSetStyle(ByVal style As Long) As Boolean
     Try
-      MyBase.SelectionFontFamily = font
+      TextOptions.SetTextFormattingMode(Me, If(style = 0, TextFormattingMode.Display, TextFormattingMode.Ideal))
       Return True
     Catch ex As Exception
       SalTrace.WriteLine("SalRichTextBox", "SalRTFTextSetStyle", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
@@ -516,16 +512,19 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFTextGetSelected() As String
+  Public Function TextGetSelected(ByRef text As String, ByVal bufferSize As Long) As Long
     Try
-      Return MyBase.SelectedText
+      ' Text past the buffer size is lost.
+      text = MyBase.SelectedText
+      If bufferSize > 0 AndAlso Len(text) > bufferSize Then text = text.Substring(0, CInt(bufferSize))
+      Return Len(text)
     Catch ex As Exception
-      SalTrace.WriteLine("SalRichTextBox", "SalRTFTextGetSelected", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
-      Return ""
+      SalTrace.WriteLine("SalRichTextBox", "TextGetSelected", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
+      Return 0
     End Try
   End Function
 
-  Public Function SalRTFTextSelect(start As Integer, length As Integer) As Long
+  Public Function TextSelect(ByVal start As Long, ByVal length As Long) As Long
     Try
       MyBase.Select(start, length)
       ' Returns the requested length, not a length read back from the control.
@@ -536,7 +535,7 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFTextSelectAll() As Boolean
+  Public Function TextSelectAll() As Boolean
     Try
       MyBase.SelectAll()
       Return True
@@ -546,7 +545,7 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFTextReplace(text As String) As Integer
+  Public Function TextReplace(ByVal text As String) As Boolean
     Try
       MyBase.ReplaceSelection(text)
       Return 1
@@ -556,10 +555,10 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFParagraphSetAlignment(align As System.Windows.Forms.HorizontalAlignment) As Integer
+  Public Function ParagraphSetAlignment(ByVal align As Long) As Boolean
     Try
       ' The base receives the enum member name, e.g. "Center", rather than its numeric value.
-      MyBase.SelectionAlignment = align.ToString
+      MyBase.SelectionAlignment = CType(align, System.Windows.Forms.HorizontalAlignment).ToString
       Return 1
     Catch ex As Exception
       SalTrace.WriteLine("SalRichTextBox", "SalRTFParagraphSetAlignment", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
@@ -567,7 +566,7 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFParagraphGetSetting(setting As Long) As Long
+  Public Function ParagraphGetSetting(ByVal setting As Long) As Long
     ' An unrecognised setting returns 0. There is no Try here, so exceptions from the paragraph
     ' properties reach the caller.
     Select Case setting
@@ -581,7 +580,45 @@ Partial Public Class SalRichTextBox
     Return 0
   End Function
 
-  Public Function SalRTFDocumentInsert(filename As String) As Boolean
+  ' An unrecognised setting returns False and changes nothing.
+  Public Function ParagraphSetSetting(ByVal setting As Long, ByVal value As Long) As Boolean
+    Select Case setting
+      Case RTFParagraphSetting.Indent
+        CurrentParagraphIndent = value
+      Case RTFParagraphSetting.LeftMargin
+        CurrentParagraphLeftMargin = CInt(value)
+      Case RTFParagraphSetting.RightMargin
+        CurrentParagraphRightMargin = CInt(value)
+      Case Else
+        Return False
+    End Select
+    Return True
+  End Function
+
+  Public Function ParagraphSetSpacing(ByVal spacing As Long) As Boolean
+    Try
+      MyBase.CurrentParagraphSpacing = CInt(spacing)
+      Return True
+    Catch ex As Exception
+      SalTrace.WriteLine("SalRichTextBox", "ParagraphSetSpacing", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
+      Return False
+    End Try
+  End Function
+
+  Public Function TableInsert(ByVal columns As Long, ByVal rows As Long) As Boolean
+    Try
+      Return MyBase.DoInsertTable(CInt(rows), CInt(columns))
+    Catch ex As Exception
+      SalTrace.WriteLine("SalRichTextBox", "TableInsert", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
+      Return False
+    End Try
+  End Function
+
+  Public Function CtrlIsPreview() As Boolean
+    Return MyBase.IsPreviewWindowOpen
+  End Function
+
+  Public Function DocumentInsert(ByVal filename As String, ByVal atCurrentPos As Boolean) As Boolean
     Try
       ' The False flag is passed through unchanged. Missing or unreadable files return False after
       ' tracing.
@@ -593,7 +630,7 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFDocumentLineCount() As Integer
+  Public Function DocumentLineCount() As Long
     Try
       Return MyBase.LineCount
     Catch ex As Exception
@@ -602,7 +639,7 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFDocumentLineLength() As Integer
+  Public Function DocumentLineLength() As Long
     Try
       Return MyBase.CurrentLineLength
     Catch ex As Exception
@@ -611,7 +648,7 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFDocumentPageCount() As Integer
+  Public Function DocumentPageCount() As Long
     Try
       Return MyBase.PageCount
     Catch ex As Exception
@@ -620,7 +657,7 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFDocumentGetPosition() As Integer
+  Public Function DocumentGetPosition() As Long
     Try
       Return MyBase.SelectionStart
     Catch ex As Exception
@@ -629,7 +666,7 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFDocumentPictureInsert(filename As String) As Integer
+  Public Function DocumentPictureInsert(ByVal filename As String, ByVal isOle As Long) As Boolean
     Try
       ' Returns 1 when the picture was inserted and 0 after an exception.
       MyBase.InsertImage(filename, False)
@@ -640,7 +677,7 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFDocumentPreview() As Integer
+  Public Function DocumentPreview(ByVal pageNo As Long) As Boolean
     Try
       MyBase.SetPreviewMode(1)
       Return 1
@@ -650,9 +687,10 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFDocumentPrint() As Integer
+  Public Function DocumentPrint(ByVal pageFrom As Long, ByVal pageTo As Long, ByVal rangeMin As Long, ByVal rangeMax As Long, ByRef lastPage As Long) As Boolean
     Try
       MyBase.PrintRTF()
+      lastPage = MyBase.PageCount
       Return 1
     Catch ex As Exception
       SalTrace.WriteLine("SalRichTextBox", "SalRTFDocumentPrint", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
@@ -660,20 +698,20 @@ Partial Public Class SalRichTextBox
     End Try
   End Function
 
-  Public Function SalRTFDocumentSave(filename As String) As Integer
+  Public Function DocumentSave(ByVal filename As String, ByVal type As Long) As Boolean
     Try
       ' An existing file is overwritten only if the message reply is SalMsgParam.One. Otherwise 0
       ' is returned and the file is left as it was.
       If IO.File.Exists(filename) Then
         If SalWindows.SendMsg(Me, 8282) Is SalMsgParam.One Then
-          ' The second argument is True only for names ending in ".rft", compared
+          ' The second argument is True only for names ending in ".rtf", compared
           ' case-insensitively.
-          MyBase.Save(filename, filename.ToLower.EndsWith(".rft"))
+          MyBase.Save(filename, filename.ToLower.EndsWith(".rtf"))
         Else
           Return 0
         End If
       Else
-        MyBase.Save(filename, filename.ToLower.EndsWith(".rft"))
+        MyBase.Save(filename, filename.ToLower.EndsWith(".rtf"))
       End If
       ' Returns 1 after a save, and 0 after a refused overwrite or any exception.
       Return 1

@@ -243,7 +243,7 @@ Namespace Windows
 
     End Sub
 
-    Public Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
+    Public Overrides Sub OnKeyPress(ByVal e As KeyEventArgs)
       MyBase.OnKeyPress(e)
 
       Dim result As Object = SalWindows.SendMsg(Me, 258L, CLng(Asc(e.KeyChar)), SalMsgParam.Zero)

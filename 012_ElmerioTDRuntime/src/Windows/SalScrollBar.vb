@@ -7,7 +7,7 @@ Namespace Windows
 ''' <summary>
 ''' Represents a Windows control that produces a scrolling effect.
 ''' </summary>
-Public Class SalScrollBar
+Partial Public Class SalScrollBar
 
 
 #Region " Global Constants "

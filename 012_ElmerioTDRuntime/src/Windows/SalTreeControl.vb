@@ -669,7 +669,7 @@ Namespace Windows
 
                 Dim parent As SalTreeItem = CType(item.Parent, SalTreeItem)
 
-                If (TypeOf (parent.Parent) Is SalTreeControl) And m_showRoot Then
+                If (parent.Parent Is Nothing) And m_showRoot Then
                     Return False
                 End If
 
@@ -709,7 +709,7 @@ Namespace Windows
 
                 If Not (TypeOf (item.Parent) Is SalTreeItem) Then
 
-                    Dim tree As SalTreeControl = CType(item.Parent, SalTreeControl)
+                    Dim tree As SalTreeControl = CType(item.TreeView, SalTreeControl)
 
                     If tree Is Nothing Then
                         Return False

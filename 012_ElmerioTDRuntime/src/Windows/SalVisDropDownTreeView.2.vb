@@ -286,8 +286,8 @@ Partial Public Class SalVisDropDownTreeView
         Try
             ' Position comes from the panel's Left/Top but is converted against the inner tree's
             ' form. Any exception is logged and yields False.
-            X.Value = SalWindows.PixelsToFormUnits(Me.Left, False, VisDropDownTreeView.FindForm())
-            Y.Value = SalWindows.PixelsToFormUnits(Me.Top, True, VisDropDownTreeView.FindForm())
+            X.Value = SalWindows.PixelsToFormUnits(CLng(Me.Left), False, VisDropDownTreeView.FindForm())
+            Y.Value = SalWindows.PixelsToFormUnits(CLng(Me.Top), True, VisDropDownTreeView.FindForm())
             Return True
         Catch e As Exception
             SalTrace.WriteLine("SalVisDropDownTreeView", "GetLocation", "Exception occurred:  " + e.Message, TraceLevel.Warning)
@@ -309,8 +309,8 @@ Partial Public Class SalVisDropDownTreeView
     Public Function GetSize(ByRef Width As Elmerio.TD.Runtime.SalSystem.SalDecimal, ByRef Height As Elmerio.TD.Runtime.SalSystem.SalDecimal) As Boolean Implements ISalWindow.GetSize
 
         ' Unlike GetLocation, there is no try here, so conversion errors reach the caller.
-        Width.Value = SalWindows.PixelsToFormUnits(Utils.GetWidth(DirectCast(Me, FrameworkElement)), False, Me.FindForm())
-        Height.Value = SalWindows.PixelsToFormUnits(Utils.GetHeight(DirectCast(Me, FrameworkElement)), True, Me.FindForm())
+        Width.Value = SalWindows.PixelsToFormUnits(CLng(Utils.GetWidth(DirectCast(Me, FrameworkElement))), False, Me.FindForm())
+        Height.Value = SalWindows.PixelsToFormUnits(CLng(Utils.GetHeight(DirectCast(Me, FrameworkElement))), True, Me.FindForm())
         Return True
 
     End Function

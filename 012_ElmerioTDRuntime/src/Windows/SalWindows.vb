@@ -2715,7 +2715,7 @@ Public Class SalWindows
 
         Try
             launchString = strAppName & Space(1) & strParameters
-            intAppId = Shell(launchString, AppWinStyle.NormalFocus, False, -1)
+            intAppId = Interaction.Shell(launchString, AppWinStyle.NormalFocus, False, -1)
             Return True
         Catch fnfex As System.IO.FileNotFoundException
             SalTrace.WriteLine("SalWindows", "LoadApp", "File Not Found Exception occured.", TraceLevel.Error)

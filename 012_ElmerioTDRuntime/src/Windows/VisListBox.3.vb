@@ -19,6 +19,18 @@ Namespace Windows
     Private m_ArrayListSmall As ArrayList
 #End Region
 
+    ''' <summary>
+    ''' The VisListType number, as the compiled program sets it for its list box class.
+    ''' </summary>
+    Public Property BehaviorType() As Integer
+        Get
+            Return mBehaviorType
+        End Get
+        Set(ByVal value As Integer)
+            mBehaviorType = CType(value, VisListType)
+        End Set
+    End Property
+
 #Region " SAL equivalent declarations"
     Public Const LBS_KillFocusFrameSelect As Long = &H400
     Public Const LBS_KillFocusNoSelect As Long = &H200

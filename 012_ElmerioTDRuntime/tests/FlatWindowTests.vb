@@ -1,0 +1,48 @@
+Imports Elmerio.TD.Runtime.Flat
+Imports Elmerio.TD.Runtime.Windows
+
+' Every ISalWindow implementation names a WPF type (ContextMenuSetPopup takes a SalContextMenu), so
+' under Mono the flat functions are reached here through their invalid-handle path, and only those
+' whose body names no WPF type (VisWinIsWindow and VisWinIsChild name the emulation's IControl).
+Public Class FlatWindowTests
+    <Fact>
+    Public Sub SalWinFunctionsRefuseAMissingWindowAndKeepTheCallersOutputs()
+        Dim text As String = "kept"
+        Assert.Equal(0L, SalWin.GetWindowText(Nothing, text, 10))
+        Assert.Equal("kept", text)
+        Assert.False(SalWin.GetItemName(Nothing, text))
+        Assert.Equal("kept", text)
+        Dim x As New SalDecimal(5D)
+        Dim y As New SalDecimal(6D)
+        Assert.False(SalWin.GetWindowLoc(Nothing, x, y))
+        Assert.Equal(5D, x.Value)
+        Assert.Equal(6D, y.Value)
+
+        ' A missing window reports the Restored state (1), not an error value.
+        Assert.Equal(1L, SalWin.GetWindowState(Nothing))
+        Assert.False(SalWin.EnableWindow(Nothing))
+        Assert.False(SalWin.IsWindowEnabled(Nothing))
+        Assert.Null(SalWin.GetNextChild(Nothing, 0))
+        Assert.Null(SalWin.FindWindow(Nothing, "frmMain"))
+        Assert.Equal(0L, SalWin.GetDataType(Nothing))
+        Assert.Equal(0L, SalWin.FmtGetFormat(Nothing))
+        Assert.Equal(0L, SalWin.ListAdd(Nothing, "item"))
+        Assert.Equal(0L, SalWin.ListQueryCount(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub VisWinFunctionsRefuseAMissingWindowAndKeepTheCallersOutputs()
+        Assert.False(VisWin.WinSetFlags(Nothing, 1, True))
+        Assert.Equal(String.Empty, VisWin.WinGetText(Nothing))
+        Assert.Equal(0L, VisWin.WinGetFlags(Nothing))
+        Assert.Null(VisWin.WinGetHandle(Nothing, "dfName", 0))
+        Assert.Null(VisWin.WinIsRequiredFieldNull(Nothing))
+        Assert.Equal(String.Empty, VisWin.ListGetText(Nothing, 0))
+        Assert.Equal(0L, VisWin.ListFindString(Nothing, -1, "item"))
+        Dim color As Long = 7
+        Dim textColor As Long = 8
+        Assert.False(VisWin.TblGetRowColor(Nothing, 1, color, textColor))
+        Assert.Equal(7L, color)
+        Assert.Equal(8L, textColor)
+    End Sub
+End Class
