@@ -51,7 +51,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public ImageMenuItem ClonedFrom { get; private set; }
         public bool IsWindowsMenu { get; set; }
         public bool IsWindowsMenuItem { get; set; }
-        public Form ParentForm { get; set; }
+        /// <summary>The form the menu belongs to; compiled programs read it as an object.</summary>
+        public object ParentForm { get; set; }
         /// <summary>The keyboard shortcut as text, such as "Ctrl+S".</summary>
         public string Shortcut { get; set; }
 

@@ -22,9 +22,13 @@ Public Class SalDateTimePicker
         If Not Nullable.Equals(m_picker.SelectedDate, shown) Then m_picker.SelectedDate = shown
     End Sub
 
-    Public ReadOnly Property SelectedDate() As Date
+    ''' <summary>
+    ''' The date shown, Nothing while the picker is empty.
+    ''' </summary>
+    Public ReadOnly Property SelectedDate() As Date?
         Get
-            Return SalGetDateTime().Value
+            Dim shown As SalDate = SalGetDateTime()
+            Return If(shown.IsNull, CType(Nothing, Date?), shown.Value)
         End Get
     End Property
 

@@ -182,6 +182,8 @@ Partial Public Class SalTreeView
         Try
             Dim selectedItem As TreeNode = Me.SelectedNode
             Dim selectedIdx As Long = Me.FindNodeIdx(selectedItem)
+            ' VisListPromote acts on the focus item only after the program asked for it here.
+            Me.VisListGetFocusIndx = True
             Return selectedIdx
         Catch exc As Exception
             ' Any exception while resolving the selected node is traced and reported as -1.
