@@ -671,7 +671,7 @@ Public Class SalReport
       reportWin.PrintCopies = lngCopies
 
       ' Copy counts below 1 are raised to 1.
-      If reportWin.PrintCopies.LessThan(1) Then
+      If reportWin.PrintCopies < 1 Then
         reportWin.PrintCopies = 1
       End If
 
