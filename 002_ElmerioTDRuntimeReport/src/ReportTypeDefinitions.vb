@@ -735,9 +735,6 @@ Public Class cReportBlock
 				' so on an unattached block this call throws NullReferenceException, which is
 				' traced and returns False.
 				If myReport.GetReportExpCount(nExpCount) Then
-					' After this decrement the loop visits indexes 0 to count minus 2. With a
-					' count of 5 it compares the names at 0, 1, 2 and 3.
-					nExpCount -= 1
 					sName = String.Empty
 					cppName = String.Empty
 					' The block is bound by index to the first expression whose name equals

@@ -403,10 +403,9 @@ Public Class SalReport
       ' for every later report.
       ReportViewerTemplate = hWndDisplay
       visibleColumns = SalReport.GetVisibleColumnsFromGrid(CType(hWndTable, Windows.ISalGrid))
-      ' TableView chooses the engine from the configured ReportingTool, not from the file
-      ' ValidateReportFile found, and Unspecified takes the non-Crystal path. The other entry
-      ' points switch on currentReportingTool instead.
-      Select Case m_reportingTool
+      ' Like the other entry points, TableView chooses the engine from the file
+      ' ValidateReportFile found.
+      Select Case currentReportingTool
         Case ReportingToolName.CrystalReports
           reportWindow = SalReport.InitializeCrystalReportWindow _
                      (reportPath, SalReportWindow.ReportTypeEnum.GridReport, _

@@ -261,6 +261,7 @@ Public Class SalReportWindow
                     AddVariableToDataRow(myDataTable.Rows(myDataTable.Rows.Count - 1), varIndex - myInputVars.Length)
                 End If
             End If
+            Return True
 
         Catch ex As Exception
             SalTrace.WriteLine("SalReportWindow", "SetStringVar", ex.Message, TraceLevel.Error)
@@ -317,6 +318,7 @@ Public Class SalReportWindow
                     AddVariableToDataRow(myDataTable.Rows(myDataTable.Rows.Count - 1), varIndex - myInputVars.Length)
                 End If
             End If
+            Return True
 
         Catch ex As Exception
             SalTrace.WriteLine("SalReportWindow", "SetNumberVar", ex.Message, TraceLevel.Error)
@@ -352,6 +354,7 @@ Public Class SalReportWindow
                     AddVariableToDataRow(myDataTable.Rows(myDataTable.Rows.Count - 1), varIndex - myInputVars.Length)
                 End If
             End If
+            Return True
 
 
         Catch ex As Exception
@@ -421,6 +424,7 @@ Public Class SalReportWindow
                 AddVariableToDataRow(myDataTable.Rows(myDataTable.Rows.Count - 1), varIndex - myInputVars.Length)
             End If
         End If
+        Return True
     End Function
 
     Public Function GetDateTimeVar(ByVal varName As String, ByRef varValue As SalDate) As Boolean
@@ -563,6 +567,7 @@ Public Class SalReportWindow
                     AddVariableToDataRow(myDataTable.Rows(myDataTable.Rows.Count - 1), varPos - myInputVars.Length)
                 End If
             End If
+            Return True
         Catch ex As Exception
             SalTrace.WriteLine("SalReportWindow", "SetObjectVar", ex.Message, TraceLevel.Error)
         End Try
@@ -989,7 +994,7 @@ Public Class SalReportWindow
     End Sub
 
     ''' <summary>
-    ''' ":a,:b" becomes {"a", "b"}. In Delayed mode the getter delegate is built here, so
+    ''' ":a,:b" becomes {"a", "b"}. In EvalAtRuntime mode the getter delegate is built here, so
     ''' DrivingWindow must be set first; without it the delegate stays Nothing.
     ''' </summary>
     Friend Sub SetBindVars(ByVal newBindVars As String)
@@ -1799,9 +1804,8 @@ Public Class SalReportWindow
 
 #Region "RunDataGatheringLoop"
     Private Sub RunDataGatheringLoop()
-        ' Saved group values, one slot per break group, indices 0 to 6. An eighth group makes
-        ' the indexing throw, and the Catch below then sets the error flag.
-        Dim breakGroupValues(6) As String
+        ' Saved group values, one slot per break group, indices 0 to 7.
+        Dim breakGroupValues(7) As String
         Dim I As Integer
 
         Try
@@ -1823,11 +1827,12 @@ Public Class SalReportWindow
                     Dim yoke As Object = SalWindows.SendMsg(myDrivingWindow, 8206L, m_handle, SalMsgParam.Zero)
                     ' For Crystal Reports and Microsoft RDL the table keeps every row, so a
                     ' count of zero means the first fetch added nothing.
-                    If myDataTable.Rows.Count = 0 Then
+                    ' In EvalAtRuntime mode the row is only built further down from the bind variables.
+                    If myDataTable.Rows.Count = 0 AndAlso SalReport.BindingMode <> EvalBindingMode.EvalAtRuntime Then
                         SalTrace.WriteLine("SalReportWindow", "RunDataGatheringLoop", "No data in DataTable.  Did you call AddRowOfDataToDataset() in the ReportFetchNext event handler?", System.Diagnostics.TraceLevel.Warning)
                         noDataFlag = True
                     End If
-                    ' A Nothing or zero reply ends the loop. In Delayed mode the row is built
+                    ' A Nothing or zero reply ends the loop. In EvalAtRuntime mode the row is built
                     ' here from the bind variables; otherwise the message handler must have
                     ' added it itself.
                     If yoke Is Nothing OrElse CInt(yoke) = 0 Then
@@ -2626,7 +2631,7 @@ Public Class SalReportWindow
                     Return False
                 End If
                 retValue = SalWindows.SendMsg(myDrivingWindow, 8206L, m_handle, SalMsgParam.Zero)
-                ' An empty table is expected in Delayed mode, because the row is only built
+                ' An empty table is expected in EvalAtRuntime mode, because the row is only built
                 ' further down from the bind variables. With immediate binding the handler of
                 ' 8206 must already have added the row.
                 If myDataTable.Rows.Count = 0 Then

@@ -175,6 +175,30 @@ Public Class ReportClassTests
     End Sub
 
     <Fact>
+    Public Sub ABlockTakesTheFormulaOfItsName()
+        Dim report As cReport = OpenOrders()
+        Dim formulas As New cReportFormulas
+        Assert.True(report.AttachFormulas(formulas))
+        Dim first As New cReportFormula
+        Dim total As New cReportFormula
+        Assert.True(formulas.CreateFormula(first, "TAX", "AMOUNT * 0.2"))
+        Assert.True(formulas.CreateFormula(total, "TOTAL", "AMOUNT * 1.2"))
+
+        Dim input As New cReportInput
+        Assert.True(report.AttachInput(input, 0))
+        Dim group As New cReportGroup
+        Assert.True(report.CreateGroup(group, 1, input))
+        Dim block As New cReportBlock
+        Assert.True(group.CreateBlock(block, SalReport.CGRE_BT_Footer))
+        Assert.True(block.SetObjectFormula(total))
+        Dim attached As New cReportFormula
+        Assert.True(block.AttachObjectFormula(attached))
+        Dim text As String = Nothing
+        Assert.True(attached.GetText(text))
+        Assert.Equal("AMOUNT * 1.2", text)
+    End Sub
+
+    <Fact>
     Public Sub ReportCommandRejectsAMissingWindow()
         Assert.False(Flat.SalRep.ReportCommand(Nothing, SalReport.RPT_CmdFirstPage))
     End Sub
