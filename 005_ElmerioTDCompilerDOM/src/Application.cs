@@ -323,7 +323,8 @@ namespace Elmerio.TD.Compiler.DOM
         }
 
         /// <summary>
-        /// The startup class of an executable: Main runs the application's message handlers.
+        /// The startup class of an executable: its entry point Main. Starting the windows and the
+        /// application's message handlers through the Windows runtime (012) is not emitted yet.
         /// </summary>
         private void EmitStartup()
         {

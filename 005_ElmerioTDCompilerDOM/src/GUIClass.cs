@@ -1779,8 +1779,8 @@ namespace Elmerio.TD.Compiler.DOM
                     if (mProperties.IsDefined(PropertyType.CellType))
                         cellTypeStr = mProperties[PropertyType.CellType].Value;
 
-                    CompilationContext.EmitEngine.Add("       .custom instance void " + Utils.GetIL(RuntimeAssembly.Common) +
-                        "Elmerio.TD.Common.ColumnCellTypeAttribute::.ctor(string) = { string('" + cellTypeStr + "')}");
+                    CompilationContext.EmitEngine.Add("       .custom instance void " + Utils.GetIL(RuntimeAssembly.Windows) +
+                        "Elmerio.TD.Runtime.Windows.ColumnCellTypeAttribute::.ctor(string) = { string('" + cellTypeStr + "')}");
                 }
 
                 // This seems necessary (instead of just when included on a ChildGrid) to anonymous TextBox GUIClasses created

@@ -46,7 +46,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Line(code, StatementType.Return, "'Hello, ' || s || ' (' || Grade(75) || ')'");
 
             code = b.Function("IsName", Datatype.Boolean, Text);
-            b.Line(code, StatementType.Return, "SalStrIsValidIdentifierName(s)");
+            b.Line(code, StatementType.Return, "SalStrIsValidIdentifierName(s) AND s <= 'm'");
 
             code = b.Function("Accumulate", Datatype.Decimal, Number);
             b.Line(code, StatementType.Set, "gnTotal = gnTotal + n * STEP");
@@ -64,6 +64,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.Equal("Hello, World (B)", Call(globals, "Greet", "World"));
             Assert.Equal(true, Call(globals, "IsName", "abc"));
             Assert.Equal(false, Call(globals, "IsName", "1abc"));
+            Assert.Equal(false, Call(globals, "IsName", "xyz"));
             Assert.Equal((SalDecimal)10m, Call(globals, "Accumulate", (SalDecimal)1m));
             Assert.Equal((SalDecimal)30m, Call(globals, "Accumulate", (SalDecimal)2m));
         }

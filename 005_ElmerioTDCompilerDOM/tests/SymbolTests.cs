@@ -1,7 +1,9 @@
 using System;
+using System.Collections;
 using System.IO;
 using System.Reflection;
 using Elmerio.TD.Compiler.Typhoon;
+using Elmerio.TD.DotNetExplorer.GAIL;
 using Elmerio.TD.Runtime.SalSystem;
 using Xunit;
 
@@ -31,6 +33,38 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             MethodInfo sum = user.Assemble(dir).GetType("MathUser.SAL_Globals").GetMethod("SumOfSquares");
 
             Assert.Equal((SalDecimal)25m, sum.Invoke(null, new object[] { (SalDecimal)3m, (SalDecimal)4m, null }));
+        }
+
+        [Fact]
+        public void StaticMethodsInTheExplorersSymbolFileAreCallable()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "domaxl" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            string self = typeof(SymbolTests).Assembly.Location;
+            LibManager explorer = new LibManager();
+            explorer.LoadCustomAssembly(Path.GetDirectoryName(self), Path.GetFileName(self));
+            explorer.GenerateProxy(explorer.AssemblyList["Elmerio.TD.Compiler.DOM.Tests"], new ArrayList { typeof(Samples.TextTools).FullName }, dir, false);
+            explorer.ExportSymbols(dir);
+
+            ProgramBuilder user = new ProgramBuilder("ToolUser", CompileTarget.Library, Path.Combine(dir, "Elmerio.TD.Compiler.DOM.Tests.axl"));
+            CodeBlock code = user.Function("Frame", Datatype.String, new object[] { "s", Datatype.String });
+            user.Line(code, StatementType.Return, "Elmerio_TD_Compiler_DOM_Tests_Samples_TextTools_Bracket(s)");
+            user.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            MethodInfo frame = user.Assemble(dir).GetType("ToolUser.SAL_Globals").GetMethod("Frame");
+
+            Assert.Equal("[abc]", frame.Invoke(null, new object[] { "abc", null }));
+        }
+    }
+}
+
+namespace Elmerio.TD.Compiler.DOM.Tests.Samples
+{
+    public class TextTools
+    {
+        public static string Bracket(string s)
+        {
+            return "[" + s + "]";
         }
     }
 }

@@ -25,7 +25,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         /// <summary>
         /// The text as the tokenizer read it: without quotes for strings, where an embedded
-        /// double quote stands as \".
+        /// backslash, quote or double quote stands as \\, \' or \".
         /// </summary>
         public string Text { get; private set; }
 
@@ -80,7 +80,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             EmitEngine emit = CompilationContext.EmitEngine;
             if (ConvertedType == Datatype.String)
             {
-                emit.AddCodeLine(OpCodes.Ldstr, QuoteIL(Text.Replace("\\\"", "\"")), mhItem);
+                emit.AddCodeLine(OpCodes.Ldstr, QuoteIL(Text), mhItem);
             }
             else if (ConvertedType == Datatype.LongNative)
             {
@@ -125,7 +125,8 @@ namespace Elmerio.TD.Compiler.Typhoon
         }
 
         /// <summary>
-        /// A string as an IL string literal in double quotes.
+        /// A string in the tokenizer's form (a backslash, quote or double quote stands escaped by a
+        /// backslash, as IL writes them too) as an IL string literal in double quotes.
         /// </summary>
         internal static string QuoteIL(string value)
         {
@@ -134,8 +135,6 @@ namespace Elmerio.TD.Compiler.Typhoon
             {
                 switch (c)
                 {
-                    case '\\': sb.Append("\\\\"); break;
-                    case '"': sb.Append("\\\""); break;
                     case '\n': sb.Append("\\n"); break;
                     case '\r': sb.Append("\\r"); break;
                     case '\t': sb.Append("\\t"); break;

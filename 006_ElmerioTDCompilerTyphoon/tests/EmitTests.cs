@@ -19,9 +19,9 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
             TestFunction fcn = new TestFunction("Shout", Datatype.String);
             fcn.AddParameter("sText", Datatype.String);
             string il = CompilerTestHost.EmitFunction(fcn,
-                new Line(StatementType.StateReturn, "SalStrUpperX(sText) || '!' ! shout it"));
+                new Line(StatementType.StateReturn, @"SalStrUpperX(sText) || ' \'s \\ ""!""' ! shout it"));
             Type t = CompilerTestHost.Assemble(il);
-            Assert.Equal("ABC!", t.GetMethod("Shout").Invoke(null, new object[] { "abc" }));
+            Assert.Equal(@"ABC 's \ ""!""", t.GetMethod("Shout").Invoke(null, new object[] { "abc" }));
         }
 
         [Fact]

@@ -5,8 +5,8 @@ using Xunit;
 namespace Elmerio.TD.Compiler.Typhoon.Tests
 {
     /// <summary>
-    /// Symbols another compile exported (the DOM's symbol document) or the .NET explorer wrote
-    /// (an .axl) are imported through SALSymbolTable and called like the runtime's functions.
+    /// Symbols another compile exported (the DOM's symbol document) are imported through
+    /// SALSymbolTable and called like the runtime's functions.
     /// </summary>
     [Collection("compiler")]
     public class SymbolTests
@@ -43,25 +43,6 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
             string il = CompileCall("Twice(nA) + nCount");
             Assert.Contains("call valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal [MathLib]MathLib.SAL_Globals::'Twice'(valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal)", il);
             Assert.Contains("ldsfld valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal [MathLib]MathLib.SAL_Globals::nCount", il);
-        }
-
-        [Fact]
-        public void ExplorerAxlClassesAndStaticMethodsAreImported()
-        {
-            string file = WriteFile(
-                "<?xml version=\"1.0\" encoding=\"utf-8\"?><symbolimport xmlns=\"urn:Elmerio.Sal.Compiler\">" +
-                "<import_description>Tools</import_description>\n" +
-                "<assembly name=\"Tools\"><class name=\"Calculator\" symbol=\"Tools_Calculator\" namespace=\"Tools\" loadassymbol=\"true\" implemented=\"true\">\n" +
-                "<functions><function name=\"Half\" symbol=\"Tools_Calculator_Half\" implemented=\"true\" loadasglobal=\"true\">\n" +
-                "<type enum=\"Decimal\"/><parameters><parameter direction=\"In\"><type enum=\"Decimal\"/></parameter></parameters></function></functions>\n" +
-                "</class></assembly></symbolimport>");
-            CompilerTestHost.StartCompile(file);
-
-            ISymbol calculator;
-            Assert.True(CompilationContext.SymbolTable.FindGlobalItem("Tools_Calculator", out calculator));
-            Assert.Equal("[Tools]Tools.Calculator", calculator.FullName);
-            string il = CompileCall("Tools_Calculator_Half(nA)");
-            Assert.Contains("[Tools]Tools.Calculator::'Half'(", il);
         }
 
         [Fact]
