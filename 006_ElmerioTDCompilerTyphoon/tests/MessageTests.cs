@@ -18,6 +18,14 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
             Assert.Equal("Clicked", runtimeEvent);
             Assert.Equal("SAM_Click", name);
 
+            // A window type may name the message's event its own way, as the runtime classes do.
+            MessageConverter.ValidateMessage(8199, Datatype.ChildGrid, ref exists, ref supported, ref runtimeEvent, ref name, 1);
+            Assert.Equal("FetchedRow", runtimeEvent);
+            MessageConverter.ValidateMessage(8199, Datatype.ColumnString, ref exists, ref supported, ref runtimeEvent, ref name, 1);
+            Assert.Equal("FetchRow", runtimeEvent);
+            MessageConverter.ValidateMessage(8257, Datatype.Button, ref exists, ref supported, ref runtimeEvent, ref name, 1);
+            Assert.Equal("ActivateForm", runtimeEvent);
+
             MessageConverter.ValidateMessage(0x2001, Datatype.Form, ref exists, ref supported, ref runtimeEvent, ref name, 1);
             Assert.True(exists);
             Assert.False(supported);

@@ -131,6 +131,10 @@ Public Structure SalDate
         Return m_Value.ToString()
     End Function
 
+    Public Overloads Shared Function ToString(ByVal value As SalDate) As String
+        Return value.ToString()
+    End Function
+
     Public Shared Function ToSalDate(ByVal text As String) As SalDate
         Return StringToDate(text)
     End Function

@@ -112,6 +112,23 @@ Public Structure SalDecimal
         Return m_Value.ToString()
     End Function
 
+    Public Overloads Shared Function ToString(ByVal number As SalDecimal) As String
+        Return number.ToString()
+    End Function
+
+    ''' <summary>
+    ''' Text read as a number in the current, then the invariant culture; empty or unreadable
+    ''' text gives NULL.
+    ''' </summary>
+    Public Shared Function Parse(ByVal text As String) As SalDecimal
+        Dim result As Decimal
+        Dim style = Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands
+        If Not String.IsNullOrWhiteSpace(text) AndAlso (Decimal.TryParse(text, style, Globalization.CultureInfo.CurrentCulture, result) OrElse Decimal.TryParse(text, style, Globalization.CultureInfo.InvariantCulture, result)) Then
+            Return New SalDecimal(result)
+        End If
+        Return Null
+    End Function
+
 #Region "Conversions"
     Public Shared Widening Operator CType(ByVal value As Decimal) As SalDecimal
         Return New SalDecimal(value)

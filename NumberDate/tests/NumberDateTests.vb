@@ -36,6 +36,7 @@ Public Class NumberDateTests
         Assert.True(If(price, True, False))
         Assert.False(If(SalDecimal.Zero, True, False))
         Assert.Equal("4", quantity.ToString())
+        Assert.Equal(1234.5D, SalDecimal.Parse("1,234.5").Value)
 
         SalLong.RandInit(7)
         Dim first As Single = Rnd()
@@ -57,6 +58,8 @@ Public Class NumberDateTests
         Assert.True((-empty).IsNull)
         Assert.True(CType(SalLong.Null, SalDecimal).IsNull)
         Assert.True(empty.ToSalLong().IsNull)
+        Assert.True(SalDecimal.Parse("").IsNull)
+        Assert.True(SalDecimal.Parse("x").IsNull)
         Assert.True(New SalDecimal(True).IsNull)
         Assert.True(New SalLong(True).IsNull)
 

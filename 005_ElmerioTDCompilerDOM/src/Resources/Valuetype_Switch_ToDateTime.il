@@ -1,23 +1,39 @@
-  // <CLASS-NAME>: a <CONTROL-TYPE> whose value is read and written as DateTime.
-  .method public hidebysig specialname instance valuetype [mscorlib]System.DateTime get_Value() cil managed
+  // <CLASS-NAME>: a <CONTROL-TYPE> whose value is read and written as Date/Time, through NullableValue and through
+  // GetValue/SetValue of the field lookup interface the class declares.
+  .method public hidebysig specialname instance valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate get_NullableValue() cil managed
   {
     .maxstack  8
     ldarg.0
-    call       instance string [System.Windows.Forms]System.Windows.Forms.Control::get_Text()
-    call       valuetype [mscorlib]System.DateTime [mscorlib]System.DateTime::Parse(string)
+    call       instance string $WIN_ASSEMBLY$$WIN_NS$.<CONTROL-TYPE>::get_Text()
+    call       valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate $NUM_ASSEMBLY$$NUM_NS$.SalDate::StringToDate(string)
     ret
   }
-  .method public hidebysig specialname instance void set_Value(valuetype [mscorlib]System.DateTime 'value') cil managed
+  .method public hidebysig specialname instance void set_NullableValue(valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate 'value') cil managed
   {
     .maxstack  8
     ldarg.0
     ldarga.s   'value'
-    call       instance string [mscorlib]System.DateTime::ToString()
-    call       instance void [System.Windows.Forms]System.Windows.Forms.Control::set_Text(string)
+    call       instance string $NUM_ASSEMBLY$$NUM_NS$.SalDate::ToString()
+    call       instance void $WIN_ASSEMBLY$$WIN_NS$.<CONTROL-TYPE>::set_Text(string)
     ret
   }
-  .property instance valuetype [mscorlib]System.DateTime Value()
+  .property instance valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate NullableValue()
   {
-    .get instance valuetype [mscorlib]System.DateTime <NAMESPACE>.<CLASS-NAME>::get_Value()
-    .set instance void <NAMESPACE>.<CLASS-NAME>::set_Value(valuetype [mscorlib]System.DateTime)
+    .get instance valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate <NAMESPACE>.<CLASS-NAME>::get_NullableValue()
+    .set instance void <NAMESPACE>.<CLASS-NAME>::set_NullableValue(valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate)
+  }
+  .method public hidebysig newslot virtual final instance valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate GetValue() cil managed
+  {
+    .maxstack  8
+    ldarg.0
+    call       instance valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate <NAMESPACE>.<CLASS-NAME>::get_NullableValue()
+    ret
+  }
+  .method public hidebysig newslot virtual final instance void SetValue(valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate 'value') cil managed
+  {
+    .maxstack  8
+    ldarg.0
+    ldarg.1
+    call       instance void <NAMESPACE>.<CLASS-NAME>::set_NullableValue(valuetype $NUM_ASSEMBLY$$NUM_NS$.SalDate)
+    ret
   }
