@@ -42,7 +42,12 @@ Friend Class DSNIterator
         Dim openedKey As UIntPtr = UIntPtr.Zero
         Dim valueName As New StringBuilder(1024)
 
-        retVal = RegistryWrapper.RegOpenKeyExW(hKey, subKeyName, 0, RegistryWrapper.KEY_READ Or flag64or32, openedKey)
+        Try
+            retVal = RegistryWrapper.RegOpenKeyExW(hKey, subKeyName, 0, RegistryWrapper.KEY_READ Or flag64or32, openedKey)
+        Catch ex As DllNotFoundException
+            ' No registry on this system: the key cannot be opened.
+            Return
+        End Try
 
         If (retVal = ERROR_SUCCESS) Then
             Dim index As UInteger = 0

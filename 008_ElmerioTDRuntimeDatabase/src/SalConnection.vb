@@ -61,6 +61,8 @@ Public Class SalConnection
     Friend ConnectionKey As String = String.Empty
     Friend shouldPreserveRecordset As Boolean = False
     Friend shouldAutoCommit As Boolean = False
+    ' True once a transaction is rolled back, until the next one begins.
+    Friend RolledBack As Boolean
     Friend myTimeout As Integer = 30
     Friend dbImplementation As ADOImplementation
     Friend _invariantName As String
@@ -802,11 +804,13 @@ Public Class SalConnection
             If useTransactions Then
                 ' Uses this instance's IsolationLevel, resolved in the constructor.
                 myTransaction = Connection.BeginTransaction(IsolationLevel)
+                RolledBack = False
             End If
         Else
             If Not useTransactions Then
                 myTransaction.Rollback()
                 myTransaction = Nothing
+                RolledBack = True
             End If
         End If
 
@@ -843,6 +847,7 @@ Public Class SalConnection
         If Not myTransaction Is Nothing Then
             myTransaction.Rollback()
             myTransaction = Nothing
+            RolledBack = True
         End If
     End Sub
 

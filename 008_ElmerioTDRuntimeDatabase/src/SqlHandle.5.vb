@@ -920,4 +920,14 @@ Partial Public Class SqlHandle
     Public Function GetResultSetCount(ByRef rowCount As SalLong) As Boolean
         Return GetResultSetCount(rowCount, False)
     End Function
+
+    ''' <summary>
+    ''' Whether the transaction of this handle's connection was rolled back and no new one has
+    ''' begun. False without a connection.
+    ''' </summary>
+    Public Function GetRollbackFlag(ByRef flag As Boolean) As Boolean
+        If myConnection Is Nothing Then Return False
+        flag = myConnection.RolledBack
+        Return True
+    End Function
 End Class

@@ -22,14 +22,29 @@ Public Class ConnectTests
 
     <Fact>
     Public Sub UnknownDatabaseFails()
+        Assert.Equal(New String() {"False 1 False", "0 Unable to create a database connection", "SalSqlException"},
+                     ProgramJob.RunAsProgram(GetType(UnknownDatabaseJob), AppDomain.CurrentDomain.SetupInformation.ConfigurationFile))
+    End Sub
+End Class
+
+''' <summary>An alias that sql.ini does not name, in a fresh program whose first SQL error it is.</summary>
+Public Class UnknownDatabaseJob
+    Inherits ProgramJob
+
+    Public Overrides Function Run() As String()
         Init()
         SqlHandle.SqlDatabase = "NOSUCHDB"
         Dim h As New SqlHandle
-        Dim errorsBefore As Integer = ErrorCount
-
-        Assert.False(Sql.Connect(h))
-        Assert.Equal(errorsBefore + 1, ErrorCount)
-        Assert.False(h.IsConnected)
-        Assert.Throws(Of SalSqlException)(Sub() Sql.Connect(h, True))
-    End Sub
+        Dim connected As Boolean = Sql.Connect(h)
+        Dim errorNumber As New SalLong
+        Dim text As String = Nothing
+        SqlHandle.GetError(errorNumber, text)
+        Dim thrown As String = "none"
+        Try
+            Sql.Connect(h, True)
+        Catch e As SalSqlException
+            thrown = e.GetType().Name
+        End Try
+        Return New String() {connected & " " & ErrorCount & " " & h.IsConnected, errorNumber.Value & " " & text.Split("."c)(0), thrown}
+    End Function
 End Class

@@ -18,12 +18,9 @@ Public Class RemoteTests
             "<add key=""UseRemoteConnections"" value=""true"" />" &
             "<add key=""DBPipeServerAddress"" value=""net.tcp://127.0.0.1:" & FreePort() & "/DBPipeServer"" />" &
             "</appSettings></configuration>")
-        Dim domain As AppDomain = AppDomain.CreateDomain("remote program", Nothing, New AppDomainSetup With {.ApplicationBase = folder, .ConfigurationFile = config})
         Try
-            Dim job As RemoteJob = CType(domain.CreateInstanceAndUnwrap(GetType(RemoteJob).Assembly.FullName, GetType(RemoteJob).FullName), RemoteJob)
-            Assert.Equal(New String() {"1 remote", "end: False", "server closed: False"}, job.Run())
+            Assert.Equal(New String() {"1 remote", "end: False", "server closed: False"}, ProgramJob.RunAsProgram(GetType(RemoteJob), config))
         Finally
-            AppDomain.Unload(domain)
             File.Delete(config)
         End Try
     End Sub
@@ -38,9 +35,9 @@ Public Class RemoteTests
 End Class
 
 Public Class RemoteJob
-    Inherits MarshalByRefObject
+    Inherits ProgramJob
 
-    Public Function Run() As String()
+    Public Overrides Function Run() As String()
         Dim seen As New List(Of String)
         Init()
         Dim host As System.ServiceModel.ServiceHost = DBPipeServer.Program.Start(Configuration.ConfigurationManager.AppSettings("DBPipeServerAddress"))

@@ -100,3 +100,22 @@ Public Module TestDb
         Return vars.nCount.Value
     End Function
 End Module
+
+''' <summary>
+''' A job run as a freshly started program: in an application domain of its own with the given
+''' configuration file, so nothing that other tests left in the runtime's shared state is seen.
+''' </summary>
+Public MustInherit Class ProgramJob
+    Inherits MarshalByRefObject
+
+    Public MustOverride Function Run() As String()
+
+    Public Shared Function RunAsProgram(ByVal jobType As Type, ByVal config As String) As String()
+        Dim domain As AppDomain = AppDomain.CreateDomain(jobType.Name, Nothing, New AppDomainSetup With {.ApplicationBase = Path.GetDirectoryName(jobType.Assembly.Location), .ConfigurationFile = config})
+        Try
+            Return CType(domain.CreateInstanceAndUnwrap(jobType.Assembly.FullName, jobType.FullName), ProgramJob).Run()
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Function
+End Class

@@ -8,12 +8,17 @@ Public Class TransactionTests
         Dim h As SqlHandle = Connect(database)
         MakeItems(h)
 
+        Dim rolledBack As Boolean
         InsertItem(h, 1, "rolled back")
         Exec(h, "ROLLBACK")
+        Assert.True(Sql.GetRollbackFlag(h, rolledBack))
+        Assert.True(rolledBack)
         Assert.Equal(0L, CountItems(h))
 
         InsertItem(h, 2, "committed")
         Exec(h, "COMMIT")
+        Assert.True(Sql.GetRollbackFlag(h, rolledBack))
+        Assert.False(rolledBack)
         InsertItem(h, 3, "rolled back")
         Exec(h, "ROLLBACK")
         Assert.Equal(1L, CountItems(h))

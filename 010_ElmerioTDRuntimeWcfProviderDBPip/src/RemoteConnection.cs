@@ -10,8 +10,8 @@ namespace Elmerio.TD.Runtime.Wcf.Provider
 {
     /// <summary>
     /// A database connection carried out by the DBPipe server. The endpoint comes from the
-    /// client section "DBPipe.IDBPipeServer" when the configuration holds one; otherwise from the
-    /// appSetting "DBPipeServerAddress", or this machine's default address.
+    /// appSetting "DBPipeServerAddress" when set; otherwise from the client section
+    /// "DBPipe.IDBPipeServer" when the configuration holds one, or this machine's default address.
     /// </summary>
     public class RemoteConnection : IDbConnection
     {

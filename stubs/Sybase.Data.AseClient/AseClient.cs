@@ -17,6 +17,7 @@ namespace Sybase.Data.AseClient
     public class AseCommand : BridgeCommand
     {
         protected override Exception Translate(OdbcException e) { return new AseException(e); }
+        protected override DbParameter CreateDbParameter() { return new AseParameter(); }
     }
 
     public class AseParameter : BridgeParameter
@@ -32,10 +33,9 @@ namespace Sybase.Data.AseClient
 
     public static class AseCommandBuilder
     {
-        /// <summary>The stand-in has no server catalog to read procedure parameters from.</summary>
         public static void DeriveParameters(AseCommand command)
         {
-            throw new InvalidOperationException("Parameter derivation needs an ASE server.");
+            command.DeriveParameters();
         }
     }
 

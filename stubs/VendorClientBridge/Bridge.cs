@@ -65,6 +65,22 @@ namespace VendorClientBridge
             catch (OdbcException e) { throw Translate(e); }
         }
 
+        /// <summary>Fills Parameters with those of the stored procedure named by CommandText, read from the database's catalog.</summary>
+        public void DeriveParameters()
+        {
+            OdbcCommandBuilder.DeriveParameters(inner);
+            parameters.Clear();
+            foreach (OdbcParameter p in inner.Parameters)
+            {
+                DbParameter derived = CreateDbParameter();
+                derived.ParameterName = p.ParameterName;
+                derived.DbType = p.DbType;
+                derived.Direction = p.Direction;
+                derived.Size = p.Size;
+                parameters.Add(derived);
+            }
+        }
+
         private void Bind()
         {
             inner.Parameters.Clear();

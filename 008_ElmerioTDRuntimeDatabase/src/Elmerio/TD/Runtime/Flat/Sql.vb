@@ -708,6 +708,11 @@ Namespace Global.Elmerio.TD.Runtime.Flat
 
         Public Shared Function GetRollbackFlag(ByVal obj As SqlHandle, _
                                                ByRef flag As Boolean) As Boolean
+            If obj Is Nothing Then
+                SalTrace.WriteLine("Sql", "GetRollbackFlag", "Object is null", TraceLevel.Warning)
+                Return False
+            End If
+            Return (obj.GetRollbackFlag(flag))
         End Function
 
         Public Shared Function OraPLSQLStringBindType(ByVal obj As SqlHandle, _
