@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Reflection.Emit;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Xml;
@@ -268,7 +269,7 @@ namespace Elmerio.TD.Compiler.DOM
             EmitGlobalClass();
 
             // Functions, variables, constants and external functions are in the global class;
-            // application messages have no class to go to and are not emitted.
+            // application messages go to the startup class of an executable, and a library has none.
             foreach (ISALDOM child in mChildren)
                 if (!(child is Variable || child is Constant || child is ExternalLibrary || child is Function))
                     child.Emit();
@@ -323,24 +324,95 @@ namespace Elmerio.TD.Compiler.DOM
         }
 
         /// <summary>
-        /// The startup class of an executable: its entry point Main. Starting the windows and the
-        /// application's message handlers through the Windows runtime (012) is not emitted yet.
+        /// The startup class of an executable, a SalSolution of the Windows runtime (012). Main
+        /// makes the WPF application, has SalSolution.Initialize take this assembly as the root
+        /// (its Exit handler calls ShutdownApplication here), sends SAM_AppStartup to the
+        /// application's actions, creates and shows the windows marked AutoCreate, then runs the
+        /// application. ShutdownApplication sends SAM_AppExit (whose Return sets the exit code)
+        /// and calls SalSolution.Shutdown.
         /// </summary>
         private void EmitStartup()
         {
             EmitEngine engine = CompilationContext.EmitEngine;
+            string appClass = Namespace + ".SAL$App";
+            string solution = WindowsAssembly + "Elmerio.TD.Runtime.Windows.SalSolution";
+            string wpfApplication = "[PresentationFramework]System.Windows.Application";
             int maxStack = 0;
-            engine.Add(".class private auto ansi abstract sealed beforefieldinit " + Namespace + ".'SAL$App'");
-            engine.Add("       extends [mscorlib]System.Object");
+            engine.Add(".class private auto ansi beforefieldinit " + appClass);
+            engine.Add("       extends " + solution);
             engine.Add("{");
+            engine.Add("  .field private static class " + appClass + " 'SAL$Instance'");
+            foreach (ISALDOM child in mChildren)
+                if (child is Function && (child as Function).IsMessage)
+                    child.Emit();
+
+            engine.Add("  .method public hidebysig specialname rtspecialname instance void  .ctor() cil managed");
+            engine.Add("  {");
+            engine.Add("    .maxstack  8");
+            engine.BeginMethod(Datatype.NoneVoid);
+            engine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
+            engine.AddCodeLine(OpCodes.Call, "instance void " + solution + "::.ctor()", mhItem);
+            engine.EndMethod(ref maxStack);
+            engine.Add("  } // end of method SAL$App::.ctor");
+
             engine.Add("  .method public hidebysig static void  Main() cil managed");
             engine.Add("  {");
             engine.Add("    .entrypoint");
+            engine.Add("    .custom instance void [mscorlib]System.STAThreadAttribute::.ctor() = ( 01 00 00 00 )");
             engine.Add("    .maxstack  8");
             engine.BeginMethod(Datatype.NoneVoid);
+            engine.AddCodeLine(OpCodes.Newobj, "instance void " + wpfApplication + "::.ctor()", mhItem);
+            engine.AddCodeLine(OpCodes.Pop, mhItem);
+            engine.AddCodeLine(OpCodes.Call, "void " + solution + "::Initialize()", mhItem);
+            engine.AddCodeLine(OpCodes.Newobj, "instance void " + appClass + "::.ctor()", mhItem);
+            engine.AddCodeLine(OpCodes.Stsfld, "class " + appClass + " " + appClass + "::'SAL$Instance'", mhItem);
+            EmitApplicationMessage("SAM_AppStartup", appClass);
+            foreach (ISALDOM child in mChildren)
+            {
+                // Shown the way an MDI window shows its AutoCreate children: no owner.
+                if (child is FormBase && (child as FormBase).Properties.IsDefined(PropertyType.AutoCreate) &&
+                    (child as FormBase).Properties[PropertyType.AutoCreate].ILValue == "Yes")
+                {
+                    engine.AddCodeLine(OpCodes.Newobj, "instance void " + child.FullName + "::.ctor()", mhItem);
+                    engine.AddCodeLine(OpCodes.Ldnull, mhItem);
+                    engine.AddCodeLine(OpCodes.Callvirt, "instance class " + WindowsAssembly + "Elmerio.TD.Runtime.Windows.ISalTopLevelWindow " + WindowsAssembly + "Elmerio.TD.Runtime.Windows.SalManagedForm::Show(class " + WindowsAssembly + "Elmerio.TD.Runtime.Windows.ISalWindow)", mhItem);
+                    engine.AddCodeLine(OpCodes.Pop, mhItem);
+                }
+            }
+            engine.AddCodeLine(OpCodes.Call, "class " + wpfApplication + " " + wpfApplication + "::get_Current()", mhItem);
+            engine.AddCodeLine(OpCodes.Callvirt, "instance int32 " + wpfApplication + "::Run()", mhItem);
+            engine.AddCodeLine(OpCodes.Pop, mhItem);
             engine.EndMethod(ref maxStack);
             engine.Add("  } // end of method SAL$App::Main");
+
+            engine.Add("  .method private hidebysig static void  ShutdownApplication() cil managed");
+            engine.Add("  {");
+            engine.Add("    .maxstack  8");
+            engine.BeginMethod(Datatype.NoneVoid);
+            EmitApplicationMessage("SAM_AppExit", appClass);
+            engine.AddCodeLine(OpCodes.Call, "void " + solution + "::Shutdown()", mhItem);
+            engine.EndMethod(ref maxStack);
+            engine.Add("  } // end of method SAL$App::ShutdownApplication");
             engine.Add("} // end of class SAL$App");
+        }
+
+        /// <summary>
+        /// Calls the application's action for a message, if it has one, with the message's args.
+        /// </summary>
+        private void EmitApplicationMessage(string message, string appClass)
+        {
+            foreach (ISALDOM child in mChildren)
+            {
+                Function action = child as Function;
+                if (action != null && action.IsMessage && action.Name == message)
+                {
+                    EmitEngine engine = CompilationContext.EmitEngine;
+                    engine.AddCodeLine(OpCodes.Ldsfld, "class " + appClass + " " + appClass + "::'SAL$Instance'", mhItem);
+                    engine.AddCodeLine(OpCodes.Ldc_I4, action.MsgNumber.ToString(), mhItem);
+                    engine.AddCodeLine(OpCodes.Newobj, "instance void [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs::.ctor(int32)", mhItem);
+                    engine.AddCodeLine(OpCodes.Callvirt, "instance void " + appClass + "::" + Utils.GetILSafeValue(action.EventMethodName) + "(class [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs)", mhItem);
+                }
+            }
         }
 
         #endregion

@@ -70,6 +70,73 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         }
 
         [Fact]
+        public void ProgramCallsAWindowRuntimeFunctionOnItsNullWindowPath()
+        {
+            ProgramBuilder b = new ProgramBuilder("WinCallLib", CompileTarget.Library);
+            CodeBlock code = b.Function("WinState", Datatype.LongNative, new object[0]);
+            b.Line(code, StatementType.Return, "SalGetWindowState(hWndNULL)");
+            code = b.Function("WinText", Datatype.String, Text);
+            b.Line(b.Line(code, StatementType.If, "SalGetWindowText(hWndNULL, s, 10) = 0"), StatementType.Return, "s");
+            b.Line(code, StatementType.Return, "''");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domwin" + Guid.NewGuid().ToString("N")))
+                .GetType("WinCallLib.SAL_Globals");
+
+            // A missing window reports the Restored state and leaves the text it was given.
+            Assert.Equal(1L, globals.GetMethod("WinState").Invoke(null, new object[1]));
+            Assert.Equal("kept", Call(globals, "WinText", "kept"));
+        }
+
+        [Fact]
+        public void ExecutableStartsThroughTheWindowRuntime()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "domapp" + Guid.NewGuid().ToString("N"));
+            ProgramBuilder b = new ProgramBuilder("StartApp", CompileTarget.WPF);
+            b.App.AppPath = dir;
+            b.Var(b.App, "gsState", Datatype.String, false, 0);
+            CodeBlock code = null;
+            foreach (string message in new[] { "SAM_AppStartup", "SAM_AppExit" })
+            {
+                Function action = new Function(b.App);
+                action.hItem = 200 + b.NextItem;
+                action.IsMessage = true;
+                action.Name = message;
+                b.App.AddChild(action);
+                code = new CodeBlock(action);
+                action.AddChild(code);
+                b.Line(code, StatementType.Set, "gsState = '" + message + "'");
+            }
+            b.Line(code, StatementType.Return, "3");
+            Form form = new Form(b.App);
+            form.hItem = 100;
+            form.Type = Datatype.Form;
+            form.Name = "frmMain";
+            b.App.AddChild(form);
+            form.Properties.Add(PropertyType.AutoCreate, "Yes");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Assembly program = b.Assemble(dir, true);
+
+            // WPF can't run here: the startup is checked by what its entry point names.
+            Assert.Equal("SAL$App", program.EntryPoint.DeclaringType.Name);
+            Assert.Equal(typeof(Elmerio.TD.Runtime.Windows.SalSolution), program.EntryPoint.DeclaringType.BaseType);
+            string il = File.ReadAllText(Path.Combine(dir, "StartApp.il"));
+            string main = il.Substring(il.IndexOf("Main() cil managed"));
+            string[] calls = { "SalSolution::Initialize()", "WindowsMsgEventArgs::.ctor(int32)", "StartApp__AppStartup",
+                "'frmMain'::.ctor()", "SalManagedForm::Show(", "System.Windows.Application::Run()",
+                "ShutdownApplication()", "StartApp__AppExit", "SalSolution::Shutdown()" };
+            int at = 0;
+            foreach (string call in calls)
+            {
+                at = main.IndexOf(call, at);
+                Assert.True(at >= 0, call);
+            }
+        }
+
+        [Fact]
         public void BreakOutsideALoopIsReportedOnItsLine()
         {
             ProgramBuilder b = new ProgramBuilder("BreakLib", CompileTarget.Library);

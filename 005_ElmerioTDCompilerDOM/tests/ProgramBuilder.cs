@@ -2,7 +2,6 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Reflection;
-using System.Reflection.Emit;
 using Elmerio.TD.Compiler.Typhoon;
 
 namespace Elmerio.TD.Compiler.DOM.Tests
@@ -13,7 +12,6 @@ namespace Elmerio.TD.Compiler.DOM.Tests
     /// </summary>
     internal class ProgramBuilder
     {
-        private static AssemblyBuilder sWindowsAssembly;
         private int mItem = 1;
         public readonly Application App;
 
@@ -28,6 +26,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             foreach (string symbolFile in symbolFiles)
                 CompilationContext.SymbolTable.ImportSymbolsFromIncludes(symbolFile);
             CompilationContext.SymbolTable.LoadExternalSymbols();
+            MessageConverter.Initialize();
             App = new Application();
             App.Name = name;
         }
@@ -90,37 +89,16 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         }
 
         /// <summary>
-        /// Global functions take the caller's window (SAL$WinCtx, an ISalWindow of the Windows
-        /// runtime part). That part (012) is not built, so when its assembly cannot be found the
-        /// interface is supplied here; the tests pass null for it.
+        /// Writes the IL, assembles it with ilasm (a .dll, or an .exe for an executable target)
+        /// and loads the result.
         /// </summary>
-        static ProgramBuilder()
-        {
-            AppDomain.CurrentDomain.AssemblyResolve += (sender, e) =>
-            {
-                string windows = AssemblyUtils.GetAssemblyName(RuntimeAssembly.Windows, CompileTarget.Library);
-                if (new AssemblyName(e.Name).Name != windows)
-                    return null;
-                if (sWindowsAssembly == null)
-                {
-                    sWindowsAssembly = AppDomain.CurrentDomain.DefineDynamicAssembly(new AssemblyName(windows), AssemblyBuilderAccess.Run);
-                    sWindowsAssembly.DefineDynamicModule(windows).DefineType("Elmerio.TD.Runtime.Windows.ISalWindow",
-                        TypeAttributes.Public | TypeAttributes.Interface | TypeAttributes.Abstract).CreateType();
-                }
-                return sWindowsAssembly;
-            };
-        }
-
-        /// <summary>
-        /// Writes the IL, assembles it with ilasm and loads the result.
-        /// </summary>
-        public Assembly Assemble(string dir)
+        public Assembly Assemble(string dir, bool exe = false)
         {
             Directory.CreateDirectory(dir);
             string ilFile = Path.Combine(dir, App.Name + ".il");
-            string dllFile = Path.Combine(dir, App.Name + ".dll");
+            string dllFile = Path.Combine(dir, App.Name + (exe ? ".exe" : ".dll"));
             App.WriteILFile(ilFile);
-            ProcessStartInfo psi = new ProcessStartInfo("ilasm", "/dll \"/output:" + dllFile + "\" \"" + ilFile + "\"");
+            ProcessStartInfo psi = new ProcessStartInfo("ilasm", (exe ? "/exe" : "/dll") + " \"/output:" + dllFile + "\" \"" + ilFile + "\"");
             psi.UseShellExecute = false;
             psi.RedirectStandardOutput = true;
             Process ilasm = Process.Start(psi);

@@ -61,10 +61,13 @@ namespace Elmerio.TD.Compiler.Typhoon
                 }
                 this.Add(errItem);
             }
+            if (errItem.Severity == ErrorSeverity.Warning)
+                mNumWarnings++;
             // Anything more severe than a warning ends the current phase by throwing, after it has
             // been recorded.
             if (errItem.Severity != ErrorSeverity.Warning && errItem.Severity != ErrorSeverity.Info)
             {
+                mNumErrors++;
                 if (errItem.Phase == ErrorPhase.Load)
                 {
                     throw new LoadException(errItem.Code, errItem.Severity, errItem.ItemName);

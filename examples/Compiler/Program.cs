@@ -5,7 +5,6 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Reflection;
-using System.Reflection.Emit;
 using Elmerio.TD.Compiler.DOM;
 using Elmerio.TD.Compiler.Typhoon;
 
@@ -14,7 +13,6 @@ namespace Elmerio.Examples.Compiler
     static class Program
     {
         static int sItem = 1;
-        static AssemblyBuilder sWindowsAssembly;
 
         static Variable Var(ISALDOM parent, string name, Datatype type, bool isParameter, int position)
         {
@@ -103,28 +101,8 @@ namespace Elmerio.Examples.Compiler
             return app;
         }
 
-        /// <summary>
-        /// Global functions take the caller's window (SAL$WinCtx, an ISalWindow of the Windows
-        /// runtime part). That part (012) is not built, so when its assembly cannot be found the
-        /// interface is supplied here; the calls below pass null for it.
-        /// </summary>
-        static Assembly ResolveWindowsAssembly(object sender, ResolveEventArgs e)
-        {
-            string windows = AssemblyUtils.GetAssemblyName(RuntimeAssembly.Windows, CompileTarget.Library);
-            if (new AssemblyName(e.Name).Name != windows)
-                return null;
-            if (sWindowsAssembly == null)
-            {
-                sWindowsAssembly = AppDomain.CurrentDomain.DefineDynamicAssembly(new AssemblyName(windows), AssemblyBuilderAccess.Run);
-                sWindowsAssembly.DefineDynamicModule(windows).DefineType("Elmerio.TD.Runtime.Windows.ISalWindow",
-                    TypeAttributes.Public | TypeAttributes.Interface | TypeAttributes.Abstract).CreateType();
-            }
-            return sWindowsAssembly;
-        }
-
         static int Main(string[] args)
         {
-            AppDomain.CurrentDomain.AssemblyResolve += ResolveWindowsAssembly;
             string outDir = Path.GetFullPath(args.Length > 0 ? args[0] : "compiled");
             Directory.CreateDirectory(outDir);
 
