@@ -1,9 +1,9 @@
 Imports Elmerio.TD.Runtime.Flat
 Imports Elmerio.TD.Runtime.Windows
 
-' Every ISalWindow implementation names a WPF type (ContextMenuSetPopup takes a SalContextMenu), so
-' under Mono the flat functions are reached here through their invalid-handle path, and only those
-' whose body names no WPF type (VisWinIsWindow and VisWinIsChild name the emulation's IControl).
+' ISalWindow's ContextMenuSetPopup and TrackPopupMenu take a SalContextMenu (a WPF ContextMenu), so
+' Mono cannot call through the interface even on SalGeneralWindow; the flat functions are reached
+' here through their invalid-handle path, and only those whose body names no WPF type.
 Public Class FlatWindowTests
     <Fact>
     Public Sub SalWinFunctionsRefuseAMissingWindowAndKeepTheCallersOutputs()
@@ -28,6 +28,16 @@ Public Class FlatWindowTests
         Assert.Equal(0L, SalWin.FmtGetFormat(Nothing))
         Assert.Equal(0L, SalWin.ListAdd(Nothing, "item"))
         Assert.Equal(0L, SalWin.ListQueryCount(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub FieldAndListFunctionsRefuseAWindowOfAnotherKind()
+        ' A general window is a window but neither a field nor a list.
+        Dim window As New SalGeneralWindow()
+        Assert.Equal(0L, SalWin.FmtGetFormat(window))
+        Assert.Equal(0L, SalWin.GetDataType(window))
+        Assert.Equal(0L, SalWin.ListQueryCount(window))
+        Assert.Equal(0L, SalWin.ListAdd(window, "item"))
     End Sub
 
     <Fact>

@@ -5,6 +5,8 @@ Public Class SalMsgUtilsTests
     Public Sub MessageParametersConvertToBooleansNumbersAndLongs()
         Assert.True(SalMsgUtils.ToBool(5))
         Assert.False(SalMsgUtils.ToBool(0L))
+        Assert.True(SalMsgUtils.ToBool(4294967296L))
+        Assert.True(SalMsgUtils.ToBool(0.4D))
         Assert.True(SalMsgUtils.ToBool(New SalDecimal(2D)))
         Assert.True(SalMsgUtils.ToBool("text"))
         Assert.False(SalMsgUtils.ToBool(Nothing))

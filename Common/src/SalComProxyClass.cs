@@ -9,5 +9,8 @@ namespace Elmerio.TD.Runtime.Automation
     public class SalComProxyClass
     {
         public virtual object ComObject { get; set; }
+
+        /// <summary>The class id of the ActiveX class; a compiled class with an ActiveX GUID sets it in its constructor.</summary>
+        public string ClassGUID { get; set; }
     }
 }

@@ -21,11 +21,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
     public class ExtendedDataGrid : RadGridView, IControl
     {
         // SAL row flags.
-        public const int ROW_SELECTED = 1;
-        public const int ROW_HIDEMARKS = 2;
+        public const int ROW_SELECTED = 2;
+        public const int ROW_HIDEMARKS = 0x40;
         public const int ROW_EDITED = 4;
         public const int ROW_NEW = 8;
-        public const int ROW_HIDDEN = 16;
+        public const int ROW_HIDDEN = 8192;
         public const int ROW_MARKDELETED = 32;
         public const int ROW_UNUSED_FLAG1 = 128;
         public const int ROW_UNUSED_FLAG2 = 256;

@@ -52,9 +52,19 @@ Public Class SalAxHost
     Private m_SalProperties As SalPropertyCollection
     Private m_VisWinFlags As Long
 
+    ''' <summary>
+    ''' The window a class instance of the program stands for (its SAL root): when set, it gives
+    ''' the parent form and the class name.
+    ''' </summary>
+    Private m_AltRoot As ISalWindow
+
+    Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+        m_AltRoot = newRoot
+    End Sub
+
     Private ReadOnly Property ISalWindow_ParentForm() As ISalParentWindow Implements ISalWindow.ParentForm
         Get
-            Return SalWindows.FindParentForm(Me)
+            Return If(m_AltRoot Is Nothing, SalWindows.FindParentForm(Me), m_AltRoot.ParentForm)
         End Get
     End Property
 
@@ -135,7 +145,7 @@ Public Class SalAxHost
     End Function
 
     Public Function WindowClassName() As String Implements ISalWindow.WindowClassName
-        Return Me.GetType().Name
+        Return If(m_AltRoot Is Nothing, Me, m_AltRoot).GetType().Name
     End Function
 
     Public Function WindowGetProperty(ByVal Name As String, ByRef Value As String) As Boolean Implements ISalWindow.WindowGetProperty
@@ -444,7 +454,7 @@ Public Class SalAxHost
     Public Event Create(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CreateComplete(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event ColumnSelectClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ContextMenu(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Public Event ContextMenuClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CornerClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CornerDoubleClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CountRows(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
@@ -550,7 +560,7 @@ Public Class SalAxHost
     Protected Overridable Sub OnColumnSelectClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
-    Protected Overridable Sub OnContextMenu(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Protected Overridable Sub OnContextMenuClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
     Protected Overridable Sub OnCornerClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)

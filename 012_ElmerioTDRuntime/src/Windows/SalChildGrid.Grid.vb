@@ -111,36 +111,105 @@ Partial Public Class SalChildGrid
     End Sub
 
     ''' <summary>
-    ''' Writes the rows of the grid to the file as the grid XML of ExportAsXML; the format is not
-    ''' checked. Every column is written.
+    ''' Writes the rows of the grid to the file in the format (SalWindows.Format_XML as the grid
+    ''' XML of ExportAsXML, Format_CSV and Format_TEXT as comma- and tab-separated lines, Format_EXCEL
+    ''' as an XML spreadsheet), every column.
     ''' </summary>
     Public Function Export(ByVal filename As String, ByVal format As Long) As Boolean Implements ISalGrid.Export
         Return ExportEx(filename, format, False, 0)
     End Function
 
     Public Function ExportEx(ByVal filename As String, ByVal format As Long, ByVal visibleOnly As Boolean, ByVal reserved As Long) As Boolean Implements ISalGrid.ExportEx
-        Return ExportAsXML(filename, visibleOnly)
+        If format = SalWindows.Format_XML Then Return ExportAsXML(filename, visibleOnly)
+        If format <> SalWindows.Format_CSV AndAlso format <> SalWindows.Format_TEXT AndAlso format <> SalWindows.Format_EXCEL Then Return False
+        Try
+            Dim columns As SalColumn() = m_SalColumnHandler.Where(Function(c) c IsNot Nothing AndAlso (Not visibleOnly OrElse c.Visible)).ToArray()
+            Dim table As New List(Of String()) From {columns.Select(Function(c) If(c.Title, "")).ToArray()}
+            For row As Integer = 0 To CInt(Me.DataTable.Rows.Count) - 1
+                Dim r As Integer = row
+                table.Add(columns.Select(Function(c) If(VisTblGetCell(r, c), "")).ToArray())
+            Next
+            If format = SalWindows.Format_EXCEL Then
+                Using writer As Xml.XmlWriter = Xml.XmlWriter.Create(filename, New Xml.XmlWriterSettings() With {.Indent = True})
+                    writer.WriteStartElement("Workbook", SpreadsheetNs)
+                    writer.WriteStartElement("Worksheet", SpreadsheetNs)
+                    writer.WriteAttributeString("ss", "Name", SpreadsheetNs, If(String.IsNullOrEmpty(Me.Name), "Sheet1", Me.Name))
+                    writer.WriteStartElement("Table", SpreadsheetNs)
+                    For Each values As String() In table
+                        writer.WriteStartElement("Row", SpreadsheetNs)
+                        For Each value As String In values
+                            writer.WriteStartElement("Cell", SpreadsheetNs)
+                            writer.WriteStartElement("Data", SpreadsheetNs)
+                            writer.WriteAttributeString("ss", "Type", SpreadsheetNs, "String")
+                            writer.WriteString(value)
+                            writer.WriteEndElement()
+                            writer.WriteEndElement()
+                        Next
+                        writer.WriteEndElement()
+                    Next
+                    writer.WriteEndElement()
+                    writer.WriteEndElement()
+                    writer.WriteEndElement()
+                End Using
+            Else
+                Dim separator As String = If(format = SalWindows.Format_CSV, ",", vbTab)
+                IO.File.WriteAllLines(filename, table.Select(Function(values) String.Join(separator, values.Select(Function(v) If(v.IndexOfAny((separator & """" & vbCr & vbLf).ToCharArray()) < 0, v, """" & v.Replace("""", """""") & """")))))
+            End If
+            Return True
+        Catch ex As Exception
+            SalTrace.WriteLine("SalChildGrid", "ExportEx", "Exception occured: " & ex.Message, TraceLevel.Error)
+            Return False
+        End Try
     End Function
 
+    Private Const SpreadsheetNs As String = "urn:schemas-microsoft-com:office:spreadsheet"
+
     ''' <summary>
-    ''' Appends the rows of a file written by Export: each GridCell goes to the column whose ColID
-    ''' its GridColumn header names. Columns the grid does not have are skipped.
+    ''' Appends the rows of a file written by Export in the same format: each value goes to the
+    ''' column its header names (the ColID of a grid XML GridColumn, else the column title).
+    ''' Columns the grid does not have are skipped.
     ''' </summary>
     Public Function Import(ByVal filename As String, ByVal format As Long) As Boolean Implements ISalGrid.Import
         Try
-            Dim doc As New System.Xml.XmlDocument()
-            doc.Load(filename)
             Dim targets As New List(Of SalColumn)
-            For Each header As System.Xml.XmlElement In doc.SelectNodes("/TeamDeveloperGrid61/TDGrid/GridColumn")
-                Dim index As Integer = CInt(header.GetAttribute("ColID")) - 32768 + 1
-                targets.Add(m_SalColumnHandler.FirstOrDefault(Function(c) c IsNot Nothing AndAlso c.ColumnIndex = index))
-            Next
-            For Each gridRow As System.Xml.XmlElement In doc.SelectNodes("/TeamDeveloperGrid61/TDGrid/GridRow")
+            Dim rows As New List(Of String())
+            If format = SalWindows.Format_XML Then
+                Dim doc As New System.Xml.XmlDocument()
+                doc.Load(filename)
+                For Each header As System.Xml.XmlElement In doc.SelectNodes("/TeamDeveloperGrid61/TDGrid/GridColumn")
+                    Dim index As Integer = CInt(header.GetAttribute("ColID")) - 32768 + 1
+                    targets.Add(m_SalColumnHandler.FirstOrDefault(Function(c) c IsNot Nothing AndAlso c.ColumnIndex = index))
+                Next
+                For Each gridRow As System.Xml.XmlElement In doc.SelectNodes("/TeamDeveloperGrid61/TDGrid/GridRow")
+                    rows.Add(gridRow.SelectNodes("GridCell").Cast(Of System.Xml.XmlNode)().Select(Function(n) n.InnerText).ToArray())
+                Next
+            Else
+                If format = SalWindows.Format_EXCEL Then
+                    Dim doc As XDocument = XDocument.Load(filename)
+                    Dim ss As XNamespace = SpreadsheetNs
+                    rows.AddRange(doc.Descendants(ss + "Row").Select(Function(r) r.Elements(ss + "Cell").Select(Function(c) CStr(c.Element(ss + "Data"))).ToArray()))
+                ElseIf format = SalWindows.Format_CSV OrElse format = SalWindows.Format_TEXT Then
+                    Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(filename)
+                        parser.SetDelimiters(If(format = SalWindows.Format_CSV, ",", vbTab))
+                        parser.HasFieldsEnclosedInQuotes = True
+                        While Not parser.EndOfData
+                            rows.Add(parser.ReadFields())
+                        End While
+                    End Using
+                Else
+                    Return False
+                End If
+                If rows.Count = 0 Then Return True
+                For Each title As String In rows(0)
+                    targets.Add(m_SalColumnHandler.FirstOrDefault(Function(c) c IsNot Nothing AndAlso c.Title = title))
+                Next
+                rows.RemoveAt(0)
+            End If
+            For Each values As String() In rows
                 Dim row As Long = InsertRow(New SalLong(2147483632L))
                 SetContext(row)
-                Dim cells As System.Xml.XmlNodeList = gridRow.SelectNodes("GridCell")
-                For i As Integer = 0 To Math.Min(cells.Count, targets.Count) - 1
-                    If targets(i) IsNot Nothing Then targets(i).Text = cells(i).InnerText
+                For i As Integer = 0 To Math.Min(values.Length, targets.Count) - 1
+                    If targets(i) IsNot Nothing Then targets(i).Text = values(i)
                 Next
             Next
             Return True

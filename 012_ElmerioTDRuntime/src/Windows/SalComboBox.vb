@@ -35,6 +35,13 @@ Partial Public Class SalComboBox
     Protected m_Country As SalFormat.Country
     Private m_AltRoot As ISalWindow
 
+    ''' <summary>
+    ''' Sets the window a class instance of the program stands for; see ParentForm.
+    ''' </summary>
+    Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+        m_AltRoot = newRoot
+    End Sub
+
     Private m_strStatusText As String
     ''' <summary>
     ''' Index of the item currently shown with the mask applied, or -1 when no item is masked.

@@ -22,6 +22,13 @@ Namespace Windows
       ''' </summary>
       Private m_AltRoot As ISalWindow
 
+    ''' <summary>
+    ''' Sets the window a class instance of the program stands for; see ParentForm.
+    ''' </summary>
+    Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+        m_AltRoot = newRoot
+    End Sub
+
       ''' <summary>
       ''' These behaviour flags are read by VisWinGetFlags and written by VisWinSetFlags, one bit
       ''' per flag. m_DisplayOnly is also mirrored into Enabled.

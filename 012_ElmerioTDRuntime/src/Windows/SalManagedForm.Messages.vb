@@ -5,77 +5,6 @@ Partial Public Class SalManagedForm
     Implements IMessageable
 
     ''' <summary>
-    ''' The message events of a form, one per SAL message (the compiled form's handlers attach to
-    ''' them), and UserEvent for the program's own messages.
-    ''' </summary>
-    Public Event Activate(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event AnyEdit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event AppExit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event AppStartup(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event CaptionDoubleClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event Clicked(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event CloseForm(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event Create(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event CreateComplete(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ColumnSelectClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ContextMenu(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event CornerClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event CornerDoubleClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event CountRows(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event Destroy(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event Dock(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DockChange(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DockResize(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DockResizeNotify(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DoubleClicked(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DragDropped(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DragEnter(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DroppingDown(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DropFiles(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event EndCellTab(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event FieldEdit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event FetchDone(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event FetchRow(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event FetchRowDone(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event Help(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event KillFocus(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event Print(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ReportStart(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ReportFetchInit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ReportFetchNext(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ReportFinish(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ReportNotify(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event RowHeaderClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event RowHeaderDoubleClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event RowValidate(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event RowSetContext(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ScrollBar(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event SetFocus(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event SqlError(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event Timer(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event Validate(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event CustControlCmd(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DragCanAutoStart(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DragStart(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DragEnd(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DragNotify(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DragExit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event DragMove(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event TabChange(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event RTFFileModified(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event RTFFileExists(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event NavResize(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ItemExpanded(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ItemCollapsed(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event NavGroupExpanded(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event NavGroupCollapsed(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event NavChange(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event XMLRowDone(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event WPFEvent(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event NetException(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event UserEvent(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-
-    ''' <summary>
     ''' Raises the message's event; unless a handler marked it Processed, the class handler runs.
     ''' </summary>
     Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
@@ -93,7 +22,7 @@ Partial Public Class SalManagedForm
     ''' UserEvent is raised first; OnUserEvent runs unless a handler marked the message Processed.
     ''' </summary>
     Friend Sub FireUserEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireUserEvent
-        RaiseEvent UserEvent(MsgEventArgs)
+        SalMessageDispatch.RaiseNamedEvent(Me, "UserEvent", MsgEventArgs)
         If Not MsgEventArgs.Processed Then OnUserEvent(MsgEventArgs)
     End Sub
 
@@ -131,7 +60,7 @@ Partial Public Class SalManagedForm
     Protected Overridable Sub OnColumnSelectClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
-    Protected Overridable Sub OnContextMenu(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Protected Overridable Sub OnContextMenuClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
     Protected Overridable Sub OnCornerClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)

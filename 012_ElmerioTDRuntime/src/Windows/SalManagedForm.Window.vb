@@ -13,6 +13,16 @@ Partial Public Class SalManagedForm
 #Region "ISalWindow"
 
     ''' <summary>
+    ''' The window a class instance of the program stands for (its SAL root): when set, it gives
+    ''' the parent form and the class name.
+    ''' </summary>
+    Private m_AltRoot As ISalWindow
+
+    Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+        m_AltRoot = newRoot
+    End Sub
+
+    ''' <summary>
     ''' A form is its own parent form.
     ''' </summary>
     Private ReadOnly Property ISalWindow_ParentForm() As ISalParentWindow Implements ISalWindow.ParentForm
@@ -101,7 +111,7 @@ Partial Public Class SalManagedForm
     End Function
 
     Public Function WindowClassName() As String Implements ISalWindow.WindowClassName
-        Return Me.GetType().Name
+        Return If(m_AltRoot Is Nothing, Me, m_AltRoot).GetType().Name
     End Function
 
     Public Function WindowGetProperty(ByVal Name As String, ByRef Value As String) As Boolean Implements ISalWindow.WindowGetProperty

@@ -26,7 +26,7 @@ Friend NotInheritable Class SalMessageDispatch
         {SalWindows.SAM_Create, "Create"},
         {SalWindows.SAM_CreateComplete, "CreateComplete"},
         {SalWindows.SAM_ColumnSelectClick, "ColumnSelectClick"},
-        {SalWindows.SAM_ContextMenu, "ContextMenu"},
+        {SalWindows.SAM_ContextMenu, "ContextMenuClick"},
         {SalWindows.SAM_CornerClick, "CornerClick"},
         {SalWindows.SAM_CornerDoubleClick, "CornerDoubleClick"},
         {SalWindows.SAM_CountRows, "CountRows"},
@@ -85,12 +85,25 @@ Friend NotInheritable Class SalMessageDispatch
 
     Public Shared Sub FireNativeEvent(ByVal target As IMessageable, ByRef MsgEventArgs As WindowsMsgEventArgs)
         Dim name As String = Nothing
-        If EventNames.TryGetValue(MsgEventArgs.Message, name) Then
-            Dim handlers As [Delegate] = GetEventHandlers(target, name)
-            If handlers IsNot Nothing Then handlers.DynamicInvoke(MsgEventArgs)
-        End If
+        If EventNames.TryGetValue(MsgEventArgs.Message, name) Then RaiseNamedEvent(target, ControlEventName(target, name), MsgEventArgs)
         If Not MsgEventArgs.Processed Then target.FireClassEvent(MsgEventArgs)
     End Sub
+
+    ''' <summary>
+    ''' Raises the event of that name on the window, if any handler is attached.
+    ''' </summary>
+    Public Shared Sub RaiseNamedEvent(ByVal target As Object, ByVal name As String, ByVal MsgEventArgs As WindowsMsgEventArgs)
+        Dim handlers As [Delegate] = GetEventHandlers(target, name)
+        If handlers IsNot Nothing Then handlers.DynamicInvoke(MsgEventArgs)
+    End Sub
+
+    ''' <summary>
+    ''' SAM_Activate is ActivateForm on the controls that declare that event, else Activate.
+    ''' </summary>
+    Private Shared Function ControlEventName(ByVal target As IMessageable, ByVal name As String) As String
+        If name = "Activate" AndAlso GetEventField(target.GetType(), "ActivateForm") IsNot Nothing Then Return "ActivateForm"
+        Return name
+    End Function
 
     ''' <summary>
     ''' A message from SAM_User on that has no name of its own goes to OnUserEvent.
@@ -101,6 +114,7 @@ Friend NotInheritable Class SalMessageDispatch
             If MsgEventArgs.Message < SalWindows.SAM_User Then Return
             name = "UserEvent"
         End If
+        name = ControlEventName(target, name)
         Dim hook As MethodInfo = target.GetType().GetMethod("On" & name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic,
                                                              Nothing, New Type() {GetType(WindowsMsgEventArgs)}, Nothing)
         If hook IsNot Nothing Then hook.Invoke(target, New Object() {MsgEventArgs})
@@ -111,10 +125,15 @@ Friend NotInheritable Class SalMessageDispatch
     ''' "Event", in the class that declares it.
     ''' </summary>
     Private Shared Function GetEventHandlers(ByVal target As Object, ByVal eventName As String) As [Delegate]
-        Dim t As Type = target.GetType()
+        Dim field As FieldInfo = GetEventField(target.GetType(), eventName)
+        If field Is Nothing Then Return Nothing
+        Return TryCast(field.GetValue(target), [Delegate])
+    End Function
+
+    Private Shared Function GetEventField(ByVal t As Type, ByVal eventName As String) As FieldInfo
         While t IsNot Nothing
             Dim field As FieldInfo = t.GetField(eventName & "Event", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly)
-            If field IsNot Nothing Then Return TryCast(field.GetValue(target), [Delegate])
+            If field IsNot Nothing Then Return field
             t = t.BaseType
         End While
         Return Nothing

@@ -31,13 +31,13 @@ Public Class SalMsgUtils
     ' SalDecimal          number                  SalDecimal
 
     If TypeOf MessageParam Is Integer Or TypeOf MessageParam Is Long Or TypeOf MessageParam Is Decimal Then
-      Return Not CInt(MessageParam) = 0
+      Return Not CDec(MessageParam) = 0
     End If
     If TypeOf MessageParam Is Boolean Then
       Return CBool(MessageParam)
     End If
     If TypeOf MessageParam Is SalDecimal Then
-      Return Not CInt(DirectCast(MessageParam, SalDecimal).Value) = 0
+      Return Not DirectCast(MessageParam, SalDecimal).Value = 0
     End If
     ' Nothing has already returned above, so every String or window reaching here gives True.
     If TypeOf MessageParam Is String OrElse TypeOf MessageParam Is ISalWindow Then

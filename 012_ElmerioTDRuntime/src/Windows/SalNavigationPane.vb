@@ -717,8 +717,19 @@ Namespace Windows
             SalTrace.WriteLine("SalNavigationPane", "OnTick", "Method not implemented", TraceLevel.Warning)
         End Sub
 
+        ''' <summary>
+        ''' The window a class instance of the program stands for (its SAL root): when set, it
+        ''' gives the parent form.
+        ''' </summary>
+        Private m_AltRoot As ISalWindow
+
+        Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+            m_AltRoot = newRoot
+        End Sub
+
         ReadOnly Property ParentForm() As ISalParentWindow Implements ISalWindow.ParentForm
             Get
+                If m_AltRoot IsNot Nothing Then Return m_AltRoot.ParentForm
                 If TypeOf (NavigationBar.ParentControl) Is ISalParentWindow Then
                     Return DirectCast(NavigationBar.ParentControl, ISalParentWindow)
                 Else

@@ -31,9 +31,19 @@ Public Class SalProgressBar
     Private m_SalProperties As SalPropertyCollection
     Private m_VisWinFlags As Long
 
+    ''' <summary>
+    ''' The window a class instance of the program stands for (its SAL root): when set, it gives
+    ''' the parent form and the class name.
+    ''' </summary>
+    Private m_AltRoot As ISalWindow
+
+    Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+        m_AltRoot = newRoot
+    End Sub
+
     Private ReadOnly Property ISalWindow_ParentForm() As ISalParentWindow Implements ISalWindow.ParentForm
         Get
-            Return SalWindows.FindParentForm(Me)
+            Return If(m_AltRoot Is Nothing, SalWindows.FindParentForm(Me), m_AltRoot.ParentForm)
         End Get
     End Property
 
@@ -114,7 +124,7 @@ Public Class SalProgressBar
     End Function
 
     Public Function WindowClassName() As String Implements ISalWindow.WindowClassName
-        Return Me.GetType().Name
+        Return If(m_AltRoot Is Nothing, Me, m_AltRoot).GetType().Name
     End Function
 
     Public Function WindowGetProperty(ByVal Name As String, ByRef Value As String) As Boolean Implements ISalWindow.WindowGetProperty
@@ -413,7 +423,7 @@ Public Class SalProgressBar
     ' IMessageable: one event per SAL message (the program's handlers attach to them), the class
     ' handlers that a control class of the program overrides, and UserEvent for its own messages.
 
-    Public Event Activate(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Public Event ActivateForm(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event AnyEdit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event AppExit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event AppStartup(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
@@ -423,7 +433,7 @@ Public Class SalProgressBar
     Public Event Create(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CreateComplete(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event ColumnSelectClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ContextMenu(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Public Event ContextMenuClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CornerClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CornerDoubleClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CountRows(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
@@ -499,7 +509,7 @@ Public Class SalProgressBar
         If Not MsgEventArgs.Processed Then OnUserEvent(MsgEventArgs)
     End Sub
 
-    Protected Overridable Sub OnActivate(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Protected Overridable Sub OnActivateForm(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
     Protected Overridable Sub OnAnyEdit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
@@ -529,7 +539,7 @@ Public Class SalProgressBar
     Protected Overridable Sub OnColumnSelectClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
-    Protected Overridable Sub OnContextMenu(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Protected Overridable Sub OnContextMenuClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
     Protected Overridable Sub OnCornerClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)

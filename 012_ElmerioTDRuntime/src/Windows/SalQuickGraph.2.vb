@@ -193,7 +193,8 @@ Partial Public Class SalQuickGraph
             ' case, so it must stay last: a listed message in that range still reaches its own
             ' handler above.
             Case Is >= Api.WindowsMessages.WM_USER
-                OnUserEvent(MsgEventArgs)
+                RaiseEvent UserEvent(MsgEventArgs)
+                If Not MsgEventArgs.Processed Then OnUserEvent(MsgEventArgs)
 
         End Select
 
@@ -644,9 +645,19 @@ Partial Public Class SalQuickGraph
     OnTick(sender, e)
   End Sub
 
+    ''' <summary>
+    ''' The window a class instance of the program stands for (its SAL root): when set, it gives
+    ''' the parent form and the class name.
+    ''' </summary>
+    Private m_AltRoot As ISalWindow
+
+    Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+        m_AltRoot = newRoot
+    End Sub
+
     Public ReadOnly Property ParentForm() As ISalParentWindow Implements ISalWindow.ParentForm
         Get
-            Return SalWindows.FindParentForm(Me)
+            Return If(m_AltRoot Is Nothing, SalWindows.FindParentForm(Me), m_AltRoot.ParentForm)
         End Get
     End Property
 

@@ -7,6 +7,7 @@ Partial Public Class SalQuickGraph
     ''' The message events this control raises from FireNativeEvent, one per message.
     ''' </summary>
     Public Event ActivateForm(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Public Event UserEvent(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event AnyEdit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event AppExit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event AppStartup(ByVal WindowsMsgArgs As WindowsMsgEventArgs)

@@ -2,7 +2,7 @@ Namespace Windows
 
 ''' <summary>
 ''' A radio button: Value is whether it is selected. Selecting it clears the other radio buttons of
-''' its parent; a click sends SAM_Click.
+''' its group on its parent; a click sends SAM_Click.
 ''' </summary>
 Public Class SalRadioButton
     Inherits SalManagedControl
@@ -23,7 +23,7 @@ Public Class SalRadioButton
         If Me.ParentControl Is Nothing Then Return
         For Each ctl As Wpf.Emulation.IControl In Me.ParentControl.Controls
             Dim other As SalRadioButton = TryCast(ctl, SalRadioButton)
-            If other IsNot Nothing AndAlso other IsNot Me Then other.Value = False
+            If other IsNot Nothing AndAlso other IsNot Me AndAlso other.GroupName = Me.GroupName Then other.Value = False
         Next
     End Sub
 
@@ -48,6 +48,24 @@ Public Class SalRadioButton
         End Get
         Set(ByVal value As Boolean)
             m_button.IsChecked = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The radio group, which the form's XAML numbers: selecting the button clears the others of
+    ''' its group.
+    ''' </summary>
+    Public Property GroupName() As String
+
+    ''' <summary>
+    ''' Value under the name the form's XAML sets.
+    ''' </summary>
+    Public Property IsChecked() As Boolean
+        Get
+            Return Value
+        End Get
+        Set(ByVal checked As Boolean)
+            Value = checked
         End Set
     End Property
 

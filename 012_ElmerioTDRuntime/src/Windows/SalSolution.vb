@@ -135,6 +135,11 @@ Public Class SalSolution
     Protected Shared Sub Initialize()
         ' Instantiate Command Line Arguments Array
         ourArgArray = New StringArray
+        Dim args As String() = Environment.GetCommandLineArgs()
+        For i As Integer = 0 To args.Length - 1
+            ourArgArray(i) = args(i)
+        Next
+        ourArgCount = args.Length
 
 
         ' This is the assembly of the method that called Initialize, and Exited later searches it

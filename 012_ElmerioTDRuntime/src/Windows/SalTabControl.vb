@@ -24,9 +24,19 @@ Partial Public Class SalTabControl
     Private m_SalProperties As SalPropertyCollection
     Private m_VisWinFlags As Long
 
+    ''' <summary>
+    ''' The window a class instance of the program stands for (its SAL root): when set, it gives
+    ''' the parent form and the class name.
+    ''' </summary>
+    Private m_AltRoot As ISalWindow
+
+    Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+        m_AltRoot = newRoot
+    End Sub
+
     Private ReadOnly Property ISalWindow_ParentForm() As ISalParentWindow Implements ISalWindow.ParentForm
         Get
-            Return SalWindows.FindParentForm(Me)
+            Return If(m_AltRoot Is Nothing, SalWindows.FindParentForm(Me), m_AltRoot.ParentForm)
         End Get
     End Property
 
@@ -107,7 +117,7 @@ Partial Public Class SalTabControl
     End Function
 
     Public Function WindowClassName() As String Implements ISalWindow.WindowClassName
-        Return Me.GetType().Name
+        Return If(m_AltRoot Is Nothing, Me, m_AltRoot).GetType().Name
     End Function
 
     Public Function WindowGetProperty(ByVal Name As String, ByRef Value As String) As Boolean Implements ISalWindow.WindowGetProperty
@@ -406,7 +416,7 @@ Partial Public Class SalTabControl
     ' IMessageable: one event per SAL message (the program's handlers attach to them), the class
     ' handlers that a control class of the program overrides, and UserEvent for its own messages.
 
-    Public Event Activate(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Public Event ActivateForm(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event AnyEdit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event AppExit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event AppStartup(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
@@ -416,7 +426,7 @@ Partial Public Class SalTabControl
     Public Event Create(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CreateComplete(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event ColumnSelectClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
-    Public Event ContextMenu(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Public Event ContextMenuClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CornerClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CornerDoubleClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event CountRows(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
@@ -492,7 +502,7 @@ Partial Public Class SalTabControl
         If Not MsgEventArgs.Processed Then OnUserEvent(MsgEventArgs)
     End Sub
 
-    Protected Overridable Sub OnActivate(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Protected Overridable Sub OnActivateForm(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
     Protected Overridable Sub OnAnyEdit(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
@@ -522,7 +532,7 @@ Partial Public Class SalTabControl
     Protected Overridable Sub OnColumnSelectClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
-    Protected Overridable Sub OnContextMenu(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    Protected Overridable Sub OnContextMenuClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     End Sub
 
     Protected Overridable Sub OnCornerClick(ByVal WindowsMsgArgs As WindowsMsgEventArgs)

@@ -401,11 +401,22 @@ Namespace Windows
 #Region " ParentForm "
 
         ''' <summary>
+        ''' The window a class instance of the program stands for (its SAL root): when set, it
+        ''' gives the parent form.
+        ''' </summary>
+        Private m_AltRoot As ISalWindow
+
+        Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+            m_AltRoot = newRoot
+        End Sub
+
+        ''' <summary>
         ''' ParentControl must be a SalTabControl, or the cast throws InvalidCastException. With no
         ''' parent, reading ParentForm throws NullReferenceException.
         ''' </summary>
         Public ReadOnly Property ParentForm() As ISalParentWindow Implements ISalWindow.ParentForm
             Get
+                If m_AltRoot IsNot Nothing Then Return m_AltRoot.ParentForm
                 Return CType(Me.ParentControl, Windows.SalTabControl).ParentForm
             End Get
         End Property

@@ -354,11 +354,22 @@ Namespace Windows
 		End Sub
 
         ''' <summary>
+        ''' The window a class instance of the program stands for (its SAL root): when set, it
+        ''' gives the parent form.
+        ''' </summary>
+        Private m_AltRoot As ISalWindow
+
+        Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+            m_AltRoot = newRoot
+        End Sub
+
+        ''' <summary>
         ''' Nothing when the direct parent is not an ISalParentWindow. The members below cast this
         ''' to SalManagedForm.
         ''' </summary>
         Public ReadOnly Property ParentForm As ISalParentWindow Implements ISalWindow.ParentForm
             Get
+                If m_AltRoot IsNot Nothing Then Return m_AltRoot.ParentForm
                 If TypeOf ParentControl Is ISalParentWindow Then
                     Return DirectCast(ParentControl, Elmerio.TD.Runtime.Windows.ISalParentWindow)
                 Else

@@ -495,6 +495,13 @@ Partial Public Class SalVisDropDownTreeView
 
     End Function
     Dim m_AltRoot As ISalWindow
+
+    ''' <summary>
+    ''' Sets the window a class instance of the program stands for; see ParentForm.
+    ''' </summary>
+    Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+        m_AltRoot = newRoot
+    End Sub
     Private Property Visible_() As Boolean Implements ISalWindow.Visible
         Get
             Return MyBase.Visible

@@ -10,9 +10,19 @@ Partial Public Class VisListBox
     Private m_SalProperties As SalPropertyCollection
     Private m_VisWinFlags As Long
 
+    ''' <summary>
+    ''' The window a class instance of the program stands for (its SAL root): when set, it gives
+    ''' the parent form and the class name.
+    ''' </summary>
+    Private m_AltRoot As ISalWindow
+
+    Protected Sub SetAltRoot(ByVal newRoot As ISalWindow)
+        m_AltRoot = newRoot
+    End Sub
+
     Private ReadOnly Property ISalWindow_ParentForm() As ISalParentWindow Implements ISalWindow.ParentForm
         Get
-            Return SalWindows.FindParentForm(Me)
+            Return If(m_AltRoot Is Nothing, SalWindows.FindParentForm(Me), m_AltRoot.ParentForm)
         End Get
     End Property
 
@@ -93,7 +103,7 @@ Partial Public Class VisListBox
     End Function
 
     Public Function WindowClassName() As String Implements ISalWindow.WindowClassName
-        Return Me.GetType().Name
+        Return If(m_AltRoot Is Nothing, Me, m_AltRoot).GetType().Name
     End Function
 
     Public Function WindowGetProperty(ByVal Name As String, ByRef Value As String) As Boolean Implements ISalWindow.WindowGetProperty
