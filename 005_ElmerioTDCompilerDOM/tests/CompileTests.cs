@@ -137,6 +137,27 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         }
 
         [Fact]
+        public void VariantAndComProxyVariablesAreTheAutomationRuntimesTypes()
+        {
+            ProgramBuilder b = new ProgramBuilder("AutomationLib", CompileTarget.Library);
+            CodeBlock code = b.Function("NewVariant", Datatype.Variant, new object[0], "v", Datatype.Variant);
+            b.Line(code, StatementType.Return, "v");
+            code = b.Function("NewProxy", Datatype.ComProxy, new object[0], "p", Datatype.ComProxy);
+            b.Line(code, StatementType.Return, "p");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domauto" + Guid.NewGuid().ToString("N")))
+                .GetType("AutomationLib.SAL_Globals");
+
+            // Each variable starts as a new object of the type ilasm bound in the real assembly.
+            MethodInfo m = globals.GetMethod("NewVariant");
+            Assert.IsType<Elmerio.TD.Runtime.Automation.SalVariant>(m.Invoke(null, new object[m.GetParameters().Length]));
+            m = globals.GetMethod("NewProxy");
+            Assert.IsType<Elmerio.TD.Runtime.Automation.SalComProxyClass>(m.Invoke(null, new object[m.GetParameters().Length]));
+        }
+
+        [Fact]
         public void BreakOutsideALoopIsReportedOnItsLine()
         {
             ProgramBuilder b = new ProgramBuilder("BreakLib", CompileTarget.Library);
