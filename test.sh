@@ -12,7 +12,7 @@ for proj in $(grep -o 'Path="[^"]*/tests/[^"]*\.Tests\.[a-z]*proj"' Elmerio.slnx
   dll="$(dirname "$proj")/bin/Debug/$(basename "${proj%.*}").dll"
   name=$(basename "$dll" .dll)
   echo "== $name"; rm -f "TestResults/$name.xml"
-  xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none -xml "TestResults/$name.xml" || rc=1
+  timeout 1200 xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none -xml "TestResults/$name.xml" || rc=1
   p=$(grep -o 'passed="[0-9]*"' "TestResults/$name.xml" | head -1 | grep -o '[0-9]*')
   f=$(grep -o 'failed="[0-9]*"' "TestResults/$name.xml" | head -1 | grep -o '[0-9]*')
   [ -n "$p" ] || { p=0; f=1; }
