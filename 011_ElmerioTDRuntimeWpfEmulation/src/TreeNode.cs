@@ -20,6 +20,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         private TreeView treeView;
         private int imageIndex = -1;
         private int selectedImageIndex = -1;
+        private int level;
         private bool isDropNode;
 
         public TreeNode()
@@ -109,7 +110,34 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         }
 
         public int Indent { get; set; }
-        public int Level { get; set; }
+
+        /// <summary>The depth of the node, 0 for a root node; its child nodes follow it.</summary>
+        public int Level
+        {
+            get { return level; }
+            set
+            {
+                level = value;
+                foreach (object item in Items)
+                    if (item is TreeNode)
+                        ((TreeNode)item).Level = value + 1;
+            }
+        }
+
+        /// <summary>A node added under this one joins its tree one level deeper.</summary>
+        protected override void OnItemsChanged(System.Collections.Specialized.NotifyCollectionChangedEventArgs e)
+        {
+            base.OnItemsChanged(e);
+            if (e.NewItems != null)
+                foreach (object item in e.NewItems)
+                    if (item is TreeNode)
+                    {
+                        var node = (TreeNode)item;
+                        node.Indent = Indent;
+                        node.Level = level + 1;
+                        node.TreeView = treeView;
+                    }
+        }
         /// <summary>How often the selected node was clicked: the second click starts the label edit.</summary>
         public int ClickedCount { get; set; }
         public bool Editable { get; set; }

@@ -377,6 +377,7 @@ namespace Telerik.Windows.Controls.GridView
         public bool ShowColumnFooters { get; set; }
         public bool CanUserReorderColumns { get; set; } = true;
         public bool CanUserResizeColumns { get; set; } = true;
+        public bool CanUserResizeRows { get; set; }
         public double RowHeight { get; set; }
         public bool IsReadOnly { get; set; }
         public GridLinesVisibility GridLinesVisibility { get; set; } = GridLinesVisibility.Both;
@@ -425,7 +426,5 @@ namespace Telerik.Windows.Controls.GridView
             CurrentCell.BeginEdit();
             return true;
         }
-
-        public void ScrollIntoView(object item) { }
     }
 }

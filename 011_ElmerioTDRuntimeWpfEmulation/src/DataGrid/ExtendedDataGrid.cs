@@ -169,7 +169,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
         }
 
         /// <summary>Whether the user may change the height of the rows.</summary>
-        public bool AllowRowSizing { get; set; }
+        public bool AllowRowSizing { get { return CanUserResizeRows; } set { CanUserResizeRows = value; } }
 
         /// <summary>Groups the rows by the column.</summary>
         public void AddGroupedColumn(IDataGridColumn column)
@@ -737,6 +737,10 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
         public void DoDragDrop(object value, DragDropEffects effects) { DragDrop.DoDragDrop(this, value, effects); }
         public virtual void OnClick(EventArgs e)
         {
+            // A click on a column header (column 0's is the corner) is reported to OnHeadClick first.
+            var source = e is RoutedEventArgs ? ((RoutedEventArgs)e).OriginalSource as DependencyObject : null;
+            var header = source as GridViewHeaderCell ?? (source == null ? null : Utils.FindVisualParent<GridViewHeaderCell>(source));
+            if (header != null) OnHeadClick(e, Columns.IndexOf(header.Column));
             if (GridClicked != null) GridClicked(this, e);
         }
         public virtual void OnDoubleClick(EventArgs e) { }

@@ -6,6 +6,7 @@ Namespace Windows
 ''' </summary>
 Public Class SalTopLevelGrid
     Inherits SalManagedForm
+    Implements Elmerio.TD.Runtime.Wpf.Emulation.ITopLevelGrid
 
     ''' <summary>
     ''' The message events of a form, one per SAL message (the compiled form's handlers attach to
