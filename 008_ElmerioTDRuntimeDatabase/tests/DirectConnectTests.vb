@@ -1,11 +1,13 @@
 ''' <summary>Job 6: a connection string handed straight to an ADO.NET provider.</summary>
 Public Class DirectConnectTests
 
-    <Fact>
-    Public Sub ConnectDotNetThroughOdbcFactory()
+    <Theory>
+    <InlineData("Driver={PostgreSQL Unicode};Server=127.0.0.1;Port=5432;Database=saltest;Uid=sal;Pwd=")>
+    <InlineData("Driver={MariaDB Unicode};Server=127.0.0.1;Port=3306;Database=saltest;Uid=sal;Pwd=")>
+    Public Sub ConnectDotNetThroughOdbcFactory(ByVal connectString As String)
         Init()
         Dim h As New SqlHandle
-        Assert.True(Sql.ConnectDotNet(h, "Driver={PostgreSQL Unicode};Server=127.0.0.1;Port=5432;Database=saltest;Uid=sal;Pwd=sal", "System.Data.Odbc", New SalLong(CInt(ProviderType.Undefined))))
+        Assert.True(Sql.ConnectDotNet(h, connectString & "sal", "System.Data.Odbc", New SalLong(CInt(ProviderType.Undefined))))
         MakeItems(h)
         InsertItem(h, 3, "direct")
         Dim vars As New SalVars With {.nId = New SalDecimal(3D)}
@@ -15,6 +17,6 @@ Public Class DirectConnectTests
         Assert.Equal(4.5D, vars.nAmount.Value)
         Sql.Disconnect(h)
 
-        Assert.False(Sql.ConnectDotNet(New SqlHandle, "Driver={PostgreSQL Unicode};Server=127.0.0.1;Port=5432;Database=saltest;Uid=sal;Pwd=wrong", "System.Data.Odbc", New SalLong(0)))
+        Assert.False(Sql.ConnectDotNet(New SqlHandle, connectString & "wrong", "System.Data.Odbc", New SalLong(0)))
     End Sub
 End Class
