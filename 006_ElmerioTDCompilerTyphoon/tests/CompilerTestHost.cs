@@ -4,120 +4,11 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Text;
+using Elmerio.TD.Compiler.DOM;
 using Elmerio.TD.Compiler.Typhoon;
 
 namespace Elmerio.TD.Compiler.Typhoon.Tests
 {
-    /// <summary>
-    /// Test helper: a global function with parameters, the part of the DOM's Function that the
-    /// statements and references ask for, and the steps the IDE takes to start a compile.
-    /// </summary>
-    internal class TestFunction : IFunctionSymbol
-    {
-        private readonly List<TestVariable> mVariables = new List<TestVariable>();
-        private readonly List<TestVariable> mLocals = new List<TestVariable>();
-
-        public TestFunction(string name, Datatype returnType)
-        {
-            SymbolName = name;
-            DataType = returnType;
-        }
-
-        public TestVariable AddParameter(string name, Datatype type)
-        {
-            TestVariable v = new TestVariable(this, name, type, SymbolType.ParameterSymbol, mVariables.Count);
-            mVariables.Add(v);
-            return v;
-        }
-
-        public TestVariable AddLocal(string name, Datatype type)
-        {
-            TestVariable v = new TestVariable(this, name, type, SymbolType.VariableSymbol, mLocals.Count);
-            mLocals.Add(v);
-            return v;
-        }
-
-        public IList<TestVariable> Locals { get { return mLocals; } }
-
-        public SymbolType SymbolType { get { return SymbolType.FunctionSymbol; } }
-        public string SymbolName { get; private set; }
-        public ISymbol SideLink { get; set; }
-        public ISymbol ParentSymbol { get { return null; } }
-        public bool DerivesFrom(ISymbol obj) { return false; }
-        public bool DerivesFromIndirect(ISymbol obj, ref List<ISymbol> delegateSymbols) { return false; }
-        public Datatype DataType { get; private set; }
-        public ISymbol ClassSymbol { get { return null; } }
-        public void LoadArgInfo(ArgInfoList argInfo) { }
-
-        public bool FindItem(string itemName, ref string newReference, ref ISymbol foundItem, ScopeSwitchList scopeList, bool searchParent)
-        {
-            foreach (TestVariable v in mVariables.Concat(mLocals))
-            {
-                if (v.SymbolName == itemName)
-                {
-                    foundItem = v;
-                    newReference = v.Position.ToString();
-                    return true;
-                }
-            }
-            return false;
-        }
-
-        public void FindAllInheritedItems(string name, bool includeCurrent, FoundSymbolInfoList foundItems, IList<string> delegateScopeShifts) { }
-        public bool IsGlobalSymbol { get { return true; } }
-        public SALContext GetContext() { return new SALContext(SymbolName); }
-        public void MarkUsed() { }
-        public string GetResolvedValue() { return ""; }
-        public string FullName { get; set; }
-        public string TrueInheritedClass { get { return null; } }
-        public bool EmitAsNoOp { get { return false; } }
-        public string Signature { get { return ""; } }
-        public bool ClassQualifiedFlag { get; set; }
-        public bool AddSqlErrArg { get { return false; } }
-        public bool BindProcess { get { return false; } }
-        public bool SeparateVars { get; set; }
-        public bool IsConstructor { get { return false; } }
-        public bool IsWSOperation { get { return false; } }
-        public ISymbol GetArgAtPosition(int pos) { return mVariables[pos]; }
-        public ISymbol GetArgByName(string argName) { return mVariables.Find(v => v.SymbolName == argName); }
-        public ISymbol GetVariableAtPosition(int pos) { return mVariables[pos]; }
-        public ISymbol ReturnSymbol { get { return null; } }
-        public bool UseBigStack { get; set; }
-        public string EventMethodName { get { return ""; } }
-    }
-
-    internal class TestVariable : ISymbol
-    {
-        public TestVariable(ISymbol parent, string name, Datatype type, SymbolType kind, int position)
-        {
-            ParentSymbol = parent;
-            SymbolName = name;
-            DataType = type;
-            SymbolType = kind;
-            Position = position;
-        }
-
-        public int Position { get; private set; }
-        public SymbolType SymbolType { get; private set; }
-        public string SymbolName { get; private set; }
-        public ISymbol SideLink { get; set; }
-        public ISymbol ParentSymbol { get; private set; }
-        public bool DerivesFrom(ISymbol obj) { return false; }
-        public bool DerivesFromIndirect(ISymbol obj, ref List<ISymbol> delegateSymbols) { return false; }
-        public Datatype DataType { get; private set; }
-        public ISymbol ClassSymbol { get { return null; } }
-        public void LoadArgInfo(ArgInfoList argInfo) { }
-        public bool FindItem(string itemName, ref string newReference, ref ISymbol foundItem, ScopeSwitchList scopeList, bool searchParent) { return false; }
-        public void FindAllInheritedItems(string name, bool includeCurrent, FoundSymbolInfoList foundItems, IList<string> delegateScopeShifts) { }
-        public bool IsGlobalSymbol { get { return false; } }
-        public SALContext GetContext() { return new SALContext(SymbolName); }
-        public void MarkUsed() { }
-        public string GetResolvedValue() { return ""; }
-        public string FullName { get; set; }
-        public string TrueInheritedClass { get { return DataType.ToILString("", true); } }
-    }
-
     /// <summary>
     /// A code line: its kind and text, and the branch targets the DOM would give it (by default
     /// the next line). EmitEndAfter names a line (an If or While) whose closing jump follows this
@@ -141,6 +32,45 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
     internal static class CompilerTestHost
     {
         /// <summary>
+        /// A global function of a new program's DOM, as the IDE builds it.
+        /// </summary>
+        public static Function NewFunction(string name, Datatype returns)
+        {
+            Application app = new Application();
+            app.Name = "T";
+            Function fcn = new Function(app);
+            fcn.Type = returns;
+            fcn.Name = name;
+            app.AddChild(fcn);
+            return fcn;
+        }
+
+        public static Variable AddParameter(this Function fcn, string name, Datatype type)
+        {
+            return AddVariable(fcn, name, type, true);
+        }
+
+        public static Variable AddLocal(this Function fcn, string name, Datatype type)
+        {
+            return AddVariable(fcn, name, type, false);
+        }
+
+        private static Variable AddVariable(Function fcn, string name, Datatype type, bool isParameter)
+        {
+            Variable v = new Variable(fcn, Variables(fcn, isParameter).Count());
+            v.Type = type;
+            v.IsParameter = isParameter;
+            v.Name = name;
+            fcn.AddChild(v);
+            return v;
+        }
+
+        private static IEnumerable<Variable> Variables(Function fcn, bool parameters)
+        {
+            return ((ISALDOM)fcn).Children.OfType<Variable>().Where(v => v.IsParameter == parameters);
+        }
+
+        /// <summary>
         /// A new library compile with the runtime symbols and the given symbol files loaded, as
         /// the IDE starts one.
         /// </summary>
@@ -159,7 +89,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
         /// Parses, analyzes and emits the lines of a function body, numbered 1, 2 ... as their
         /// hItems, the way the DOM's code lines do; returns the method's IL.
         /// </summary>
-        public static string EmitFunction(TestFunction fcn, params Line[] lines)
+        public static string EmitFunction(Function fcn, params Line[] lines)
         {
             List<Statement> statements = new List<Statement>();
             Parser parser = new Parser();
@@ -180,7 +110,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
             emit.Add("{");
             emit.Add("  .maxstack 40");
             emit.BeginMethod(fcn.DataType, 0);
-            foreach (TestVariable local in fcn.Locals)
+            foreach (Variable local in Variables(fcn, false))
             {
                 emit.AddLocalVar(local.DataType, local.SymbolName, "");
             }
@@ -196,17 +126,9 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
             return emit.GetText();
         }
 
-        private static string Parameters(TestFunction fcn)
+        private static string Parameters(Function fcn)
         {
-            StringBuilder sb = new StringBuilder();
-            for (int i = 0; ; i++)
-            {
-                ISymbol p;
-                try { p = fcn.GetArgAtPosition(i); } catch (ArgumentOutOfRangeException) { break; }
-                if (sb.Length > 0) sb.Append(", ");
-                sb.Append(p.DataType.ToILString("", true)).Append(' ').Append(p.SymbolName);
-            }
-            return sb.ToString();
+            return string.Join(", ", Variables(fcn, true).Select(p => p.DataType.ToILString("", true) + " " + p.SymbolName));
         }
 
         /// <summary>

@@ -1,4 +1,5 @@
 using System;
+using Elmerio.TD.Compiler.DOM;
 using Elmerio.TD.Compiler.Typhoon;
 using Elmerio.TD.Runtime.SalSystem;
 using Xunit;
@@ -16,7 +17,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
         public void RuntimeFunctionCallAndConcatenationRun()
         {
             CompilerTestHost.StartCompile();
-            TestFunction fcn = new TestFunction("Shout", Datatype.String);
+            Function fcn = CompilerTestHost.NewFunction("Shout", Datatype.String);
             fcn.AddParameter("sText", Datatype.String);
             string il = CompilerTestHost.EmitFunction(fcn,
                 new Line(StatementType.StateReturn, @"SalStrUpperX(sText) || ' \'s \\ ""!""' ! shout it"));
@@ -28,7 +29,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
         public void ArithmeticFollowsOperatorPrecedence()
         {
             CompilerTestHost.StartCompile();
-            TestFunction fcn = new TestFunction("Calc", Datatype.Decimal);
+            Function fcn = CompilerTestHost.NewFunction("Calc", Datatype.Decimal);
             fcn.AddParameter("nA", Datatype.Decimal);
             string il = CompilerTestHost.EmitFunction(fcn,
                 new Line(StatementType.StateReturn, "nA + 2 * (3 - 1) - 10 / 4 - -1 + 0x10"));
@@ -41,7 +42,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
         public void WhileIfAndBreakBranchToTheirLines()
         {
             CompilerTestHost.StartCompile();
-            TestFunction fcn = new TestFunction("Count", Datatype.Decimal);
+            Function fcn = CompilerTestHost.NewFunction("Count", Datatype.Decimal);
             fcn.AddParameter("nLimit", Datatype.Decimal);
             fcn.AddLocal("nI", Datatype.Decimal);
             string il = CompilerTestHost.EmitFunction(fcn,
@@ -62,7 +63,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
             CompilerTestHost.StartCompile();
             Datatype stringArray = Datatype.String;
             stringArray.IsArray = true;
-            TestFunction fcn = new TestFunction("Append", Datatype.String);
+            Function fcn = CompilerTestHost.NewFunction("Append", Datatype.String);
             fcn.AddParameter("sNames", stringArray);
             string il = CompilerTestHost.EmitFunction(fcn,
                 new Line(StatementType.StateSet, "sNames[1 + 1] = sNames[0] || 'x'"),
@@ -78,7 +79,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
         public void FallingOffTheEndReturnsTheTypesDefault()
         {
             CompilerTestHost.StartCompile();
-            TestFunction fcn = new TestFunction("Maybe", Datatype.Decimal);
+            Function fcn = CompilerTestHost.NewFunction("Maybe", Datatype.Decimal);
             fcn.AddParameter("nA", Datatype.Decimal);
             string il = CompilerTestHost.EmitFunction(fcn,
                 new Line(StatementType.StateIf, "nA > 0") { JumpItem = 3, JumpItem2 = 3 },
@@ -92,7 +93,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
         public void ParseErrorsAreReportedAtTheirLine()
         {
             CompilerTestHost.StartCompile();
-            TestFunction fcn = new TestFunction("Broken", Datatype.Decimal);
+            Function fcn = CompilerTestHost.NewFunction("Broken", Datatype.Decimal);
             fcn.AddParameter("nA", Datatype.Decimal);
             Statement stmt = new Statement();
             stmt.hItem = 42;

@@ -1,4 +1,5 @@
 using System.IO;
+using Elmerio.TD.Compiler.DOM;
 using Elmerio.TD.Compiler.Typhoon;
 using Xunit;
 
@@ -7,7 +8,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
     [Collection("compiler")]
     public class ErrorTests
     {
-        private static void AnalyzeLine(TestFunction fcn, int hItem, StatementType type, string text)
+        private static void AnalyzeLine(Function fcn, int hItem, StatementType type, string text)
         {
             Statement stmt = new Statement();
             stmt.hItem = hItem;
@@ -26,7 +27,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
         public void UndefinedVariableAndTypeMismatchAreReportedAndExported()
         {
             CompilerTestHost.StartCompile();
-            TestFunction fcn = new TestFunction("Check", Datatype.NoneVoid);
+            Function fcn = CompilerTestHost.NewFunction("Check", Datatype.NoneVoid);
             fcn.AddParameter("sText", Datatype.String);
             AnalyzeLine(fcn, 10, StatementType.StateSet, "nMissing = 1");
             AnalyzeLine(fcn, 11, StatementType.StateSet, "sText = 5 * 2");

@@ -1,4 +1,5 @@
 using System.IO;
+using Elmerio.TD.Compiler.DOM;
 using Elmerio.TD.Compiler.Typhoon;
 using Xunit;
 
@@ -20,7 +21,7 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
 
         private static string CompileCall(string call)
         {
-            TestFunction fcn = new TestFunction("UseLibrary", Datatype.Decimal);
+            Function fcn = CompilerTestHost.NewFunction("UseLibrary", Datatype.Decimal);
             fcn.AddParameter("nA", Datatype.Decimal);
             return CompilerTestHost.EmitFunction(fcn, new Line(StatementType.StateReturn, call));
         }

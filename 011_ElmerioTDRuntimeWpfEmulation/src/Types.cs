@@ -42,13 +42,6 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public bool Handled { get; set; }
     }
 
-    public class KeyPressEventArgs : EventArgs
-    {
-        public KeyPressEventArgs(char keyChar) { KeyChar = keyChar; }
-        public char KeyChar { get; set; }
-        public bool Handled { get; set; }
-    }
-
     /// <summary>The label edit of a tree node; setting CancelEdit keeps the old text.</summary>
     public class NodeLabelEditEventArgs : EventArgs
     {

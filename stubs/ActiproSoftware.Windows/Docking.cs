@@ -136,7 +136,6 @@ namespace ActiproSoftware.Windows.Controls.Docking
         public string Title { get; set; }
         public System.Windows.Media.ImageSource Icon { get; set; }
         public System.Windows.Media.ImageSource ImageSource { get { return Icon; } set { Icon = value; } }
-        public bool IsActive { get; set; }
         public WindowStyle WindowStyle { get; set; } = WindowStyle.SingleBorderWindow;
         public ResizeMode ResizeMode { get; set; } = ResizeMode.CanResize;
         public bool HasMinimizeButton { get; set; } = true;
@@ -169,7 +168,6 @@ namespace ActiproSoftware.Windows.Controls.Docking
 
         public virtual bool Activate()
         {
-            IsActive = true;
             return Focus();
         }
 

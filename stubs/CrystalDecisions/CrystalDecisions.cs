@@ -72,9 +72,6 @@ namespace CrystalDecisions.CrystalReports.Engine
 
 		public void PrintToPrinter(int nCopies, bool collated, int startPageN, int endPageN)
 		{
-			PrintOptions.LastCopies = nCopies;
-			PrintOptions.LastStartPage = startPageN;
-			PrintOptions.LastEndPage = endPageN;
 		}
 
 		public void SaveAs(string filename)
@@ -93,7 +90,6 @@ namespace CrystalDecisions.CrystalReports.Engine
 	public class PrintOptions
 	{
 		public string PrinterName { get; set; }
-		internal int LastCopies, LastStartPage, LastEndPage;
 	}
 
 	public class Database { public Tables Tables { get; } = new Tables(); }
