@@ -4,7 +4,7 @@ using Xunit;
 
 namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 {
-	// Job 3: what a native SAL program does through GAILWrapper.dll, here through GAILInterop itself.
+	// What a native SAL program does through GAILWrapper.dll, here through GAILInterop itself.
 	public class BridgeTests
 	{
 		const string SampleClass = "Elmerio.TD.DotNetExplorer.GAIL.Tests.Samples.Sample";

@@ -5,7 +5,7 @@ using Xunit;
 
 namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 {
-	// Job 5: the fast reflection extension methods and their caches.
+	// The fast reflection extension methods and their caches.
 	public class FastReflectionTests
 	{
 		[Fact]

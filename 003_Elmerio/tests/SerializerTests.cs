@@ -5,7 +5,7 @@ using Xunit;
 
 namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 {
-	// Job 4: the bridge's XML payloads both ways, and the type map between .NET and SAL.
+	// The bridge's XML payloads both ways, and the type map between .NET and SAL.
 	public class SerializerTests
 	{
 		[Fact]

@@ -5,7 +5,7 @@ using Xunit;
 
 namespace Elmerio.TD.Compiler.WSImport.Tests
 {
-	// Job 6: import a web service from its WSDL, as the IDE's import dialog drives WSWrapGen.
+	// Import a web service from its WSDL, as the IDE's import dialog drives WSWrapGen.
 	public class WSWrapGenTests
 	{
 		static WSWrapGen Importer(string wsdl, string outDir)

@@ -1,4 +1,4 @@
-''' <summary>Job 1: connecting through sql.ini's ODBC router.</summary>
+''' <summary>Connecting through sql.ini's ODBC router.</summary>
 Public Class ConnectTests
 
     <Theory>

@@ -1,4 +1,4 @@
-''' <summary>Job 6: a connection string handed straight to an ADO.NET provider.</summary>
+''' <summary>A connection string handed straight to an ADO.NET provider.</summary>
 Public Class DirectConnectTests
 
     <Theory>

@@ -1,4 +1,4 @@
-''' <summary>Job 4: SQL errors, the SqlError handler and error.sql.</summary>
+''' <summary>SQL errors, the SqlError handler and error.sql.</summary>
 Public Class ErrorTests
 
     Private Shared Function PrepareDuplicateInsert(ByVal database As String) As SqlHandle

@@ -1,4 +1,4 @@
-''' <summary>Job 5: stored procedures whose result sets are fetched into variables.</summary>
+''' <summary>Stored procedures whose result sets are fetched into variables.</summary>
 Public Class ProcedureTests
 
     <Theory>

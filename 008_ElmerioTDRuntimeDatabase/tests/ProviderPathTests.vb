@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 5, the Sybase path: a direct connection of provider type SYBASE goes through the ASE
+''' The Sybase path of stored procedures: a direct connection of provider type SYBASE goes through the ASE
 ''' client stand-in, which hands the work on to ODBC.
 ''' </summary>
 Public Class SybaseTests
@@ -21,7 +21,7 @@ Public Class SybaseTests
 End Class
 
 ''' <summary>
-''' Job 5, the PL/SQL path: it runs only on an Oracle connection, here the Oracle client stand-in
+''' The PL/SQL path of stored procedures: it runs only on an Oracle connection, here the Oracle client stand-in
 ''' over ODBC to MariaDB, whose compound statements stand for PL/SQL blocks.
 ''' </summary>
 Public Class PlsqlTests

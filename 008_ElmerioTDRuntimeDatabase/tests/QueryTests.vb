@@ -1,4 +1,4 @@
-''' <summary>Job 2: binds from SAL variables, INTO variables and the fetch directions.</summary>
+''' <summary>Binds from SAL variables, INTO variables and the fetch directions.</summary>
 Public Class QueryTests
 
     <Theory>

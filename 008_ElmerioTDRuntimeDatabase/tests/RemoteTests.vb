@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Net.Sockets
 
 ''' <summary>
-''' Job 7: the same work through the remote database pipe and its stand-in server. It runs in an
+''' The same work through the remote database pipe and its stand-in server. It runs in an
 ''' application domain of its own whose configuration sets UseRemoteConnections and the server's
 ''' address, as a program's app.config does.
 ''' </summary>

@@ -1,4 +1,4 @@
-''' <summary>Job 3: COMMIT, ROLLBACK, autocommit and the isolation level.</summary>
+''' <summary>COMMIT, ROLLBACK, autocommit and the isolation level.</summary>
 Public Class TransactionTests
 
     <Theory>

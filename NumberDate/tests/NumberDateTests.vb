@@ -6,7 +6,7 @@ Imports System.Threading
 Imports Xunit
 
 ''' <summary>
-''' Job 1 of the runtime base: SAL numbers and dates, their arithmetic, comparisons, NULL and
+''' SAL numbers and dates, their arithmetic, comparisons, NULL and
 ''' the conversions of SalNumber.
 ''' </summary>
 Public Class NumberDateTests

@@ -1,4 +1,4 @@
-// Example of issue 6: does the SAL IDE's part for the .NET explorer and the web-service import.
+// Does the SAL IDE's part for the .NET explorer and the web-service import.
 using System;
 using System.Collections;
 using System.IO;
