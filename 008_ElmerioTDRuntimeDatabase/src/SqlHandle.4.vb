@@ -64,6 +64,9 @@ Partial Public Class SqlHandle
         Catch ex As Exception
             HandleException(ex, useErrException, "Exists", errorOccurred, 0, _
              False, Nothing)
+        Finally
+            ' A call that fails releases its connection too.
+            If curHandle IsNot Nothing Then curHandle.Disconnect()
         End Try
 
         Return errorOccurred
@@ -398,6 +401,7 @@ Partial Public Class SqlHandle
             Else
                 myCurrentRow = rowNum
                 myCurStatement.CurrentRow = myDataTable.Rows(myCurrentRow)
+                fetchStatus.Value = 0
                 errorOccurred = True
             End If
         Catch ex As Exception
@@ -781,8 +785,8 @@ Partial Public Class SqlHandle
 
                 buffer = LineInput(errorFileHandle)
                 ' Continuation lines are read until the next line that starts with a digit, which
-                ' is where the next error entry begins.
-                While EOF(errorFileHandle) = False AndAlso (buffer = "" OrElse Char.IsDigit(buffer(0)) = False)
+                ' is where the next error entry begins, or to the end of the file.
+                While buffer = "" OrElse Char.IsDigit(buffer(0)) = False
                     If buffer <> "" Then
                         ' Both labels take 14 characters: six spaces plus "Reason: " or "Remedy:
                         ' ". Text after the label starts the field.
@@ -802,6 +806,7 @@ Partial Public Class SqlHandle
                         reasonStart = False
                         remedyStart = False
                     End If
+                    If EOF(errorFileHandle) Then Exit While
                     buffer = LineInput(errorFileHandle)
                 End While
             End If

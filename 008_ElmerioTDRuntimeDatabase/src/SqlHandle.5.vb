@@ -60,9 +60,10 @@ Partial Public Class SqlHandle
         Dim bRet As Boolean = False
 
         Try
-            ' The value is recorded on the SalConnection type rather than on myConnection, so
-            ' this succeeds even when the handle has no connection.
+            ' The value is recorded on the SalConnection type for later connections, and on the
+            ' handle's own connection, if any, for its next transaction.
             SalConnection.IsolationLevelSetByUser = newLevel
+            If myConnection IsNot Nothing Then myConnection.IsolationLevel = newLevel
             bRet = True
 
         Catch ex As Exception
@@ -156,11 +157,11 @@ Partial Public Class SqlHandle
                 Case 3
                     ' Unsupported codes fall through with bRet False and both outputs
                     ' untouched. paramValueStr is never written by any code.
-                    paramValueNum.Value = Me.shouldPreserveRecordset
+                    paramValueNum.Value = If(Me.shouldPreserveRecordset, 1, 0)
                     bRet = True
 
                 Case 1
-                    paramValueNum.Value = Me.shouldAutoCommit
+                    paramValueNum.Value = If(Me.shouldAutoCommit, 1, 0)
                     bRet = True
 
                 Case 2
@@ -863,12 +864,18 @@ Partial Public Class SqlHandle
         Return True
     End Function
 
+    ''' <summary>
+    ''' Executes the prepared statement, whose results are then fetched; the cursor name is not kept.
+    ''' </summary>
     Public Function SqlOpen(ByVal cursorName As String, ByVal useErrException As Boolean) As Boolean
-        Return False
+        Return Execute(useErrException)
     End Function
 
+    ''' <summary>
+    ''' Drops the results that SqlOpen gave, so the next fetch reports the end of the data.
+    ''' </summary>
     Public Function SqlClose(ByVal cursorName As String, ByVal useErrException As Boolean) As Boolean
-        Return False
+        Return CloseAllSPResultSets()
     End Function
 
     Public Shared Function DirectoryByName(ByVal strServerName As String, ByRef strDatabases As SalArray(Of String)) As Boolean

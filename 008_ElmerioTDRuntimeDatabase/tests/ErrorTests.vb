@@ -49,5 +49,7 @@ Public Class ErrorTests
         Assert.True(SqlHandle.ErrorText(1062, SqlHandle.SQLERROR_Remedy, text, 10, length))
         Assert.Equal("Change the", text)
         Assert.Equal(10L, length.Value)
+        Assert.True(SqlHandle.ErrorText(401, SqlHandle.SQLERROR_Remedy, text, 100, length))
+        Assert.Equal("Check the remotedbname lines of sql.ini.", text)
     End Sub
 End Class

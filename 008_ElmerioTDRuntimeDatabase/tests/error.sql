@@ -9,4 +9,3 @@
       Reason: No database of that name is known.
 
       Remedy: Check the remotedbname lines of sql.ini.
-

@@ -615,7 +615,7 @@ Namespace Global.Elmerio.TD.Runtime.Flat
                 SalTrace.WriteLine("Sql", "GetModifiedRows", "Object is null", TraceLevel.Warning)
                 Return False
             End If
-            Return False
+            Return (obj.OdrGetNextResults(intoList, bEndOfRS, useErrException))
         End Function
 
         ''' <summary>
