@@ -240,7 +240,7 @@ Public Class LongArray  '' Long Array
     '
     ' Function to fill the array with specific number
     '
-    Public Function VisArrayFillNumber(ByVal newValue As Long, ByVal count As Long) As Boolean
+    Public Overloads Function VisArrayFillNumber(ByVal newValue As Long, ByVal count As Long) As Boolean
         Dim i As Integer
         Try
             ' Only one-dimensional arrays are filled; others are returned unchanged.
@@ -274,6 +274,11 @@ Public Class LongArray  '' Long Array
         End Try
     End Function
 
+    ' The fill that Vis.ArrayFillNumber reaches through SalBaseArray: the number truncated to Long.
+    Public Overrides Function VisArrayFillNumber(ByVal newValue As SalDecimal, ByVal count As Long) As Boolean
+        Return VisArrayFillNumber(newValue.ToSalLong().Value, count)
+    End Function
+
     '
     ' Function to sort the array either in ascending - default, or in descending order
     '
@@ -288,6 +293,7 @@ Public Class LongArray  '' Long Array
             Else
                 ArraySortInternalDesc(0, IndexDim0(UpperBound(0)))
             End If
+            Return IndexDim0(UpperBound(0)) + 1
         Catch ex As Exception
             SalTrace.WriteLine("SalNumberArray", "VisArraySort", "Exception Occurred: " + ex.Message, TraceLevel.Error)
         End Try

@@ -241,10 +241,10 @@ Public Class DecimalArray
             End If
 
             'If count > UpperBound, resize the array:
-            If UpperBound(0) < LowerBound(0) + count Then
+            If UpperBound(0) < LowerBound(0) + count - 1 Then
                 ' CInt throws OverflowException when count exceeds Integer.MaxValue. The catch
                 ' below turns that into a False result, and the array is left unchanged.
-                UpperBound(0) = LowerBound(0) + CInt(count)
+                UpperBound(0) = LowerBound(0) + CInt(count) - 1
             End If
 
             ' This loops over storage slots, not logical indexes, and compares the slot number
@@ -272,6 +272,12 @@ Public Class DecimalArray
 
     End Function
 
+    ''' <summary>
+    ''' The fill that Vis.ArrayFillNumber reaches through SalBaseArray: the Decimal fill above.
+    ''' </summary>
+    Public Overrides Function VisArrayFillNumber(ByVal newValue As SalDecimal, ByVal count As Long) As Boolean
+        Return VisArrayFillNumber(newValue.Value, count)
+    End Function
 
     '''<summary> Sort the Array in ascending/descending order .</summary>
     ''' <param name="sortOrder"> In which order Sorting should be done. </param>
@@ -286,6 +292,7 @@ Public Class DecimalArray
             Else
                 ArraySortInternalDesc(0, Me.IndexDim0(UpperBound(0)))
             End If
+            Return Me.IndexDim0(UpperBound(0)) + 1
         Catch e As Exception
             ' Exceptions from the sort are logged and not passed on. The array may then be
             ' left partly reordered.
@@ -759,10 +766,10 @@ Public Class SalDateArray
             End If
 
             'If count > UpperBound, resize the array:
-            If UpperBound(0) < LowerBound(0) + count Then
+            If UpperBound(0) < LowerBound(0) + count - 1 Then
                 ' Same overflow rule as the Decimal fill: a count above Integer.MaxValue makes
                 ' CInt throw, and the result is False.
-                UpperBound(0) = LowerBound(0) + CInt(count)
+                UpperBound(0) = LowerBound(0) + CInt(count) - 1
             End If
 
             For i = Me.IndexDim0(LowerBound(0)) To Me.IndexDim0(UpperBound(0))
@@ -797,6 +804,7 @@ Public Class SalDateArray
         Else
             ArraySortInternalDesc(0, Me.IndexDim0(Me.UpperBound(0)))
         End If
+        Return Me.IndexDim0(Me.UpperBound(0)) + 1
     End Function
 
     Private Sub ArraySortInternalAsc(ByVal left As Integer, ByVal right As Integer)

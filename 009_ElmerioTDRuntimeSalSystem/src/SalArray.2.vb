@@ -619,10 +619,10 @@ Public Class SalArray(Of elementType)
 						Return False
 					End If
 
-					' With lower bound 0 and count 3 the upper bound becomes at least 3; positions
+					' With lower bound 0 and count 3 the upper bound becomes at least 2; positions
 					' below 3 get newValue and the rest get SalDate.Null.
-					If (UpperBound(0) < (LowerBound(0) + count)) Then
-						UpperBound(0) = LowerBound(0) + CInt(count)
+					If (UpperBound(0) < (LowerBound(0) + count - 1)) Then
+						UpperBound(0) = LowerBound(0) + CInt(count) - 1
 					End If
 
 					Dim i As Integer

@@ -491,6 +491,10 @@ Public Class SalDecimalArray : Inherits SalNumberArray
         Return VisArrayFillNumber(newValue.ToSalDecimal, count)
     End Function
 
+    Public Overrides Function VisArrayFillNumber(ByVal newValue As SalDecimal, ByVal count As Long) As Boolean
+        Return FillDim0(newValue, SalDecimal.Zero, count)
+    End Function
+
     ''' <summary>
     ''' Sorts the first dimension in place: a sortOrder of 0 sorts ascending and any other value
     ''' sorts descending. The range runs from storage slot 0 to the slot IndexDim0 gives for the
@@ -505,9 +509,9 @@ Public Class SalDecimalArray : Inherits SalNumberArray
             Else
                 ArraySortInternalDesc(0, IndexDim0(UpperBound(0)))
             End If
+            retVal = IndexDim0(UpperBound(0)) + 1
         Catch ex As Exception
-            ' Exceptions are traced at Error level and not rethrown, so a failed sort returns
-            ' to the caller like a finished one.
+            ' Exceptions are traced at Error level and not rethrown; a failed sort returns 0.
             SalTrace.WriteLine("SalDecimalArray", "VisArraySort", "Exception Occurred: " & ex.Message, TraceLevel.[Error])
         End Try
         Return retVal

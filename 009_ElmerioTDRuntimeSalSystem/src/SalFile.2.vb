@@ -87,11 +87,11 @@ Partial Public Class SalFile
                     ' wrote; closing after each file puts every file's text on disk before the
                     ' next is read.
                     targetStreamWriterSingle = New StreamWriter(targetFileInfo.FullName, True)
-                    currentFile.OpenRead()
                     sourceStreamReaderSingle = currentFile.OpenText()
                     ' WriteLine adds a line break after each source's content, so a source
                     ' that already ends with one leaves an empty line in the target.
                     targetStreamWriterSingle.WriteLine(sourceStreamReaderSingle.ReadToEnd())
+                    sourceStreamReaderSingle.Close()
                     targetStreamWriterSingle.Close()
                     lngRc += 1
                 Next ' currentFile
@@ -105,9 +105,9 @@ Partial Public Class SalFile
                 End If ' If individualFile.Exists = False
 
                 targetStreamWriter = New StreamWriter(targetFileInfo.FullName, True)
-                individualFile.OpenRead()
                 sourceStreamReader = individualFile.OpenText()
                 targetStreamWriter.WriteLine(sourceStreamReader.ReadToEnd())
+                sourceStreamReader.Close()
                 targetStreamWriter.Close()
                 lngRc = 1
             End If ' If / Else
@@ -791,20 +791,19 @@ Partial Public Class SalFile
                 Dim FilesBuff() As FileInfo
                 Dim CurrentDir As DirectoryInfo
                 ' The wildcards are swapped for "x" only so FileInfo can parse the spec and
-                ' give its directory; the pattern is then the spec minus that directory and a
-                ' backslash. "C:\tmp\*.log" parses as "C:\tmp\x.log", giving DirBuff "C:\tmp"
-                ' and FileBuff "*.log". For a bare "*.log" the directory is the current one,
-                ' nothing is removed and the pattern stays "*.log".
+                ' give its directory; the pattern is the spec's file name part.
+                ' "C:\tmp\*.log" parses as "C:\tmp\x.log", giving DirBuff "C:\tmp" and FileBuff
+                ' "*.log". For a bare "*.log" the directory is the current one.
                 SpecBuff = Replace(strFileSpec, "*", "x")
                 SpecBuff = Replace(SpecBuff, "?", "x")
                 Dim FileInfoBuff As New FileInfo(SpecBuff)
                 DirBuff = FileInfoBuff.DirectoryName
-                FileBuff = Replace(strFileSpec, DirBuff & "\", String.Empty)
+                FileBuff = Path.GetFileName(strFileSpec)
                 CurrentDir = New DirectoryInfo(DirBuff)
                 FilesBuff = CurrentDir.GetFiles(FileBuff)
                 If FilesBuff.GetLength(0) > 0 Then
                     For nIndex = 0 To FilesBuff.GetUpperBound(0)
-                        Kill(DirBuff & "\" & FilesBuff(nIndex).Name)
+                        Kill(FilesBuff(nIndex).FullName)
                     Next
                     ' When a For loop finishes, nIndex is one past the upper bound, so it
                     ' equals the number of files killed: three matches leave nIndex at 3.

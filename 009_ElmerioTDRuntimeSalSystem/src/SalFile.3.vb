@@ -437,10 +437,10 @@ SplitPathAtlastField:
       asFile = Nothing
       If sPath.IndexOf("*") <> -1 Then
         If sPath.IndexOf("\") <> -1 Then
-          ' The path is cut at the first "\": "C:\*.txt" gives folder "C:\" and pattern "*.txt". A
-          ' pattern without any "\" leaves asFile as Nothing and returns 0.
-          sFile = sPath.Substring(sPath.IndexOf("\") + 1)
-          sPath = sPath.Substring(0, sPath.IndexOf("\") + 1)
+          ' The path is cut at the last "\": "C:\data\*.txt" gives folder "C:\data\" and pattern
+          ' "*.txt". A pattern without any "\" leaves asFile as Nothing and returns 0.
+          sFile = sPath.Substring(sPath.LastIndexOf("\") + 1)
+          sPath = sPath.Substring(0, sPath.LastIndexOf("\") + 1)
           asFile = Directory.GetFiles(sPath, sFile)
         End If
       Else

@@ -319,9 +319,9 @@ Partial Public Class SalFile
 
     End Function
     ''' <summary>
-    ''' With a wildcard, the pattern after the last backslash is not applied: "C:\data\a*" lists
-    ''' every subfolder of "C:\data\". Without a wildcard, the last segment of the spec is returned
-    ''' as the only name, with a count of 1.
+    ''' With a wildcard, the pattern after the last backslash selects subfolders: "C:\data\a*" lists
+    ''' those of "C:\data\" whose names begin with "a". Without a wildcard, the last segment of the
+    ''' spec is returned as the only name, with a count of 1.
     ''' </summary>
     Public Shared Function VisDosEnumDirs(ByVal sDirSpec As String, ByVal saDir As StringArray) As Long
         Try
@@ -339,7 +339,7 @@ Partial Public Class SalFile
                 dir = sDirSpec.Substring(0, sDirSpec.LastIndexOf("\") + 1)
 
                 dInfo = New DirectoryInfo(dir)
-                infos = dInfo.GetDirectories()
+                infos = dInfo.GetDirectories(sDirSpec.Substring(dir.Length))
 
                 For Each info In infos
                     i += 1
@@ -370,11 +370,11 @@ Partial Public Class SalFile
     End Function
 
     ''' <summary>
-    ''' Drive names such as "C:\" are appended without clearing the array first, so the returned
-    ''' Count includes any entries that were already present.
+    ''' Fills the array with the drive names, such as "C:\", and returns their count.
     ''' </summary>
     Public Shared Function VisDosEnumDrives(ByVal drives As SalArray(Of String)) As Long
         Dim logicalDrives() As String = Environment.GetLogicalDrives()
+        drives.Clear()
         For Each d As String In logicalDrives
             drives.Add(d)
         Next
@@ -635,7 +635,7 @@ Partial Public Class SalFile
                 dir = sDirSpec.Substring(0, sDirSpec.LastIndexOf("\") + 1)
 
                 dInfo = New DirectoryInfo(dir)
-                infos = dInfo.GetDirectories()
+                infos = dInfo.GetDirectories(sDirSpec.Substring(dir.Length))
 
                 For Each info In infos
                     i += 1

@@ -113,7 +113,7 @@ Partial Public Class SalFile
                 strBuffer = Encoder.GetString(lstBytes.ToArray)
             End If
 
-            Return lngBufferSize - bufferLen
+            Return lstBytes.Count
 
         Catch ex As System.IO.IOException
 

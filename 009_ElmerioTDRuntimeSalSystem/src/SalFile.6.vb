@@ -457,6 +457,7 @@ Partial Public Class SalFile
             If isOpen.ContainsKey(intFileNumber) Then
                 FileClose(intFileNumber)
                 isOpen.Remove(intFileNumber)
+                fileEncoding.Remove(intFileNumber)
                 Return True
             End If
             Return False

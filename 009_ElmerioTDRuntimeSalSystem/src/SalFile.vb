@@ -62,7 +62,7 @@ Partial Public Class SalFile
   Public Const OF_Share_Deny_None As Long = &H40
   Public Const OF_Share_Deny_Read As Long = &H30
   Public Const OF_Share_Deny_Write As Long = &H20
-  Public Const OF_Share_Exclusive As Long = &H16
+  Public Const OF_Share_Exclusive As Long = &H10
   '// For text files
   Public Const OF_Text As Long = &H0
   Public Const OF_Write As Long = &H1

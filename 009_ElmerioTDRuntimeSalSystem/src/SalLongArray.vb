@@ -122,22 +122,8 @@ Public Class SalLongArray : Inherits SalNumberArray
         Return Element(num1Index1, num1Index2, num1Index3, num1Index4, num1Index5).CompareTo(Element(num2Index1, num2Index2, num2Index3, num2Index4, num2Index5))
     End Function
 
-    ''' <summary>
-    ''' Fills a one-dimensional array: the first count elements get newValue and the rest zero,
-    ''' raising the upper bound to lower bound + count when it is below.
-    ''' </summary>
     Public Overloads Function VisArrayFillNumber(ByVal newValue As SalLong, ByVal count As Long) As Boolean
-        Try
-            If Rank > 1 Then Return False
-            If UpperBound(0) < LowerBound(0) + count Then UpperBound(0) = LowerBound(0) + CInt(count)
-            For i As Integer = 0 To IndexDim0(UpperBound(0))
-                CType(m_Array, SalLong())(i) = If(i < count, newValue, SalLong.Zero)
-            Next
-            Return True
-        Catch ex As Exception
-            SalTrace.WriteLine("SalLongArray", "VisArrayFillNumber", ex.Message, TraceLevel.Error)
-            Return False
-        End Try
+        Return FillDim0(newValue, SalLong.Zero, count)
     End Function
 
     ''' <summary>
@@ -148,6 +134,7 @@ Public Class SalLongArray : Inherits SalNumberArray
             Dim items As Integer = Count(0)
             Array.Sort(CType(m_Array, SalLong()), 0, items, Comparer(Of SalLong).Create(Function(a, b) a.Value.CompareTo(b.Value)))
             If sortOrder <> 0 Then Array.Reverse(m_Array, 0, items)
+            Return items
         Catch ex As Exception
             SalTrace.WriteLine("SalLongArray", "VisArraySort", "Exception Occurred: " & ex.Message, TraceLevel.Error)
         End Try

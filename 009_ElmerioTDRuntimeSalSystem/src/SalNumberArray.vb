@@ -55,6 +55,24 @@ Public MustInherit Class SalNumberArray
     Public MustOverride Function Compare_To(ByVal num1Index1 As Integer, ByVal num1Index2 As Integer, ByVal num1Index3 As Integer, ByVal num1Index4 As Integer, ByVal num1Index5 As Integer, ByVal num2Index1 As Integer, ByVal num2Index2 As Integer, ByVal num2Index3 As Integer, ByVal num2Index4 As Integer, ByVal num2Index5 As Integer) As Integer
 
     ''' <summary>
+    ''' Fills a one-dimensional array of T: the first count elements get newValue and the rest
+    ''' zero, raising the upper bound to lower bound + count - 1 when it is below.
+    ''' </summary>
+    Protected Function FillDim0(Of T)(ByVal newValue As T, ByVal zero As T, ByVal count As Long) As Boolean
+        Try
+            If Rank > 1 Then Return False
+            If UpperBound(0) < LowerBound(0) + count - 1 Then UpperBound(0) = LowerBound(0) + CInt(count) - 1
+            For i As Integer = 0 To IndexDim0(UpperBound(0))
+                CType(m_Array, T())(i) = If(i < count, newValue, zero)
+            Next
+            Return True
+        Catch ex As Exception
+            SalTrace.WriteLine(Me.GetType().Name, "VisArrayFillNumber", ex.Message, TraceLevel.Error)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Every element in index order, the last dimension varying fastest. A one-dimensional array
     ''' gives its elements through GetValue1, so a NULL element stays NULL; the others give plain
     ''' values.

@@ -227,6 +227,7 @@ Public Class StringArray
             Else
                 Me.ArraySortInternalDesc(0, IndexDim0(Me.UpperBound(0)))
             End If
+            Return IndexDim0(Me.UpperBound(0)) + 1
         Catch ex As Exception
             SalTrace.WriteLine("StringArray", "VisArraySort", String.Concat("Exception Occurred: ", ex.Message), TraceLevel.Error)
         End Try

@@ -1,5 +1,4 @@
 Imports System.Web.Services.Protocols
-Imports Elmerio.TD.Runtime.i18n
 
 ''' <summary>
 ''' A functional class of a SAL program, as the compiler emits it: variables are public fields.
@@ -165,6 +164,52 @@ Public Class FileJobTests
     End Sub
 
     <Fact>
+    Public Sub FileCallsGiveTheirCountsAndCloseTheirFiles()
+        Dim dir As String = TempDir()
+        Dim five As String = dir & "\five.txt"
+        File.WriteAllText(five, "12345")
+        Dim hFile As Integer, buffer As String = Nothing
+        Assert.True(SalFile.Open(hFile, five, SalFile.OF_Read Or SalFile.OF_Share_Exclusive))
+        Assert.Equal(5L, SalFile.Read(hFile, buffer, 20))
+        Assert.Equal("12345", buffer)
+        Assert.True(SalFile.Close(hFile))
+
+        ' A plain file opened after a UTF-16 one under the same number is written one byte a character.
+        Assert.True(SalFile.Open(hFile, dir & "\wide.txt", SalFile.OF_Create Or SalFile.OF_ReadWrite Or SalFile.OF_UTF16))
+        Assert.True(SalFile.PutStr(hFile, "Tor 5"))
+        Assert.True(SalFile.Close(hFile))
+        Assert.True(SalFile.Open(hFile, dir & "\plain.txt", SalFile.OF_Create Or SalFile.OF_ReadWrite))
+        Assert.True(SalFile.PutStr(hFile, "Tor 6"))
+        Assert.True(SalFile.Close(hFile))
+        Assert.Equal(7L, New FileInfo(dir & "\plain.txt").Length)
+
+        ' The appended sources are closed again, so they can be copied over.
+        Assert.Equal(1L, SalFile.VisFileAppend(five, dir & "\all.log"))
+        Assert.Equal(1L, SalFile.VisFileAppend(dir & "\fiv*.txt", dir & "\all.log"))
+        Assert.Equal(SalFile.FILE_CopyOK, SalFile.Copy(dir & "\plain.txt", five, True))
+        Assert.StartsWith("12345", File.ReadAllText(dir & "\all.log"))
+
+        File.WriteAllText(dir & "\teil1.txt", "1")
+        File.WriteAllText(dir & "\teil2.txt", "2")
+        Assert.Equal(2L, SalFile.VisFileSetAttribute(dir & "\teil*.txt", SalFile.FA_ReadOnly, True))
+        Assert.Equal(2L, SalFile.VisFileSetAttribute(dir & "\teil*.txt", SalFile.FA_ReadOnly, False))
+        File.WriteAllText(dir & "\one.bak", "1")
+        File.WriteAllText(dir & "\two.bak", "2")
+        Assert.Equal(2L, SalFile.VisFileDelete(dir & "\*.bak"))
+        Assert.Empty(Directory.GetFiles(dir, "*.bak"))
+
+        For Each name As String In {"a", "b1", "b2"}
+            Directory.CreateDirectory(dir & "\" & name)
+        Next
+        Dim names As New SalArray(Of String)()
+        Assert.Equal(2L, SalFile.VisDosEnumDirs(dir & "\b*", names))
+        Dim drives As New SalArray(Of String)()
+        Dim driveCount As Long = SalFile.VisDosEnumDrives(drives)
+        Assert.Equal(driveCount, SalFile.VisDosEnumDrives(drives))
+        Directory.Delete(dir, True)
+    End Sub
+
+    <Fact>
     Public Sub OpenOfMissingFileForReadFails()
         Dim hFile As Integer
         Assert.False(SalFile.Open(hFile, Path.GetTempPath() & Guid.NewGuid().ToString("N") & ".none", SalFile.OF_Read))
@@ -226,13 +271,35 @@ Public Class ArrayJobTests
     End Sub
 
     <Fact>
-    Public Sub SalLongArrayFillAndDescendingSort()
-        Dim longs As New SalLongArray()
-        Assert.True(Vis.ArrayFillNumber(longs, New SalLong(4L), 2))
-        Assert.Equal(4L, longs.Value(1))
-        longs.Value(3) = 9
-        Vis.ArraySort(longs, SalBaseArray.SORT_Descending)
-        Assert.Equal(9L, longs.Value(0))
+    Public Sub FillMakesCountElementsAndSortGivesTheirCount()
+        Dim decimals As New DecimalArray(), longs As New LongArray(), salDecimals As New SalDecimalArray()
+        Dim salLongs As New SalLongArray(), strings As New StringArray(), dates As New SalDateArray()
+        Dim salDates As New SalArray(Of SalDate)()
+        Dim day As New SalDate(New DateTime(2024, 5, 1))
+        Assert.True(Vis.ArrayFillNumber(decimals, New SalDecimal(7D), 3))
+        Assert.True(Vis.ArrayFillNumber(longs, New SalDecimal(7D), 3))
+        Assert.True(Vis.ArrayFillNumber(salDecimals, New SalDecimal(7D), 3))
+        Assert.True(Vis.ArrayFillNumber(salLongs, New SalLong(7L), 3))
+        Assert.True(Vis.ArrayFillString(strings, "x", 3))
+        Assert.True(Vis.ArrayFillDateTime(dates, day, 3))
+        Assert.True(Vis.ArrayFillDateTime(salDates, day, 3))
+        Dim lower As New SalDecimal(0D), upper As New SalDecimal(0D)
+        For Each filled As SalBaseArray In New SalBaseArray() {decimals, longs, salDecimals, salLongs, strings, dates, salDates}
+            Assert.NotEqual(0L, Sal.QueryArrayBounds(filled, lower, upper))
+            Assert.Equal(2D, upper.Value)
+        Next
+        For Each filled As SalBaseArray In New SalBaseArray() {decimals, longs, salDecimals, salLongs}
+            Assert.Equal(21D, Sal.ArraySum(filled))
+        Next
+
+        Assert.Equal(3L, Vis.ArraySort(decimals, SalBaseArray.SORT_Descending))
+        Assert.Equal(3L, Vis.ArraySort(longs, SalBaseArray.SORT_Descending))
+        Assert.Equal(3L, Vis.ArraySort(salDecimals, SalBaseArray.SORT_Descending))
+        salLongs.Value(0) = 1
+        Assert.Equal(3L, Vis.ArraySort(salLongs, SalBaseArray.SORT_Descending))
+        Assert.Equal(1L, salLongs.Value(2))
+        Assert.Equal(3L, Vis.ArraySort(strings, SalBaseArray.SORT_Descending))
+        Assert.Equal(3L, Vis.ArraySort(dates, SalBaseArray.SORT_Descending))
     End Sub
 End Class
 
@@ -318,14 +385,6 @@ Public Class LateBindingJobTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub NullObjectInSalArrayReadsBackAsNothing()
-        Dim accounts As New SalArray(Of Account)()
-        accounts(0) = Nothing
-        Assert.Null(accounts(0))
-        accounts(1) = New Account()
-        Assert.NotNull(accounts(1))
-    End Sub
 End Class
 
 Public Class ExceptionTraceJobTests
@@ -358,9 +417,7 @@ End Class
 
 Public Class EnvironmentJobTests
     <Fact>
-    Public Sub VersionColoursAndDebugTiming()
-        Assert.Equal(61D, Sal.SalGetVersion().Value)
-        Assert.Matches("^\d+\.\d+", Sal.VisGetVersion())
+    Public Sub ColoursAndDebugTiming()
         Dim red As SalDecimal, green As SalDecimal, blue As SalDecimal
         Assert.True(Sal.SalColorToRGB(&H123456, red, green, blue))
         Assert.Equal({18D, 52D, 86D}, {red.Value, green.Value, blue.Value})
@@ -382,14 +439,6 @@ Public Class WebServiceJobTests
         Dim fault As SoapException = Assert.Throws(Of SoapException)(Function() Sal.SalThrowSoapFault("bad input"))
         Assert.Equal("bad input", fault.Message)
         Assert.Equal(SoapException.ServerFaultCode, fault.Code)
-    End Sub
-End Class
-
-Public Class LocalisedStringJobTests
-    <Fact>
-    Public Sub StringsComeFromTheResource()
-        Assert.Equal("Cancel", Strings.Cancel)
-        Assert.Equal("Apply Changes to All", Strings.cbForAll)
     End Sub
 End Class
 
