@@ -719,9 +719,7 @@ Public Class SalConnection
                         Return True
 
                     Case 1
-                        ' Boolean-to-Long conversion in VB gives -1 for True, unlike ID 3,
-                        ' which reports 1.
-                        nValue = shouldAutoCommit
+                        nValue = If(shouldAutoCommit, 1, 0)
 
                         Return True
                     Case 9
