@@ -91,19 +91,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         OpLTEquals,
         OpGTEquals,
         OpUnaryPlus,
-        OpNew,
-        // The debugger's names.
-        OP_ADDITION = OpAdd,
-        OP_SUBTRACTION = OpSub,
-        OP_MULTIPLY = OpMultiply,
-        OP_DIVIDE = OpDivide,
-        OP_CONCAT = OpConcat,
-        OP_EQ = OpEquals,
-        OP_NOT_EQ = OpNotEquals,
-        OP_LESS_THAN = OpLessThan,
-        OP_GREATER_THAN = OpGreaterThan,
-        OP_LESS_THAN_OR_EQ = OpLTEquals,
-        OP_GREATER_THAN_OR_EQ = OpGTEquals
+        OpNew
     }
 
     /// <summary>
@@ -159,8 +147,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         Comment = StateComment,
         WhenCatch = StateWhenException,
         EndCatch = StateEndException,
-        RethrowCatch = StateReThrow,
-        ST_LET = StateSet
+        RethrowCatch = StateReThrow
     }
 
     /// <summary>
@@ -227,24 +214,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         ByRefFunctionParameter,
         FunctionLocalVariable,
         LoadConstantAddress,
-        cast,
-        // The debugger's names.
-        NONE,
-        ARRAY,
-        CHILDGRID,
-        COMPONENT,
-        EVENTFUNCTION,
-        FUNCTION,
-        GLOBAL,
-        INDEX,
-        MDI,
-        NAMESPACE,
-        PARENT,
-        PARENTWINDOW,
-        FUNCTION_POINTER,
-        ARRAY_NATIVE_INDEX,
-        INDEX_NATIVE_ARRAYSHIFT,
-        EVENTFUNCTION_MEMBERSHIFT
+        cast
     }
  
 }

@@ -11,12 +11,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             ExpTypeOp = 1,
             ExpTypeLiteral = 2,
             ExpTypeFunctionCall = 3,
-            ExpTypeReference = 4,
-            // The debugger's names.
-            OPERATION = ExpTypeOp,
-            LITERAL = ExpTypeLiteral,
-            FUNCTION = ExpTypeFunctionCall,
-            REFERENCE = ExpTypeReference
+            ExpTypeReference = 4
         }
 
 		private ExpType meExpressionType;

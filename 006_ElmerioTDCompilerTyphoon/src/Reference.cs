@@ -43,15 +43,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             SQLErrorParameter,
             WhenSQLErrorParameter,
             CLASS_REF_METHOD,
-            // The debugger's names for the kinds above.
-            ARG = FunctionParameter,
-            ARG2 = FunctionByRefParameter,
-            BASETEXT = LocalVariable,
-            PROPERTY = PropertyCall,
-            STATIC_PROPERTY = StaticPropertyCall,
-            STATIC_FUNCTION = GlobalFunction,
-            RETURN = MessageParameter,
-            SELF = ThisSelf,
+            // The debugger's name for a literal.
             STRLITERAL = Literal
         }
 
