@@ -204,12 +204,18 @@ namespace Elmerio.TD.Compiler.DOM
             for (int i = 0; i < mAutoClasses.Count; i++)
                 if (!mAutoClasses[i].InheritanceInitialized)
                     mAutoClasses[i].InitializeInheritance();
+            // With every class linked, each window takes its class, default and parent properties
+            // (and a data field the type its Data Type names), down through its children.
+            foreach (ISALDOM child in mChildren)
+                if (child is GUIBase)
+                    (child as GUIBase).InheritProperties(false);
         }
 
         /// <summary>
         /// Runs the phases in their order on the whole program: symbols, class links,
-        /// inheritance, the structure and code analysis, then the emit. Errors above Warning stop
-        /// it with the ErrorEngine's exception.
+        /// inheritance, the structure and code analysis, then the emit. A load error stops it with
+        /// the ErrorEngine's exception; the analysis reports every line's errors, and a program
+        /// with errors above Warning is not emitted.
         /// </summary>
         public void Compile()
         {
@@ -218,7 +224,8 @@ namespace Elmerio.TD.Compiler.DOM
             InitializeInheritance();
             Analyze(AnalyzeScope.Structure);
             Analyze(AnalyzeScope.Code);
-            Emit();
+            if (CompilationContext.ErrorEngine.NumErrors == 0)
+                Emit();
         }
 
         public override void Analyze(AnalyzeScope scope)

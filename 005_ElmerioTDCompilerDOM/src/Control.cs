@@ -7,7 +7,7 @@ using Elmerio.TD.Compiler.DOM.XAML;
 
 namespace Elmerio.TD.Compiler.DOM
 {
-    public class Control : GUIBase, ISALDOM, IContainerSymbol
+    public class Control : GUIBase, ISALDOM, IContainerSymbol, IGUISymbol
     {
         #region Member Data
         private string      mValuePropertySource = "";
@@ -1395,7 +1395,7 @@ namespace Elmerio.TD.Compiler.DOM
                     }
 
                     // This is a workaround -- for some reason the LongString Property is not fully specified.
-                    if (mType == Datatype.TextBoxString && mProperties[PropertyType.Datatype].Value == "Long String")
+                    if (mType == Datatype.TextBoxString && mProperties.IsDefined(PropertyType.Datatype) && mProperties[PropertyType.Datatype].Value == "Long String")
                     {
                         if (mProperties.IsDefined(PropertyType.StringType))
                             mProperties[PropertyType.StringType].Value = "Long String";
@@ -1758,16 +1758,16 @@ namespace Elmerio.TD.Compiler.DOM
 
             if (this.mType == Datatype.Label)
             {
-                // A label is remembered so that the next control can name it as its associated
-                // label.
-                FormBase.CurrentForm.LastProcessedControl = this;
                 XamlEngine.Instance.Writer.WriteAttributeString("Padding", "0");
             }
 
-            // Emit the association for this label and preceding control
+            // Emit the association for the label right before this control
             if (FormBase.CurrentForm.LastProcessedControl != null &&
                 FormBase.CurrentForm.LastProcessedControl.Type == Datatype.Label)
                 EmitAssociatedLabelProperty();
+            // Every control is remembered, so only the control right after a label names it as
+            // its associated label.
+            FormBase.CurrentForm.LastProcessedControl = this;
 
             if (this.mType == Datatype.ChildGrid)
             { }

@@ -291,13 +291,14 @@ namespace Elmerio.TD.Compiler.DOM
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ceq);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stloc_1, mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldloc_1, mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Brtrue_S, "IL_0012", mhItem);
+            CompilationContext.EmitEngine.AddCodeBranch(OpCodes.Brtrue_S, -12, mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldnull, mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stsfld, "class " + mFullName + " " + mFullName + "::_myref", mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Nop, mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Br_S, "IL_0014", mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
+            CompilationContext.EmitEngine.AddCodeBranch(OpCodes.Br_S, -14, mhItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, -12);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stsfld, "class " + mFullName + " " + mFullName + "::_myref", mhItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Nop, -14);
 
             // assign to any pass by reference variables
             nStackPosition = 1;

@@ -69,6 +69,45 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         }
 
         /// <summary>
+        /// A form or dialog of the program.
+        /// </summary>
+        public Form Window(ISALDOM parent, string name, Datatype type)
+        {
+            Form form = new Form(parent);
+            form.hItem = mItem++;
+            form.Type = type;
+            form.Name = name;
+            parent.AddChild(form);
+            return form;
+        }
+
+        public Control Control(ISALDOM parent, string name, Datatype type)
+        {
+            Control control = new Control(parent);
+            control.hItem = mItem++;
+            control.Type = type;
+            control.Name = name;
+            parent.AddChild(control);
+            return control;
+        }
+
+        /// <summary>
+        /// The actions of a message (SAM_Click ...) of a window or control.
+        /// </summary>
+        public CodeBlock Message(ISALDOM parent, string message)
+        {
+            Function action = new Function(parent);
+            action.hItem = mItem++;
+            action.IsMessage = true;
+            action.Name = message;
+            parent.AddChild(action);
+            CodeBlock code = new CodeBlock(action);
+            code.hItem = mItem++;
+            action.AddChild(code);
+            return code;
+        }
+
+        /// <summary>
         /// A global function with its parameters and locals (name, type pairs); returns its actions.
         /// </summary>
         public CodeBlock Function(string name, Datatype returns, object[] parameters, params object[] locals)

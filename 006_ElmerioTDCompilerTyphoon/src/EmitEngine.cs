@@ -10,7 +10,8 @@ namespace Elmerio.TD.Compiler.Typhoon
     /// output; between BeginMethod and EndMethod the body is held back so that its locals, which
     /// are declared while the body is written, can be put in front of it.
     /// Branch targets are outline items: the first instruction of each line is labelled by its
-    /// hItem ("L12"). Three targets are special: -1 returns with the value on the stack, -2 leaves
+    /// hItem ("L12"; the negative hItems that the DOM's generated methods branch to give "Lm25").
+    /// Three targets are special: -1 returns with the value on the stack, -2 leaves
     /// a protected block and returns function$Return, -3 leaves the current try/catch.
     /// </summary>
     public class EmitEngine
@@ -123,9 +124,11 @@ namespace Elmerio.TD.Compiler.Typhoon
             if (unplaced.Count > 0 || !mLastWasJump)
             {
                 mPendingLabels.AddRange(unplaced);
-                if (ReturnsValue)
+                // A SAL function (it has function$Return) that ends without Return gives its type's
+                // default; a method the compiler writes itself leaves its own result on the stack.
+                if (ReturnsValue && IsUsingReturnVar)
                     EmitDefaultValue(mReturnType);
-                else
+                else if (!ReturnsValue)
                     AddInstruction(OpCodes.Nop, "", 0);
             }
             mPendingLabels.Add(ReturnLabel);
@@ -330,7 +333,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         private void AddInstruction(OpCode opCode, string operand, int hItem)
         {
-            if (hItem > 0)
+            if (hItem != 0)
             {
                 string own = Label(hItem);
                 if (!mDefinedLabels.Contains(own) && !mPendingLabels.Contains(own))

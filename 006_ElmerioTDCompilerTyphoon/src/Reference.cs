@@ -52,6 +52,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         private int mhItem;
         private Datatype mArrayType;
         private bool mElementAccess;
+        private bool mValueProperty;
 
         public Reference(string baseText)
         {
@@ -137,6 +138,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             mHostFcn = hostFcn;
             mhItem = hItem;
             mElementAccess = false;
+            mValueProperty = false;
             ScopeLoads = new ScopeSwitchList();
             AnalyzeContext ctx = new AnalyzeContext(hostFcn, hItem, ScopeLoads, argInfo, this, WhenSqlErrorChild);
 
@@ -255,11 +257,35 @@ namespace Elmerio.TD.Compiler.Typhoon
                     break;
 
                 default:
-                    if (newReference.Contains("::"))
+                    if (newReference == "this")
                     {
-                        // A static local: FindItem gives its field.
+                        // The window or class whose code runs: its own name, or hWndForm in a form.
+                        ConvertedReferenceType = ConvertedRefType.ThisSelf;
+                        ScopeLoads.Clear();
+                    }
+                    else if (newReference.Contains("::") && found.SymbolType == SymbolType.StaticVariableSymbol)
+                    {
+                        // A static local or static class variable: FindItem gives its field.
                         ConvertedReferenceType = ConvertedRefType.StaticField;
                         ConvertedValue = newReference;
+                        ScopeLoads.Clear();
+                    }
+                    else if (newReference.Contains("::"))
+                    {
+                        // A window variable, control or instance variable of the enclosing object.
+                        ConvertedReferenceType = ConvertedRefType.InstanceField;
+                        ConvertedValue = newReference;
+                        if (!throughObject && ScopeLoads.Count == 0)
+                            ScopeLoads.Add(ScopeSwitchType.This);
+                        ResolveValueProperty(found);
+                    }
+                    else if (found.SymbolType == SymbolType.WindowSymbol && found.IsGlobalSymbol)
+                    {
+                        // Another window by name: its class, which SalModalDialog and
+                        // SalCreateWindow create; as a value, the open instance (its myref).
+                        ConvertedReferenceType = ConvertedRefType.Class;
+                        ConvertedValue = found.FullName;
+                        ClassName = "class " + found.FullName;
                     }
                     else if (found.ParentSymbol == hostFcn && hostFcn != null && newReference != "")
                     {
@@ -290,6 +316,26 @@ namespace Elmerio.TD.Compiler.Typhoon
                 ConvertedType = found.DataType.ElementType;
                 ClassName = found.ClassSymbol != null ? "class " + found.ClassSymbol.FullName : "";
             }
+        }
+
+        /// <summary>
+        /// A data field, combo box, check box or radio button holds its value in a property of the
+        /// runtime control: the reference then loads the control (its field is the last scope
+        /// step), ConvertedValue is the value setter that a Set calls, and EmitGetFieldValue reads
+        /// the value through the matching getter.
+        /// </summary>
+        private void ResolveValueProperty(ISymbol found)
+        {
+            Datatype type = found.DataType;
+            Datatype valueType = type.GetValueType();
+            if (!(found is IGUISymbol) || type.IsArray || valueType == Datatype.Object ||
+                !(type.IsField || type == Datatype.CheckBox || type == Datatype.Radio || type == Datatype.ComboBox))
+                return;
+            string property = valueType == Datatype.Decimal || valueType == Datatype.Date ? "NullableValue" : "Value";
+            ScopeLoads.Add(ScopeSwitchType.ToObject, ConvertedValue);
+            ConvertedReferenceType = ConvertedRefType.None;
+            ConvertedValue = "void " + (found as IGUISymbol).ValuePropSource + "::set_" + property + "(" + valueType.ToILString("", true) + ")";
+            mValueProperty = true;
         }
 
         private static string ReturnIL(ExternalFunction fcn)
@@ -408,6 +454,10 @@ namespace Elmerio.TD.Compiler.Typhoon
                 case ConvertedRefType.ThisSelf:
                     emit.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                     break;
+                case ConvertedRefType.Class:
+                    if (Symbol != null && Symbol.SymbolType == SymbolType.WindowSymbol)
+                        emit.AddCodeLine(OpCodes.Call, ClassName + " " + ConvertedValue + "::get_myref()", mhItem);
+                    break;
             }
         }
 
@@ -520,6 +570,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             {
                 case ScopeSwitchType.This:
                 case ScopeSwitchType.ParentType:
+                case ScopeSwitchType.ToDirectForm:
                     emit.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                     break;
                 case ScopeSwitchType.ToArgument:
@@ -543,12 +594,18 @@ namespace Elmerio.TD.Compiler.Typhoon
         }
 
         /// <summary>
-        /// Fields, controls and check boxes hold their value in a property; a plain variable is its
-        /// value, so nothing is emitted and baseType stays the reference's type.
+        /// Fields, controls and check boxes hold their value in a property, which replaces the
+        /// control on the stack; a plain variable is its value, so nothing is emitted and baseType
+        /// stays the reference's type.
         /// </summary>
         public void EmitGetFieldValue(ref Datatype baseType)
         {
             baseType = ConvertedType;
+            if (mValueProperty)
+            {
+                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance " + GetterOf(ConvertedValue), mhItem);
+                baseType = ConvertedType.GetValueType();
+            }
         }
 
         private string StoredType()

@@ -173,7 +173,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         Class = ClassSymbol,
         SymbolClass = ClassSymbol,
         FN_STATIC_CLASS = ClassSymbol,
-        GUI = GUIClassSymbol,
+        GUI = WindowSymbol,
         Menu = MenuSymbol,
         Enumeration = EnumerationSymbol,
         Resource = ResourceSymbol,

@@ -1,0 +1,117 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using System.Xml;
+using Elmerio.TD.Compiler.Typhoon;
+using Xunit;
+
+namespace Elmerio.TD.Compiler.DOM.Tests
+{
+    public class FormProgramTests
+    {
+        private const string Windows = "[Elmerio.TD.Runtime.Wpf.Windows]Elmerio.TD.Runtime.Windows.";
+
+        /// <summary>
+        /// The text of a method of the IL, from its name to its end.
+        /// </summary>
+        private static string Method(string il, string name)
+        {
+            int start = Regex.Match(il, @"\.method[^{]*?" + Regex.Escape(name) + @"\(").Index;
+            return il.Substring(start, il.IndexOf("} // end of method", start) - start);
+        }
+
+        private static void AssertInOrder(string text, params string[] parts)
+        {
+            int at = 0;
+            foreach (string part in parts)
+            {
+                at = text.IndexOf(part, at, StringComparison.Ordinal);
+                Assert.True(at >= 0, part);
+            }
+        }
+
+        [Fact]
+        public void FormCreatesItsControlsAndItsActionsReachThem()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "domform" + Guid.NewGuid().ToString("N"));
+            ProgramBuilder b = new ProgramBuilder("OrderApp", CompileTarget.WPF);
+            b.App.AppPath = dir;
+            b.Var(b.App, "gnX", Datatype.Decimal, false, 0);
+            Form form = b.Window(b.App, "frmOrder", Datatype.Form);
+            b.Var(form, "nClicks", Datatype.Decimal, false, 0);
+            b.Control(form, "lblAmount", Datatype.Label).Properties.Add(PropertyType.Title, "Amount");
+            b.Control(form, "dfAmount", Datatype.TextBox).Properties.Add(PropertyType.Datatype, "Number");
+            b.Control(form, "dfName", Datatype.TextBoxString);
+            b.Control(form, "cbOk", Datatype.CheckBox);
+            b.Control(form, "cmbKind", Datatype.ComboBox);
+            Control go = b.Control(form, "pbGo", Datatype.Button);
+            CodeBlock code = b.Message(go, "SAM_Click");
+            b.Line(code, StatementType.Set, "dfAmount = 5");
+            b.Line(code, StatementType.Set, "gnX = dfAmount");
+            b.Line(code, StatementType.Set, "nClicks = nClicks + 1");
+            b.Line(code, StatementType.Set, "cbOk = TRUE");
+            b.Line(code, StatementType.Call, "SalSetWindowText(pbGo, cmbKind)");
+            b.Line(code, StatementType.Call, "SalSetWindowText(hWndItem, 'Done')");
+            b.Line(code, StatementType.Call, "SalModalDialog(dlgAsk, hWndForm)");
+            b.Line(code, StatementType.Call, "SalSendMsg(dfName, SAM_User, 0, 0)");
+            Form dialog = b.Window(b.App, "dlgAsk", Datatype.Form);
+            dialog.FormType = FormBase.FormTypes.DialogBox;
+            dialog.Properties.Add(PropertyType.DialogType, "Modal");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            b.Assemble(dir, true);
+            string il = File.ReadAllText(Path.Combine(dir, "OrderApp.il"));
+
+            // InitializeComponent loads the XAML the first time; Connect stores each control the
+            // XAML connects, in its order, and attaches the button's action.
+            string init = Method(il, "InitializeComponent");
+            Assert.Matches(@"brtrue\.s (\w+)\s+nop\s+br\.s SAL\$Return\s+\1:\s+ldarg\.0", init);
+            Assert.Contains("Application::LoadComponent(", init);
+            string connect = Method(il, "Connect");
+            AssertInOrder(connect, "'lblAmount'", "'dfAmount'", "'dfName'", "'cbOk'", "'cmbKind'", "'pbGo'",
+                "ldvirtftn instance void 'OrderApp'.'frmOrder'::'pbGo__Clicked'", Windows + "SalButton::add_Clicked(");
+            foreach (Match next in Regex.Matches(connect, @"brtrue (Lm\d+)"))
+                Assert.Contains(next.Groups[1].Value + ":", connect);
+            Assert.Contains(".field public class " + Windows + "SalTextBoxDecimal 'dfAmount'", il);
+
+            // The action runs on the form: data fields through their value properties, the window
+            // variable as the form's field, the controls and the form itself as the windows passed.
+            string click = Method(il, "'pbGo__Clicked'");
+            AssertInOrder(click,
+                "ldarg.0", "ldfld class " + Windows + "SalTextBoxDecimal 'OrderApp'.'frmOrder'::'dfAmount'", "SalTextBoxDecimal::set_NullableValue(",
+                "SalTextBoxDecimal::get_NullableValue()", "stsfld valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal 'OrderApp'.SAL$Globals::'gnX'",
+                "ldfld valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal 'OrderApp'.'frmOrder'::'nClicks'", "stfld valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal 'OrderApp'.'frmOrder'::'nClicks'",
+                "SalCheckBox::set_Value(bool)",
+                "ldfld class " + Windows + "SalButton 'OrderApp'.'frmOrder'::'pbGo'", "SalComboBox::get_Value()", "SalWin::'SetWindowText'(",
+                "ldfld class " + Windows + "SalButton 'OrderApp'.'frmOrder'::'pbGo'", "SalWin::'SetWindowText'(",
+                "ldarg.0", "call int64 'OrderApp'.'dlgAsk'::ShowDialog(class " + Windows + "ISalWindow)",
+                "'dfName'", Windows + "SalWindows::'SendMsg'(class " + Windows + "IMessageable, int64, object, object)");
+            Assert.DoesNotContain("ldsfld", click.Replace("ldsfld valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal 'OrderApp'.SAL$Globals::'gnX'", ""));
+
+            // Only the control right after the label names it; the dialog gets its ShowDialog.
+            XmlDocument xaml = new XmlDocument();
+            xaml.Load(Path.Combine(dir, XamlEngine.XAML_DIR_NAME, "frmOrder.xaml"));
+            Assert.Equal(new[] { "", "lblAmount", "", "", "", "" },
+                xaml.DocumentElement.FirstChild.ChildNodes.Cast<XmlElement>().Select(e => e.GetAttribute("LabelName")).ToArray());
+            Assert.Contains("int64 'OrderApp'.'dlgAsk'::ShowMe(", Method(il, "ShowDialog"));
+        }
+
+        [Fact]
+        public void ProgramWithErrorsIsReportedAndNotEmitted()
+        {
+            ProgramBuilder b = new ProgramBuilder("BrokenLib", CompileTarget.Library);
+            CodeBlock code = b.Function("F", Datatype.Decimal, new object[] { "n", Datatype.Decimal });
+            CodeLine undefined = b.Line(code, StatementType.Set, "nMissing = n");
+            CodeLine wrongType = b.Line(code, StatementType.Return, "'text'");
+
+            b.App.Compile();
+
+            ErrorEngine errors = CompilationContext.ErrorEngine;
+            Assert.Equal(undefined.hItem, errors.Single(e => e.Code == ErrorCode.CompileReferenceUnknown).hItem);
+            Assert.Equal(wrongType.hItem, errors.Single(e => e.Severity == ErrorSeverity.Error && e.Code != ErrorCode.CompileReferenceUnknown).hItem);
+            Assert.Equal("", CompilationContext.EmitEngine.GetText());
+        }
+    }
+}
