@@ -3,7 +3,9 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using Elmerio.TD.Compiler.Typhoon;
+using Elmerio.TD.DotNetExplorer.GAIL.Proxy;
 using Elmerio.TD.Runtime.SalSystem;
+using SalCDK;
 using Xunit;
 
 namespace Elmerio.TD.Compiler.DOM.Tests
@@ -155,6 +157,34 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.IsType<Elmerio.TD.Runtime.Automation.SalVariant>(m.Invoke(null, new object[m.GetParameters().Length]));
             m = globals.GetMethod("NewProxy");
             Assert.IsType<Elmerio.TD.Runtime.Automation.SalComProxyClass>(m.Invoke(null, new object[m.GetParameters().Length]));
+        }
+
+        [Fact]
+        public void ExplorersNumberDeserializerReadsItsPayload()
+        {
+            // The actions the .NET explorer writes for reading a Number result, from its SAL text.
+            string dir = Path.Combine(Path.GetTempPath(), "domgail" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            CSalFile proxy = new CSalFile();
+            new CNETBaseClass().GenerateProxy(proxy);
+            proxy.Save(Path.Combine(dir, "base.apl"));
+            string[] lines = File.ReadAllLines(Path.Combine(dir, "base.apl")).Select(l => l.Trim()).ToArray();
+            int at = Array.IndexOf(lines, "Actions", Array.IndexOf(lines, "Function: __Base_Deserialize_Number"));
+
+            ProgramBuilder b = new ProgramBuilder("ExplorerLib", CompileTarget.Library);
+            CodeBlock code = b.Function("DeserializeNumber", Datatype.Boolean, new object[] { "paramPayLoad", Datatype.String, "returnPayLoad", Datatype.Decimal });
+            foreach (Variable parameter in ((ISALDOM)code.Parent).Children.OfType<Variable>())
+                parameter.IsByRef = true;
+            for (int i = at + 1; lines[i].StartsWith("Set "); i++)
+                b.Line(code, StatementType.Set, lines[i].Substring(4));
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            MethodInfo m = b.Assemble(dir).GetType("ExplorerLib.SAL_Globals").GetMethod("DeserializeNumber");
+
+            object[] args = { "<NUMBER numtype=\"Decimal\">-12.5000</NUMBER><BOOLEAN>TRUE</BOOLEAN>", SalDecimal.Null, null };
+            m.Invoke(null, args);
+            Assert.Equal((SalDecimal)(-12.5m), args[1]);
+            Assert.Equal("<BOOLEAN>TRUE</BOOLEAN>", args[0]);
         }
 
         [Fact]

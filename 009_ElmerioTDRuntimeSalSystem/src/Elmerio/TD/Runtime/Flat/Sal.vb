@@ -1318,6 +1318,88 @@ Namespace Global.Elmerio.TD.Runtime.Flat
             End If
         End Function
 
+        Public Shared Function StrLeftX(obj As String, arg1 As Long) As String
+            If obj Is Nothing Then
+                SalSystem.SalTrace.WriteLine("Sal", "StrLeftX", "Object is null", TraceLevel.Warning)
+                Return String.Empty
+            Else
+                Return obj.Substring(0, CInt(Math.Max(0, Math.Min(arg1, obj.Length))))
+            End If
+        End Function
+
+        Public Shared Function StrMidX(obj As String, arg1 As Long, arg2 As Long) As String
+            If obj Is Nothing Then
+                SalSystem.SalTrace.WriteLine("Sal", "StrMidX", "Object is null", TraceLevel.Warning)
+                Return String.Empty
+            Else
+                ' The part from offset arg1 (0 first) of length arg2, cut at the end of the string.
+                Dim start As Integer = CInt(Math.Max(0, Math.Min(arg1, obj.Length)))
+                Return obj.Substring(start, CInt(Math.Max(0, Math.Min(arg2, obj.Length - start))))
+            End If
+        End Function
+
+        Public Shared Function StrRightX(obj As String, arg1 As Long) As String
+            If obj Is Nothing Then
+                SalSystem.SalTrace.WriteLine("Sal", "StrRightX", "Object is null", TraceLevel.Warning)
+                Return String.Empty
+            Else
+                Return SalString.RightX(obj, arg1)
+            End If
+        End Function
+
+        ''' <summary>
+        ''' The offset (0 first) of the first arg1 in obj, ignoring case; -1 when it is not there.
+        ''' </summary>
+        Public Shared Function StrScan(obj As String, arg1 As String) As Long
+            If obj Is Nothing OrElse arg1 Is Nothing Then
+                SalSystem.SalTrace.WriteLine("Sal", "StrScan", "Object is null", TraceLevel.Warning)
+                Return -1
+            Else
+                Return obj.IndexOf(arg1, StringComparison.OrdinalIgnoreCase)
+            End If
+        End Function
+
+        Public Shared Function StrToDate(obj As String) As SalDate
+            If obj Is Nothing Then
+                SalSystem.SalTrace.WriteLine("Sal", "StrToDate", "Object is null", TraceLevel.Warning)
+                Return SalDate.Null
+            Else
+                Return SalDate.StringToDate(obj)
+            End If
+        End Function
+
+        Public Shared Function StrToNumber(obj As String) As SalDecimal
+            If obj Is Nothing Then
+                SalSystem.SalTrace.WriteLine("Sal", "StrToNumber", "Object is null", TraceLevel.Warning)
+                Return SalDecimal.Null
+            Else
+                Return SalDecimal.Parse(obj)
+            End If
+        End Function
+
+        ''' <summary>
+        ''' The number with arg1 decimal places; NULL gives an empty string.
+        ''' </summary>
+        Public Shared Function NumberToStrX(obj As SalDecimal, arg1 As Long) As String
+            If obj.IsNull Then
+                Return String.Empty
+            Else
+                Return CType(obj, Decimal).ToString("F" & Math.Max(0, arg1).ToString(), CultureInfo.CurrentCulture)
+            End If
+        End Function
+
+        ''' <summary>
+        ''' The number in the picture arg1 (a .NET number format such as "#0.00"); NULL gives an
+        ''' empty string.
+        ''' </summary>
+        Public Shared Function FmtFormatNumber(obj As SalDecimal, arg1 As String) As String
+            If obj.IsNull Then
+                Return String.Empty
+            Else
+                Return SalFormat.FormatNumber(CType(obj, Decimal), SalFormat.Format.FMT_Picture, arg1, SalFormat.Country.Default)
+            End If
+        End Function
+
         ''' <summary>
         ''' This is read from the entry assembly by SalIsDotNet. Values 1 to 5 map to the TARGET_
         ''' constants.
