@@ -40,7 +40,7 @@ namespace Elmerio.TD.Compiler.DOM
 
 		protected override void SetFullName()
 		{
-            mFullName = Application.Namespace + "." + Utils.GetILSafeValue(mName);
+            mFullName = "'" + Application.Namespace + "'." + Utils.GetILSafeValue(mName);
 		}
 
         // Other classes that this class is derived from
@@ -153,7 +153,7 @@ namespace Elmerio.TD.Compiler.DOM
                     // Delegation parents are always constructed through their alternate-root
                     // constructor, taking the parent's parallel interface, so they must be SAL
                     // classes that emit EmitDelegateConstructor.
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Newobj, "instance void " + mClasses[i].FullName + "::.ctor(class " + Application.Namespace + "." + Utils.GetILSafeValue("I" + mClasses[i].SymbolName) + ")", mhItem);
+                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Newobj, "instance void " + mClasses[i].FullName + "::.ctor(class '" + Application.Namespace + "'." + Utils.GetILSafeValue("I" + mClasses[i].SymbolName) + ")", mhItem);
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, "class " + mClasses[i].FullName + " " + mFullName + "::SAL$" + mClasses[i].SymbolName, mhItem);
                 }
             }
@@ -167,7 +167,7 @@ namespace Elmerio.TD.Compiler.DOM
             // We also need to include any inherited interfaces.  It is invalid to implement an interface 
             // unless you also implement any of its included interfaces.
 
-            CompilationContext.EmitEngine.Add(".class interface " + (mAccessLevel == AccessLevel.PublicAccess ? "public" : "private") + " abstract auto ansi " + Application.Namespace + "." + Utils.GetILSafeValue("I" + mName));
+            CompilationContext.EmitEngine.Add(".class interface " + (mAccessLevel == AccessLevel.PublicAccess ? "public" : "private") + " abstract auto ansi '" + Application.Namespace + "'." + Utils.GetILSafeValue("I" + mName));
             // Starts at 1 because index 0 is this class's own parallel interface, added first by
             // GetImplementedInterfaces in Analyze; the interface must not implement itself but
             // must list every other interface the class implements.
@@ -199,7 +199,7 @@ namespace Elmerio.TD.Compiler.DOM
 
         private void EmitClassVariables()
         {
-            CompilationContext.EmitEngine.Add("  .field private class " + Application.Namespace + "." + Utils.GetILSafeValue("I" + mName) + " SAL$myRoot");
+            CompilationContext.EmitEngine.Add("  .field private class '" + Application.Namespace + "'." + Utils.GetILSafeValue("I" + mName) + " SAL$myRoot");
             foreach (ISALDOM child in mChildren)
             {
                 if (child is Variable)
@@ -290,7 +290,7 @@ namespace Elmerio.TD.Compiler.DOM
             // SAL$myRoot points to this instance itself when the object is created directly;
             // dispatch through the root then reaches this class's own methods.
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, "class " + Application.Namespace + "." + Utils.GetILSafeValue("I" + mName) + " " + mFullName + "::SAL$myRoot", mhItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, "class '" + Application.Namespace + "'." + Utils.GetILSafeValue("I" + mName) + " " + mFullName + "::SAL$myRoot", mhItem);
 
             // Delegation objects are created after myRoot is set and receive this instance as
             // their root.
@@ -313,7 +313,7 @@ namespace Elmerio.TD.Compiler.DOM
             // First, emit the constructor method
 
             CompilationContext.EmitEngine.Add("  .method public hidebysig specialname rtspecialname ");
-            CompilationContext.EmitEngine.Add("          instance void  .ctor(class " + Application.Namespace + "." + Utils.GetILSafeValue("I" + mName) + " alternateRoot) cil managed");
+            CompilationContext.EmitEngine.Add("          instance void  .ctor(class '" + Application.Namespace + "'." + Utils.GetILSafeValue("I" + mName) + " alternateRoot) cil managed");
             CompilationContext.EmitEngine.Add("  {");
 
             CompilationContext.EmitEngine.BeginMethod(Datatype.NoneVoid);
@@ -336,7 +336,7 @@ namespace Elmerio.TD.Compiler.DOM
             else
             {
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_1, mhItem);
-                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance void " + mTrueInheritedClass.Substring(mTrueInheritedClass.IndexOf(" ") + 1) + "::.ctor(class " + Application.Namespace + "." + Utils.GetILSafeValue("I" + mClasses[mClassWithTrueInheritance].SymbolName) + ")", mhItem);
+                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance void " + mTrueInheritedClass.Substring(mTrueInheritedClass.IndexOf(" ") + 1) + "::.ctor(class '" + Application.Namespace + "'." + Utils.GetILSafeValue("I" + mClasses[mClassWithTrueInheritance].SymbolName) + ")", mhItem);
             }
 
             // Now initialize the myRoot variable
@@ -344,7 +344,7 @@ namespace Elmerio.TD.Compiler.DOM
             // The root stored is the caller's alternateRoot, not this, so calls made inside a
             // delegated part go back to the outermost object.
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_1, mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, "class " + Application.Namespace + "." + Utils.GetILSafeValue("I" + mName) + " " + mFullName + "::SAL$myRoot", mhItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, "class '" + Application.Namespace + "'." + Utils.GetILSafeValue("I" + mName) + " " + mFullName + "::SAL$myRoot", mhItem);
 
             EmitDelegateInstantiation(false);
             if(!String.IsNullOrEmpty(ActiveXGuid))
@@ -943,9 +943,9 @@ namespace Elmerio.TD.Compiler.DOM
             string interfaceName = Utils.GetILSafeValue("I" + mName);
             // Duplicates are skipped so a parent reached through several paths is implemented
             // once.
-            if (!interfaces.Contains(Application.Namespace + "." + interfaceName))
+            if (!interfaces.Contains("'" + Application.Namespace + "'." + interfaceName))
             {
-                interfaces.Add(Application.Namespace + "." + interfaceName);
+                interfaces.Add("'" + Application.Namespace + "'." + interfaceName);
             }
 
             foreach (ISymbol parentSymbol in mClasses)

@@ -1010,8 +1010,8 @@ namespace Elmerio.TD.Compiler.Typhoon
                 }
                 else {
                     // Value-type targets and enum-scoped local calls need Call, because callvirt
-                    // needs an object reference.
-                    OpCode callInstruction = (mUseLocalCall || mCallAgainstValueType) ? OpCodes.Call : OpCodes.Callvirt;
+                    // needs an object reference; a ..name call reaches the base class's own function.
+                    OpCode callInstruction = (mUseLocalCall || mCallAgainstValueType || mFunctionRef.IsDoubleDotted) ? OpCodes.Call : OpCodes.Callvirt;
                     CompilationContext.EmitEngine.AddCodeLine(callInstruction, "instance " + mFunctionRef.ConvertedValue + "(" + argList + ")", mhItem);
                 }
 
@@ -1563,7 +1563,8 @@ namespace Elmerio.TD.Compiler.Typhoon
 
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call,
                         "instance object [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.SalFunctionalClass::GetItemContext(object, object)", mhItem);
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Castclass, Utils.GetIL(RuntimeAssembly.Windows) +
+                    // Without a window the context is the class's root, which is no window: null.
+                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Isinst, Utils.GetIL(RuntimeAssembly.Windows) +
                         "Elmerio.TD.Runtime.Windows.ISalWindow", mhItem);
                 }
                 else {

@@ -166,7 +166,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                 expr.Singleton = new Literal(token.Text, token.DataType);
                 return expr;
             }
-            if (token.TokenType != Token.SalTokenType.TokenIdentifier)
+            if (token.TokenType != Token.SalTokenType.TokenIdentifier && !IsOperator(".."))
                 Error(ErrorCode.ParserErrMissingOperand);
 
             Reference reference = ParseReference();
@@ -197,11 +197,20 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         /// <summary>
         /// name[index, ...] followed by any number of .name or ..name parts, each with its own
-        /// index.
+        /// index. A leading ..name is the member as the class's base class has it.
         /// </summary>
         private Reference ParseReference()
         {
+            bool baseMember = IsOperator("..");
+            if (baseMember)
+            {
+                mPos++;
+                if (Peek() == null || Peek().TokenType != Token.SalTokenType.TokenIdentifier)
+                    Error(ErrorCode.ParserErrMissingIDInRef);
+            }
             Reference reference = new Reference(mTokens[mPos++].Text);
+            if (baseMember)
+                reference.RefDotType = DotType.DoubleDot;
             ParseIndex(reference);
             while (IsOperator(".") || IsOperator(".."))
             {

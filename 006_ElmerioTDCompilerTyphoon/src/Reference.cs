@@ -156,6 +156,8 @@ namespace Elmerio.TD.Compiler.Typhoon
 
             string newReference = "";
             ISymbol found = null;
+            if (IsDoubleDotted)
+                return AnalyzeBaseMember(hostFcn, argInfo, hItem);
             bool local = hostFcn != null && hostFcn.FindItem(BaseText, ref newReference, ref found, ScopeLoads, true);
             if (!local)
             {
@@ -195,6 +197,27 @@ namespace Elmerio.TD.Compiler.Typhoon
                 return false;
             }
             Resolve(found, newReference, argInfo, hostFcn, !isClass);
+            return true;
+        }
+
+        /// <summary>
+        /// "..name" in a class's function: the member of the class it derives from, reached on this
+        /// object (a function of it is called without virtual dispatch).
+        /// </summary>
+        private bool AnalyzeBaseMember(ISymbol hostFcn, ArgInfoList argInfo, int hItem)
+        {
+            ISymbol baseClass = hostFcn != null && hostFcn.ParentSymbol != null ? hostFcn.ParentSymbol.ClassSymbol : null;
+            string newReference = "";
+            ISymbol found = null;
+            if (baseClass == null || !baseClass.FindItem(BaseText, ref newReference, ref found, ScopeLoads, true))
+            {
+                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze,
+                    argInfo != null ? ErrorCode.CompileUndefinedFunction : ErrorCode.CompileReferenceUnknown,
+                    ErrorSeverity.Default, hItem, ".." + BaseText);
+                return false;
+            }
+            ScopeLoads.AddFirst(new ScopeSwitchInfo(ScopeSwitchType.This));
+            Resolve(found, newReference, argInfo, hostFcn, false);
             return true;
         }
 
