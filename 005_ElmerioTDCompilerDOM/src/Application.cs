@@ -125,6 +125,15 @@ namespace Elmerio.TD.Compiler.DOM
         }
 
         /// <summary>
+        /// The global class, which holds the program's functions, variables and constants (and the
+        /// context classes of its functions).
+        /// </summary>
+        public override string FullName
+        {
+            get { return Namespace + "." + CompilationContext.SalGlobalClass; }
+        }
+
+        /// <summary>
         /// Setting the name also names the output assembly and its namespace.
         /// </summary>
         public override string Name
@@ -295,6 +304,8 @@ namespace Elmerio.TD.Compiler.DOM
             engine.Add(".class public auto ansi abstract sealed beforefieldinit " + globalClass);
             engine.Add("       extends [mscorlib]System.Object");
             engine.Add("{");
+            // The runtime looks up global bind and INTO variables in the classes so marked.
+            engine.Add("  .custom instance void [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.GlobalModuleAttribute::.ctor() = ( 01 00 00 00 )");
             foreach (ISALDOM child in mChildren)
             {
                 if (child is Variable || child is Constant)
@@ -456,6 +467,8 @@ namespace Elmerio.TD.Compiler.DOM
             bool isExe = IsExecutable;
             sb.AppendLine(".assembly '" + mName + "'");
             sb.AppendLine("{");
+            // The assemblies so marked are those whose types the runtime looks variables up in.
+            sb.AppendLine("  .custom instance void [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.VarLookupAttribute::.ctor() = ( 01 00 00 00 )");
             sb.AppendLine("  .ver " + v.Major + ":" + v.Minor + ":" + Math.Max(v.Build, 0) + ":" + Math.Max(v.Revision, 0));
             sb.AppendLine("}");
             sb.AppendLine(".module '" + mName + (isExe ? ".exe" : ".dll") + "'");

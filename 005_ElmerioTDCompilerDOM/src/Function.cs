@@ -442,7 +442,12 @@ namespace Elmerio.TD.Compiler.DOM
                 // A global function is static and has no "this" to pass. Its context lookup comes
                 // from the parent context of SAL$WinCtx, or from null when the target is GUIClass
                 // or GUIInterface, which have no WinCtx argument.
-                if (bGlobal)
+                if (bGlobal && (CompilationContext.CompileTarget == CompileTarget.Library || CompilationContext.CompileTarget == CompileTarget.WebService))
+                {
+                    // A library or web service has no windows, so no parent context either.
+                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldnull, this.mhItem);
+                }
+                else if (bGlobal)
                 {
                     if (CompilationContext.CompileTarget != CompileTarget.GUIClass && CompilationContext.CompileTarget != CompileTarget.GUIInterface) { 
                         CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, "SAL$WinCtx", this.mhItem);

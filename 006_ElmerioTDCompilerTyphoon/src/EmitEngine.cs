@@ -43,6 +43,8 @@ namespace Elmerio.TD.Compiler.Typhoon
         private HashSet<string> mUsedLabels;
         private List<string> mPendingLabels;
         private Stack<short> mTryIds;
+        private Stack<string> mTryLabels;
+        private int mTryCount;
         private short mNextTryId;
         private bool mLastWasJump;
 
@@ -91,6 +93,8 @@ namespace Elmerio.TD.Compiler.Typhoon
             mUsedLabels = new HashSet<string>();
             mPendingLabels = new List<string>();
             mTryIds = new Stack<short>();
+            mTryLabels = new Stack<string>();
+            mTryCount = 0;
             mNextTryId = 1000;
             mLastWasJump = false;
             ImplicitReturn = 0;
@@ -371,8 +375,19 @@ namespace Elmerio.TD.Compiler.Typhoon
             return "T" + hItem.ToString() + "_" + targetId.ToString();
         }
 
-        private static string EndTryLabel(short tryId)
+        /// <summary>
+        /// The end label of the innermost open .try of that id. Each .try has its own, as several
+        /// (the SQL calls after one When SqlError) may share an id.
+        /// </summary>
+        private string EndTryLabel(short tryId)
         {
+            short[] ids = mTryIds.ToArray();
+            string[] labels = mTryLabels.ToArray();
+            for (int i = 0; i < ids.Length; i++)
+            {
+                if (ids[i] == tryId)
+                    return labels[i];
+            }
             return "SAL$EndTry" + tryId.ToString();
         }
 
@@ -396,6 +411,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             if (mPendingLabels.Count > 0)
                 AddInstruction(OpCodes.Nop, "", 0);
             mTryIds.Push(tryId);
+            mTryLabels.Push("SAL$EndTry" + tryId.ToString() + "_" + (mTryCount++).ToString());
             mBody.Add("    .try {");
         }
 
@@ -442,9 +458,13 @@ namespace Elmerio.TD.Compiler.Typhoon
             if (!mLastWasJump)
                 AddCodeBranch(OpCodes.Leave, -3, hItem, tryId);
             mBody.Add("    }");
+            string endLabel = EndTryLabel(tryId);
             if (mTryIds.Count > 0)
+            {
                 mTryIds.Pop();
-            mPendingLabels.Add(EndTryLabel(tryId));
+                mTryLabels.Pop();
+            }
+            mPendingLabels.Add(endLabel);
             mLastWasJump = false;
         }
 

@@ -126,6 +126,26 @@ namespace Elmerio.TD.Compiler.Typhoon
             get { return mHostFcn is IFunctionSymbol && (mHostFcn as IFunctionSymbol).SeparateVars; }
         }
 
+        /// <summary>
+        /// A local or parameter of a function that keeps its variables apart (SeparateVars, known
+        /// only once every line is analyzed): a field of the context object in local 0.
+        /// </summary>
+        private bool InContextObject
+        {
+            get
+            {
+                return HostFunctionSepVars && Symbol != null && Symbol.ParentSymbol == mHostFcn &&
+                       (ConvertedReferenceType == ConvertedRefType.LocalVariable ||
+                        ConvertedReferenceType == ConvertedRefType.FunctionParameter ||
+                        ConvertedReferenceType == ConvertedRefType.FunctionByRefParameter);
+            }
+        }
+
+        private string ContextField
+        {
+            get { return Symbol.TrueInheritedClass + " " + Symbol.FullName; }
+        }
+
         #region Analyze
 
         /// <summary>
@@ -442,6 +462,11 @@ namespace Elmerio.TD.Compiler.Typhoon
         private void EmitValueLoad(bool loadAddress)
         {
             EmitEngine emit = CompilationContext.EmitEngine;
+            if (InContextObject)
+            {
+                emit.AddCodeLine(loadAddress ? OpCodes.Ldflda : OpCodes.Ldfld, ContextField, mhItem);
+                return;
+            }
             switch (ConvertedReferenceType)
             {
                 case ConvertedRefType.Literal:
@@ -495,6 +520,11 @@ namespace Elmerio.TD.Compiler.Typhoon
                 EmitElementAccess(true);
                 return;
             }
+            if (InContextObject)
+            {
+                emit.AddCodeLine(OpCodes.Stfld, ContextField, mhItem);
+                return;
+            }
             switch (ConvertedReferenceType)
             {
                 case ConvertedRefType.FunctionParameter:
@@ -543,6 +573,8 @@ namespace Elmerio.TD.Compiler.Typhoon
             {
                 mQualifier.EmitLoad(false, false);
             }
+            if (InContextObject)
+                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldloc_0, mhItem);
             foreach (ScopeSwitchInfo info in ScopeLoads)
             {
                 EmitScopeLoad(info, setGlobalFrame);
