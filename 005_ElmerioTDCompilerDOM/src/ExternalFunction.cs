@@ -92,8 +92,9 @@ namespace Elmerio.TD.Compiler.DOM
       /// </remarks>
       protected override void SetFullName()
       {
-         // The full name uses the grandparent's name, skipping the direct parent.
-         mFullName = mParent.Parent.Name + "::" + mName;
+         // The wrapper is a method of the grandparent's (the program's) global class, skipping
+         // the library.
+         mFullName = mParent.Parent.FullName + "::" + mName;
       }
       private void EmitExternalFunctionDeclaration()
       {
