@@ -347,7 +347,8 @@ namespace Elmerio.TD.Compiler.DOM
         /// (its Exit handler calls ShutdownApplication here), sends SAM_AppStartup to the
         /// application's actions, creates and shows the windows marked AutoCreate, then runs the
         /// application. ShutdownApplication sends SAM_AppExit (whose Return sets the exit code)
-        /// and calls SalSolution.Shutdown.
+        /// and calls SalSolution.Shutdown. A console program has no window runtime: its Main
+        /// sends SAM_AppStartup, then SAM_AppExit.
         /// </summary>
         private void EmitStartup()
         {
@@ -355,6 +356,9 @@ namespace Elmerio.TD.Compiler.DOM
             string appClass = Namespace + ".SAL$App";
             string solution = WindowsAssembly + "Elmerio.TD.Runtime.Windows.SalSolution";
             string wpfApplication = "[PresentationFramework]System.Windows.Application";
+            bool console = CompilationContext.CompileTarget == CompileTarget.Console;
+            if (console)
+                solution = "[mscorlib]System.Object";
             int maxStack = 0;
             engine.Add(".class private auto ansi beforefieldinit " + appClass);
             engine.Add("       extends " + solution);
@@ -379,12 +383,23 @@ namespace Elmerio.TD.Compiler.DOM
             engine.Add("    .custom instance void [mscorlib]System.STAThreadAttribute::.ctor() = ( 01 00 00 00 )");
             engine.Add("    .maxstack  8");
             engine.BeginMethod(Datatype.NoneVoid);
-            engine.AddCodeLine(OpCodes.Newobj, "instance void " + wpfApplication + "::.ctor()", mhItem);
-            engine.AddCodeLine(OpCodes.Pop, mhItem);
-            engine.AddCodeLine(OpCodes.Call, "void " + solution + "::Initialize()", mhItem);
+            if (!console)
+            {
+                engine.AddCodeLine(OpCodes.Newobj, "instance void " + wpfApplication + "::.ctor()", mhItem);
+                engine.AddCodeLine(OpCodes.Pop, mhItem);
+                engine.AddCodeLine(OpCodes.Call, "void " + solution + "::Initialize()", mhItem);
+            }
             engine.AddCodeLine(OpCodes.Newobj, "instance void " + appClass + "::.ctor()", mhItem);
             engine.AddCodeLine(OpCodes.Stsfld, "class " + appClass + " " + appClass + "::'SAL$Instance'", mhItem);
             EmitApplicationMessage("SAM_AppStartup", appClass);
+            if (console)
+            {
+                EmitApplicationMessage("SAM_AppExit", appClass);
+                engine.EndMethod(ref maxStack);
+                engine.Add("  } // end of method SAL$App::Main");
+                engine.Add("} // end of class SAL$App");
+                return;
+            }
             foreach (ISALDOM child in mChildren)
             {
                 // Shown the way an MDI window shows its AutoCreate children: no owner.
@@ -475,7 +490,7 @@ namespace Elmerio.TD.Compiler.DOM
             sb.AppendLine(".imagebase 0x00400000");
             sb.AppendLine(".file alignment 0x00000200");
             sb.AppendLine(".stackreserve 0x00100000");
-            sb.AppendLine(".subsystem " + (isExe ? "0x0002" : "0x0003"));
+            sb.AppendLine(".subsystem " + (isExe && CompilationContext.CompileTarget != CompileTarget.Console ? "0x0002" : "0x0003"));
             sb.AppendLine(".corflags 0x00000001");
             sb.AppendLine();
             return sb.ToString();

@@ -66,6 +66,10 @@ namespace Elmerio.TD.Compiler.Typhoon
 			{
 				compileType = CompileTarget.WebService;
 			}
+			else if (targetType == "CONSOLE")
+			{
+				compileType = CompileTarget.Console;
+			}
 			else
 			{
 				compileType = CompileTarget.WinForm;
