@@ -1173,8 +1173,13 @@ namespace Elmerio.TD.Compiler.DOM
                         break;
                     case StatementType.Case:
                     case StatementType.Default:
-                        mParsedStmt.JumpItem = st.GetJumpItem();                        
-                        return true;
+                        // A Break that names a Loop leaves that Loop, through any Select in it.
+                        if (mParsedStmt.StateConstant == null || mParsedStmt.StateConstant.Length == 0)
+                        {
+                            mParsedStmt.JumpItem = st.GetJumpItem();
+                            return true;
+                        }
+                        break;
                     default:
                         break;
                 }

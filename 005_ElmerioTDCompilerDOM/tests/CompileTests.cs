@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -19,7 +20,8 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         {
             MethodInfo m = globals.GetMethod(name);
             object[] args = new object[m.GetParameters().Length];
-            args[0] = arg;
+            if (args.Length > 1)
+                args[0] = arg;
             return m.Invoke(null, args);
         }
 
@@ -54,6 +56,15 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Line(code, StatementType.Set, "gnTotal = gnTotal + n * STEP");
             b.Line(code, StatementType.Return, "gnTotal");
 
+            // Precedence, a hex literal and unary minus; a quote and a backslash escaped in a
+            // literal, and a trailing comment; a body that ends without Return.
+            code = b.Function("Calc", Datatype.Decimal, Number);
+            b.Line(code, StatementType.Return, "n + 2 * (3 - 1) - 10 / 4 - -1 + 0x10");
+            code = b.Function("Shout", Datatype.String, Text);
+            b.Line(code, StatementType.Return, @"SalStrUpperX(s) || ' \'s \\ ""!""' ! shout it");
+            code = b.Function("Positive", Datatype.Decimal, Number);
+            b.Line(b.Line(code, StatementType.If, "n > 0"), StatementType.Return, "n");
+
             b.App.Compile();
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
             Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domjob1" + Guid.NewGuid().ToString("N")))
@@ -69,6 +80,9 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.Equal(false, Call(globals, "IsName", "xyz"));
             Assert.Equal((SalDecimal)10m, Call(globals, "Accumulate", (SalDecimal)1m));
             Assert.Equal((SalDecimal)30m, Call(globals, "Accumulate", (SalDecimal)2m));
+            Assert.Equal((SalDecimal)19.5m, Call(globals, "Calc", (SalDecimal)1m));
+            Assert.Equal(@"ABC 's \ ""!""", Call(globals, "Shout", "abc"));
+            Assert.Equal((SalDecimal)0m, Call(globals, "Positive", (SalDecimal)(-5m)));
         }
 
         [Fact]
@@ -185,6 +199,141 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             m.Invoke(null, args);
             Assert.Equal((SalDecimal)(-12.5m), args[1]);
             Assert.Equal("<BOOLEAN>TRUE</BOOLEAN>", args[0]);
+        }
+
+        [Fact]
+        public void ClassFunctionsOverrideAndReachTheirBase()
+        {
+            ProgramBuilder b = new ProgramBuilder("ShapeLib", CompileTarget.Library);
+            Class shape = b.Class("cShape");
+            b.Var(shape, "nSides", Datatype.Decimal, false, 0);
+            b.Var(shape, "nMade", Datatype.Decimal, false, 1).IsStatic = true;
+            b.Line(b.Function(shape, "Area", Datatype.Decimal, new object[0]), StatementType.Return, "nSides");
+            b.Line(b.Function(shape, "Kind", Datatype.String, new object[0]), StatementType.Return, "'shape'");
+            CodeBlock code = b.Function(shape, "Count", Datatype.Decimal, new object[0]);
+            b.Line(code, StatementType.Set, "nMade = nMade + 1");
+            b.Line(code, StatementType.Return, "nMade");
+            b.Line(b.Function(shape, "Describe", Datatype.String, new object[0]), StatementType.Return, "Kind() || ' ' || SalNumberToStrX(Area(), 1)");
+            Class tri = b.Class("cTri", "cShape");
+            b.Var(tri, "nBase", Datatype.Decimal, false, 0);
+            b.Var(tri, "nHeight", Datatype.Decimal, false, 1);
+            b.Line(b.Function(tri, "Area", Datatype.Decimal, new object[0]), StatementType.Return, "nBase * nHeight / 2");
+            b.Line(b.Function(tri, "Kind", Datatype.String, new object[0]), StatementType.Return, "'tri/' || ..Kind()");
+
+            Datatype shapes = Datatype.Object;
+            shapes.IsArray = true;
+            code = b.Function("Shapes", Datatype.String, new object[0], "t", Datatype.Object, "s", Datatype.Object, "a", shapes, "i", Datatype.Decimal, "nSum", Datatype.Decimal);
+            Variable[] locals = ((ISALDOM)code.Parent).Children.OfType<Variable>().ToArray();
+            locals[0].BaseClass = "cTri";
+            locals[1].BaseClass = "cShape";
+            locals[2].BaseClass = "cShape";
+            locals[2].AddDimension("*");
+            b.Line(code, StatementType.Set, "t.nBase = 4");
+            b.Line(code, StatementType.Set, "t.nHeight = 3");
+            b.Line(code, StatementType.Set, "s = t");
+            b.Line(code, StatementType.Set, "a[0] = t");
+            b.Line(code, StatementType.Set, "a[1] = new cShape");
+            b.Line(code, StatementType.Set, "a[1].nSides = 5");
+            b.Line(code, StatementType.Set, "a[2] = new cTri");
+            CodeLine loop = b.Line(code, StatementType.While, "i < 3");
+            b.Line(loop, StatementType.Set, "nSum = nSum + a[i].Area()");
+            b.Line(loop, StatementType.Set, "i = i + a[i].Count()");
+            b.Line(code, StatementType.Return, "s.Describe() || ' ' || SalNumberToStrX(nSum, 0)");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domcls" + Guid.NewGuid().ToString("N"))).GetType("ShapeLib.SAL_Globals");
+
+            // The base-typed s runs cTri's Area and Kind, which reaches cShape's Kind; the array
+            // sums cTri's 6 and cShape's 5, stepping by the class-wide count 1, then 2.
+            Assert.Equal("tri/shape 6.0 11", Call(globals, "Shapes", null));
+        }
+
+        [Fact]
+        public void DeclaredNativeFunctionsAreCalled()
+        {
+            ProgramBuilder b = new ProgramBuilder("ExtLab", CompileTarget.Library);
+            b.External("libc.so.6", "abs", Datatype.Decimal, "INT", "n", Datatype.Decimal, "INT", false);
+            b.External("libc.so.6", "strlen", Datatype.Decimal, "LONG", "s", Datatype.String, "LPSTR", false);
+            b.External("libc.so.6", "strncpy", Datatype.Decimal, "LONG", "sDest", Datatype.String, "LPSTR", true,
+                "sSrc", Datatype.String, "LPSTR", false, "n", Datatype.Decimal, "INT", false);
+            CodeBlock code = b.Function("Native", Datatype.String, Text, "sBuf", Datatype.String);
+            b.Line(code, StatementType.Set, "sBuf = '.....'");
+            b.Line(code, StatementType.Call, "strncpy(sBuf, s, 3)");
+            b.Line(code, StatementType.Return, "sBuf || ' ' || SalNumberToStrX(abs(-7) + strlen(s), 0)");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domext" + Guid.NewGuid().ToString("N"))).GetType("ExtLab.SAL_Globals");
+
+            Assert.Equal("abc.. 13", Call(globals, "Native", "abcdef"));
+        }
+
+        [Fact]
+        public void ConsoleProgramRunsItsApplicationActionsFromMain()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "domcon" + Guid.NewGuid().ToString("N"));
+            ProgramBuilder b = new ProgramBuilder("ConApp", CompileTarget.Console);
+            b.App.AppPath = dir;
+            b.Var(b.App, "hFile", Datatype.FileHandle, false, 0);
+            CodeBlock code = b.Message(b.App, "SAM_AppStartup");
+            b.Line(b.Line(code, StatementType.If, "NOT SalFileOpen(hFile, 'greeting.txt', OF_Create | OF_Write)"), StatementType.Return, "1");
+            b.Line(code, StatementType.Call, "SalFilePutStr(hFile, 'started')");
+            code = b.Message(b.App, "SAM_AppExit");
+            b.Line(code, StatementType.Call, "SalFilePutStr(hFile, 'exiting')");
+            b.Line(code, StatementType.Call, "SalFileClose(hFile)");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            string exe = b.Assemble(dir, true).Location;
+            ProcessStartInfo psi = new ProcessStartInfo("mono", "\"" + exe + "\"");
+            psi.UseShellExecute = false;
+            psi.WorkingDirectory = dir;
+            psi.EnvironmentVariables["MONO_PATH"] = Path.GetDirectoryName(typeof(CompileTests).Assembly.Location);
+            Process program = Process.Start(psi);
+            program.WaitForExit();
+
+            Assert.Equal(0, program.ExitCode);
+            Assert.Equal(new[] { "started", "exiting" }, File.ReadAllLines(Path.Combine(dir, "greeting.txt")));
+        }
+
+        [Fact]
+        public void NamedBreakLeavesItsLoopFromASelect()
+        {
+            ProgramBuilder b = new ProgramBuilder("ScanLib", CompileTarget.Library);
+            CodeBlock code = b.Function("Scan", Datatype.Decimal, new object[0], "i", Datatype.Decimal);
+            CodeLine loop = b.Line(code, StatementType.Loop, "scan");
+            b.Line(loop, StatementType.Set, "i = i + 1");
+            b.Line(b.Line(loop, StatementType.If, "i > 20"), StatementType.Break, "");
+            CodeLine select = b.Line(loop, StatementType.Select, "i");
+            b.Line(b.Line(select, StatementType.Case, "5"), StatementType.Break, "scan");
+            b.Line(b.Line(select, StatementType.Default, ""), StatementType.Break, "");
+            b.Line(code, StatementType.Return, "i");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domscan" + Guid.NewGuid().ToString("N"))).GetType("ScanLib.SAL_Globals");
+
+            Assert.Equal((SalDecimal)5m, Call(globals, "Scan", null));
+        }
+
+        [Fact]
+        public void NegativeCasesAndStaticLocalsOfGlobalFunctions()
+        {
+            ProgramBuilder b = new ProgramBuilder("SignLib", CompileTarget.Library);
+            CodeBlock code = b.Function("Sign", Datatype.String, Number, "nCalls", Datatype.Decimal);
+            ((ISALDOM)code.Parent).Children.OfType<Variable>().Single(v => !v.IsParameter).IsStatic = true;
+            b.Line(code, StatementType.Set, "nCalls = nCalls + 1");
+            CodeLine select = b.Line(code, StatementType.Select, "n");
+            b.Line(b.Line(select, StatementType.Case, "-1"), StatementType.Return, "'minus ' || SalNumberToStrX(nCalls, 0)");
+            b.Line(b.Line(select, StatementType.Default, ""), StatementType.Return, "'other ' || SalNumberToStrX(nCalls, 0)");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domsign" + Guid.NewGuid().ToString("N"))).GetType("SignLib.SAL_Globals");
+
+            Assert.Equal("other 1", Call(globals, "Sign", (SalDecimal)1m));
+            Assert.Equal("minus 2", Call(globals, "Sign", (SalDecimal)(-1m)));
         }
 
         [Fact]

@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using Elmerio.TD.Compiler.Typhoon;
 
@@ -69,6 +70,55 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         }
 
         /// <summary>
+        /// A functional class deriving from the classes named.
+        /// </summary>
+        public Class Class(string name, params string[] baseClasses)
+        {
+            Class c = new Class(App);
+            c.hItem = mItem++;
+            c.Type = Datatype.Object;
+            c.Name = name;
+            foreach (string baseClass in baseClasses)
+                c.AddBaseClass(baseClass);
+            App.AddChild(c);
+            return c;
+        }
+
+        /// <summary>
+        /// A function of an external library (the library is made on first use), its return and
+        /// parameters given with their native types: name, type, native type, Receive.
+        /// </summary>
+        public ExternalFunction External(string library, string name, Datatype returns, string nativeReturn, params object[] parameters)
+        {
+            ExternalLibrary lib = App.Children.OfType<ExternalLibrary>().FirstOrDefault(l => l.Name == library);
+            if (lib == null)
+            {
+                lib = new ExternalLibrary(App);
+                lib.hItem = mItem++;
+                lib.Name = library;
+                App.AddChild(lib);
+            }
+            ExternalFunction f = new ExternalFunction(lib);
+            f.hItem = mItem++;
+            f.Type = returns;
+            f.MappedReturnType = nativeReturn;
+            f.Name = name;
+            lib.AddChild(f);
+            for (int i = 0; i < parameters.Length; i += 4)
+            {
+                Variable v = new Variable(f, i / 4);
+                v.hItem = mItem++;
+                v.Type = (Datatype)parameters[i + 1];
+                v.IsParameter = true;
+                v.IsByRef = (bool)parameters[i + 3];
+                v.MappedTypeName = (string)parameters[i + 2];
+                v.Name = (string)parameters[i];
+                f.AddChild(v);
+            }
+            return f;
+        }
+
+        /// <summary>
         /// A form or dialog of the program.
         /// </summary>
         public Form Window(ISALDOM parent, string name, Datatype type)
@@ -112,11 +162,19 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         /// </summary>
         public CodeBlock Function(string name, Datatype returns, object[] parameters, params object[] locals)
         {
-            Function f = new Function(App);
+            return Function(App, name, returns, parameters, locals);
+        }
+
+        /// <summary>
+        /// A function of the program or of one of its classes.
+        /// </summary>
+        public CodeBlock Function(ISALDOM owner, string name, Datatype returns, object[] parameters, params object[] locals)
+        {
+            Function f = new Function(owner);
             f.hItem = mItem++;
             f.Type = returns;
             f.Name = name;
-            App.AddChild(f);
+            owner.AddChild(f);
             for (int i = 0; i < parameters.Length; i += 2)
                 Var(f, (string)parameters[i], (Datatype)parameters[i + 1], true, i / 2);
             for (int i = 0; i < locals.Length; i += 2)

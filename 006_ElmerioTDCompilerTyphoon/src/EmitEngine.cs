@@ -219,7 +219,8 @@ namespace Elmerio.TD.Compiler.Typhoon
         }
 
         /// <summary>
-        /// className is the IL class ("class X") of object locals.
+        /// className is the IL type of object locals and arrays of objects ("class X", a variable's
+        /// TrueInheritedClass).
         /// </summary>
         public void AddLocalVar(Datatype type, string name, string className)
         {
@@ -251,8 +252,9 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         private static string LocalType(Datatype type, string className)
         {
-            if (!string.IsNullOrEmpty(className) && !type.IsArray &&
-                (type == Datatype.Object || type == Datatype.ObjectNative || type == Datatype.ComProxy))
+            Datatype element = type.ElementType;
+            if (!string.IsNullOrEmpty(className) &&
+                (element == Datatype.Object || element == Datatype.ObjectNative || element == Datatype.ComProxy))
                 return className;
             return type.ToILString(className ?? "", true);
         }

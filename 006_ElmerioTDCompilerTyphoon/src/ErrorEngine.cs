@@ -116,10 +116,25 @@ namespace Elmerio.TD.Compiler.Typhoon
             }
         }
 
+        /// <summary>
+        /// Each level's own name: Enum.ToString may give any of the aliases that share its value.
+        /// </summary>
+        private static readonly Dictionary<ErrorSeverity, string> mSeverityNames = new Dictionary<ErrorSeverity, string>
+        {
+            { ErrorSeverity.Info, nameof(ErrorSeverity.Info) },
+            { ErrorSeverity.Warning, nameof(ErrorSeverity.Warning) },
+            { ErrorSeverity.Error, nameof(ErrorSeverity.Error) },
+            { ErrorSeverity.SevereError, nameof(ErrorSeverity.SevereError) },
+            { ErrorSeverity.InternalError, nameof(ErrorSeverity.InternalError) }
+        };
+
         public void Export(TextWriter writer, ErrorItem ei)
         {
             string itemName = mErrorLookupTable[(int)ei.Code].Message;
-            writer.WriteLine(((int)ei.Code).ToString() + "\t" + ei.Severity + " - " + ErrorDescription(ei));
+            string severity;
+            if (!mSeverityNames.TryGetValue(ei.Severity, out severity))
+                severity = ei.Severity.ToString();
+            writer.WriteLine(((int)ei.Code).ToString() + "\t" + severity + " - " + ErrorDescription(ei));
         }
 
         /// <summary>
@@ -130,9 +145,9 @@ namespace Elmerio.TD.Compiler.Typhoon
             ErrorLookupItem errLookup = mErrorLookupTable[(int)errItem.Code];
             string errMessage = errLookup.Message;
 
-            // Item strings are used as format arguments; an ItemName takes priority over the Items
-            // array.
-            if (!string.IsNullOrEmpty(errItem.ItemName))
+            // Item strings are used as format arguments; an ItemName, even an empty one, takes
+            // priority over the Items array.
+            if (errItem.ItemName != null)
             {
                 errMessage = string.Format(errMessage, errItem.ItemName);
             }

@@ -1404,14 +1404,19 @@ namespace Elmerio.TD.Compiler.Typhoon
                 // be reached.
                 if (caseInfo.statementType == StatementType.StateCase)
                 {
-                    // If a case expression is neither a literal nor a reference, lval stays empty
-                    // and Ldc_I8 gets no number.
+                    // If a case expression is neither a literal, a negative literal nor a
+                    // reference, lval stays empty and Ldc_I8 gets no number.
                     string lval = "";
                     Expression.ExpType ExprType = caseInfo.SingleExpr.ExpressionType;
                     switch (ExprType)
                     {
                         case Expression.ExpType.ExpTypeLiteral:
                             lval = (caseInfo.SingleExpr.Singleton  as Literal).Text;
+                            break;
+                        case Expression.ExpType.ExpTypeOp:
+                            // "Case -1" is a unary minus on the literal.
+                            if (caseInfo.SingleExpr.OpType == OperatorType.OpUnaryMinus && caseInfo.SingleExpr.Operand1.Singleton is Literal)
+                                lval = "-" + (caseInfo.SingleExpr.Operand1.Singleton as Literal).Text;
                             break;
                         case Expression.ExpType.ExpTypeReference :
                             // NUMBER_Null as a case value is compared as 0.

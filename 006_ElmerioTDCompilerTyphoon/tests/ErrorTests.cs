@@ -57,6 +57,41 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
         }
 
         [Fact]
+        public void AWarningIsExportedUnderItsLevelsName()
+        {
+            CompilerTestHost.StartCompile();
+            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileDeprecatedFunction, ErrorSeverity.Default, 1, "SalOld");
+            StringWriter export = new StringWriter();
+            CompilationContext.ErrorEngine.Export(export, ErrorSeverity.All);
+            Assert.StartsWith(((int)ErrorCode.CompileDeprecatedFunction).ToString() + "\tWarning - ", export.ToString());
+        }
+
+        [Fact]
+        public void AMessageReportedWithoutItemTextKeepsNoPlaceholder()
+        {
+            CompilerTestHost.StartCompile();
+            CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.CompileTempNoResources, ErrorSeverity.Default, 12, "");
+            Assert.DoesNotContain("{0}", CompilationContext.ErrorEngine.ErrorDescription(CompilationContext.ErrorEngine[0]));
+        }
+
+        [Fact]
+        public void ParseErrorsAreReportedAtTheirLine()
+        {
+            CompilerTestHost.StartCompile();
+            Function fcn = CompilerTestHost.NewFunction("Broken", Datatype.Decimal);
+            fcn.AddParameter("nA", Datatype.Decimal);
+            Statement stmt = new Statement();
+            stmt.hItem = 42;
+            Assert.Throws<AnalyzeException>(() => stmt.Parse(StatementType.StateSet, "nA = (nA + 1", new Parser(), fcn));
+            ErrorItem error = CompilationContext.ErrorEngine[0];
+            Assert.Equal(ErrorCode.ParserErrMissingParen, error.Code);
+            Assert.Equal(42, error.hItem);
+
+            Assert.Throws<AnalyzeException>(() => stmt.Parse(StatementType.StateSet, "nA 1", new Parser(), fcn));
+            Assert.Equal(ErrorCode.ParserErrMissingEQIn, CompilationContext.ErrorEngine[1].Code);
+        }
+
+        [Fact]
         public void AnErrorAboveWarningStopsThePhaseOfItsKind()
         {
             CompilerTestHost.StartCompile();
