@@ -1,6 +1,7 @@
-// The IDE's part of a compile: builds the DOM of a small SAL library (global functions, a
-// constant and a global variable), runs the compiler's phases, writes the IL, assembles it with
-// ilasm and calls the compiled functions.
+// The IDE's part of a compile: builds the DOM of a small SAL console program and of a small SAL
+// library (global functions, a constant and a global variable), runs the compiler's phases,
+// writes the IL and assembles it with ilasm; starts the console program under Mono and calls the
+// library's compiled functions.
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -55,6 +56,86 @@ namespace Elmerio.Examples.Compiler
             return actions;
         }
 
+        /// <summary>
+        /// The actions of an application message (SAM_AppStartup ...).
+        /// </summary>
+        static CodeBlock Message(Application app, string message)
+        {
+            Function action = new Function(app);
+            action.hItem = sItem++;
+            action.IsMessage = true;
+            action.Name = message;
+            app.AddChild(action);
+            CodeBlock actions = new CodeBlock(action);
+            actions.hItem = sItem++;
+            action.AddChild(actions);
+            return actions;
+        }
+
+        /// <summary>
+        /// A console program: SAM_AppStartup opens a file and writes to it, SAM_AppExit writes
+        /// its last line and closes it.
+        /// </summary>
+        static Application BuildConsoleProgram()
+        {
+            Application app = new Application();
+            app.Name = "SalGreeter";
+            Var(app, "hFile", Datatype.FileHandle, false, 0);
+            CodeBlock code = Message(app, "SAM_AppStartup");
+            Line(Line(code, StatementType.If, "NOT SalFileOpen(hFile, 'greeting.txt', OF_Create | OF_Write)"), StatementType.Return, "1");
+            Line(code, StatementType.Call, "SalFilePutStr(hFile, 'Hello from ' || SalStrUpperX('sal'))");
+            code = Message(app, "SAM_AppExit");
+            Line(code, StatementType.Call, "SalFilePutStr(hFile, 'Goodbye')");
+            Line(code, StatementType.Call, "SalFileClose(hFile)");
+            return app;
+        }
+
+        /// <summary>
+        /// Runs the phases, writes the IL and assembles it; the output's path, or null.
+        /// </summary>
+        static string Compile(Application app, string outDir, bool exe)
+        {
+            app.Compile();
+            foreach (ErrorItem error in CompilationContext.ErrorEngine)
+                Console.WriteLine("compile message: " + CompilationContext.ErrorEngine.ErrorDescription(error) + " (item " + error.hItem + ")");
+
+            string ilFile = Path.Combine(outDir, app.Name + ".il");
+            string output = Path.Combine(outDir, app.Name + (exe ? ".exe" : ".dll"));
+            app.WriteILFile(ilFile);
+            Process ilasm = Process.Start(new ProcessStartInfo("ilasm", (exe ? "/exe" : "/dll") + " /quiet \"/output:" + output + "\" \"" + ilFile + "\"") { UseShellExecute = false });
+            ilasm.WaitForExit();
+            if (ilasm.ExitCode != 0)
+            {
+                Console.WriteLine("ilasm failed on " + ilFile);
+                return null;
+            }
+            Console.WriteLine("IL: " + ilFile);
+            Console.WriteLine("assembly: " + output);
+            return output;
+        }
+
+        /// <summary>
+        /// The console program starts from its own Main, finding the runtime beside this example.
+        /// </summary>
+        static bool RunConsoleProgram(string outDir)
+        {
+            CompilationContext.InitializeContext(CompileTarget.Console, WPFApplicationType.Desktop);
+            CompilationContext.SymbolTable.Initialize(500);
+            CompilationContext.SymbolTable.LoadExternalSymbols();
+            MessageConverter.Initialize();
+            string exe = Compile(BuildConsoleProgram(), outDir, true);
+            if (exe == null)
+                return false;
+            ProcessStartInfo psi = new ProcessStartInfo("mono", "\"" + exe + "\"") { UseShellExecute = false, WorkingDirectory = outDir };
+            psi.EnvironmentVariables["MONO_PATH"] = AppDomain.CurrentDomain.BaseDirectory;
+            Process program = Process.Start(psi);
+            program.WaitForExit();
+            Console.WriteLine("SalGreeter exited with " + program.ExitCode + " and wrote greeting.txt:");
+            foreach (string line in File.ReadAllLines(Path.Combine(outDir, "greeting.txt")))
+                Console.WriteLine("  " + line);
+            return program.ExitCode == 0;
+        }
+
         static Application BuildProgram()
         {
             Application app = new Application();
@@ -105,28 +186,16 @@ namespace Elmerio.Examples.Compiler
         {
             string outDir = Path.GetFullPath(args.Length > 0 ? args[0] : "compiled");
             Directory.CreateDirectory(outDir);
+            if (!RunConsoleProgram(outDir))
+                return 1;
 
+            // The library is compiled last: it is the program the Debugger example goes on with.
             CompilationContext.InitializeContext(CompileTarget.Library, WPFApplicationType.Desktop);
             CompilationContext.SymbolTable.Initialize(500);
             CompilationContext.SymbolTable.LoadExternalSymbols();
-
-            Application app = BuildProgram();
-            app.Compile();
-            foreach (ErrorItem error in CompilationContext.ErrorEngine)
-                Console.WriteLine("compile message: " + CompilationContext.ErrorEngine.ErrorDescription(error) + " (item " + error.hItem + ")");
-
-            string ilFile = Path.Combine(outDir, app.Name + ".il");
-            string dllFile = Path.Combine(outDir, app.Name + ".dll");
-            app.WriteILFile(ilFile);
-            Process ilasm = Process.Start(new ProcessStartInfo("ilasm", "/dll /quiet \"/output:" + dllFile + "\" \"" + ilFile + "\"") { UseShellExecute = false });
-            ilasm.WaitForExit();
-            if (ilasm.ExitCode != 0)
-            {
-                Console.WriteLine("ilasm failed on " + ilFile);
+            string dllFile = Compile(BuildProgram(), outDir, false);
+            if (dllFile == null)
                 return 1;
-            }
-            Console.WriteLine("IL: " + ilFile);
-            Console.WriteLine("assembly: " + dllFile);
 
             Type globals = Assembly.LoadFrom(dllFile).GetType(Application.Namespace + "." + CompilationContext.SalGlobalClass);
             foreach (string call in new[] { "Factorial(5)", "Grade(95)", "Grade(60)", "Grade(10)", "Greet('World')", "IsName('abc')", "IsName('1a')", "Accumulate(1)", "Accumulate(2)" })
