@@ -115,22 +115,11 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             CodeBlock code = null;
             foreach (string message in new[] { "SAM_AppStartup", "SAM_AppExit" })
             {
-                Function action = new Function(b.App);
-                action.hItem = 200 + b.NextItem;
-                action.IsMessage = true;
-                action.Name = message;
-                b.App.AddChild(action);
-                code = new CodeBlock(action);
-                action.AddChild(code);
+                code = b.Message(b.App, message);
                 b.Line(code, StatementType.Set, "gsState = '" + message + "'");
             }
             b.Line(code, StatementType.Return, "3");
-            Form form = new Form(b.App);
-            form.hItem = 100;
-            form.Type = Datatype.Form;
-            form.Name = "frmMain";
-            b.App.AddChild(form);
-            form.Properties.Add(PropertyType.AutoCreate, "Yes");
+            b.Window(b.App, "frmMain", Datatype.Form).Properties.Add(PropertyType.AutoCreate, "Yes");
 
             b.App.Compile();
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);

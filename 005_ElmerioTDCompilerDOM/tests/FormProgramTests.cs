@@ -55,6 +55,8 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Line(code, StatementType.Call, "SalSetWindowText(hWndItem, 'Done')");
             b.Line(code, StatementType.Call, "SalModalDialog(dlgAsk, hWndForm)");
             b.Line(code, StatementType.Call, "SalSendMsg(dfName, SAM_User, 0, 0)");
+            b.Line(code, StatementType.Call, "SalCreateWindow(frmOrder, hWndNULL)");
+            b.Line(code, StatementType.Call, "SalMessageBox('Saved', 'Order', MB_Ok | MB_IconAsterisk)");
             Form dialog = b.Window(b.App, "dlgAsk", Datatype.Form);
             dialog.FormType = FormBase.FormTypes.DialogBox;
             dialog.Properties.Add(PropertyType.DialogType, "Modal");
@@ -87,7 +89,9 @@ namespace Elmerio.TD.Compiler.DOM.Tests
                 "ldfld class " + Windows + "SalButton 'OrderApp'.'frmOrder'::'pbGo'", "SalComboBox::get_Value()", "SalWin::'SetWindowText'(",
                 "ldfld class " + Windows + "SalButton 'OrderApp'.'frmOrder'::'pbGo'", "SalWin::'SetWindowText'(",
                 "ldarg.0", "call int64 'OrderApp'.'dlgAsk'::ShowDialog(class " + Windows + "ISalWindow)",
-                "'dfName'", Windows + "SalWindows::'SendMsg'(class " + Windows + "IMessageable, int64, object, object)");
+                "'dfName'", Windows + "SalWindows::'SendMsg'(class " + Windows + "IMessageable, int64, object, object)",
+                "newobj instance void 'OrderApp'.'frmOrder'::.ctor()", "'OrderApp'.'frmOrder'::Show(class " + Windows + "ISalWindow)",
+                "ldstr \"Saved\"", "[Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.SalMessageBox::'Show'(string, string, int64)");
             Assert.DoesNotContain("ldsfld", click.Replace("ldsfld valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal 'OrderApp'.SAL$Globals::'gnX'", ""));
 
             // Only the control right after the label names it; the dialog gets its ShowDialog.

@@ -32,11 +32,6 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             App.Name = name;
         }
 
-        public int NextItem
-        {
-            get { return mItem; }
-        }
-
         public Variable Var(ISALDOM parent, string name, Datatype type, bool isParameter, int position)
         {
             Variable v = new Variable(parent, position);

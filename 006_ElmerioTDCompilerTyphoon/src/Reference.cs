@@ -302,8 +302,10 @@ namespace Elmerio.TD.Compiler.Typhoon
                 default:
                     if (newReference == "this")
                     {
-                        // The window or class whose code runs: its own name, or hWndForm in a form.
+                        // The window or class whose code runs: its own name, or hWndForm in a form;
+                        // the class is what SalCreateWindow makes another of.
                         ConvertedReferenceType = ConvertedRefType.ThisSelf;
+                        ConvertedValue = found.FullName;
                         ScopeLoads.Clear();
                     }
                     else if (newReference.Contains("::") && found.SymbolType == SymbolType.StaticVariableSymbol)
