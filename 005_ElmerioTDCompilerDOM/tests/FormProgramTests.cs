@@ -57,6 +57,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Line(code, StatementType.Call, "SalSendMsg(dfName, SAM_User, 0, 0)");
             b.Line(code, StatementType.Call, "SalCreateWindow(frmOrder, hWndNULL)");
             b.Line(code, StatementType.Call, "SalMessageBox('Saved', 'Order', MB_Ok | MB_IconAsterisk)");
+            b.Line(b.Message(form, "SAM_Create"), StatementType.Call, "SalSetFocus(hWndItem)");
             Form dialog = b.Window(b.App, "dlgAsk", Datatype.Form);
             dialog.FormType = FormBase.FormTypes.DialogBox;
             dialog.Properties.Add(PropertyType.DialogType, "Modal");
@@ -93,6 +94,9 @@ namespace Elmerio.TD.Compiler.DOM.Tests
                 "newobj instance void 'OrderApp'.'frmOrder'::.ctor()", "'OrderApp'.'frmOrder'::Show(class " + Windows + "ISalWindow)",
                 "ldstr \"Saved\"", "[Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.SalMessageBox::'Show'(string, string, int64)");
             Assert.DoesNotContain("ldsfld", click.Replace("ldsfld valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal 'OrderApp'.SAL$Globals::'gnX'", ""));
+
+            // The form's own action asks the runtime for its current item.
+            AssertInOrder(Method(il, "'frmOrder__Create'"), "ldarg.0", Windows + "SalWindows::GetWindowItem(", Windows + "SalWindows::'SetFocus'(");
 
             // Only the control right after the label names it; the dialog gets its ShowDialog.
             XmlDocument xaml = new XmlDocument();

@@ -497,6 +497,10 @@ namespace Elmerio.TD.Compiler.Typhoon
                 case ConvertedRefType.StaticPropertyCall:
                     emit.AddCodeLine(OpCodes.Call, GetterOf(ConvertedValue), mhItem);
                     break;
+                case ConvertedRefType.StaticFunctionCall:
+                    // A keyword's runtime lookup (GetWindowItem ...) of what the scope loads pushed.
+                    emit.AddCodeLine(OpCodes.Call, ConvertedValue, mhItem);
+                    break;
                 case ConvertedRefType.PropertyCall:
                     if (!loadAddress)
                         emit.AddCodeLine(OpCodes.Callvirt, "instance " + GetterOf(ConvertedValue), mhItem);
