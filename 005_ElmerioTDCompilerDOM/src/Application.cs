@@ -125,6 +125,15 @@ namespace Elmerio.TD.Compiler.DOM
         }
 
         /// <summary>
+        /// The global class, which holds the program's functions, variables and constants (and the
+        /// context classes of its functions).
+        /// </summary>
+        public override string FullName
+        {
+            get { return Namespace + "." + CompilationContext.SalGlobalClass; }
+        }
+
+        /// <summary>
         /// Setting the name also names the output assembly and its namespace.
         /// </summary>
         public override string Name
@@ -204,12 +213,18 @@ namespace Elmerio.TD.Compiler.DOM
             for (int i = 0; i < mAutoClasses.Count; i++)
                 if (!mAutoClasses[i].InheritanceInitialized)
                     mAutoClasses[i].InitializeInheritance();
+            // With every class linked, each window takes its class, default and parent properties
+            // (and a data field the type its Data Type names), down through its children.
+            foreach (ISALDOM child in mChildren)
+                if (child is GUIBase)
+                    (child as GUIBase).InheritProperties(false);
         }
 
         /// <summary>
         /// Runs the phases in their order on the whole program: symbols, class links,
-        /// inheritance, the structure and code analysis, then the emit. Errors above Warning stop
-        /// it with the ErrorEngine's exception.
+        /// inheritance, the structure and code analysis, then the emit. A load error stops it with
+        /// the ErrorEngine's exception; the analysis reports every line's errors, and a program
+        /// with errors above Warning is not emitted.
         /// </summary>
         public void Compile()
         {
@@ -218,7 +233,8 @@ namespace Elmerio.TD.Compiler.DOM
             InitializeInheritance();
             Analyze(AnalyzeScope.Structure);
             Analyze(AnalyzeScope.Code);
-            Emit();
+            if (CompilationContext.ErrorEngine.NumErrors == 0)
+                Emit();
         }
 
         public override void Analyze(AnalyzeScope scope)
@@ -288,6 +304,8 @@ namespace Elmerio.TD.Compiler.DOM
             engine.Add(".class public auto ansi abstract sealed beforefieldinit " + globalClass);
             engine.Add("       extends [mscorlib]System.Object");
             engine.Add("{");
+            // The runtime looks up global bind and INTO variables in the classes so marked.
+            engine.Add("  .custom instance void [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.GlobalModuleAttribute::.ctor() = ( 01 00 00 00 )");
             foreach (ISALDOM child in mChildren)
             {
                 if (child is Variable || child is Constant)
@@ -329,7 +347,8 @@ namespace Elmerio.TD.Compiler.DOM
         /// (its Exit handler calls ShutdownApplication here), sends SAM_AppStartup to the
         /// application's actions, creates and shows the windows marked AutoCreate, then runs the
         /// application. ShutdownApplication sends SAM_AppExit (whose Return sets the exit code)
-        /// and calls SalSolution.Shutdown.
+        /// and calls SalSolution.Shutdown. A console program has no window runtime: its Main
+        /// sends SAM_AppStartup, then SAM_AppExit.
         /// </summary>
         private void EmitStartup()
         {
@@ -337,6 +356,9 @@ namespace Elmerio.TD.Compiler.DOM
             string appClass = Namespace + ".SAL$App";
             string solution = WindowsAssembly + "Elmerio.TD.Runtime.Windows.SalSolution";
             string wpfApplication = "[PresentationFramework]System.Windows.Application";
+            bool console = CompilationContext.CompileTarget == CompileTarget.Console;
+            if (console)
+                solution = "[mscorlib]System.Object";
             int maxStack = 0;
             engine.Add(".class private auto ansi beforefieldinit " + appClass);
             engine.Add("       extends " + solution);
@@ -361,12 +383,23 @@ namespace Elmerio.TD.Compiler.DOM
             engine.Add("    .custom instance void [mscorlib]System.STAThreadAttribute::.ctor() = ( 01 00 00 00 )");
             engine.Add("    .maxstack  8");
             engine.BeginMethod(Datatype.NoneVoid);
-            engine.AddCodeLine(OpCodes.Newobj, "instance void " + wpfApplication + "::.ctor()", mhItem);
-            engine.AddCodeLine(OpCodes.Pop, mhItem);
-            engine.AddCodeLine(OpCodes.Call, "void " + solution + "::Initialize()", mhItem);
+            if (!console)
+            {
+                engine.AddCodeLine(OpCodes.Newobj, "instance void " + wpfApplication + "::.ctor()", mhItem);
+                engine.AddCodeLine(OpCodes.Pop, mhItem);
+                engine.AddCodeLine(OpCodes.Call, "void " + solution + "::Initialize()", mhItem);
+            }
             engine.AddCodeLine(OpCodes.Newobj, "instance void " + appClass + "::.ctor()", mhItem);
             engine.AddCodeLine(OpCodes.Stsfld, "class " + appClass + " " + appClass + "::'SAL$Instance'", mhItem);
             EmitApplicationMessage("SAM_AppStartup", appClass);
+            if (console)
+            {
+                EmitApplicationMessage("SAM_AppExit", appClass);
+                engine.EndMethod(ref maxStack);
+                engine.Add("  } // end of method SAL$App::Main");
+                engine.Add("} // end of class SAL$App");
+                return;
+            }
             foreach (ISALDOM child in mChildren)
             {
                 // Shown the way an MDI window shows its AutoCreate children: no owner.
@@ -449,13 +482,15 @@ namespace Elmerio.TD.Compiler.DOM
             bool isExe = IsExecutable;
             sb.AppendLine(".assembly '" + mName + "'");
             sb.AppendLine("{");
+            // The assemblies so marked are those whose types the runtime looks variables up in.
+            sb.AppendLine("  .custom instance void [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.VarLookupAttribute::.ctor() = ( 01 00 00 00 )");
             sb.AppendLine("  .ver " + v.Major + ":" + v.Minor + ":" + Math.Max(v.Build, 0) + ":" + Math.Max(v.Revision, 0));
             sb.AppendLine("}");
             sb.AppendLine(".module '" + mName + (isExe ? ".exe" : ".dll") + "'");
             sb.AppendLine(".imagebase 0x00400000");
             sb.AppendLine(".file alignment 0x00000200");
             sb.AppendLine(".stackreserve 0x00100000");
-            sb.AppendLine(".subsystem " + (isExe ? "0x0002" : "0x0003"));
+            sb.AppendLine(".subsystem " + (isExe && CompilationContext.CompileTarget != CompileTarget.Console ? "0x0002" : "0x0003"));
             sb.AppendLine(".corflags 0x00000001");
             sb.AppendLine();
             return sb.ToString();

@@ -10,7 +10,8 @@ namespace Elmerio.TD.Compiler.Typhoon
     /// output; between BeginMethod and EndMethod the body is held back so that its locals, which
     /// are declared while the body is written, can be put in front of it.
     /// Branch targets are outline items: the first instruction of each line is labelled by its
-    /// hItem ("L12"). Three targets are special: -1 returns with the value on the stack, -2 leaves
+    /// hItem ("L12"; the negative hItems that the DOM's generated methods branch to give "Lm25").
+    /// Three targets are special: -1 returns with the value on the stack, -2 leaves
     /// a protected block and returns function$Return, -3 leaves the current try/catch.
     /// </summary>
     public class EmitEngine
@@ -42,6 +43,8 @@ namespace Elmerio.TD.Compiler.Typhoon
         private HashSet<string> mUsedLabels;
         private List<string> mPendingLabels;
         private Stack<short> mTryIds;
+        private Stack<string> mTryLabels;
+        private int mTryCount;
         private short mNextTryId;
         private bool mLastWasJump;
 
@@ -90,6 +93,8 @@ namespace Elmerio.TD.Compiler.Typhoon
             mUsedLabels = new HashSet<string>();
             mPendingLabels = new List<string>();
             mTryIds = new Stack<short>();
+            mTryLabels = new Stack<string>();
+            mTryCount = 0;
             mNextTryId = 1000;
             mLastWasJump = false;
             ImplicitReturn = 0;
@@ -123,9 +128,11 @@ namespace Elmerio.TD.Compiler.Typhoon
             if (unplaced.Count > 0 || !mLastWasJump)
             {
                 mPendingLabels.AddRange(unplaced);
-                if (ReturnsValue)
+                // A SAL function (it has function$Return) that ends without Return gives its type's
+                // default; a method the compiler writes itself leaves its own result on the stack.
+                if (ReturnsValue && IsUsingReturnVar)
                     EmitDefaultValue(mReturnType);
-                else
+                else if (!ReturnsValue)
                     AddInstruction(OpCodes.Nop, "", 0);
             }
             mPendingLabels.Add(ReturnLabel);
@@ -212,7 +219,8 @@ namespace Elmerio.TD.Compiler.Typhoon
         }
 
         /// <summary>
-        /// className is the IL class ("class X") of object locals.
+        /// className is the IL type of object locals and arrays of objects ("class X", a variable's
+        /// TrueInheritedClass).
         /// </summary>
         public void AddLocalVar(Datatype type, string name, string className)
         {
@@ -244,8 +252,9 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         private static string LocalType(Datatype type, string className)
         {
-            if (!string.IsNullOrEmpty(className) && !type.IsArray &&
-                (type == Datatype.Object || type == Datatype.ObjectNative || type == Datatype.ComProxy))
+            Datatype element = type.ElementType;
+            if (!string.IsNullOrEmpty(className) &&
+                (element == Datatype.Object || element == Datatype.ObjectNative || element == Datatype.ComProxy))
                 return className;
             return type.ToILString(className ?? "", true);
         }
@@ -330,7 +339,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         private void AddInstruction(OpCode opCode, string operand, int hItem)
         {
-            if (hItem > 0)
+            if (hItem != 0)
             {
                 string own = Label(hItem);
                 if (!mDefinedLabels.Contains(own) && !mPendingLabels.Contains(own))
@@ -368,8 +377,19 @@ namespace Elmerio.TD.Compiler.Typhoon
             return "T" + hItem.ToString() + "_" + targetId.ToString();
         }
 
-        private static string EndTryLabel(short tryId)
+        /// <summary>
+        /// The end label of the innermost open .try of that id. Each .try has its own, as several
+        /// (the SQL calls after one When SqlError) may share an id.
+        /// </summary>
+        private string EndTryLabel(short tryId)
         {
+            short[] ids = mTryIds.ToArray();
+            string[] labels = mTryLabels.ToArray();
+            for (int i = 0; i < ids.Length; i++)
+            {
+                if (ids[i] == tryId)
+                    return labels[i];
+            }
             return "SAL$EndTry" + tryId.ToString();
         }
 
@@ -393,6 +413,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             if (mPendingLabels.Count > 0)
                 AddInstruction(OpCodes.Nop, "", 0);
             mTryIds.Push(tryId);
+            mTryLabels.Push("SAL$EndTry" + tryId.ToString() + "_" + (mTryCount++).ToString());
             mBody.Add("    .try {");
         }
 
@@ -439,9 +460,13 @@ namespace Elmerio.TD.Compiler.Typhoon
             if (!mLastWasJump)
                 AddCodeBranch(OpCodes.Leave, -3, hItem, tryId);
             mBody.Add("    }");
+            string endLabel = EndTryLabel(tryId);
             if (mTryIds.Count > 0)
+            {
                 mTryIds.Pop();
-            mPendingLabels.Add(EndTryLabel(tryId));
+                mTryLabels.Pop();
+            }
+            mPendingLabels.Add(endLabel);
             mLastWasJump = false;
         }
 

@@ -43,15 +43,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             SQLErrorParameter,
             WhenSQLErrorParameter,
             CLASS_REF_METHOD,
-            // The debugger's names for the kinds above.
-            ARG = FunctionParameter,
-            ARG2 = FunctionByRefParameter,
-            BASETEXT = LocalVariable,
-            PROPERTY = PropertyCall,
-            STATIC_PROPERTY = StaticPropertyCall,
-            STATIC_FUNCTION = GlobalFunction,
-            RETURN = MessageParameter,
-            SELF = ThisSelf,
+            // The debugger's name for a literal.
             STRLITERAL = Literal
         }
 
@@ -60,6 +52,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         private int mhItem;
         private Datatype mArrayType;
         private bool mElementAccess;
+        private bool mValueProperty;
 
         public Reference(string baseText)
         {
@@ -133,6 +126,26 @@ namespace Elmerio.TD.Compiler.Typhoon
             get { return mHostFcn is IFunctionSymbol && (mHostFcn as IFunctionSymbol).SeparateVars; }
         }
 
+        /// <summary>
+        /// A local or parameter of a function that keeps its variables apart (SeparateVars, known
+        /// only once every line is analyzed): a field of the context object in local 0.
+        /// </summary>
+        private bool InContextObject
+        {
+            get
+            {
+                return HostFunctionSepVars && Symbol != null && Symbol.ParentSymbol == mHostFcn &&
+                       (ConvertedReferenceType == ConvertedRefType.LocalVariable ||
+                        ConvertedReferenceType == ConvertedRefType.FunctionParameter ||
+                        ConvertedReferenceType == ConvertedRefType.FunctionByRefParameter);
+            }
+        }
+
+        private string ContextField
+        {
+            get { return Symbol.TrueInheritedClass + " " + Symbol.FullName; }
+        }
+
         #region Analyze
 
         /// <summary>
@@ -145,6 +158,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             mHostFcn = hostFcn;
             mhItem = hItem;
             mElementAccess = false;
+            mValueProperty = false;
             ScopeLoads = new ScopeSwitchList();
             AnalyzeContext ctx = new AnalyzeContext(hostFcn, hItem, ScopeLoads, argInfo, this, WhenSqlErrorChild);
 
@@ -162,6 +176,8 @@ namespace Elmerio.TD.Compiler.Typhoon
 
             string newReference = "";
             ISymbol found = null;
+            if (IsDoubleDotted)
+                return AnalyzeBaseMember(hostFcn, argInfo, hItem);
             bool local = hostFcn != null && hostFcn.FindItem(BaseText, ref newReference, ref found, ScopeLoads, true);
             if (!local)
             {
@@ -201,6 +217,27 @@ namespace Elmerio.TD.Compiler.Typhoon
                 return false;
             }
             Resolve(found, newReference, argInfo, hostFcn, !isClass);
+            return true;
+        }
+
+        /// <summary>
+        /// "..name" in a class's function: the member of the class it derives from, reached on this
+        /// object (a function of it is called without virtual dispatch).
+        /// </summary>
+        private bool AnalyzeBaseMember(ISymbol hostFcn, ArgInfoList argInfo, int hItem)
+        {
+            ISymbol baseClass = hostFcn != null && hostFcn.ParentSymbol != null ? hostFcn.ParentSymbol.ClassSymbol : null;
+            string newReference = "";
+            ISymbol found = null;
+            if (baseClass == null || !baseClass.FindItem(BaseText, ref newReference, ref found, ScopeLoads, true))
+            {
+                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze,
+                    argInfo != null ? ErrorCode.CompileUndefinedFunction : ErrorCode.CompileReferenceUnknown,
+                    ErrorSeverity.Default, hItem, ".." + BaseText);
+                return false;
+            }
+            ScopeLoads.AddFirst(new ScopeSwitchInfo(ScopeSwitchType.This));
+            Resolve(found, newReference, argInfo, hostFcn, false);
             return true;
         }
 
@@ -263,11 +300,37 @@ namespace Elmerio.TD.Compiler.Typhoon
                     break;
 
                 default:
-                    if (newReference.Contains("::"))
+                    if (newReference == "this")
                     {
-                        // A static local: FindItem gives its field.
+                        // The window or class whose code runs: its own name, or hWndForm in a form;
+                        // the class is what SalCreateWindow makes another of.
+                        ConvertedReferenceType = ConvertedRefType.ThisSelf;
+                        ConvertedValue = found.FullName;
+                        ScopeLoads.Clear();
+                    }
+                    else if (newReference.Contains("::") && found.SymbolType == SymbolType.StaticVariableSymbol)
+                    {
+                        // A static local or static class variable: FindItem gives its field.
                         ConvertedReferenceType = ConvertedRefType.StaticField;
                         ConvertedValue = newReference;
+                        ScopeLoads.Clear();
+                    }
+                    else if (newReference.Contains("::"))
+                    {
+                        // A window variable, control or instance variable of the enclosing object.
+                        ConvertedReferenceType = ConvertedRefType.InstanceField;
+                        ConvertedValue = newReference;
+                        if (!throughObject && ScopeLoads.Count == 0)
+                            ScopeLoads.Add(ScopeSwitchType.This);
+                        ResolveValueProperty(found);
+                    }
+                    else if (found.SymbolType == SymbolType.WindowSymbol && found.IsGlobalSymbol)
+                    {
+                        // Another window by name: its class, which SalModalDialog and
+                        // SalCreateWindow create; as a value, the open instance (its myref).
+                        ConvertedReferenceType = ConvertedRefType.Class;
+                        ConvertedValue = found.FullName;
+                        ClassName = "class " + found.FullName;
                     }
                     else if (found.ParentSymbol == hostFcn && hostFcn != null && newReference != "")
                     {
@@ -298,6 +361,26 @@ namespace Elmerio.TD.Compiler.Typhoon
                 ConvertedType = found.DataType.ElementType;
                 ClassName = found.ClassSymbol != null ? "class " + found.ClassSymbol.FullName : "";
             }
+        }
+
+        /// <summary>
+        /// A data field, combo box, check box or radio button holds its value in a property of the
+        /// runtime control: the reference then loads the control (its field is the last scope
+        /// step), ConvertedValue is the value setter that a Set calls, and EmitGetFieldValue reads
+        /// the value through the matching getter.
+        /// </summary>
+        private void ResolveValueProperty(ISymbol found)
+        {
+            Datatype type = found.DataType;
+            Datatype valueType = type.GetValueType();
+            if (!(found is IGUISymbol) || type.IsArray || valueType == Datatype.Object ||
+                !(type.IsField || type == Datatype.CheckBox || type == Datatype.Radio || type == Datatype.ComboBox))
+                return;
+            string property = valueType == Datatype.Decimal || valueType == Datatype.Date ? "NullableValue" : "Value";
+            ScopeLoads.Add(ScopeSwitchType.ToObject, ConvertedValue);
+            ConvertedReferenceType = ConvertedRefType.None;
+            ConvertedValue = "void " + (found as IGUISymbol).ValuePropSource + "::set_" + property + "(" + valueType.ToILString("", true) + ")";
+            mValueProperty = true;
         }
 
         private static string ReturnIL(ExternalFunction fcn)
@@ -381,6 +464,11 @@ namespace Elmerio.TD.Compiler.Typhoon
         private void EmitValueLoad(bool loadAddress)
         {
             EmitEngine emit = CompilationContext.EmitEngine;
+            if (InContextObject)
+            {
+                emit.AddCodeLine(loadAddress ? OpCodes.Ldflda : OpCodes.Ldfld, ContextField, mhItem);
+                return;
+            }
             switch (ConvertedReferenceType)
             {
                 case ConvertedRefType.Literal:
@@ -409,12 +497,20 @@ namespace Elmerio.TD.Compiler.Typhoon
                 case ConvertedRefType.StaticPropertyCall:
                     emit.AddCodeLine(OpCodes.Call, GetterOf(ConvertedValue), mhItem);
                     break;
+                case ConvertedRefType.StaticFunctionCall:
+                    // A keyword's runtime lookup (GetWindowItem ...) of what the scope loads pushed.
+                    emit.AddCodeLine(OpCodes.Call, ConvertedValue, mhItem);
+                    break;
                 case ConvertedRefType.PropertyCall:
                     if (!loadAddress)
                         emit.AddCodeLine(OpCodes.Callvirt, "instance " + GetterOf(ConvertedValue), mhItem);
                     break;
                 case ConvertedRefType.ThisSelf:
                     emit.AddCodeLine(OpCodes.Ldarg_0, mhItem);
+                    break;
+                case ConvertedRefType.Class:
+                    if (Symbol != null && Symbol.SymbolType == SymbolType.WindowSymbol)
+                        emit.AddCodeLine(OpCodes.Call, ClassName + " " + ConvertedValue + "::get_myref()", mhItem);
                     break;
             }
         }
@@ -428,6 +524,11 @@ namespace Elmerio.TD.Compiler.Typhoon
             if (mElementAccess)
             {
                 EmitElementAccess(true);
+                return;
+            }
+            if (InContextObject)
+            {
+                emit.AddCodeLine(OpCodes.Stfld, ContextField, mhItem);
                 return;
             }
             switch (ConvertedReferenceType)
@@ -478,6 +579,8 @@ namespace Elmerio.TD.Compiler.Typhoon
             {
                 mQualifier.EmitLoad(false, false);
             }
+            if (InContextObject)
+                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldloc_0, mhItem);
             foreach (ScopeSwitchInfo info in ScopeLoads)
             {
                 EmitScopeLoad(info, setGlobalFrame);
@@ -528,6 +631,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             {
                 case ScopeSwitchType.This:
                 case ScopeSwitchType.ParentType:
+                case ScopeSwitchType.ToDirectForm:
                     emit.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                     break;
                 case ScopeSwitchType.ToArgument:
@@ -551,12 +655,18 @@ namespace Elmerio.TD.Compiler.Typhoon
         }
 
         /// <summary>
-        /// Fields, controls and check boxes hold their value in a property; a plain variable is its
-        /// value, so nothing is emitted and baseType stays the reference's type.
+        /// Fields, controls and check boxes hold their value in a property, which replaces the
+        /// control on the stack; a plain variable is its value, so nothing is emitted and baseType
+        /// stays the reference's type.
         /// </summary>
         public void EmitGetFieldValue(ref Datatype baseType)
         {
             baseType = ConvertedType;
+            if (mValueProperty)
+            {
+                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance " + GetterOf(ConvertedValue), mhItem);
+                baseType = ConvertedType.GetValueType();
+            }
         }
 
         private string StoredType()
