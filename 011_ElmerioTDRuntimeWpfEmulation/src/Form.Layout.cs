@@ -589,7 +589,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             else
             {
                 // not an MDIContainer or fixed size Form, set up standardLayout + room for docking
-                var dockingWindow = new ToolWindow() { HasTitleBar = false };
+                var dockingWindow = new DockingWindow() { HasTitleBar = false };
                 if (autoScroll || ((verticalScroll && resizable) || (horizontalScroll && resizable)))
                 {
                     contentSize = ContentSize;

@@ -197,7 +197,7 @@ namespace ActiproSoftware.Windows.Controls.Docking
     }
 
     /// <summary>A window of a dock site: docked beside the workspace, floating, or a document in it.</summary>
-    public abstract class DockingWindow : WindowControl, IDockTarget
+    public class DockingWindow : WindowControl, IDockTarget
     {
         public static readonly DependencyProperty StandardMdiLeftProperty =
             DependencyProperty.RegisterAttached("StandardMdiLeft", typeof(double), typeof(DockingWindow), new PropertyMetadata(0.0));
