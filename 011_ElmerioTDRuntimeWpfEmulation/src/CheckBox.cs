@@ -36,6 +36,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public bool Focused { get; set; }
         public bool TabStop { get { return Utils.GetTabStop(this); } set { Utils.SetTabStop(this, value); } }
         public virtual string Text { get { return Utils.GetText(this); } set { Utils.SetText(this, value); } }
+        public string TextInternal { get { return Content as string; } set { Content = value; } }
         public string StatusText { get; set; }
         public string InternalName { get; set; }
         public bool IsDisposed { get; set; }

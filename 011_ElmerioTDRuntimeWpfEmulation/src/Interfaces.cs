@@ -57,8 +57,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         void OnValidating(CancelEventArgs args);
     }
 
-    /// <summary>A control that shows text.</summary>
-    public interface ITextControl : IControl { }
+    /// <summary>A control that shows text; TextInternal is where the control keeps its text.</summary>
+    public interface ITextControl : IControl
+    {
+        string TextInternal { get; set; }
+    }
 
     /// <summary>A control that a key or the form can click.</summary>
     public interface IButtonControl : IControl

@@ -2022,7 +2022,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		/// </summary>
 		private FlowDocument CreatePrintDocument()
 		{
-			string text = this.Text;
+			string text = TextInternal;
 			FlowDocument document = new FlowDocument();
 			TextRange range = new TextRange(document.ContentStart, document.ContentEnd);
 			List<int> breaksList = new List<int>();
@@ -2082,12 +2082,12 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		}
 
 		/// <summary>
-		/// Rebuilds the document from Text for saving. pageBreaks holds blocks of the live
+		/// Rebuilds the document from its RTF for saving. pageBreaks holds blocks of the live
 		/// document, so they are turned into paragraph ordinals and reapplied to the new copy.
 		/// </summary>
 		private FlowDocument CreateSaveDocument()
 		{
-			string text = this.Text;
+			string text = TextInternal;
 			FlowDocument document = new FlowDocument();
 			TextRange range = new TextRange(document.ContentStart, document.ContentEnd);
 			List<int> breaksList = new List<int>();
@@ -2840,9 +2840,12 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		[Browsable(false)]
 		public virtual string Text
 		{
+			// The document as plain text, without the break after its last paragraph; set, it
+			// loads the document as TextInternal does.
 			get
 			{
-				return Utils.GetText(this);
+				string text = new TextRange(textbox.Document.ContentStart, textbox.Document.ContentEnd).Text;
+				return text.EndsWith("\r\n") ? text.Substring(0, text.Length - 2) : text;
 			}
 			set
 			{

@@ -44,6 +44,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public bool Visible { get { return Utils.GetVisible(this); } set { Utils.SetVisible(this, value); } }
         public bool Focused { get; set; }
         public bool TabStop { get { return Utils.GetTabStop(this); } set { Utils.SetTabStop(this, value); } }
+        public string TextInternal { get { return Text; } set { Text = value; } }
         public string StatusText { get; set; }
         public string InternalName { get; set; }
         public bool IsDisposed { get; set; }

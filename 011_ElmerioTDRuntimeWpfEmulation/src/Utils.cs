@@ -200,11 +200,16 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         #region Text
 
-        /// <summary>The text of a text-carrying element: Text, Content or Header, whichever it has.</summary>
+        /// <summary>
+        /// The text of a text-carrying element: a form's caption, a text control's own text, or its
+        /// Text, Content or Header, whichever it has.
+        /// </summary>
         public static string GetText(object element)
         {
             if (element is TextBox) return ((TextBox)element).Text;
             if (element is TextBlock) return ((TextBlock)element).Text;
+            if (element is Form) return ((Form)element).Title;
+            if (element is ITextControl) return ((ITextControl)element).TextInternal;
             if (element is HeaderedContentControl) return ((HeaderedContentControl)element).Header as string;
             if (element is HeaderedItemsControl) return ((HeaderedItemsControl)element).Header as string;
             if (element is ContentControl)
@@ -219,6 +224,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             if (element is TextBox) ((TextBox)element).Text = value;
             else if (element is TextBlock) ((TextBlock)element).Text = value;
+            else if (element is Form) ((Form)element).Title = value;
+            else if (element is ITextControl) ((ITextControl)element).TextInternal = value;
             else if (element is HeaderedContentControl) ((HeaderedContentControl)element).Header = value;
             else if (element is HeaderedItemsControl) ((HeaderedItemsControl)element).Header = value;
             else if (element is ContentControl) ((ContentControl)element).Content = value;
