@@ -24,6 +24,18 @@ Partial Public Class SalRichTextBox
 	#Region "Report Builder emulation members"
     Private m_labelName As String
 	#End Region
+
+    ''' <summary>
+    ''' The name of the label that InitializeLabel pairs with this field.
+    ''' </summary>
+    Public Property LabelName As String
+        Get
+            Return m_labelName
+        End Get
+        Set(ByVal value As String)
+            m_labelName = value
+        End Set
+    End Property
 	Public Function CursorSet(ByVal bytes() As Byte, ByVal lngType As Long) As Boolean
 		Dim cursor As System.Windows.Input.Cursor
 		Dim mStream As System.IO.Stream

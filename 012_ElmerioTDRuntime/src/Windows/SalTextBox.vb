@@ -9,6 +9,17 @@ Public Class SalTextBox
     Implements IMessageable
 
     ''' <summary>
+    ''' A data field is one line, without the rich text box's ruler, toolbars and status bar; the
+    ''' program turns them on where it wants them.
+    ''' </summary>
+    Public Sub New()
+        Multiline = False
+        IsRulerVisible = False
+        IsToolBarVisible = False
+        StatusBarVisible = False
+    End Sub
+
+    ''' <summary>
     ''' The message events of a data field, which the compiled program attaches to through
     ''' SalTextBox/<Event>EventHandler; SalMessageDispatch raises them, then the field's class handler.
     ''' </summary>
