@@ -224,8 +224,15 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             return false;
         }
 
-        /// <summary>Called as the item's menu opens; a program's menu sets the state of its items here.</summary>
-        public virtual void OnPopup(RoutedEventArgs e) { }
+        /// <summary>Raised as the item's menu opens; a form's handler sets the state of the items.</summary>
+        public event RoutedEventHandler Popup;
+
+        /// <summary>Called as the item's menu opens; a named menu of the program overrides it to set its items.</summary>
+        protected virtual void OnPopup(RoutedEventArgs e)
+        {
+            if (Popup != null)
+                Popup(this, e);
+        }
 
         /// <summary>Lets the item and its parent menu items set their state, as if their menus opened.</summary>
         public void DoOnPopup(RoutedEventArgs arg)
