@@ -115,7 +115,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public virtual void OnMouseUp(MouseEventArgs e) { }
         public virtual void OnValidating(System.ComponentModel.CancelEventArgs e) { }
         #endregion
-        public ControlList Controls { get { return null; } }
+        /// <summary>The forms in the panes, as they stand.</summary>
+        public ControlList Controls { get { return new ControlList(this); } }
     }
 
     /// <summary>A pane of a splitter.</summary>
