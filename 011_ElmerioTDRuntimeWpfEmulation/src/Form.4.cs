@@ -70,6 +70,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 }
 
                 if (hasStatusBar && !isEmbedded) InitializeStatusBar();
+                // The status bar stands in the window's layout, outside the canvas; it is listed
+                // among the form's controls, as the toolbar is, so the controls find it there.
+                if (statusBar != null) controls.AddControl(statusBar);
                 MarkControlActivated();
                 foreach (var control in allControls)
                 {

@@ -953,7 +953,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation {
             set { navigatorPage = value; }
         }
 
-        internal StatusBar CreateStatusBar()
+        protected internal virtual StatusBar CreateStatusBar()
         {
             if (statusBar == null)
             {

@@ -273,6 +273,7 @@ Namespace Windows
       ' Use default icon depending on type of window.          
       If TypeOf Me Is SalMDI Then
         Me.Icon = Utils.LoadEmbeddedImage("Images/MDIWINDO.ICO")
+        Me.IsMdiContainer = True
       ElseIf TypeOf Me Is SalTopLevelGrid Then
         Me.Icon = Utils.LoadEmbeddedImage("Images/TABLEWIN.ICO")
       Else
@@ -384,8 +385,8 @@ Namespace Windows
     End Function
 
 
-        Protected Function CreateStatusBar() As StatusBar
-            Dim result As StatusBar = New StatusBar()
+        Protected Overrides Function CreateStatusBar() As StatusBar
+            Dim result As StatusBar = MyBase.CreateStatusBar()
             m_StatusBar = result
             Return result
         End Function
@@ -1315,6 +1316,19 @@ Namespace Windows
             ' The menu is read only after base loading.
             m_imenuItem = MyBase.Menu
             VisMenu.AddMenuItems(m_imenuItem)
+            ' The form and all its children exist and are not shown yet: the children get
+            ' SAM_Create, then the form.
+            SendMsgToChildrenOfContainer(SalWindows.SAM_Create, 0, 0)
+            SalWindows.SendMsg(Me, SalWindows.SAM_Create, 0, 0)
+        End Sub
+
+        ' Once the form shows, its child grids and embedded forms get SAM_CreateComplete, then the
+        ' form; an embedded form gets it from the form that holds it.
+        Protected Overrides Sub OnShown(ByVal e As EventArgs)
+            MyBase.OnShown(e)
+            If IsEmbedded Then Return
+            SendCreateCompleteMsgToChildren(Me, 0, 0)
+            SalWindows.SendMsg(Me, SalWindows.SAM_CreateComplete, 0, 0)
         End Sub
 
         ' Populate the list of all the messageable controls 

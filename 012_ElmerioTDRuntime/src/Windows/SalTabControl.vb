@@ -489,7 +489,12 @@ Partial Public Class SalTabControl
         End Get
     End Property
 
+    ''' <summary>
+    ''' SAM_Create goes on to the pages, which pass it to their controls; the form sends it to the
+    ''' tab control alone.
+    ''' </summary>
     Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
+        If MsgEventArgs.Message = SalWindows.SAM_Create Then SendMsgToChildren(SalWindows.SAM_Create, 0, 0)
         SalMessageDispatch.FireNativeEvent(Me, MsgEventArgs)
     End Sub
 
