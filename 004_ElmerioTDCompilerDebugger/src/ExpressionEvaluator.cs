@@ -926,7 +926,8 @@ namespace Elmerio.TD.Compiler.Debugger
 			string globalName = "";
 			string funcName = "";
 			
-			ilFunCall = ilFunCall.Substring(ilFunCall.IndexOf(" ") + 1);
+			// The return type before the owner may hold spaces itself ("valuetype [asm]Type").
+			ilFunCall = ilFunCall.Substring(ilFunCall.LastIndexOf(' ', ilFunCall.LastIndexOf("::")) + 1);
 			//funcName
 			int seperatorIndex = ilFunCall.LastIndexOf("::");
 			// Throws if there is no "::", since LastIndexOf then gives -1.
@@ -981,10 +982,16 @@ namespace Elmerio.TD.Compiler.Debugger
 		string CallFunction(FunctionCall functionCall, EvaluationContext evalCtx)
 		{
 			List<string> argList = new List<string>();
+			ArgInfoList argInfo = new ArgInfoList();
+			functionCall.FunctionRef.Symbol.LoadArgInfo(argInfo);
 
 			foreach(Expression constArg in functionCall.Args)
 			{
 				string paramVal = LoadExpression(constArg, evalCtx);
+				// A number literal or computed value for a Number parameter is made a SalDecimal in
+				// the debuggee, as the compiled call converts it.
+				if(IsLiteralValue(paramVal) && argInfo[argList.Count].ArgType == Datatype.Decimal)
+					debugger.EvaluateFunctionCall(ConvertILString(Datatype.Decimal.ToILString("")) + ".Parse", 0, new string[] {'"' + paramVal.Trim('"') + '"'}, out paramVal);
 				argList.Add(paramVal);
 			}
 

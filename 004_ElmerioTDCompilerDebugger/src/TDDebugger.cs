@@ -1029,7 +1029,18 @@ namespace Elmerio.TD.Compiler.Debugger
                 return true;
             string value;
             StopReason result;
-            this.compiler.Evaluate(condition, this, errors, out value, out result);
+            if (this.compiler != null)
+                this.compiler.Evaluate(condition, this, errors, out value, out result);
+            else
+            {
+                // Without the IDE's compiler the condition is evaluated here; any answer other
+                // than TRUE or FALSE is the evaluator's error message.
+                string text = this.EvaluateTDExpression(condition, false);
+                value = text.ToLowerInvariant();
+                result = (value == "true" || value == "false") ? StopReason.EvalComplete : StopReason.UserError;
+                if (result != StopReason.EvalComplete)
+                    errors.Add(text);
+            }
             // A condition that fails to evaluate still stops execution. Only a completed
             // evaluation that does not return "true" skips the breakpoint.
             return (result != StopReason.EvalComplete) || "true".Equals(value);
@@ -1404,7 +1415,15 @@ namespace Elmerio.TD.Compiler.Debugger
                 newProc.Breakpoints.CreateBreakpoint(bp);
             }
             newProc.Go().WaitOne();
-            output = this.GetStopReason(this.CoreStopReason);
+            // As in Go, a breakpoint whose condition is false is passed over. The stop is read
+            // before the condition, whose evaluations stop the process again.
+            object stop;
+            while ((stop = this.CoreStopReason) is BreakpointHitStopReason &&
+                !this.EvaluateBreakpointCondition(((BreakpointHitStopReason)stop).Breakpoint.Number, new List<string>()))
+            {
+                newProc.Go().WaitOne();
+            }
+            output = this.GetStopReason(stop);
         }
         public StopReason RunBrowserApp(string xbap)
         {
@@ -1463,11 +1482,10 @@ namespace Elmerio.TD.Compiler.Debugger
             {
                 // set breakpoint and add it to the condition dictionary
                 BreakpointLineNumberLocation info = new BreakpointLineNumberLocation(file, magicNumber);
-                this.ActiveProcess.Breakpoints.CreateBreakpoint(info);
-                // The returned number is the breakpoint count after adding, and conditions is
-                // appended in the same order. This keeps condition index number minus one in step
-                // with the breakpoint number.
-                output = this.ActiveProcess.Breakpoints.Count;
+                // The returned number is the engine's, which numbers breakpoints as it creates
+                // them, and conditions is appended in the same order. This keeps condition index
+                // number minus one in step with the breakpoint number.
+                output = this.ActiveProcess.Breakpoints.CreateBreakpoint(info).Number;
                 this.conditions.Add(condition);
             }
             catch

@@ -1,35 +1,37 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Threading;
 using Elmerio.TD.Compiler.DOM;
 using Elmerio.TD.Compiler.Typhoon;
+using Elmerio.TD.Runtime.SalSystem;
 using Microsoft.Samples.Debugging.MdbgEngine;
 using Xunit;
 
 namespace Elmerio.TD.Compiler.Debugger.Tests
 {
     /// <summary>
-    /// The IDE's side of a debug session. The program's DOM holds Grade(Number n) and Greet(String s);
-    /// the MDbg stand-in is given a run of Greet calling Grade(75), its frames carrying methods of
-    /// those names and the outline hItems of the lines as source positions.
+    /// The IDE's side of a debug session. The program's DOM holds Grade(Number n), Greet(String s)
+    /// and Square(Number i), compiled and assembled with ilasm; the MDbg stand-in is given a run of
+    /// Greet calling Grade(75), its frames carrying the compiled methods and the outline hItems of
+    /// the lines as source positions.
     /// </summary>
     public class DebuggerTests : IDisposable
     {
         const string File = "Sal.app";
-        static readonly string Program = typeof(DebuggerTests).Assembly.Location;
+        static readonly string Program = Path.Combine(Path.GetTempPath(), "dbg_" + Process.GetCurrentProcess().Id, "Sal.dll");
+        static readonly Type Globals;
         static int item = 1;
         static CodeLine gradeIf, gradeSet, gradeReturn, greetSet, greetReturn;
 
-        // The compiled methods the frames run in: only their names and parameters matter here.
-        public static string Grade(decimal n) { return null; }
-        public static string Greet(string s) { return null; }
         // A field of the object Greet's frames run in.
         public int nCalls = 3;
 
-        readonly Dictionary<string, object> gradeVars = new Dictionary<string, object> { { "n", 75m }, { "sText", "B" } };
-        readonly Dictionary<string, object> greetVars = new Dictionary<string, object> { { "s", "World" } };
+        readonly Dictionary<string, object> gradeVars = new Dictionary<string, object> { { "n", new SalDecimal(75m) }, { "SAL$WinCtx", null }, { "sText", "B" } };
+        readonly Dictionary<string, object> greetVars = new Dictionary<string, object> { { "s", "World" }, { "SAL$WinCtx", null } };
         readonly List<DebuggerStoppedEventArgs> stops = new List<DebuggerStoppedEventArgs>();
         readonly SemaphoreSlim stopped = new SemaphoreSlim(0);
         TDDebugger debugger;
@@ -49,7 +51,14 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
             CodeBlock greet = Function(app, "Greet", Datatype.String, "s", Datatype.String, "sName", Datatype.String);
             greetSet = Line(greet, StatementType.Set, "s = s || Grade(75)");
             greetReturn = Line(greet, StatementType.Return, "'Hello, ' || s");
+            Line(Function(app, "Square", Datatype.Decimal, "i", Datatype.Decimal, "nUnused", Datatype.Decimal), StatementType.Return, "i * i");
             app.Compile();
+            Directory.CreateDirectory(Path.GetDirectoryName(Program));
+            string il = Path.ChangeExtension(Program, ".il");
+            app.WriteILFile(il);
+            Process ilasm = Process.Start(new ProcessStartInfo("ilasm", "/dll /quiet \"/output:" + Program + "\" \"" + il + "\"") { UseShellExecute = false });
+            ilasm.WaitForExit();
+            Globals = Assembly.LoadFrom(Program).GetType(Application.Namespace + "." + CompilationContext.SalGlobalClass);
         }
 
         static CodeBlock Function(Application app, string name, Datatype returns, string parameter, Datatype parameterType, string local, Datatype localType)
@@ -70,8 +79,8 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
             return line;
         }
 
-        MDbgFrame InGrade(CodeLine line) { return new MDbgFrame(GetType().GetMethod("Grade"), File, line.hItem, 0, gradeVars, null); }
-        MDbgFrame InGreet(CodeLine line) { return new MDbgFrame(GetType().GetMethod("Greet"), File, line.hItem, 0, greetVars, this); }
+        MDbgFrame InGrade(CodeLine line) { return new MDbgFrame(Globals.GetMethod("Grade"), File, line.hItem, 0, gradeVars, null); }
+        MDbgFrame InGreet(CodeLine line) { return new MDbgFrame(Globals.GetMethod("Greet"), File, line.hItem, 0, greetVars, this); }
         MDbgFrame Native() { return new MDbgFrame(GetType().GetMethod("Dispose"), null, 0, 0, null, null); }
 
         void Give(params MDbgFrame[][] steps) { MDbgProcess.GivenRuns[Path.GetFileName(Program)] = steps; }
@@ -177,7 +186,7 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
             GiveGreetRun();
             Start(new TDDebugger(new MDbgEngine()), gradeSet);
             Assert.Equal(new[] { gradeSet.hItem, greetSet.hItem }, debugger.CallStack.Select(p => p.HItemLow));
-            Assert.Equal(new[] { "sText", "n" }, debugger.GetLocalVariableNames());
+            Assert.Equal(new[] { "sText", "n", "SAL$WinCtx" }, debugger.GetLocalVariableNames());
             string value;
             Assert.True(debugger.GetVariableAsString("s", 1, out value));
             Assert.Equal("\"World\"", value);
@@ -222,6 +231,23 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
         }
 
         [Fact]
+        public void AProgramFunctionReturningANumberEvaluatesAtAStop()
+        {
+            GiveGreetRun();
+            Start(new TDDebugger(new MDbgEngine()), gradeSet);
+            Assert.Equal("Number: 5625", debugger.Evaluate("Square(n)", new List<string>()));
+        }
+
+        [Fact]
+        public void NumberLiteralsAndComputedNumbersPassToANumberParameter()
+        {
+            GiveGreetRun();
+            Start(new TDDebugger(new MDbgEngine()), gradeSet);
+            Assert.Equal("79", debugger.Evaluate("n + Square(2)", new List<string>()));
+            Assert.Equal("5776", debugger.EvaluateTDExpression("Square(n + 1)", false));
+        }
+
+        [Fact]
         public void AnExpressionThatDoesNotAnalyseReturnsItsErrors()
         {
             GiveGreetRun();
@@ -254,6 +280,36 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
             Then(debugger.Go);
             Assert.Equal(new[] { StopReason.BreakpointHit, StopReason.ProcessExited }, stops.Select(s => s.StopReason).ToArray());
             Assert.Equal(gradeSet.hItem, stops[0].HItemLow);
+        }
+
+        [Fact]
+        public void ABreakpointSetAfterARemovalIsRemovedByItsOwnNumber()
+        {
+            GiveGreetRun();
+            Start(new TDDebugger(new MDbgEngine()), greetSet);
+            int first, second;
+            debugger.SetBreakpoint(File, gradeIf.hItem, out first);
+            debugger.RemoveBreakpoint(first);
+            debugger.SetBreakpoint(File, gradeSet.hItem, out second);
+            debugger.RemoveBreakpoint(second);
+            Then(debugger.Go);
+            Assert.Equal(StopReason.ProcessExited, stops.Single().StopReason);
+        }
+
+        [Fact]
+        public void WithoutACompilerConditionsAreEvaluatedAtRunsFirstStopAndOnGo()
+        {
+            GiveGreetRun();
+            debugger = TDDebugger.GetTDDebugger(new MDbgEngine());
+            debugger.DebuggerStopped += (sender, e) => { stops.Add(e); stopped.Release(); };
+            int number;
+            debugger.SetBreakpoint(File, greetSet.hItem, "s = 'Nobody'", out number);
+            debugger.SetBreakpoint(File, gradeSet.hItem, "n = 75", out number);
+            debugger.SetBreakpoint(File, gradeReturn.hItem, "n = 10", out number);
+            Assert.Equal(StopReason.BreakpointHit, debugger.Run(Program, ""));
+            Assert.Equal(gradeSet.hItem, debugger.CallStack[0].HItemLow);
+            Then(debugger.Go);
+            Assert.Equal(StopReason.ProcessExited, stops.Single().StopReason);
         }
 
         [Fact]
