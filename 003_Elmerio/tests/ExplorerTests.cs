@@ -73,5 +73,23 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 			Assert.Contains("<enumvalue name=\"Blue\" value=\"5\" />", axl);
 			Directory.Delete(outDir, true);
 		}
+
+		[Fact]
+		public void TwoProxyRunsInARowGiveTheSameProxyAndSymbolFile()
+		{
+			Func<string> generate = () =>
+			{
+				string outDir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
+				Directory.CreateDirectory(outDir);
+				LibManager lib = new LibManager();
+				lib.LoadCustomAssembly(Path.GetDirectoryName(TestFile), Path.GetFileName(TestFile));
+				lib.GenerateProxy(lib.AssemblyList["Elmerio.TD.DotNetExplorer.GAIL.Tests"], new ArrayList { Ns + "Sample" }, outDir, false);
+				lib.ExportSymbols(outDir);
+				string files = File.ReadAllText(Path.Combine(outDir, "Elmerio.TD.DotNetExplorer.GAIL.Tests.apl")) + File.ReadAllText(Path.Combine(outDir, "Elmerio.TD.DotNetExplorer.GAIL.Tests.axl"));
+				Directory.Delete(outDir, true);
+				return files;
+			};
+			Assert.Equal(generate(), generate());
+		}
 	}
 }

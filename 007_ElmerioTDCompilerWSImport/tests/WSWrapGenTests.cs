@@ -1,6 +1,8 @@
 using System;
+using System.Collections;
 using System.IO;
 using System.Reflection;
+using Elmerio.TD.DotNetExplorer.GAIL;
 using Xunit;
 
 namespace Elmerio.TD.Compiler.WSImport.Tests
@@ -45,6 +47,28 @@ namespace Elmerio.TD.Compiler.WSImport.Tests
 			Assert.Contains("<import_description>Web Service Interop: CalculatorService</import_description>", axl);
 			Assert.Contains("<class name=\"Calculator\" symbol=\"CalculatorService_Calculator\"", axl);
 			Assert.Contains("<function name=\"Add\" symbol=\"Add\"", axl);
+		}
+
+		[Fact]
+		public void AnImportAfterAnExplorationHoldsOnlyTheServiceAndAnExplorationAfterItHasNoImportTitle()
+		{
+			string dir = AppDomain.CurrentDomain.BaseDirectory, outDir = NewDir();
+			Action explore = () =>
+			{
+				LibManager lib = new LibManager();
+				lib.LoadCustomAssembly(dir, "Elmerio.TD.Compiler.WSImport.Tests.dll");
+				lib.GenerateProxy(lib.AssemblyList["Elmerio.TD.Compiler.WSImport.Tests"], new ArrayList { typeof(WSWrapGenTests).FullName }, outDir, false);
+				lib.ExportSymbols(outDir);
+			};
+			explore();
+			WSWrapGen gen = Importer(Path.Combine(dir, "Calculator.wsdl"), outDir);
+			gen.RetrieveWSDL();
+			gen.GenerateWrapperCode();
+			gen.GenerateWrapper();
+			gen.GenerateAXL();
+			Assert.DoesNotContain("Elmerio.TD.Compiler.WSImport.Tests", File.ReadAllText(Path.Combine(outDir, "CalculatorService.axl")));
+			explore();
+			Assert.DoesNotContain("import_description", File.ReadAllText(Path.Combine(outDir, "Elmerio.TD.Compiler.WSImport.Tests.axl")));
 		}
 
 		[Fact]

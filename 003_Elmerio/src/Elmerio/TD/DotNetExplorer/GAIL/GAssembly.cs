@@ -220,8 +220,8 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
         public CustomAssembly(String name, String path)
         {
 
-            // Loads from the combined path. name must include its extension, while the generated
-            // calls append ".dll" to the simple name.
+            // Loads from the combined path. name must include its extension, and the generated
+            // calls name the same file.
             this.NETAssembly = System.Reflection.Assembly.LoadFrom(System.IO.Path.Combine(path, name));
             System.Reflection.AssemblyName assemblyName = this.NETAssembly.GetName();
             this.Name = assemblyName.Name;
@@ -234,7 +234,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
         {
             // The 4GL line passes payLoad, which must exist as a variable in the generated
             // function.
-            function.AddLine("Call this.__Base_Constructor_Overload2( '" + Name + ".dll', '" + className + "', payLoad )", 0);
+            function.AddLine("Call this.__Base_Constructor_Overload2( '" + System.IO.Path.GetFileName(NETAssembly.Location) + "', '" + className + "', payLoad )", 0);
         }
 
         public override void AddLoadAssemblyCall(CSalFunction function)
@@ -242,7 +242,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
             // appDir must be declared in the generated function, and the assembly is then loaded
             // relative to the current directory.
             function.AddLine("Call SalFileGetCurrentDirectory( appDir )", 0);
-            function.AddLine("Call GAIL_LoadCustomAssembly(appDir, '" + Name + ".dll')", 0);
+            function.AddLine("Call GAIL_LoadCustomAssembly(appDir, '" + System.IO.Path.GetFileName(NETAssembly.Location) + "')", 0);
         }
     }
 }

@@ -27,8 +27,8 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Proxy
 		{
 			get
 			{
-				// One shared controller. proxyAssemblies is only ever added to in this class, so
-				// assemblies from earlier Generate calls stay in it.
+				// One shared controller. Each Generate and GenerateSymbolFileWS starts its own
+				// assembly list, which GenerateSymbolFile then writes.
 				if (_instance == null)
 				{
 					_instance = new ProxyController();
@@ -56,6 +56,8 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Proxy
 		{
 			// The generated .apl and .axl files are named after the user-selected assembly.
 			this.aplName = gAssembly.Name;
+			this.importTitle = "";
+			this.proxyAssemblies = new GAssemblyList();
 			this.AddUserSelectedAssembly(gAssembly, qualifiedClassNames);
 			// AnalyzeDependencies is repeated until it finds nothing new. This pulls in
 			// dependencies of dependencies as well. The counter is only incremented.
@@ -81,6 +83,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Proxy
 			// Web services take every class of the assembly rather than a user selection. Enums go
 			// to SelectedEnumes, and other classes have their Sal class built right away.
 			int iteration = 0;
+			this.proxyAssemblies = new GAssemblyList();
 			this.AddUserSelectedAssembly(gAssembly, new System.Collections.ArrayList());
 			this.aplName = gAssembly.Name;
 
