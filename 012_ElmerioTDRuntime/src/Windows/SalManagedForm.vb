@@ -1382,7 +1382,8 @@ Namespace Windows
           If Not (TypeOf (newChild) Is Form) And Not (TypeOf (newChild) Is SalToolbar) Then
 
             ' Tab controls and navigation bars are not walked; SendMsgToChildrenOfContainer
-            ' reaches tab control children through the tab control itself.
+            ' reaches tab control children through the tab control itself, and a navigation bar
+            ' passes SAM_Create and SAM_Destroy on to its panes.
             If newChild.Controls.Count > 0 AndAlso Not (TypeOf (newChild) Is SalTabControl) AndAlso Not (TypeOf (newChild) Is SalNavigationBar) Then
               PopulateMessageableControlList(newChild)
             End If

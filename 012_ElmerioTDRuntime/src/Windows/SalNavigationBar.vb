@@ -485,7 +485,16 @@ Partial Public Class SalNavigationBar
         End Get
     End Property
 
+    ''' <summary>
+    ''' SAM_Create and SAM_Destroy go on to the panes, which pass them to their controls; the form
+    ''' sends them to the navigation bar alone.
+    ''' </summary>
     Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
+        If MsgEventArgs.Message = SalWindows.SAM_Create OrElse MsgEventArgs.Message = SalWindows.SAM_Destroy Then
+            For Each p As Object In Me.Panes
+                SalWindows.SendMsg(TryCast(p, SalNavigationPane), MsgEventArgs.Message, 0, 0)
+            Next
+        End If
         SalMessageDispatch.FireNativeEvent(Me, MsgEventArgs)
     End Sub
 
