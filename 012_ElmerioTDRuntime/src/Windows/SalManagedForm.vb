@@ -1316,6 +1316,10 @@ Namespace Windows
             ' The menu is read only after base loading.
             m_imenuItem = MyBase.Menu
             VisMenu.AddMenuItems(m_imenuItem)
+            ' Each control finds the label that the program names for it among its siblings.
+            For Each ctl As IControl In AllControls
+                If TypeOf ctl Is ISalControl Then DirectCast(ctl, ISalControl).InitializeLabel()
+            Next
             ' The form and all its children exist and are not shown yet: the children get
             ' SAM_Create, then the form.
             SendMsgToChildrenOfContainer(SalWindows.SAM_Create, 0, 0)
