@@ -51,6 +51,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public ImageMenuItem ClonedFrom { get; private set; }
         public bool IsWindowsMenu { get; set; }
         public bool IsWindowsMenuItem { get; set; }
+        /// <summary>The items of the item's menu; a named menu of the program adds its items here.</summary>
+        public ItemCollection MenuItems { get { return Items; } }
         /// <summary>The form the menu belongs to; compiled programs read it as an object.</summary>
         public object ParentForm { get; set; }
         /// <summary>The keyboard shortcut as text, such as "Ctrl+S".</summary>
