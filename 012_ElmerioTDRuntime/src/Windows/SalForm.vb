@@ -80,6 +80,11 @@ Public Class SalForm
     Public Event WPFEvent(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event NetException(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event UserEvent(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    ''' <summary>
+    ''' Raised as the menu bar opens and by DrawMenuBar: the form's handler sets the Enabled and
+    ''' Checked of its menu bar's menus anew.
+    ''' </summary>
+    Public Event RedrawMenuBar()
 
     Public Function EndDialog(ByVal result As Long) As Boolean
         ReturnValue = result

@@ -77,6 +77,11 @@ Public Class SalMDI
     Public Event WPFEvent(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event NetException(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event UserEvent(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    ''' <summary>
+    ''' Raised as the menu bar opens and by DrawMenuBar: the form's handler sets the Enabled and
+    ''' Checked of its menu bar's menus anew.
+    ''' </summary>
+    Public Event RedrawMenuBar()
 
     Public Function Cascade() As Boolean
         Me.LayoutMdi(Wpf.Emulation.MdiLayout.Cascade)

@@ -372,9 +372,11 @@ Partial Public Class SalManagedForm
     End Sub
 
     ''' <summary>
-    ''' The WPF menu bar redraws itself when its items change; nothing is left to do.
+    ''' The form's RedrawMenuBar handler sets the Enabled and Checked of its menu bar's menus anew;
+    ''' the WPF menu bar shows them as they change.
     ''' </summary>
     Public Function DrawMenuBar() As Boolean Implements ISalTopLevelWindow.DrawMenuBar
+        SalMessageDispatch.RaiseNamedEvent(Me, "RedrawMenuBar")
         Return True
     End Function
 

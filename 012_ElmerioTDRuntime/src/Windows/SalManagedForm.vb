@@ -1316,6 +1316,13 @@ Namespace Windows
             ' The menu is read only after base loading.
             m_imenuItem = MyBase.Menu
             VisMenu.AddMenuItems(m_imenuItem)
+            ' The menu bar's Enabled when and Checked when are evaluated as it opens: a click on it,
+            ' or one of its menus opening by its access key.
+            Dim menuBar As MainMenu = TryCast(m_imenuItem, MainMenu)
+            If menuBar IsNot Nothing Then
+                AddHandler menuBar.PreviewMouseDown, Sub() DrawMenuBar()
+                menuBar.AddHandler(System.Windows.Controls.MenuItem.SubmenuOpenedEvent, New RoutedEventHandler(Sub() DrawMenuBar()))
+            End If
             ' Each control finds the label that the program names for it among its siblings.
             For Each ctl As IControl In AllControls
                 If TypeOf ctl Is ISalControl Then DirectCast(ctl, ISalControl).InitializeLabel()

@@ -90,11 +90,11 @@ Friend NotInheritable Class SalMessageDispatch
     End Sub
 
     ''' <summary>
-    ''' Raises the event of that name on the window, if any handler is attached.
+    ''' Raises the event of that name on the window, with those arguments, if any handler is attached.
     ''' </summary>
-    Public Shared Sub RaiseNamedEvent(ByVal target As Object, ByVal name As String, ByVal MsgEventArgs As WindowsMsgEventArgs)
+    Public Shared Sub RaiseNamedEvent(ByVal target As Object, ByVal name As String, ByVal ParamArray args As Object())
         Dim handlers As [Delegate] = GetEventHandlers(target, name)
-        If handlers IsNot Nothing Then handlers.DynamicInvoke(MsgEventArgs)
+        If handlers IsNot Nothing Then handlers.DynamicInvoke(args)
     End Sub
 
     ''' <summary>

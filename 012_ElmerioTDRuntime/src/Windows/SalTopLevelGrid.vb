@@ -79,6 +79,11 @@ Public Class SalTopLevelGrid
     Public Event WPFEvent(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event NetException(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
     Public Event UserEvent(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
+    ''' <summary>
+    ''' Raised as the menu bar opens and by DrawMenuBar: the form's handler sets the Enabled and
+    ''' Checked of its menu bar's menus anew.
+    ''' </summary>
+    Public Event RedrawMenuBar()
 
     Private ReadOnly m_Grid As New SalChildGrid()
 
