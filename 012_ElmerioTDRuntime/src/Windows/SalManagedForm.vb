@@ -1316,6 +1316,17 @@ Namespace Windows
             ' The menu is read only after base loading.
             m_imenuItem = MyBase.Menu
             VisMenu.AddMenuItems(m_imenuItem)
+            ' The menu bar's Enabled when and Checked when are evaluated as it opens: a click on it,
+            ' or one of its menus opening by its access key.
+            Dim menuBar As MainMenu = TryCast(m_imenuItem, MainMenu)
+            If menuBar IsNot Nothing Then
+                AddHandler menuBar.PreviewMouseDown, Sub() DrawMenuBar()
+                menuBar.AddHandler(System.Windows.Controls.MenuItem.SubmenuOpenedEvent, New RoutedEventHandler(Sub() DrawMenuBar()))
+            End If
+            ' Each control finds the label that the program names for it among its siblings.
+            For Each ctl As IControl In AllControls
+                If TypeOf ctl Is ISalControl Then DirectCast(ctl, ISalControl).InitializeLabel()
+            Next
             ' The form and all its children exist and are not shown yet: the children get
             ' SAM_Create, then the form.
             SendMsgToChildrenOfContainer(SalWindows.SAM_Create, 0, 0)
@@ -1382,7 +1393,8 @@ Namespace Windows
           If Not (TypeOf (newChild) Is Form) And Not (TypeOf (newChild) Is SalToolbar) Then
 
             ' Tab controls and navigation bars are not walked; SendMsgToChildrenOfContainer
-            ' reaches tab control children through the tab control itself.
+            ' reaches tab control children through the tab control itself, and a navigation bar
+            ' passes SAM_Create and SAM_Destroy on to its panes.
             If newChild.Controls.Count > 0 AndAlso Not (TypeOf (newChild) Is SalTabControl) AndAlso Not (TypeOf (newChild) Is SalNavigationBar) Then
               PopulateMessageableControlList(newChild)
             End If
