@@ -319,7 +319,7 @@ namespace Elmerio.TD.Compiler.DOM
         {
             // The parallel interface I<name> lets delegates and circular references use the window
             // through an interface rather than the concrete class.
-            String iFaceName = Application.Namespace + "." + Utils.GetILSafeValue("I" + mName);
+            String iFaceName = "'" + Application.Namespace + "'." + Utils.GetILSafeValue("I" + mName);
 
             CompilationContext.EmitEngine.Add(".class interface public abstract auto ansi " + iFaceName);
 
@@ -455,7 +455,7 @@ namespace Elmerio.TD.Compiler.DOM
 
         private void EmitClassVariables()
         {
-            CompilationContext.EmitEngine.Add("  .field private class " + Application.Namespace + "." +
+            CompilationContext.EmitEngine.Add("  .field private class '" + Application.Namespace + "'." +
                 Utils.GetILSafeValue("I" + mName) + " SAL$myRoot");
 
             foreach (ISALDOM child in mChildren)
@@ -741,7 +741,7 @@ namespace Elmerio.TD.Compiler.DOM
             // SAL$myRoot points at this instance unless the delegate constructor overrides it.
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, "class " + Application.Namespace + "." +
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, "class '" + Application.Namespace + "'." +
                 Utils.GetILSafeValue("I" + mName) + " " + mFullName + "::SAL$myRoot", mhItem);
 
             EmitDelegateInstantiation(true);
@@ -788,14 +788,14 @@ namespace Elmerio.TD.Compiler.DOM
             CompilationContext.EmitEngine.Add("  .method public hidebysig specialname rtspecialname ");
             if (!mType.IsDescendantOf(Datatype.Column))
             {
-                CompilationContext.EmitEngine.Add("          instance void  .ctor(class " + Application.Namespace + "." +
+                CompilationContext.EmitEngine.Add("          instance void  .ctor(class '" + Application.Namespace + "'." +
                     Utils.GetILSafeValue("I" + mName) + " alternateRoot) cil managed");
             }
             else
             {
                 CompilationContext.EmitEngine.Add("          instance void  .ctor(class " +
                     Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ISalGrid myParent, int32 myIdx, class " +
-                    Application.Namespace + "." + Utils.GetILSafeValue("I" + mName) + " alternateRoot) cil managed");
+                    "'" + Application.Namespace + "'." + Utils.GetILSafeValue("I" + mName) + " alternateRoot) cil managed");
             }
             CompilationContext.EmitEngine.Add("  {");
             CompilationContext.EmitEngine.BeginMethod(Datatype.NoneVoid);
@@ -835,7 +835,7 @@ namespace Elmerio.TD.Compiler.DOM
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_1, mhItem);
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call,
                         "instance void " + mTrueInheritedClass.Substring(mTrueInheritedClass.IndexOf(" ") + 1) +
-                        "::.ctor(class " + Application.Namespace + ".'I" + mClasses[mClassWithTrueInheritance].SymbolName + "')", mhItem);
+                        "::.ctor(class '" + Application.Namespace + "'.'I" + mClasses[mClassWithTrueInheritance].SymbolName + "')", mhItem);
                 }
                 else
                 {
@@ -846,7 +846,7 @@ namespace Elmerio.TD.Compiler.DOM
                         "instance void " + mTrueInheritedClass.Substring(mTrueInheritedClass.IndexOf(" ") + 1) +
                         "::.ctor(class " + Utils.GetIL(RuntimeAssembly.Windows) +
                         "Elmerio.TD.Runtime.Windows.ISalGrid myParent, int32 myIdx, class " +
-                        Application.Namespace + ".'I" + mClasses[mClassWithTrueInheritance].SymbolName + "')", mhItem);
+                        "'" + Application.Namespace + "'.'I" + mClasses[mClassWithTrueInheritance].SymbolName + "')", mhItem);
                 }
             }
 
@@ -861,14 +861,14 @@ namespace Elmerio.TD.Compiler.DOM
             {
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_3, mhItem);
             }
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, "class " + Application.Namespace + "." +
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld, "class '" + Application.Namespace + "'." +
                 Utils.GetILSafeValue("I" + mName) + " " + mFullName + "::SAL$myRoot", mhItem);
 
             // SetAltRoot is resolved on the runtime TextBox or Column base for those types, and on
             // the true inherited class otherwise.
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, "class " + Application.Namespace + "." +
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, "class '" + Application.Namespace + "'." +
                 Utils.GetILSafeValue("I" + mName) + " " + mFullName + "::SAL$myRoot", mhItem);
             if (mType.IsDescendantOf(Datatype.TextBox))
             {
@@ -1036,7 +1036,7 @@ namespace Elmerio.TD.Compiler.DOM
                     else
                     {
                         CompilationContext.EmitEngine.AddCodeLine(OpCodes.Newobj,
-                            "instance void " + mClasses[i].FullName + "::.ctor(class " + Application.Namespace + "." +
+                            "instance void " + mClasses[i].FullName + "::.ctor(class '" + Application.Namespace + "'." +
                             Utils.GetILSafeValue("I" + mClasses[i].SymbolName) + ")", mhItem);
                     }
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stfld,
@@ -1630,7 +1630,7 @@ namespace Elmerio.TD.Compiler.DOM
 
         protected override void SetFullName()
         {
-            mFullName = Application.Namespace + "." + Utils.GetILSafeValue(mName);
+            mFullName = "'" + Application.Namespace + "'." + Utils.GetILSafeValue(mName);
         }
 
 
@@ -2235,8 +2235,8 @@ namespace Elmerio.TD.Compiler.DOM
         {
             String iFaceName = Utils.GetILSafeValue("I" + mName);
             
-            if (!interfaces.Contains(Application.Namespace + "." + iFaceName))
-                interfaces.Add(Application.Namespace + "." + iFaceName);
+            if (!interfaces.Contains("'" + Application.Namespace + "'." + iFaceName))
+                interfaces.Add("'" + Application.Namespace + "'." + iFaceName);
 
             for (int i = 0; i < mClasses.Count; i++)
             {
