@@ -107,6 +107,46 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         }
 
         [Fact]
+        public void WindowClassesAssembleAndTheirActionsReachTheirWindows()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "domwincls" + Guid.NewGuid().ToString("N"));
+            ProgramBuilder b = new ProgramBuilder("ClassApp", CompileTarget.WPF);
+            b.App.AppPath = dir;
+            GUIClass formClass = b.WindowClass("clsForm", Datatype.Form);
+            b.Var(formClass, "nOpened", Datatype.Decimal, false, 0);
+            b.Line(b.Function(formClass, "Title", Datatype.String, new object[0]), StatementType.Return, "SalNumberToStrX(nOpened, 0)");
+            CodeBlock code = b.Message(formClass, "SAM_Create");
+            b.Line(code, StatementType.Set, "nOpened = nOpened + 1");
+            b.Line(code, StatementType.Call, "SalSetWindowText(hWndForm, Title())");
+            b.Line(code, StatementType.Call, "SalSetFocus(hWndItem)");
+            GUIClass fieldClass = b.WindowClass("clsName", Datatype.TextBoxString);
+            b.Line(b.Function(fieldClass, "Label", Datatype.String, new object[0]), StatementType.Return, "'name'");
+            b.Line(b.Message(fieldClass, "SAM_Validate"), StatementType.Call, "SalSetWindowText(hWndItem, Label())");
+            Form form = b.Window(b.App, "frmMain", Datatype.Form);
+            form.BaseClass = "clsForm";
+            b.Control(form, "dfName", Datatype.TextBoxString).BaseClass = "clsName";
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            b.Assemble(dir, true);
+            string il = File.ReadAllText(Path.Combine(dir, "ClassApp.il"));
+            Assert.Contains("'ClassApp'.'frmMain'\n       extends 'ClassApp'.'clsForm'", il.Replace("\r", ""));
+            Assert.Contains(".field public class 'ClassApp'.'clsName' 'dfName'", il);
+
+            // A class's actions run on the object: its variables are fields, its functions are
+            // called on it, hWndForm is the form of its root window and hWndItem that form's
+            // current item, or in a control's class the root itself.
+            string create = Method(il, "'OnCreate'");
+            AssertInOrder(create, "ldfld valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal 'ClassApp'.'clsForm'::'nOpened'",
+                "stfld valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal 'ClassApp'.'clsForm'::'nOpened'");
+            Assert.Matches(@"ldarg\.0\s+ldfld class 'ClassApp'\.'IclsForm' 'ClassApp'\.'clsForm'::SAL\$myRoot\s+call .*SalWindows::GetWindowForm\(.*\s+" +
+                @"ldarg\.0\s+ldarg\.0\s+callvirt instance string 'ClassApp'\.'clsForm'::'Title'\(.*\s+call .*SalWin::'SetWindowText'", create);
+            Assert.Matches(@"SAL\$myRoot\s+call .*::GetWindowForm\(.*\s+call .*::GetWindowItem\(.*\s+call .*SalWindows::'SetFocus'", create);
+            Assert.Matches(@"ldarg\.0\s+ldfld class 'ClassApp'\.'IclsName' 'ClassApp'\.'clsName'::SAL\$myRoot\s+" +
+                @"ldarg\.0\s+ldarg\.0\s+callvirt instance string 'ClassApp'\.'clsName'::'Label'\(.*\s+call .*SalWin::'SetWindowText'", Method(il, "'OnValidate'"));
+        }
+
+        [Fact]
         public void ProgramWithErrorsIsReportedAndNotEmitted()
         {
             ProgramBuilder b = new ProgramBuilder("BrokenLib", CompileTarget.Library);

@@ -69,13 +69,9 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         /// </summary>
         public Class Class(string name, params string[] baseClasses)
         {
-            Class c = new Class(App);
-            c.hItem = mItem++;
-            c.Type = Datatype.Object;
-            c.Name = name;
+            Class c = Add(App, new Class(App), name, Datatype.Object);
             foreach (string baseClass in baseClasses)
                 c.AddBaseClass(baseClass);
-            App.AddChild(c);
             return c;
         }
 
@@ -118,22 +114,32 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         /// </summary>
         public Form Window(ISALDOM parent, string name, Datatype type)
         {
-            Form form = new Form(parent);
-            form.hItem = mItem++;
-            form.Type = type;
-            form.Name = name;
-            parent.AddChild(form);
-            return form;
+            return Add(parent, new Form(parent), name, type);
+        }
+
+        /// <summary>
+        /// A window class of the program (a form class, a data-field class ...).
+        /// </summary>
+        public GUIClass WindowClass(string name, Datatype type)
+        {
+            return Add(App, new GUIClass(App), name, type);
         }
 
         public Control Control(ISALDOM parent, string name, Datatype type)
         {
-            Control control = new Control(parent);
-            control.hItem = mItem++;
-            control.Type = type;
-            control.Name = name;
-            parent.AddChild(control);
-            return control;
+            return Add(parent, new Control(parent), name, type);
+        }
+
+        /// <summary>
+        /// The node, with its outline handle, type and name, added to its parent.
+        /// </summary>
+        private T Add<T>(ISALDOM parent, T node, string name, Datatype type) where T : SALDOMBase
+        {
+            node.hItem = mItem++;
+            node.Type = type;
+            node.Name = name;
+            parent.AddChild(node);
+            return node;
         }
 
         /// <summary>

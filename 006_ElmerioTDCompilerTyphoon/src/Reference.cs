@@ -172,7 +172,15 @@ namespace Elmerio.TD.Compiler.Typhoon
                 return AnalyzeQualified(hostFcn, argInfo, hItem);
 
             if (argInfo == null && Keywords.AnalyzeKeyword(BaseText, ctx))
+            {
+                // A keyword lists its steps from the window it names back to the object the code
+                // runs on, and they are taken from the last (as FunctionCall.Emit does).
+                ScopeSwitchList steps = new ScopeSwitchList();
+                foreach (ScopeSwitchInfo step in ScopeLoads)
+                    steps.AddFirst(step);
+                ScopeLoads = steps;
                 return true;
+            }
 
             string newReference = "";
             ISymbol found = null;
@@ -622,7 +630,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         /// <summary>
         /// One scope step: the enclosing object (this), an argument, a local or a field holding
-        /// the object whose member is reached next.
+        /// the object whose member is reached next, or the form of the window loaded before.
         /// </summary>
         public void EmitScopeLoad(ScopeSwitchInfo scopeInfo, bool setGlobalFrame)
         {
@@ -639,6 +647,11 @@ namespace Elmerio.TD.Compiler.Typhoon
                     break;
                 case ScopeSwitchType.ToLocalObject:
                     emit.AddCodeLine(OpCodes.Ldloc, scopeInfo.ScopeName, mhItem);
+                    break;
+                case ScopeSwitchType.ToContextForm:
+                    emit.AddCodeLine(OpCodes.Call, "class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ISalWindow " +
+                        Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalWindows::GetWindowForm(class " +
+                        Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ISalWindow)", mhItem);
                     break;
                 case ScopeSwitchType.ToObject:
                 case ScopeSwitchType.PushOn:

@@ -170,7 +170,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         WINDOW = WindowSymbol,
         Function = FunctionSymbol,
         eExternalFunction = FunctionSymbol,
-        Class = ClassSymbol,
+        Class = GUIClassSymbol,
         SymbolClass = ClassSymbol,
         FN_STATIC_CLASS = ClassSymbol,
         GUI = WindowSymbol,
