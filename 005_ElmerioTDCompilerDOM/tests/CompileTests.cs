@@ -223,19 +223,20 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Line(code, StatementType.Set, "a[0] = t");
             b.Line(code, StatementType.Set, "a[1] = new cShape");
             b.Line(code, StatementType.Set, "a[1].nSides = 5");
-            b.Line(code, StatementType.Set, "a[2] = new cTri");
             CodeLine loop = b.Line(code, StatementType.While, "i < 3");
             b.Line(loop, StatementType.Set, "nSum = nSum + a[i].Area()");
             b.Line(loop, StatementType.Set, "i = i + a[i].Count()");
-            b.Line(code, StatementType.Return, "s.Describe() || ' ' || SalNumberToStrX(nSum, 0)");
+            b.Line(code, StatementType.Set, "a[2] = new cTri");
+            b.Line(code, StatementType.Return, "s.Describe() || ' ' || SalNumberToStrX(nSum, 0) || ' ' || SalNumberToStrX(a[2].Count(), 0)");
 
             b.App.Compile();
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
             Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domcls" + Guid.NewGuid().ToString("N"))).GetType("ShapeLib.SAL_Globals");
 
             // The base-typed s runs cTri's Area and Kind, which reaches cShape's Kind; the array
-            // sums cTri's 6 and cShape's 5, stepping by the class-wide count 1, then 2.
-            Assert.Equal("tri/shape 6.0 11", Call(globals, "Shapes", null));
+            // sums cTri's 6 and cShape's 5, stepping by the class-wide count 1, then 2, which a
+            // new object leaves as it is.
+            Assert.Equal("tri/shape 6.0 11 3", Call(globals, "Shapes", null));
         }
 
         [Fact]
