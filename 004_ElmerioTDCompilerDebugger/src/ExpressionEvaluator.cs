@@ -285,12 +285,14 @@ namespace Elmerio.TD.Compiler.Debugger
 			}
 			else if(varRefDataType == Datatype.Date || varRefDataType == Datatype.TextBoxDateTime)
 			{
-				string val = null;
-				debugger.EvaluateFunctionCall("mscorlib!System.DateTime.Parse", 0, new string[] {value}, out val);
-				value = val;
-
+				// A Date variable keeps the text, which SetVariable converts to its SalDate.
 				if(varRefDataType == Datatype.TextBoxDateTime)
+				{
+					string val = null;
+					debugger.EvaluateFunctionCall("mscorlib!System.DateTime.Parse", 0, new string[] {value}, out val);
+					value = val;
 					setFunctionName = varTypeName + ".set_Value";
+				}
 			}			
 			else if(varRefDataType.IsDescendantOf(Datatype.Column))
 			{
@@ -322,8 +324,8 @@ namespace Elmerio.TD.Compiler.Debugger
 				if( rsn != StopReason.EvalComplete)
 					throw new Exception("set failed: " + rsn.ToString());
 			}
-			else
-				debugger.SetVariable(variableName, 0, value);
+			else if(!debugger.SetVariable(variableName, 0, value))
+				throw new Exception("set failed");
 
 		}
 
@@ -991,7 +993,7 @@ namespace Elmerio.TD.Compiler.Debugger
 				// A number literal or computed value for a Number parameter is made a SalDecimal in
 				// the debuggee, as the compiled call converts it.
 				if(IsLiteralValue(paramVal) && argInfo[argList.Count].ArgType == Datatype.Decimal)
-					debugger.EvaluateFunctionCall(ConvertILString(Datatype.Decimal.ToILString("")) + ".Parse", 0, new string[] {'"' + paramVal.Trim('"') + '"'}, out paramVal);
+					paramVal = ConvertString(paramVal, Datatype.Decimal);
 				argList.Add(paramVal);
 			}
 
@@ -1019,6 +1021,17 @@ namespace Elmerio.TD.Compiler.Debugger
 			return functionReturn;
 		}
 
+
+		/// <summary>
+		/// Converts a literal to a Number or Date in the debuggee as the compiled code converts a
+		/// String (SalDecimal.Parse, SalDate.StringToDate); returns the debugger variable holding it.
+		/// </summary>
+		internal string ConvertString(string literal, Datatype type)
+		{
+			string result = null;
+			debugger.EvaluateFunctionCall(ConvertILString(type.ToILString("")) + (type == Datatype.Date ? ".StringToDate" : ".Parse"), 0, new string[] {'"' + literal.Trim('"') + '"'}, out result);
+			return result;
+		}
 
 		/// <summary>
 		/// Chooses the window context expression passed to SAL functions that need one. It defaults

@@ -1378,7 +1378,7 @@ namespace Elmerio.TD.Compiler.Debugger
         }
         private void RunDelegate(object[] inputs, out object output)
         {
-            ArrayList l = new ArrayList();
+            SortedList<int, object> l = new SortedList<int, object>();
             string program = inputs[0] as string;
             string arguments = inputs[1] as string;
  
@@ -1389,10 +1389,10 @@ namespace Elmerio.TD.Compiler.Debugger
             // they can be recreated in the new process.
             if (this.Processes.HaveActive)
             {
-                // save all breakpoint locations so we can put them in the new debugging session.
+                // save all breakpoint locations by number so we can put them in the new debugging session.
                 foreach (MDbgBreakpoint bp in this.ActiveProcess.Breakpoints)
                 {
-                    l.Add(bp.Location);
+                    l.Add(bp.Number, bp.Location);
                 }
                 this.KillActiveProcess();
             }
@@ -1400,6 +1400,15 @@ namespace Elmerio.TD.Compiler.Debugger
             newProc = this.Processes.CreateLocalProcess(version);
             newProc.DebugMode = DebugModeFlag.Debug;
             newProc.CreateProcess(program, arguments);
+            // The engine numbers a new process's breakpoints from 1 again. Each saved breakpoint is
+            // created again under its own number, which its condition is kept by; the number of a
+            // removed one is taken by a breakpoint deleted at once.
+            for (int number = 1; number <= this.conditions.Count; number++)
+            {
+                MDbgBreakpoint bp = newProc.Breakpoints.CreateBreakpoint(l.ContainsKey(number) ? l[number] : new BreakpointLineNumberLocation("", 0));
+                if (!l.ContainsKey(number))
+                    bp.Delete();
+            }
             int bpNumber;
             // Pending breakpoints are applied after the process is created. Each is recorded again
             // through SetBreakpoint and may be numbered afresh. The pending list is then cleared.
@@ -1410,10 +1419,6 @@ namespace Elmerio.TD.Compiler.Debugger
                 this.SetBreakpoint(info.file, info.line, info.condition, out bpNumber);
             }
             this.initialBreakpoints.Clear();
-            foreach (object bp in l)
-            {
-                newProc.Breakpoints.CreateBreakpoint(bp);
-            }
             newProc.Go().WaitOne();
             // As in Go, a breakpoint whose condition is false is passed over. The stop is read
             // before the condition, whose evaluations stop the process again.
@@ -1516,6 +1521,17 @@ namespace Elmerio.TD.Compiler.Debugger
             if (vr == null || value.Length == 0)
             {
                 return;
+            }
+            // A Number or Date variable takes a number or text converted in the debuggee as the
+            // evaluator converts it; that evaluation resumes the process, so the variable is
+            // resolved again.
+            foreach (Datatype salType in new Datatype[] { Datatype.Decimal, Datatype.Date })
+            {
+                if (salType.ToILString("", false).EndsWith("]" + vr.TypeName) && (RepresentsPrimitiveValue(value) || value[0] == '"'))
+                {
+                    value = new ExpressionEvaluator(this).ConvertString(value, salType);
+                    vr = this.GetVariable(name, frameNumber);
+                }
             }
             CorValue val;
             if (RepresentsPrimitiveValue(value))

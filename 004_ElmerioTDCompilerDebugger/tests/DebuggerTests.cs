@@ -15,7 +15,7 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
 {
     /// <summary>
     /// The IDE's side of a debug session. The program's DOM holds Grade(Number n), Greet(String s)
-    /// and Square(Number i), compiled and assembled with ilasm; the MDbg stand-in is given a run of
+    /// and Square(Number i) with a Date local, compiled and assembled with ilasm; the MDbg stand-in is given a run of
     /// Greet calling Grade(75), its frames carrying the compiled methods and the outline hItems of
     /// the lines as source positions.
     /// </summary>
@@ -25,7 +25,7 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
         static readonly string Program = Path.Combine(Path.GetTempPath(), "dbg_" + Process.GetCurrentProcess().Id, "Sal.dll");
         static readonly Type Globals;
         static int item = 1;
-        static CodeLine gradeIf, gradeSet, gradeReturn, greetSet, greetReturn;
+        static CodeLine gradeIf, gradeSet, gradeReturn, greetSet, greetReturn, squareReturn;
 
         // A field of the object Greet's frames run in.
         public int nCalls = 3;
@@ -51,7 +51,7 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
             CodeBlock greet = Function(app, "Greet", Datatype.String, "s", Datatype.String, "sName", Datatype.String);
             greetSet = Line(greet, StatementType.Set, "s = s || Grade(75)");
             greetReturn = Line(greet, StatementType.Return, "'Hello, ' || s");
-            Line(Function(app, "Square", Datatype.Decimal, "i", Datatype.Decimal, "nUnused", Datatype.Decimal), StatementType.Return, "i * i");
+            squareReturn = Line(Function(app, "Square", Datatype.Decimal, "i", Datatype.Decimal, "dWhen", Datatype.Date), StatementType.Return, "i * i");
             app.Compile();
             Directory.CreateDirectory(Path.GetDirectoryName(Program));
             string il = Path.ChangeExtension(Program, ".il");
@@ -248,6 +248,22 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
         }
 
         [Fact]
+        public void NumberAndDateVariablesTakeTheTextTypedAndASetExpression()
+        {
+            Dictionary<string, object> squareVars = new Dictionary<string, object> { { "i", new SalDecimal(3m) }, { "dWhen", SalDate.Null }, { "SAL$WinCtx", null } };
+            Give(new[] { new MDbgFrame(Globals.GetMethod("Square"), File, squareReturn.hItem, 0, squareVars, null) });
+            Start(new TDDebugger(new MDbgEngine()), squareReturn);
+            Assert.True(debugger.SetVariable("i", 0, "12.5"));
+            Assert.True(debugger.SetVariable("dWhen", 0, "2024-01-31"));
+            Assert.Equal("Number: 12.5", debugger.Evaluate("i", new List<string>()));
+            Assert.Equal(new SalDate(new DateTime(2024, 1, 31)), squareVars["dWhen"]);
+            Assert.Equal("SET!", debugger.Evaluate("Set i = i + 1", new List<string>()));
+            Assert.Equal("SET!", debugger.Evaluate("Set dWhen = SalStrToDate('2025-02-28')", new List<string>()));
+            Assert.Equal("Number: 13.5", debugger.Evaluate("i", new List<string>()));
+            Assert.Equal(new SalDate(new DateTime(2025, 2, 28)), squareVars["dWhen"]);
+        }
+
+        [Fact]
         public void AnExpressionThatDoesNotAnalyseReturnsItsErrors()
         {
             GiveGreetRun();
@@ -310,6 +326,21 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
             Assert.Equal(gradeSet.hItem, debugger.CallStack[0].HItemLow);
             Then(debugger.Go);
             Assert.Equal(StopReason.ProcessExited, stops.Single().StopReason);
+        }
+
+        [Fact]
+        public void ARunAfterARemovalKeepsEachBreakpointsNumberAndCondition()
+        {
+            GiveGreetRun();
+            int first = Start(new TDDebugger(new IdeCompiler()), greetSet);
+            int never, last;
+            debugger.SetBreakpoint(File, gradeIf.hItem, "n = 10", out never);
+            debugger.SetBreakpoint(File, gradeReturn.hItem, out last);
+            debugger.RemoveBreakpoint(first);
+            Assert.Equal(StopReason.BreakpointHit, debugger.Run(Program, ""));
+            Assert.Equal(gradeReturn.hItem, debugger.CallStack[0].HItemLow);
+            debugger.RemoveBreakpoint(last);
+            Assert.Equal(StopReason.ProcessExited, debugger.Run(Program, ""));
         }
 
         [Fact]
