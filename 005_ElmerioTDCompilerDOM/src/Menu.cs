@@ -393,7 +393,7 @@ namespace Elmerio.TD.Compiler.DOM
             // Each call replaces any earlier Enabled When line. hItem ties later errors and debug
             // lines to the item where the expression was written.
             mEnabledWhen = new CodeLine(this);
-            mEnabledWhen.StatementType = StatementType.Expression;
+            mEnabledWhen.StatementType = StatementType.Assignment;
             mEnabledWhen.Text = MENU_EXPRESSION_VARAIBLE + " = " + expression;
             mEnabledWhen.hItem = hItem;
         }
@@ -406,7 +406,7 @@ namespace Elmerio.TD.Compiler.DOM
         public void SetCheckedWhen(string expression, int hItem)
         {
             mCheckedWhen = new CodeLine(this);
-            mCheckedWhen.StatementType = StatementType.Expression;
+            mCheckedWhen.StatementType = StatementType.Assignment;
             mCheckedWhen.Text = MENU_EXPRESSION_VARAIBLE + " = " + expression;
             mCheckedWhen.hItem = hItem;
         }

@@ -251,7 +251,9 @@ namespace Elmerio.TD.Compiler.Typhoon
                 // This is not a comment or select.  Use the parser to break apart the 
                 // statement into expression.
                 objParser.CurrenthItem = mhItem; // Line number for Error Message!
-                mRExpression = objParser.Parse(strLine, meStateType == StatementType.StateSet, ref mstrComment, ref mLExpression);
+                // A menu's or toolbar button's When text, "temp = expression", is an assignment
+                // too: its expression is the right-hand side.
+                mRExpression = objParser.Parse(strLine, meStateType == StatementType.StateSet || meStateType == StatementType.Assignment, ref mstrComment, ref mLExpression);
             }
             else
             {
@@ -379,6 +381,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                         break;
 
                     case StatementType.StateSet:
+                    case StatementType.Assignment:
                         AnalyzeSet(hostFcn);
                         break;
 
