@@ -356,9 +356,8 @@ namespace Elmerio.TD.Compiler.DOM
             {
                 if (mParent is Application)
                 {
-                    // Example: namespace "App" and name "Edit" give "App." followed by the IL-safe
-                    // form of "Edit".
-                    mFullName = Application.Namespace + "." + Utils.GetILSafeValue(mName);
+                    // Example: namespace "App" and name "Edit" give "'App'.'Edit'".
+                    mFullName = "'" + Application.Namespace + "'." + Utils.GetILSafeValue(mName);
                 }
                 else
                 {
@@ -369,10 +368,9 @@ namespace Elmerio.TD.Compiler.DOM
 					// Quotes are stripped before re-quoting. Otherwise the parent's quoting would
 					// sit in the middle of the new name.
 					mFullName = mFullName.Replace("'", "");
-					// The name is split at its first dot. The namespace part is kept as is and
-					// only the rest is made IL-safe, so this needs a dot in the parent's full
-					// name.
-					mFullName = mFullName.Substring(0, mFullName.IndexOf(".")) + "." + Utils.GetILSafeValue(mFullName.Substring(mFullName.IndexOf(".") + 1));
+					// The name is split at its first dot and both parts are quoted, so this
+					// needs a dot in the parent's full name.
+					mFullName = "'" + mFullName.Substring(0, mFullName.IndexOf(".")) + "'." + Utils.GetILSafeValue(mFullName.Substring(mFullName.IndexOf(".") + 1));
                 }
 			}
 			else
@@ -591,8 +589,8 @@ namespace Elmerio.TD.Compiler.DOM
 
 			CompilationContext.EmitEngine.AddCodeLine(System.Reflection.Emit.OpCodes.Ldarg_0, mhItem);
             // mFullName is expected to end in a quote. The last character is removed, the suffix
-            // is added and the quote is put back. Example: "'App.Edit'" becomes
-            // "'App.Edit$Cxt'::SetupMenuItems()".
+            // is added and the quote is put back. Example: "'App'.'Edit'" becomes
+            // "'App'.'Edit$Cxt'::SetupMenuItems()".
             CompilationContext.EmitEngine.AddCodeLine(System.Reflection.Emit.OpCodes.Call, "instance void " + mFullName.Substring(0, mFullName.Length - 1) + suffix + "\'::SetupMenuItems()", mhItem);
             CompilationContext.EmitEngine.EndMethod(ref saveOffset);
 			CompilationContext.EmitEngine.Add("  } // end of method " + mName + suffix + "::.ctor");
@@ -1419,7 +1417,7 @@ namespace Elmerio.TD.Compiler.DOM
 			{
 				if (mIsNamedMenu && mEmitAsContext)
 				{
-					// Example: "'App.Edit'" becomes "'App.Edit$Cxt'" during the context pass.
+					// Example: "'App'.'Edit'" becomes "'App'.'Edit$Cxt'" during the context pass.
 					return mFullName.Substring(0, mFullName.Length - 1) + "$Cxt\'";
 				}
 				else
