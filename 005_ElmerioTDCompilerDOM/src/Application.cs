@@ -286,9 +286,14 @@ namespace Elmerio.TD.Compiler.DOM
 
             // Functions, variables, constants and external functions are in the global class;
             // application messages go to the startup class of an executable, and a library has none.
+            // A window's named menus, and those of the windows in it, are classes of their own.
             foreach (ISALDOM child in mChildren)
                 if (!(child is Variable || child is Constant || child is ExternalLibrary || child is Function))
+                {
                     child.Emit();
+                    if (child is FormBase && (child as FormBase).HasNamedMenuDefinitions)
+                        (child as FormBase).EmitFormNamedMenus();
+                }
             for (int i = 0; i < mAutoClasses.Count; i++)
                 mAutoClasses[i].Emit();
 
