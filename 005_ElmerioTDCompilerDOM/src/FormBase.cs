@@ -1697,7 +1697,7 @@ namespace Elmerio.TD.Compiler.DOM
 
         protected override void EmitXamlControlChildren(List<ISALDOM> wpfControlList)
         {
-            if (HasChildControl())
+            if (HasChildControl() || mHasMenu || InheritsMenu())
             {
                 XamlEngine.Instance.Writer.WriteString(Environment.NewLine);
                 string runtimeWpfPrefix = XamlEngine.Instance.NSMap.GetPrefix("Elmerio.TD.Runtime.Wpf.Emulation");
