@@ -147,6 +147,51 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         }
 
         [Fact]
+        public void MenusWithEnabledAndCheckedWhenAssemble()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "dommenu" + Guid.NewGuid().ToString("N"));
+            ProgramBuilder b = new ProgramBuilder("MenuApp", CompileTarget.WPF);
+            b.App.AppPath = dir;
+            b.Var(b.App, "gbReady", Datatype.Boolean, false, 0);
+            b.Menu(b.Menu(b.App, "mnuEdit", named: true), "&Copy");
+            Form form = b.Window(b.App, "frmMain", Datatype.Form);
+            b.Menu(b.Menu(form, "mnuTools", named: true), "&Options");
+            Menu file = b.Menu(form, "&File", popup: true);
+            file.SetEnabledWhen("gbReady", file.hItem);
+            Menu save = b.Menu(file, "&Save");
+            save.SetEnabledWhen("gbReady", save.hItem);
+            save.SetCheckedWhen("NOT gbReady", save.hItem);
+            b.Menu(form, "mnuTools", instance: true);
+            b.Menu(form, "mnuEdit", instance: true);
+            b.Menu(b.Menu(b.MDIWindow("mdiMain"), "&Window", popup: true), "&Tile");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            b.Assemble(dir, true);
+            string il = File.ReadAllText(Path.Combine(dir, "MenuApp.il"));
+
+            // Opening File sets its item's Enabled and Checked from their expressions; the menu
+            // bar's redraw sets File's own and resets the named menus.
+            string emulation = "[Elmerio.TD.Runtime.Wpf.Emulation]Elmerio.TD.Runtime.Wpf.Emulation.ImageMenuItem";
+            AssertInOrder(Method(il, "Connect"), "ldftn instance void 'MenuApp'.'frmMain'::'frmMain__RedrawMenuBar'()", Windows + "SalForm::add_RedrawMenuBar(",
+                "ldvirtftn instance void 'MenuApp'.'frmMain'::'menu_File_Popup'(", emulation + "::add_Popup(");
+            AssertInOrder(Method(il, "'menu_File_Popup'"),
+                "'frmMain'::'menu_File_0'", "ldsfld bool 'MenuApp'.SAL$Globals::'gbReady'", emulation + "::set_Enabled(bool)",
+                "'frmMain'::'menu_File_0'", "ldsfld bool 'MenuApp'.SAL$Globals::'gbReady'", "ldc.i4.0", "ceq", emulation + "::set_Checked(bool)");
+            AssertInOrder(Method(il, "frmMain__RedrawMenuBar"), "'frmMain'::'menu_File'", "'gbReady'", emulation + "::set_Enabled(bool)",
+                "MenuApp.frmMain_mnuTools::ResetEnabled()", "MenuApp.mnuEdit::ResetEnabled()");
+            Assert.Contains(".class public auto ansi beforefieldinit 'MenuApp'.'mnuEdit'\n", il.Replace("\r", ""));
+            Assert.Contains(".class public auto ansi beforefieldinit 'MenuApp'.'frmMain_mnuTools'\n", il.Replace("\r", ""));
+
+            // The MDI window has no controls, and its menu bar is still written.
+            XmlDocument xaml = new XmlDocument();
+            xaml.Load(Path.Combine(dir, XamlEngine.XAML_DIR_NAME, "mdiMain.xaml"));
+            XmlElement bar = (XmlElement)xaml.DocumentElement.FirstChild.FirstChild;
+            Assert.Equal("MainMenu", bar.LocalName);
+            Assert.Equal("menu_Window", ((XmlElement)bar.FirstChild).GetAttribute("x:Name"));
+        }
+
+        [Fact]
         public void ProgramWithErrorsIsReportedAndNotEmitted()
         {
             ProgramBuilder b = new ProgramBuilder("BrokenLib", CompileTarget.Library);

@@ -125,6 +125,28 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             return Add(App, new GUIClass(App), name, type);
         }
 
+        public MDI MDIWindow(string name)
+        {
+            return Add(App, new MDI(App), name, Datatype.MDI);
+        }
+
+        /// <summary>
+        /// A menu item of a window, a menu or the application, its flags set before its name as
+        /// the IDE does: a named menu, an instance of one (named as the named menu), or an item
+        /// named by its text.
+        /// </summary>
+        public Menu Menu(ISALDOM parent, string name, bool popup = false, bool named = false, bool instance = false)
+        {
+            Menu menu = new Menu(parent);
+            menu.hItem = mItem++;
+            menu.IsPopup = popup;
+            menu.IsNamedMenu = named;
+            menu.IsNamedMenuInstance = instance;
+            menu.Name = name;
+            parent.AddChild(menu);
+            return menu;
+        }
+
         public Control Control(ISALDOM parent, string name, Datatype type)
         {
             return Add(parent, new Control(parent), name, type);
