@@ -88,7 +88,7 @@ Public Class SalForm
 
     Public Function EndDialog(ByVal result As Long) As Boolean
         ReturnValue = result
-        Me.Close()
+        DestroyWindowInt()
         Return True
     End Function
 End Class

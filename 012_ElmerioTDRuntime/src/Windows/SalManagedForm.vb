@@ -1080,6 +1080,8 @@ Namespace Windows
 
         ' Recurse the hierachy firing the destroyed message required for some controls
         Protected Sub FireDestroyMessage(ByVal frm As SalManagedForm)
+            ' A form gets SAM_Destroy once: from then on it is closed, and SendMsg drops its messages.
+            If frm.IsClosed Then Return
             Try
                 ' The parent form
                 Dim ptrParent As Form
@@ -1104,7 +1106,21 @@ Namespace Windows
                 ' Send a destroy message to the form to allow for clean-up processing
                 SalWindows.SendMsg(frm, 4098, 0, 0)
                 frm.SendMsgToChildrenOfContainer(4098, 0, 0)
+                frm.IsClosed = True
             End Try
+        End Sub
+
+        ' The user's close (close box, system menu) sends SAM_Close, to the handlers only, and
+        ' FALSE from its actions keeps the form open. SalDestroyWindow (CloseByApp), a form already
+        ' destroyed and a form whose owner is closing close without it.
+        Protected Overrides Sub OnClosing(ByVal e As CancelEventArgs)
+            MyBase.OnClosing(e)
+            Dim ownerForm As SalManagedForm = TryCast(Owner, SalManagedForm)
+            If Not (CloseByApp OrElse IsClosed OrElse (ownerForm IsNot Nothing AndAlso ownerForm.ClosingHasBegun)) Then
+                Dim result As Object = SalWindows.SendMsg(Me, SalWindows.SAM_Close, 0, 0, False)
+                e.Cancel = result IsNot Nothing AndAlso Not SalMsgUtils.ToBool(result)
+            End If
+            ClosingHasBegun = Not e.Cancel
         End Sub
 
     Private Shared formToPrint As ISalTopLevelWindow
@@ -1256,6 +1272,7 @@ Namespace Windows
 
     Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
       MyBase.OnFormClosed(e)
+      FireDestroyMessage(Me)
       ' After AppQuit, the form stays in allForms and its menu items stay registered.
       If m_AppExited Then
         Exit Sub
@@ -1283,6 +1300,7 @@ Namespace Windows
           If allForms.Contains(f) Then
             SalWindows.SendMsg(f, 4098, 0, 0)
             f.SendMsgToChildrenOfContainer(4098, 0, 0)
+            f.IsClosed = True
           End If
         Next
         ' Set before Shutdown, so forms closed during shutdown skip the menu and list cleanup in
