@@ -838,8 +838,8 @@ namespace Elmerio.TD.Compiler.DOM
             // The item is not native to us - check the child parent items, if we have one
             ISymbol childSymbol;
             // Parents are searched in declaration order and the first hit wins; a hit through a
-            // delegated parent adds a cast via its SAL$ field at the front of the scope list, so
-            // outer switches come before inner ones.
+            // delegated parent adds a cast via its SAL$ field after the parent's own switches, so
+            // inner switches come before outer ones (as a window class's are).
             for (int i = 0; i < mClasses.Count; i++)
             {
                 childSymbol = (mClasses[i] as ISymbol);
@@ -847,7 +847,7 @@ namespace Elmerio.TD.Compiler.DOM
                 {
                     if (i != mClassWithTrueInheritance)
                     {
-                        scopeList.AddFirst(ScopeSwitchType.cast, "class " + childSymbol.FullName + " " + mFullName + "::SAL$" + childSymbol.SymbolName);
+                        scopeList.Add(ScopeSwitchType.cast, "class " + childSymbol.FullName + " " + mFullName + "::SAL$" + childSymbol.SymbolName);
                     }
                     return true;
                 }

@@ -1010,8 +1010,8 @@ namespace Elmerio.TD.Compiler.Typhoon
                 }
                 else {
                     // Value-type targets and enum-scoped local calls need Call, because callvirt
-                    // needs an object reference; a ..name call reaches the base class's own function.
-                    OpCode callInstruction = (mUseLocalCall || mCallAgainstValueType || mFunctionRef.IsDoubleDotted) ? OpCodes.Call : OpCodes.Callvirt;
+                    // needs an object reference.
+                    OpCode callInstruction = (mUseLocalCall || mCallAgainstValueType) ? OpCodes.Call : OpCodes.Callvirt;
                     CompilationContext.EmitEngine.AddCodeLine(callInstruction, "instance " + mFunctionRef.ConvertedValue + "(" + argList + ")", mhItem);
                 }
 
@@ -1030,6 +1030,29 @@ namespace Elmerio.TD.Compiler.Typhoon
             else { // HARDCODE:
                 EmitHardCoded();
             }
+        }
+
+        /// <summary>
+        /// The window context of a functional class's function, the item it passes on: GetItemContext
+        /// of the context it was given and the class's root.
+        /// </summary>
+        internal static void EmitClassItemContext(string classFullName, int hItem)
+        {
+            //loading the variable of type SalWindow located within the systemmethod
+            //using class this to cast
+            string buff = Utils.GetInterfaceName(classFullName);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, hItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, "SAL$WinCtx", hItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, hItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, "class " +
+                buff + " " +
+                classFullName + "::SAL$myRoot", hItem);
+
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call,
+                "instance object [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.SalFunctionalClass::GetItemContext(object, object)", hItem);
+            // Without a window the context is the class's root, which is no window: null.
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Isinst, Utils.GetIL(RuntimeAssembly.Windows) +
+                "Elmerio.TD.Runtime.Windows.ISalWindow", hItem);
         }
 
         private void EmitAsNoOp()
@@ -1551,21 +1574,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                 // Class methods get the window from GetItemContext, using the passed context and
                 // the class's root.
                 if (mHostFunc.ParentSymbol != null && mHostFunc.ParentSymbol.SymbolType == SymbolType.ClassSymbol) {
-                    //loading the variable of type SalWindow located within the systemmethod
-                    //using class this to cast
-                    string buff = Utils.GetInterfaceName(mHostFunc.ParentSymbol.FullName);
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, "SAL$WinCtx", mhItem);
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, "class " +
-                        buff + " " +
-                        mHostFunc.ParentSymbol.FullName + "::SAL$myRoot", mhItem);
-
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call,
-                        "instance object [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.SalFunctionalClass::GetItemContext(object, object)", mhItem);
-                    // Without a window the context is the class's root, which is no window: null.
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Isinst, Utils.GetIL(RuntimeAssembly.Windows) +
-                        "Elmerio.TD.Runtime.Windows.ISalWindow", mhItem);
+                    EmitClassItemContext(mHostFunc.ParentSymbol.FullName, mhItem);
                 }
                 else {
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, "SAL$WinCtx", mhItem);

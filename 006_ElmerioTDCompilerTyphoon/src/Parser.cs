@@ -197,7 +197,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         /// <summary>
         /// name[index, ...] followed by any number of .name or ..name parts, each with its own
-        /// index. A leading ..name is the member as the class's base class has it.
+        /// index. A leading ..name is the late-bound call, found as an unqualified name is.
         /// </summary>
         private Reference ParseReference()
         {

@@ -173,19 +173,12 @@ namespace Elmerio.TD.Compiler.Typhoon
 
             if (argInfo == null && Keywords.AnalyzeKeyword(BaseText, ctx))
             {
-                // A keyword lists its steps from the window it names back to the object the code
-                // runs on, and they are taken from the last (as FunctionCall.Emit does).
-                ScopeSwitchList steps = new ScopeSwitchList();
-                foreach (ScopeSwitchInfo step in ScopeLoads)
-                    steps.AddFirst(step);
-                ScopeLoads = steps;
+                ScopeLoads = FromLast(ScopeLoads);
                 return true;
             }
 
             string newReference = "";
             ISymbol found = null;
-            if (IsDoubleDotted)
-                return AnalyzeBaseMember(hostFcn, argInfo, hItem);
             bool local = hostFcn != null && hostFcn.FindItem(BaseText, ref newReference, ref found, ScopeLoads, true);
             if (!local)
             {
@@ -205,7 +198,8 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         /// <summary>
         /// "a.b": b is looked up in the class of a. A class qualifier reaches its static members,
-        /// an object qualifier its instance members.
+        /// and in a class that is or derives from it its functions; an object qualifier reaches its
+        /// instance members.
         /// </summary>
         private bool AnalyzeQualified(ISymbol hostFcn, ArgInfoList argInfo, int hItem)
         {
@@ -224,33 +218,46 @@ namespace Elmerio.TD.Compiler.Typhoon
                     ErrorSeverity.Default, hItem, mQualifier.BaseText + "." + BaseText);
                 return false;
             }
+            ISymbol hostClass = hostFcn != null ? hostFcn.ParentSymbol : null;
+            if (isClass && found is IFunctionSymbol && !(found is ExternalFunction) && hostClass != null &&
+                (hostClass == scope || hostClass.DerivesFrom(scope)))
+            {
+                // That class's version, called on this object through its non-virtual wrapper.
+                ((IFunctionSymbol)found).ClassQualifiedFlag = true;
+                ScopeLoads.Add(ScopeSwitchType.This);
+                Resolve(found, newReference, argInfo, hostFcn, false);
+                ConvertedValue = ConvertedValue.Replace("::'" + found.SymbolName + "'", "::'" + found.ParentSymbol.SymbolName + "$" + found.SymbolName + "'");
+                return true;
+            }
+            if (!isClass && found is IFunctionSymbol && ScopeLoads.Count > 0 && ScopeLoads.First.Value.SwitchType == ScopeSwitchType.cast)
+            {
+                // A function of a second base class: the class's delegation method, which reaches
+                // it through the class's SAL$ field.
+                ScopeLoads.Clear();
+                Resolve(found, newReference, argInfo, hostFcn, true);
+                ConvertedValue = ConvertedValue.Replace(found.ParentSymbol.FullName + "::", scope.FullName + "::");
+                return true;
+            }
             Resolve(found, newReference, argInfo, hostFcn, !isClass);
             return true;
         }
 
         /// <summary>
-        /// "..name" in a class's function: the member of the class it derives from, reached on this
-        /// object (a function of it is called without virtual dispatch).
+        /// A keyword lists its steps from the window it names back to the object the code runs on,
+        /// and a lookup from the member it finds back to the object it starts from (the object the
+        /// code runs on, or the qualifier): they are taken from the last (as FunctionCall.Emit does).
         /// </summary>
-        private bool AnalyzeBaseMember(ISymbol hostFcn, ArgInfoList argInfo, int hItem)
+        private static ScopeSwitchList FromLast(ScopeSwitchList steps)
         {
-            ISymbol baseClass = hostFcn != null && hostFcn.ParentSymbol != null ? hostFcn.ParentSymbol.ClassSymbol : null;
-            string newReference = "";
-            ISymbol found = null;
-            if (baseClass == null || !baseClass.FindItem(BaseText, ref newReference, ref found, ScopeLoads, true))
-            {
-                CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze,
-                    argInfo != null ? ErrorCode.CompileUndefinedFunction : ErrorCode.CompileReferenceUnknown,
-                    ErrorSeverity.Default, hItem, ".." + BaseText);
-                return false;
-            }
-            ScopeLoads.AddFirst(new ScopeSwitchInfo(ScopeSwitchType.This));
-            Resolve(found, newReference, argInfo, hostFcn, false);
-            return true;
+            ScopeSwitchList fromLast = new ScopeSwitchList();
+            foreach (ScopeSwitchInfo step in steps)
+                fromLast.AddFirst(step);
+            return fromLast;
         }
 
         private void Resolve(ISymbol found, string newReference, ArgInfoList argInfo, ISymbol hostFcn, bool throughObject)
         {
+            ScopeLoads = FromLast(ScopeLoads);
             Symbol = found;
             ConvertedType = found.DataType;
             IsArray = found.DataType.IsArray;
@@ -653,8 +660,12 @@ namespace Elmerio.TD.Compiler.Typhoon
                         Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalWindows::GetWindowForm(class " +
                         Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ISalWindow)", mhItem);
                     break;
+                case ScopeSwitchType.ToContextItem:
+                    FunctionCall.EmitClassItemContext(scopeInfo.ScopeName, mhItem);
+                    break;
                 case ScopeSwitchType.ToObject:
                 case ScopeSwitchType.PushOn:
+                case ScopeSwitchType.cast:
                     emit.AddCodeLine(OpCodes.Ldfld, scopeInfo.ScopeName, mhItem);
                     break;
                 case ScopeSwitchType.ParentObject:
