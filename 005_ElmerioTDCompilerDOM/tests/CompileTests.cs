@@ -207,7 +207,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Var(tri, "nBase", Datatype.Decimal, false, 0);
             b.Var(tri, "nHeight", Datatype.Decimal, false, 1);
             b.Line(b.Function(tri, "Area", Datatype.Decimal, new object[0]), StatementType.Return, "nBase * nHeight / 2");
-            b.Line(b.Function(tri, "Kind", Datatype.String, new object[0]), StatementType.Return, "'tri/' || ..Kind()");
+            b.Line(b.Function(tri, "Kind", Datatype.String, new object[0]), StatementType.Return, "'tri'");
 
             Datatype shapes = Datatype.Object;
             shapes.IsArray = true;
@@ -233,10 +233,48 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
             Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domcls" + Guid.NewGuid().ToString("N"))).GetType("ShapeLib.SAL_Globals");
 
-            // The base-typed s runs cTri's Area and Kind, which reaches cShape's Kind; the array
-            // sums cTri's 6 and cShape's 5, stepping by the class-wide count 1, then 2, which a
+            // The base-typed s runs cTri's Area and Kind; the array sums cTri's 6 and cShape's 5, stepping by the class-wide count 1, then 2, which a
             // new object leaves as it is.
-            Assert.Equal("tri/shape 6.0 11 3", Call(globals, "Shapes", null));
+            Assert.Equal("tri 6.0 11 3", Call(globals, "Shapes", null));
+        }
+
+        [Fact]
+        public void ClassFunctionsReachTheirClassesVersionsSecondBasesAndTheirItem()
+        {
+            ProgramBuilder b = new ProgramBuilder("BindLab", CompileTarget.Console);
+            b.Line(b.Function(b.Class("cAnimal"), "Sound", Datatype.String, new object[0]), StatementType.Return, "'...'");
+            Class dog = b.Class("cDog", "cAnimal");
+            b.Line(b.Function(dog, "Sound", Datatype.String, new object[0]), StatementType.Return, "'woof'");
+            b.Line(b.Function(dog, "Both", Datatype.String, new object[0]), StatementType.Return, "Sound() || '/' || cAnimal.Sound()");
+            Class cBase = b.Class("cBase");
+            b.Line(b.Function(cBase, "Kind", Datatype.String, new object[0]), StatementType.Return, "'base'");
+            b.Line(b.Function(cBase, "Say", Datatype.String, new object[0]), StatementType.Return, "'I am ' || ..Kind()");
+            b.Line(b.Function(b.Class("cDerived", "cBase"), "Kind", Datatype.String, new object[0]), StatementType.Return, "'derived'");
+            Class left = b.Class("cLeft");
+            b.Var(left, "nLeft", Datatype.Decimal, false, 0);
+            b.Line(b.Function(left, "LeftName", Datatype.String, new object[0]), StatementType.Return, "'left'");
+            Class right = b.Class("cRight");
+            b.Var(right, "nRight", Datatype.Decimal, false, 0);
+            b.Line(b.Function(right, "RightName", Datatype.String, new object[0]), StatementType.Return, "'right'");
+            CodeBlock code = b.Function(b.Class("cBoth", "cLeft", "cRight"), "Names", Datatype.String, new object[0]);
+            b.Line(code, StatementType.Set, "nLeft = 1");
+            b.Line(code, StatementType.Set, "nRight = 2");
+            b.Line(code, StatementType.Return, "LeftName() || RightName() || SalNumberToStrX(nLeft + nRight * 10, 0)");
+            b.Line(b.Function(b.Class("cWhere"), "NoItem", Datatype.Boolean, new object[0]), StatementType.Return, "hWndItem = hWndNULL");
+
+            code = b.Function("Run", Datatype.String, new object[0], "d", Datatype.Object, "e", Datatype.Object, "o", Datatype.Object, "w", Datatype.Object);
+            string[] classes = { "cDog", "cDerived", "cBoth", "cWhere" };
+            foreach (Variable local in ((ISALDOM)code.Parent).Children.OfType<Variable>())
+                local.BaseClass = classes[local.Position];
+            b.Line(code, StatementType.Return, "d.Both() || ' ' || e.Say() || ' ' || o.Names() || ' ' || o.RightName() || ' ' || SalNumberToStrX(w.NoItem(), 0)");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "dombind" + Guid.NewGuid().ToString("N")), true).GetType("BindLab.SAL$Globals");
+
+            // cAnimal.Sound() reaches cAnimal's version on the cDog object and ..Kind() the object's
+            // own; cRight's members live in cBoth's SAL$cRight object; with no window, hWndItem is null.
+            Assert.Equal("woof/... I am derived leftright21 right 1", Call(globals, "Run", null));
         }
 
         [Fact]
