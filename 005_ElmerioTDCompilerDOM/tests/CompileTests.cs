@@ -259,7 +259,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             CodeBlock code = b.Function(b.Class("cBoth", "cLeft", "cRight"), "Names", Datatype.String, new object[0]);
             b.Line(code, StatementType.Set, "nLeft = 1");
             b.Line(code, StatementType.Set, "nRight = 2");
-            b.Line(code, StatementType.Return, "LeftName() || RightName() || SalNumberToStrX(nLeft + nRight * 10, 0)");
+            b.Line(code, StatementType.Return, "LeftName() || RightName() || cRight.RightName() || SalNumberToStrX(nLeft + nRight * 10, 0)");
             b.Line(b.Function(b.Class("cWhere"), "NoItem", Datatype.Boolean, new object[0]), StatementType.Return, "hWndItem = hWndNULL");
 
             code = b.Function("Run", Datatype.String, new object[0], "d", Datatype.Object, "e", Datatype.Object, "o", Datatype.Object, "w", Datatype.Object);
@@ -273,8 +273,9 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "dombind" + Guid.NewGuid().ToString("N")), true).GetType("BindLab.SAL$Globals");
 
             // cAnimal.Sound() reaches cAnimal's version on the cDog object and ..Kind() the object's
-            // own; cRight's members live in cBoth's SAL$cRight object; with no window, hWndItem is null.
-            Assert.Equal("woof/... I am derived leftright21 right 1", Call(globals, "Run", null));
+            // own; cRight's members, qualified or not, live in cBoth's SAL$cRight object; with no
+            // window, hWndItem is null.
+            Assert.Equal("woof/... I am derived leftrightright21 right 1", Call(globals, "Run", null));
         }
 
         [Fact]

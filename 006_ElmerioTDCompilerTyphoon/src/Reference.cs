@@ -219,11 +219,25 @@ namespace Elmerio.TD.Compiler.Typhoon
                 return false;
             }
             ISymbol hostClass = hostFcn != null ? hostFcn.ParentSymbol : null;
-            if (isClass && found is IFunctionSymbol && !(found is ExternalFunction) && hostClass != null &&
-                (hostClass == scope || hostClass.DerivesFrom(scope)))
+            bool classFunction = isClass && found is IFunctionSymbol && !(found is ExternalFunction) && hostClass != null;
+            FoundSymbolInfo reached = null;
+            if (classFunction && hostClass != scope && !hostClass.DerivesFrom(scope))
+            {
+                // A class that has it through a second base reaches it through the SAL$ fields on the way.
+                FoundSymbolInfoList inherited = new FoundSymbolInfoList();
+                hostClass.FindAllInheritedItems(found.SymbolName, false, inherited, new List<string>());
+                reached = inherited.Find(info => info.Method == found);
+            }
+            if (classFunction && (hostClass == scope || hostClass.DerivesFrom(scope) || reached != null))
             {
                 // That class's version, called on this object through its non-virtual wrapper.
                 ((IFunctionSymbol)found).ClassQualifiedFlag = true;
+                if (reached != null)
+                {
+                    ScopeLoads.Clear();
+                    for (int i = reached.ScopeSwitches.Count - 1; i >= 0; i--)
+                        ScopeLoads.Add(ScopeSwitchType.cast, "class " + reached.ScopeSwitches[i]);
+                }
                 ScopeLoads.Add(ScopeSwitchType.This);
                 Resolve(found, newReference, argInfo, hostFcn, false);
                 ConvertedValue = ConvertedValue.Replace("::'" + found.SymbolName + "'", "::'" + found.ParentSymbol.SymbolName + "$" + found.SymbolName + "'");
