@@ -233,8 +233,8 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
             Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domcls" + Guid.NewGuid().ToString("N"))).GetType("ShapeLib.SAL_Globals");
 
-            // The base-typed s runs cTri's Area and Kind; the array sums cTri's 6 and cShape's 5, stepping by the class-wide count 1, then 2, which a
-            // new object leaves as it is.
+            // The base-typed s runs cTri's Area and Kind; the array sums cTri's 6 and cShape's 5,
+            // stepping by the class-wide count 1, then 2, which a new object leaves as it is.
             Assert.Equal("tri 6.0 11 3", Call(globals, "Shapes", null));
         }
 
