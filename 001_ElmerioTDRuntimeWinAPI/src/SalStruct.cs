@@ -198,7 +198,7 @@ namespace Elmerio.TD.Runtime.WinAPI
 					float flt = ByteArrayToFloat(fltArray);
 					// Round-trip formatting keeps every digit the float holds before parsing into
 					// a decimal; NaN or infinity fail to parse and return 0.
-					return decimal.Parse(flt.ToString("R"));
+					return decimal.Parse(flt.ToString("R"), System.Globalization.NumberStyles.Float);
 					}
 				else
 					return 0;
@@ -237,7 +237,7 @@ namespace Elmerio.TD.Runtime.WinAPI
 					double dbl = ByteArrayToDouble(dblArray);
 					// A double outside the decimal range throws OverflowException and the method
 					// returns 0.
-					return decimal.Parse(dbl.ToString("R"));
+					return decimal.Parse(dbl.ToString("R"), System.Globalization.NumberStyles.Float);
 				}
 				else
 					return 0;
