@@ -137,16 +137,9 @@ namespace Elmerio.TD.Runtime.WinAPI
 					return false;
 				}
 
-				// A nonzero idNewItem is used as the insert position, so a value past the item
-				// count throws and returns false.
-				if (idNewItem != 0)
-				{
-					menu.Items.Insert((int)idNewItem, item);
-				}
-				else
-				{
-					menu.Items.Add(item);
-				}
+				// idNewItem is a command id, not a position, so the item is always appended
+				// at the end of the menu.
+				menu.Items.Add(item);
 			}
 			catch (Exception ex)
 			{
