@@ -159,9 +159,9 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 				{
 					if (returnValue.Prefix.Equals("NUMBER") && returnValue.Value.GetType().IsEnum)
 					{
-						// Parsing the member's own name yields the boxed enum again. The (int)
-						// unboxing requires the enum's underlying type to be int.
-						enumValue = (int)Enum.Parse(returnValue.Value.GetType(), returnValue.Value.ToString());
+						// Parsing the member's own name yields the boxed enum again. Its underlying
+						// value is then converted to int, whatever the enum's underlying type.
+						enumValue = Convert.ToInt32(Enum.Parse(returnValue.Value.GetType(), returnValue.Value.ToString()));
 						returnValue.Value = enumValue;
 					}
 				}
