@@ -196,6 +196,14 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
         // Overload == operator
         public static bool operator ==(GAssembly assemblyThis, GAssembly assemblyThat)
         {
+            if (ReferenceEquals(assemblyThis, assemblyThat))
+            {
+                return true;
+            }
+            if (ReferenceEquals(assemblyThis, null) || ReferenceEquals(assemblyThat, null) || assemblyThis.NETAssembly == null || assemblyThat.NETAssembly == null)
+            {
+                return false;
+            }
             if (assemblyThis.NETAssembly.FullName.Equals(assemblyThat.NETAssembly.FullName))
             {
                 return true;
@@ -206,11 +214,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
         // Overload != operator
         public static bool operator !=(GAssembly assemblyThis, GAssembly assemblyThat)
         {
-            if (assemblyThis.NETAssembly.FullName.Equals(assemblyThat.NETAssembly.FullName))
-            {
-                return false;
-            }
-            return true;
+            return !(assemblyThis == assemblyThat);
         }
 
     }
