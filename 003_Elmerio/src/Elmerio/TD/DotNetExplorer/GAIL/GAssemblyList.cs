@@ -178,12 +178,16 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 			{
 				try
 				{
-					refAssembly = new GACAssembly( value );
+					refAssembly = FindByFullName( value.FullName );
 
-					assembly.ReferencedAssemblies.Add( refAssembly );
-					if ( !this.Contains( refAssembly ) )
+					if ( refAssembly == null )
 					{
+						refAssembly = new GACAssembly( value );
 						this.Add( refAssembly );
+					}
+					if ( !assembly.ReferencedAssemblies.Contains( refAssembly ) )
+					{
+						assembly.ReferencedAssemblies.Add( refAssembly );
 					}
 				}
 				catch ( Exception e )
@@ -297,6 +301,19 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 					}
 				}
 			}
+		}
+
+		private IGAssembly FindByFullName( string fullName )
+		{
+			foreach ( IGAssembly value in this )
+			{
+				if ( value.NETAssembly != null && value.NETAssembly.FullName.Equals( fullName, StringComparison.OrdinalIgnoreCase ) )
+				{
+					return value;
+				}
+			}
+
+			return null;
 		}
 
 		private int FileComparison( string file1, string file2 )
