@@ -464,6 +464,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
         protected virtual bool SerializeSimpleType(CSalFunction function, ParameterInfo parameter, SalDataType salType)
         {
             bool rc = false;
+            string p_name = Common.IsReserveWord(parameter.Name) ? "_" + parameter.Name : parameter.Name;
             Type parameterType = parameter.ParameterType;
             if (parameterType.IsByRef)
             {
@@ -499,30 +500,30 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
                 switch (salType)
                 {
                     case SalDataType.Boolean:
-                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Boolean( " + parameter.Name + " , payLoad, " + isRef + " )");
+                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Boolean( " + p_name + " , payLoad, " + isRef + " )");
                         rc = true;
                         break;
                     case SalDataType.DateTime:
-                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_DateTime( " + parameter.Name + " , payLoad, " + isRef + " )");
+                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_DateTime( " + p_name + " , payLoad, " + isRef + " )");
                         rc = true;
                         break;
                     case SalDataType.Number:
                         if (parameter.ParameterType.IsEnum)
                         {
-                            function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Enum( " + parameter.Name + " , '" + s + "', payLoad )");
+                            function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Enum( " + p_name + " , '" + s + "', payLoad )");
                         }
                         else
                         {
-                            function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Number( " + parameter.Name + " , payLoad, '" + s + "', " + isRef + " )");
+                            function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Number( " + p_name + " , payLoad, '" + s + "', " + isRef + " )");
                         }
                         rc = true;
                         break;
                     case SalDataType.String:
-                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_String( " + parameter.Name + " , payLoad, " + isRef + " )");
+                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_String( " + p_name + " , payLoad, " + isRef + " )");
                         rc = true;
                         break;
                     case SalDataType.Binary:
-                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Binary( " + parameter.Name + " , payLoad, '" + s + "', " + isRef + " )");
+                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Binary( " + p_name + " , payLoad, '" + s + "', " + isRef + " )");
                         rc = true;
                         break;
                 }
@@ -535,26 +536,25 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
                 // The array is wrapped in Array and ArrayValues elements with its element type
                 // named. BYREFSTRING is added to the tag name for by-ref arrays.
                 function.AddLine("Set payLoad = payLoad || '<Array" + (parameter.ParameterType.IsByRef ? "BYREFSTRING" : "") + "><ArrayType>" + parameterType.GetElementType().FullName + "</ArrayType><ArrayValues>'");
-                function.AddLine("Call SalArrayGetUpperBound( " + parameter.Name + ", 1, _arrayLength )");
+                function.AddLine("Call SalArrayGetUpperBound( " + p_name + ", 1, _arrayLength )");
                 function.AddLine("Set _counter = 0");
-                function.AddLine("While _counter < _arrayLength");
+                function.AddLine("While _counter <= _arrayLength");
                 switch (salType)
                 {
                     case SalDataType.Boolean:
-                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Boolean( " + parameter.Name + "[_counter] , payLoad, FALSE )", 1);
+                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Boolean( " + p_name + "[_counter] , payLoad, FALSE )", 1);
                         break;
                     case SalDataType.DateTime:
-                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_DateTime( " + parameter.Name + "[_counter] , payLoad, FALSE )", 1);
+                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_DateTime( " + p_name + "[_counter] , payLoad, FALSE )", 1);
                         break;
                     case SalDataType.Number:
-                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Number( " + parameter.Name + "[_counter] , payLoad, '', FALSE )", 1);
+                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_Number( " + p_name + "[_counter] , payLoad, '', FALSE )", 1);
                         break;
                     case SalDataType.String:
-                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_String( " + parameter.Name + "[_counter] , payLoad, FALSE )", 1);
+                        function.AddLine("Call " + ObjPrefix + "__Base_Serialize_String( " + p_name + "[_counter] , payLoad, FALSE )", 1);
                         break;
                 }
-                // Counts from 0 up to the upper bound, so the item at the upper bound index is not
-                // included.
+                // Counts from 0 up to and including the upper bound index.
                 function.AddLine("Set _counter = _counter + 1", 1);
                 function.AddLine("Set payLoad = payLoad || '</ArrayValues></Array>'");
             }
@@ -619,11 +619,11 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
                 function.AddLocalVariable(new CSalVariable("_counter", SalDataType.Number));
                 function.AddLine("Call SalArrayGetUpperBound( " + p_name + ", 1, _arrayLength )");
                 function.AddLine("Set _counter = 0");
-                function.AddLine("While _counter < _arrayLength");
-                // The counter is raised before the element is used here, so indices run from 1 to
-                // the upper bound. The other loops start at 0.
-                function.AddLine("Set _counter = _counter + 1", 1);
+                function.AddLine("While _counter <= _arrayLength");
+                // The counter is raised after the element is used, so indices run from 0 to
+                // the upper bound, as in the other loops.
                 function.AddLine("Call " + p_name + "[_counter].__Base_Serialize_Object( payLoad )", 1);
+                function.AddLine("Set _counter = _counter + 1", 1);
             }
             rc = true;
             return rc;
@@ -692,6 +692,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
         protected virtual bool DeserializeComplexType(CSalFunction function, ParameterInfo parameter, SalDataType salType)
         {
             bool rc = true;
+            string p_name = string.IsNullOrEmpty(parameter.Name) ? SAL_RETURN_PARAMETER_NAME : Common.IsReserveWord(parameter.Name) ? "_" + parameter.Name : parameter.Name;
             Type parameterType = parameter.ParameterType;
             if (parameterType.IsByRef)
             {
@@ -708,7 +709,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
                 }
                 else
                 {
-                    function.AddLine("Call " + parameter.Name + ".__Base_Deserialize_Object( payLoad )");
+                    function.AddLine("Call " + p_name + ".__Base_Deserialize_Object( payLoad )");
                 }
             }
             else
@@ -727,7 +728,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
                 function.AddLine("While _counter < _arrayLength");
                 if (salType == SalDataType.ClassId)
                 {
-                    function.AddLine("Call " + parameter.Name + "[_counter].__Base_Deserialize_Object( payLoad )", 1);
+                    function.AddLine("Call " + p_name + "[_counter].__Base_Deserialize_Object( payLoad )", 1);
                 }
                 else
                 {
@@ -735,7 +736,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
                     // index.
                     function.AddLocalVariable(new CSalVariable("_currArrVal", salType));
                     this.DeserializeSimpleType(function, salType, "_currArrVal", 1);
-                    function.AddLine("Set " + parameter.Name + "[_counter] = _currArrVal", 1);
+                    function.AddLine("Set " + p_name + "[_counter] = _currArrVal", 1);
                 }
                 function.AddLine("Set _counter = _counter + 1", 1);
             }
