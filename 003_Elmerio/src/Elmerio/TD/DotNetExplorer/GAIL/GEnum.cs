@@ -39,9 +39,11 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 
             foreach (Object o in enumValuesArray)
             {
-                // GetHashCode is used as the integer value. For int-backed enums this equals the
-                // value, e.g. 3 stays 3; for long or unsigned enums it can differ.
-                int itemValue = o.GetHashCode();
+                // The member value is converted through its underlying type and kept as an int,
+                // e.g. 3 stays 3 and -1 stays -1.
+                int itemValue = Enum.GetUnderlyingType(type) == typeof(ulong)
+                    ? unchecked((int)Convert.ToUInt64(o))
+                    : unchecked((int)Convert.ToInt64(o));
                 string itemName = enumNames[enumCounter];
                 EnumItem enumItem = new EnumItem(itemName, itemValue);
                 EnumItems.Add(enumItem);
