@@ -232,14 +232,23 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 
 					if (objGClass != null)
 					{
+						bool created;
 						if (obj == null)
 						{
-							CreateObject(objGClass, ref objectID, parameters);
+							created = CreateObject(objGClass, ref objectID, parameters);
 						}
 						else
 						{
-							ReuseObject(objGClass, obj, ref objectID);
+							created = ReuseObject(objGClass, obj, ref objectID);
 						}
+						if (!created)
+						{
+							return false;
+						}
+					}
+					else
+					{
+						throw new GAILException("Cannot locate " + qualifiedClassName + " in loaded assemblies.");
 					}
 				}
 				else
@@ -644,7 +653,11 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 				ObjectValue returnValue = null;
 
 				// serialize the return value
-				if (methodInfo.ReturnParameter.ParameterType.IsArray)
+				if (res == null)
+				{
+					returnValue = NullValue.Value;
+				}
+				else if (methodInfo.ReturnParameter.ParameterType.IsArray)
 				{
 					returnValue = ProcessArrayValue(res, methodInfo.ReturnParameter.ParameterType.GetElementType());
 				}
