@@ -610,7 +610,8 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Proxy
             method.AddParameter(new CSalVariable("propertyName", SalDataType.String));
             method.AddParameter(new CSalVariable("newValue", SalDataType.String));
 
-            method.AddLine("Call GAIL_SetProperty( objectID, propertyName, newValue )");
+            method.AddLine("If Not GAIL_SetProperty( objectID, propertyName, newValue )");
+            method.AddLine("Call __Base_ReportError( propertyName )", 1);
 
             return method;
         }
