@@ -153,7 +153,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
                             if (Int32.TryParse(parameterValues[i] as string, out id) && id != 0)
                             {
                                 obj = LibManager.Instance.GetObjectFromID(id);
-                                paramList.Add(Convert.ChangeType(obj, parameterType));
+                                paramList.Add(parameterType.IsInstanceOfType(obj) ? obj : Convert.ChangeType(obj, parameterType));
                                 isConverted = true;
                             }
                         }
@@ -177,9 +177,8 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
                         switch (salType)
                         {
                             case SalDataType.Number:
-                                // A boxed int 0 is added even for long or double targets, so a
-                                // later invoke can reject the type.
-                                nullValue = 0;
+                                // Value-type targets get their own zero default; others keep a boxed int 0.
+                                nullValue = parameterType.IsValueType ? Activator.CreateInstance(parameterType) : 0;
                                 break;
                             case SalDataType.DateTime: //date
                                 nullValue = new DateTime();
