@@ -152,9 +152,9 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
                 }
                 catch 
                 {
-                    // On an access error the root path is appended, not the directory that failed,
-                    // and its subdirectories are not visited.
-                    fileList.Add(path);
+                    // On an access error the directory that failed is logged and its subdirectories
+                    // are not visited.
+                    Log(dir);
                 }
             }
         }
