@@ -1288,6 +1288,10 @@ namespace Elmerio.TD.Compiler.Debugger
                     else if (arg.StartsWith("\""))
                     {
                         CorReferenceValue v = this.CreateString(arg);
+                        if (v == null)
+                        {
+                            return StopReason.UserError;
+                        }
                         parameters[i] = v;
                         types[i] = v.ExactType;
                     }
