@@ -539,15 +539,18 @@ namespace Elmerio.TD.Compiler.DOM
 
         internal int MeasureComplexity()
         {
-            // Counts this class's own size plus that of every parent class; each entry in mClasses
-            // is cast to Class, so external parents would give null here.
+            // Counts this class's own size plus that of every SAL parent class; external parents
+            // are not Class objects and are skipped.
             int complexity = 0;
 
             complexity = Size(false);
 
             foreach (SALDOMBase child in mClasses)
             {
-                complexity += (child as Class).MeasureComplexity();
+                if (child is Class)
+                {
+                    complexity += (child as Class).MeasureComplexity();
+                }
             }
 
 
