@@ -450,7 +450,7 @@ namespace Elmerio.TD.Compiler.DOM
                         {
                             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, "class " + mUIBaseClass + " " + fieldName, mhItem);
-                            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + listItem + "\"", mhItem);
+                            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + listItem.Replace("\\", "\\\\").Replace("\"", "\\\"") + "\"", mhItem);
                             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void " + mUIBaseClass + "::Add(string)", mhItem);
                         }
                     }
@@ -761,7 +761,7 @@ namespace Elmerio.TD.Compiler.DOM
                     else
                     {
                         colString.Append("[Elmerio.TD.Runtime.Wpf.Emulation]Elmerio.TD.Runtime.Wpf.Emulation" + 
-                            " .DataGrid.");
+                            ".DataGrid.");
                     }
                     colString.Append(this.GetColumnClassName());
                     this.mUIBaseClass = colString.ToString();
