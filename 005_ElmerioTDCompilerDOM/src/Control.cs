@@ -529,7 +529,7 @@ namespace Elmerio.TD.Compiler.DOM
                     CompilationContext.EmitEngine.Add("  .field assembly class [System.Data]System.Data.DataColumn " + Utils.GetILSafeValue(nameWOPrefix + "_colSalRowFlagsDT"));
                     foreach (ISALDOM child in this.Children)
                     if (child is Column)
-                        CompilationContext.EmitEngine.Add("  .field assembly class [System.Data]System.Data.DataColumn " + Utils.GetILSafeValue(mName + "_" + child.Name + "DT"));
+                        CompilationContext.EmitEngine.Add("  .field assembly class [System.Data]System.Data.DataColumn " + Utils.GetILSafeValue(nameWOPrefix + "_" + child.Name + "DT"));
                 }
             }
             else if (mType == Datatype.Navigator)
