@@ -478,10 +478,13 @@ namespace Elmerio.TD.Compiler.DOM
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4, nativeDate.Month.ToString(), mhItem);
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4, nativeDate.Day.ToString(), mhItem);
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Newobj, "instance void [mscorlib]System.DateTime::.ctor(int32, int32, int32)", mhItem);
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stsfld, "valuetype [mscorlib]System.DateTime " + Application.Namespace + "." + CompilationContext.SalGlobalClass +  "::" + mName, mhItem);
+                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stsfld, "valuetype [mscorlib]System.DateTime " + Application.Namespace + "." + CompilationContext.SalGlobalClass +  "::" + Utils.GetILSafeValue(mName), mhItem);
                 }
                 catch
-                { }
+                {
+                    CompilationContext.ErrorEngine.Add(new ErrorItem(ErrorCode.BadConstantInitialization,
+                        ErrorSeverity.Error, mhItem, ""));
+                }
             }
         }
 
