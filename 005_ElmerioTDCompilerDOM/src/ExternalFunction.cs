@@ -227,11 +227,11 @@ namespace Elmerio.TD.Compiler.DOM
                {
                   if (arg.IsByRef)
                   {
-                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, chIdx.ToString(), mhItem);
+                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, wrapperIdx.ToString(), mhItem);
                      if (arg.Type == Datatype.Decimal || arg.Type == Datatype.Date)
                      {
                         // The ldobj type is the text after the first space in TrueInheritedClass.
-                        CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldobj, arg.TrueInheritedClass.Substring(mTrueInheritedClass.IndexOf(" ") + 1), mhItem);
+                        CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldobj, arg.TrueInheritedClass.Substring(arg.TrueInheritedClass.IndexOf(" ") + 1), mhItem);
                      }
                      else if (arg.Type == Datatype.Boolean || arg.Type == Datatype.LongNative)
                      {
@@ -244,7 +244,7 @@ namespace Elmerio.TD.Compiler.DOM
                   }
                   else
                   {
-                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, chIdx.ToString(), mhItem);
+                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, wrapperIdx.ToString(), mhItem);
                   }
                   CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stloc, chIdx.ToString(), mhItem);
                   wrapperIdx++;
@@ -296,7 +296,7 @@ namespace Elmerio.TD.Compiler.DOM
       /// </summary>
       private void EmitLoadStructReferenceOntoStack(int extFcnIdx, bool pointerToStruct, Variable structObj)
       {
-         if (structObj.DataType != Datatype.StructPtr)
+         if (structObj.DataType != Datatype.StructPtr && structObj.Parent is Variable)
          {
             EmitLoadStructReferenceOntoStack(extFcnIdx, false, structObj.Parent as Variable);
 
@@ -325,7 +325,7 @@ namespace Elmerio.TD.Compiler.DOM
 
             if (field.Type == Datatype.Decimal || field.Type == Datatype.Date)
             {
-               CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldobj, field.TrueInheritedClass.Substring(mTrueInheritedClass.IndexOf(" ") + 1), mhItem);
+               CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldobj, field.TrueInheritedClass.Substring(field.TrueInheritedClass.IndexOf(" ") + 1), mhItem);
             }
             else if (field.Type == Datatype.Boolean || field.Type == Datatype.LongNative)
             {
@@ -358,7 +358,7 @@ namespace Elmerio.TD.Compiler.DOM
                if (arg.IsByRef)
                {
                   CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, wrapperIdx.ToString(), mhItem);
-                  CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldloc, wrapperIdx.ToString(), mhItem);
+                  CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldloc, chIdx.ToString(), mhItem);
                   arg.MappedType.EmitTypeConversion(arg.Type, mhItem);
 
                   if (arg.Type == Datatype.Boolean || arg.Type == Datatype.LongNative)
@@ -377,7 +377,9 @@ namespace Elmerio.TD.Compiler.DOM
                }
                else if (arg.DataType == Datatype.StructPtr)
                {
-                  EmitStructArgReassignment(arg, ref chIdx, wrapperIdx);
+                  EmitStructArgReassignment(arg, ref wrapperIdx, chIdx);
+                  chIdx++;
+                  continue;
                }
                else
                {
