@@ -331,7 +331,7 @@ namespace Elmerio.TD.Compiler.DOM
                             }
                             else if (var.Type == Datatype.Boolean || var.Type == Datatype.LongNative)
                             {
-                                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldind_I1, "", mhItem);
+                                CompilationContext.EmitEngine.AddCodeLine(var.Type == Datatype.LongNative ? OpCodes.Ldind_I8 : OpCodes.Ldind_I1, "", mhItem);
                             }
                             else if (var.Type == Datatype.FileHandle)
                             {
@@ -371,9 +371,9 @@ namespace Elmerio.TD.Compiler.DOM
                             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg, nStackPosition.ToString(), mhItem);
                             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, obj.TrueInheritedClass + " " + obj.FullName, mhItem);
-                            if (obj.Type == Datatype.Boolean)
+                            if (obj.Type == Datatype.Boolean || obj.Type == Datatype.LongNative)
                             {
-                                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stind_I1, mhItem);
+                                CompilationContext.EmitEngine.AddCodeLine(obj.Type == Datatype.LongNative ? OpCodes.Stind_I8 : OpCodes.Stind_I1, mhItem);
                             }
                             else if (obj.Type == Datatype.FileHandle)
                             {
