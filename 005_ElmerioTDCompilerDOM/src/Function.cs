@@ -666,10 +666,9 @@ namespace Elmerio.TD.Compiler.DOM
 
         internal void EmitDeclaration(string methodPrefix, bool asInterface)
         {
-            // The array is sized to the child count plus nothing, so a function whose children are
-            // all parameters and that also needs WinCtx would index past the end. As written, the
-            // parameters must be followed by at least one other child.
-            string[] args = new string[mChildren.Count];
+            // The array is sized to the child count plus one, so a function whose children are
+            // all parameters still has room for the WinCtx argument.
+            string[] args = new string[mChildren.Count + 1];
             int x;
             int z = 0;
             System.Text.StringBuilder declaration = new System.Text.StringBuilder(64);
