@@ -673,9 +673,9 @@ namespace Elmerio.TD.Compiler.DOM
                     {
                         tmpClass = (mClasses[mClassWithTrueInheritance] as GUIClass).GetAutoClassOfType(this.mType);
                     }
-                    // The replacement is stored at index 0, not at mClassWithTrueInheritance, and
+                    // The replacement is stored at mClassWithTrueInheritance, and
                     // inheritance is set up again so that it picks up the new class.
-                    mClasses[0] = tmpClass;
+                    mClasses[mClassWithTrueInheritance] = tmpClass;
                     this.InitializeInheritance();
                     if (this is Control)
                     {
@@ -1130,7 +1130,7 @@ namespace Elmerio.TD.Compiler.DOM
                             }
                         }
                         // add the call to base class on message
-                        methodName = mFullName;
+                        methodName = info.ScopeSwitches[0].Symbol.FullName;
                         methodName += "::" + Utils.GetILSafeValue("On" + constant.SymbolName);
                     }
                 }
@@ -1173,7 +1173,10 @@ namespace Elmerio.TD.Compiler.DOM
                 if (info.IsInherited)
                 {
                     //Load the details from the arg.
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldind_Ref, mhItem);
+                    if (this is GUIClass)
+                    {
+                        CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldind_Ref, mhItem);
+                    }
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, 
                                                                     "    instance void " + methodName + "(class [Elmerio.TD.Runtime.System]" +
                                                                     "Elmerio.TD.Runtime.SalSystem" +
