@@ -68,7 +68,9 @@ namespace Elmerio.TD.Compiler.DOM
                     {
                         if (bcSym.DataType == mType)
                         {
-                            return (bcSym as GUIClass).FindEmbeddedToolbarSource(ref foundItem);
+                            if ((bcSym as GUIClass).FindEmbeddedToolbarSource(ref foundItem))
+                                return true;
+                            break;
                         }
                     }
                 }
@@ -1494,7 +1496,7 @@ namespace Elmerio.TD.Compiler.DOM
             {
                 if (cls is GUIClass)
                     totalSize += (cls as GUIClass).MeasureComplexity();
-                else
+                else if (cls is Class)
                     totalSize += (cls as Class).MeasureComplexity();
             }
 
@@ -1674,15 +1676,14 @@ namespace Elmerio.TD.Compiler.DOM
                                 ErrorSeverity.Fatal, mhItem, "");
                     }
 
-                    // The loop stops at the first static variable, so menus that come after it are
-                    // not checked for mHasMenu or the redraw event.
+                    // Every child is checked, so menus after a static variable still set mHasMenu
+                    // and the redraw event.
                     foreach (ISALDOM child in mChildren)
                     {
                         if ((child is Variable) &&
                             ((child as Variable).IsStatic))
                         {
                             mHastaticVars = true;
-                            break;
                         }
                         else if ((child is Function) && ((child as Function).HasStaticVars))
                             mHastaticVars = true;
@@ -1831,8 +1832,8 @@ namespace Elmerio.TD.Compiler.DOM
                 {
                     EmitGridColumnEventMethods();
 
-                    // Only auto-created grids emit OnInitializeColumns.
-                    if (mAutoCreated)
+                    // Auto-created grids do not emit OnInitializeColumns.
+                    if (!mAutoCreated)
                         EmitGridInitializeColumns();
                 }
 
