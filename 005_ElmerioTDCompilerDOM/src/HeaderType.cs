@@ -1,6 +1,6 @@
 namespace Elmerio.TD.Compiler.DOM {
     /// <summary>
-    /// Values 1 to 11 follow the Win32 resource type numbers shown beside them, so they must not be
+    /// Values other than zero follow the Win32 resource type numbers shown beside them, so they must not be
     /// renumbered; zero means no header kind.
     /// </summary>
     public enum HeaderType
@@ -14,11 +14,11 @@ namespace Elmerio.TD.Compiler.DOM {
         StringTable = 6,// RT_STRING = 6,
         FontDirectory = 7,// RT_FONTDIR = 7,
         Font = 8,// RT_FONT = 8,
-        GroupIcon = 9,// RT_GROUP_ICON = 9,
-        VersionInfo = 10,// RT_VERSION = 10,
+        GroupIcon = 14,// RT_GROUP_ICON = 14,
+        VersionInfo = 16,// RT_VERSION = 16,
         /// <summary>
         /// This member keeps the Win32 name and not the naming style of the ones above it.
         /// </summary>
-        RT_MANIFEST = 11,
+        RT_MANIFEST = 24,
     }
 }
