@@ -516,7 +516,7 @@ namespace Elmerio.TD.Compiler.DOM
 		{
             int saveOffset = 0;
 
-			CompilationContext.EmitEngine.Add("  .method public hidebysig specialname rtspecialname ");
+			CompilationContext.EmitEngine.Add("  .method public hidebysig ");
 			CompilationContext.EmitEngine.Add("            instance void  ResetEnabled() cil managed");
 			CompilationContext.EmitEngine.Add("  {");
 			CompilationContext.EmitEngine.BeginMethod(Datatype.NoneVoid);
@@ -707,7 +707,11 @@ namespace Elmerio.TD.Compiler.DOM
 
             if (!asCxt)
             {
-                CompilationContext.EmitEngine.AddCodeLine(System.Reflection.Emit.OpCodes.Call, "instance void [Elmerio.TD.Runtime.Wpf.Emulation]Elmerio.TD.Runtime.Wpf.Emulation.ImageMenuItem::OnPopup(class [PresentationCore]System.Windows.RoutedEventArgs)", mhItem);
+                CompilationContext.EmitEngine.AddCodeLine(System.Reflection.Emit.OpCodes.Call, "instance void " + mTrueInheritedClass.Substring(mTrueInheritedClass.IndexOf(" ") + 1) + "::OnPopup(class " + mEventArgsType + ")", mhItem);
+            }
+            else if (CompilationContext.CompileTarget == CompileTarget.CSharp)
+            {
+                CompilationContext.EmitEngine.AddCodeLine(System.Reflection.Emit.OpCodes.Call, "instance void " + Datatype.ContextMenu.ToILString("", false) + "::OnPopup(class [mscorlib]System.EventArgs)", mhItem);
             }
             else
             {
