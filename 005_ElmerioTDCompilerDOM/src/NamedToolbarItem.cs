@@ -107,6 +107,13 @@ namespace Elmerio.TD.Compiler.DOM
             mFullName = mParent.FullName + "::" + Typhoon.Utils.GetILSafeValue(mName);
         }
 
+        private static string EscapeILString(string value)
+        {
+            if (value == null)
+                return value;
+            return value.Replace("\\", "\\\\").Replace("\"", "\\\"");
+        }
+
         /// <summary>
         /// Resolves the picture against the application path; a missing file is a blocking error
         /// and leaves mResourceName unset.
@@ -218,7 +225,7 @@ namespace Elmerio.TD.Compiler.DOM
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, "class [PresentationFramework]System.Windows.Controls.Button " + mFullName, mhItem);
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + mResourceName + "\"", mhItem);
-                    Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + mTitle + "\"", mhItem);
+                    Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + EscapeILString(mTitle) + "\"", mhItem);
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "object [Elmerio.TD.Runtime.Wpf.Windows]Elmerio.TD.Runtime.Windows.SalResource::GetObjectAsImage(string, string)", mhItem);
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void [PresentationFramework]System.Windows.Controls.Button::set_Content(object)", mhItem);
                     
@@ -235,7 +242,7 @@ namespace Elmerio.TD.Compiler.DOM
                 {
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, "class [PresentationFramework]System.Windows.Controls.Button " + mFullName, mhItem);
-                    Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + mTitle + "\"", mhItem);
+                    Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + EscapeILString(mTitle) + "\"", mhItem);
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void [PresentationFramework]System.Windows.Controls.Button::set_Content(object)", mhItem);
                 }
 
@@ -244,7 +251,7 @@ namespace Elmerio.TD.Compiler.DOM
                 {
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, "class [PresentationFramework]System.Windows.Controls.Button " + mFullName, mhItem);
-                    Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + mTooltip + "\"", mhItem);
+                    Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + EscapeILString(mTooltip) + "\"", mhItem);
                     Typhoon.CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void [PresentationFramework]System.Windows.Controls.Button::set_ToolTip(object)", mhItem);
                 }
             }
