@@ -22,7 +22,7 @@ namespace Elmerio.TD.Compiler.DOM
         public override string ILValue
         {
             // mILValue stays null until Convert has set it, and a skipped value never sets it.
-            get { return mILValue.ToString(); }
+            get { return mILValue; }
         }
 
         /// <summary>
