@@ -465,6 +465,10 @@ namespace Elmerio.TD.Compiler.DOM
                 int i;
                 string IL;
 
+                // Set before the bases and children are reached, so a class reached again through
+                // recursion is treated as done.
+                mInheritanceInitialized = true;
+
                 // Inherit any classes that have not been inherited
                 // already (since this can occur outside the normal tree
                 // traversal order)...
@@ -493,10 +497,6 @@ namespace Elmerio.TD.Compiler.DOM
                         IL = mClasses[mClassWithTrueInheritance] is IClass && (mClasses[mClassWithTrueInheritance] as IClass).IsValueType ? "valuetype " : "class ";
                         mTrueInheritedClass = IL + mClasses[mClassWithTrueInheritance].FullName;
                     }
-
-                // The flag is set before children and GUIClass delegation are handled, so a class
-                // reached again through recursion is treated as done.
-                mInheritanceInitialized = true;
 
                 // Now that we've determined it all, we need to account for some special cases
                 // (ie: internally defined classes that have been derived from our layer
