@@ -31,7 +31,7 @@ namespace Elmerio.TD.Compiler.DOM {
     ) : base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfoWinform) { }
 
     public override string ILValue {
-      get { return mILValue.ToString(); }
+      get { return mILValue; }
     }
 
     public override void Convert(ISALDOM parent) {
@@ -72,9 +72,9 @@ namespace Elmerio.TD.Compiler.DOM {
               case "Helv":
                 mILValue = "Helvetica";
                 break;
-              // An empty name only raises a warning and leaves the output value unset, so reading
-              // ILValue afterwards fails unless a value was set earlier.
+              // An empty name only raises a warning, and its output value is empty.
               case "":
+                mILValue = "";
                 Typhoon.CompilationContext.ErrorEngine.Add(Typhoon.ErrorPhase.DOM, Typhoon.ErrorCode.Err_DOM_FontUndefined, Typhoon.ErrorSeverity.Warning, parent.hItem, parent.Name);
                 break;
               case "Arial Unicode MS":
