@@ -36,7 +36,7 @@ namespace Elmerio.TD.Compiler.DOM
         public string ILProperty { get; set; }
         public string ILType { get; set; }
         /// <summary>
-        /// "i4" loads a 32-bit value; any other size loads 64 bits.
+        /// "i2" and "i4" load a 32-bit value; any other size loads 64 bits.
         /// </summary>
         public string PropSize { get; set; }
 

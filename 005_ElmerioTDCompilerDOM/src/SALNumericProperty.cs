@@ -46,6 +46,7 @@ namespace Elmerio.TD.Compiler.DOM
                     if (mPropInstruction == SALPropertyInstruction.UseDefaultValue && mTargetInfo.ValidValues.Count > 0)
                     {
                         mILValue = mTargetInfo.ValidValues[0].ILVal;
+                        mWPFValue = mTargetInfo.ValidValues[0].WPFName;
                         // These early returns leave mIsDirty set, so the conversion is repeated on
                         // the next call.
                         return;
@@ -81,8 +82,8 @@ namespace Elmerio.TD.Compiler.DOM
 
         protected override void EmitConvertedValue(int hItem)
         {
-            // Any PropSize other than "i4" is emitted as a 64-bit load.
-            if (mTargetInfo.PropSize == "i4")
+            // Any PropSize other than "i2" or "i4" is emitted as a 64-bit load.
+            if (mTargetInfo.PropSize == "i4" || mTargetInfo.PropSize == "i2")
             {
                 CompilationContext.EmitEngine.AddCodeLine(System.Reflection.Emit.OpCodes.Ldc_I4, mILValue.ToString(), hItem);
             }//end if
