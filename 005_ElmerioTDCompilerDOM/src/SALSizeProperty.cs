@@ -12,6 +12,7 @@ namespace Elmerio.TD.Compiler.DOM
         private int mILValue;
         private bool mConvertVertical;
         private RelativePosition mRelativePositionCalculated;
+        private FontSizeRatio mFontRatio;
 
         public bool ConvertVertical
         {
@@ -125,6 +126,7 @@ namespace Elmerio.TD.Compiler.DOM
                     }
                     else
                     {
+                        mFontRatio = useFontRatio;
                         mRelativePositionCalculated = RelativePosition.NotCalculated;
                     }
                 }
@@ -189,9 +191,7 @@ namespace Elmerio.TD.Compiler.DOM
         {
             if (mRelativePositionCalculated == RelativePosition.NotCalculated)
             {
-                Control relativePosControl = (parent as Control).RelativePositionControl;
-                mILValue -= int.Parse(relativePosControl.Properties[this.mPropType].ILValue);
-                mRelativePositionCalculated = RelativePosition.Calculated;
+                AdjustPositionToParent(parent as Control, mFontRatio);
             }
         }
 
