@@ -85,8 +85,8 @@ namespace Elmerio.TD.Compiler.DOM
                 {
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance class [System.Windows.Forms]System.Windows.Forms.ListBox/ObjectCollection [System.Windows.Forms]System.Windows.Forms.ListBox::get_Items()", hItem);
                 }
-                // Items are not escaped, unlike other string values.
-                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + comboBoxValues[loop] + "\"", hItem);
+                // Items are escaped, like other string values.
+                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldstr, "\"" + AddEscapeCharacters(comboBoxValues[loop]) + "\"", hItem);
                 if (mParentType == Datatype.ComboBox)
                 {
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance int32 [System.Windows.Forms]System.Windows.Forms.ComboBox/ObjectCollection::Add(object)", hItem);
