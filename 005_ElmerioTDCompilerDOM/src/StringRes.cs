@@ -15,8 +15,8 @@ namespace Elmerio.TD.Compiler.DOM
         {
             szKey = key;
             value = newValue;
-            // Length in bytes including the terminator, e.g. "abc" gives 3*2+2 = 8.
-            wValueLength = (UInt16)(newValue.Length * 2 + 2);
+            // Length in characters including the terminator, e.g. "abc" gives 3+1 = 4.
+            wValueLength = (UInt16)(newValue.Length + 1);
         }
 
         public StringRes(byte[] inData)
