@@ -228,17 +228,17 @@ namespace Elmerio.TD.Compiler.DOM
             }
             catch (EmitException failedEmit)
             {
-                // Only Info-level emit failures are rethrown. Failures of any other severity are
-                // swallowed here, so the method text may stay unfinished without further report.
-                if (failedEmit.FailureSeverity == ErrorSeverity.Info)
-                    throw failedEmit;
+                // Emit failures above Info level are rethrown. Info-level failures are
+                // swallowed here.
+                if (failedEmit.FailureSeverity != ErrorSeverity.Info)
+                    throw;
             }
             catch
             {
-                // Any other exception is reported as a warning against this window and does not
-                // stop compilation.
-                CompilationContext.ErrorEngine.Add(ErrorPhase.Emit, ErrorCode.VarUnreferenced,
-                    ErrorSeverity.Warning, mhItem, mName + "::OnInitializeColumns");
+                // Any other exception is reported as an error against this window, and the
+                // ErrorEngine's EmitException stops compilation.
+                CompilationContext.ErrorEngine.Add(ErrorPhase.Emit, ErrorCode.EmitterFailed,
+                    ErrorSeverity.Error, mhItem, mName + "::OnInitializeColumns");
             }
         }
 
