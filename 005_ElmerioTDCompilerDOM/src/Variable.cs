@@ -449,8 +449,8 @@ namespace Elmerio.TD.Compiler.DOM
 					else
 					{
 						// For native object arrays this is the only value left on the stack and
-						// becomes the newarr length, so it must stay int32.
-						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4, mArrayDimSize[i].End.ToString(), mhItem);
+						// becomes the newarr length (last index plus one), so it must stay int32.
+						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4, (mArrayDimSize[i].End + 1).ToString(), mhItem);
 					}
 				}
 				
@@ -625,8 +625,9 @@ namespace Elmerio.TD.Compiler.DOM
 				{
 					if (v.Type != Datatype.Struct)
 					{
-						// arg2 is not cleared between members, so once one member sets a marshal
-						// clause the members after it reuse it.
+						// arg2 is cleared for each member, so a marshal clause applies only to
+						// the member that sets it.
+						arg2 = "";
 						if (v.MarshalAttribute != "")
 						{
 							arg2 = "marshal( " + v.MarshalAttribute + ") ";
@@ -787,7 +788,7 @@ namespace Elmerio.TD.Compiler.DOM
 				obj.Save(saveFile);
 			}
 	
-			saveFile.WriteLine("</SALVariable>");
+			saveFile.WriteLine("</Variable>");
 		}
 
 		public override string ToString()
