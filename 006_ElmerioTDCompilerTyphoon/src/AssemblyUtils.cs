@@ -179,17 +179,18 @@ namespace Elmerio.TD.Compiler.Typhoon
 					if (dbRequiredLibsSet.Contains(fi.Name))
 						continue;
 
-					// File.Copy runs without overwrite, so a file that already exists throws. The
-					// empty catch then ends all remaining copying without any report.
-					File.Copy(dll, dll.Replace(srcPath, targetDir));
+					// File.Copy overwrites a file that already exists. Any error ends the remaining
+					// copying and is passed on to the caller.
+					File.Copy(dll, dll.Replace(srcPath, targetDir), true);
 				}
 				foreach (var ini in Directory.GetFiles(srcPath, "*.ini"))
 				{
-					File.Copy(ini, ini.Replace(srcPath, targetDir));
+					File.Copy(ini, ini.Replace(srcPath, targetDir), true);
 				}
 			}
 			catch (Exception)
 			{
+				throw;
 			}
 		}
 
