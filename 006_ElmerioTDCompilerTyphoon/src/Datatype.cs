@@ -2630,9 +2630,9 @@ namespace Elmerio.TD.Compiler.Typhoon
 					else if (newType == ContextMenu)
 						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, ContextMenu.ToILString("", true) + " '" + CompilationContext.AppNamespace + "'.SAL$App::CreateCxtMenu(string)", hItem);
 					else if (newType == Decimal)
-						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, Decimal.ToILString("", true) + Decimal.ToILString("", false) + "::Parse(string)", hItem);
+						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, Decimal.ToILString("", true) + " " + Decimal.ToILString("", false) + "::Parse(string)", hItem);
 					else if (newType == Date)
-						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, Date.ToILString("", true) + Date.ToILString("", false) + "::StringToDate(string)", hItem);
+						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, Date.ToILString("", true) + " " + Date.ToILString("", false) + "::StringToDate(string)", hItem);
 					else if (newType == ColumnBinary)
 						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, Binary.ToILString("", false) + " [Elmerio.TD.Runtime.System]Elmerio.TD.Runtime.SalSystem.SalString::ToByteArray(string)", hItem);
 					else if (newType == StringBuilder)
@@ -2650,12 +2650,12 @@ namespace Elmerio.TD.Compiler.Typhoon
 						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Castclass, Datatype.String.ToILString("", true), hItem);
 					else if (newType == Datatype.Decimal || newType == Datatype.TextBoxDecimal || newType == Datatype.ColumnDecimal)
                                         {
-						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Unbox, "[mscorlib]System.Decimal", hItem);
+						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Unbox_Any, "[mscorlib]System.Decimal", hItem);
 						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDecimal::op_Implicit(valuetype [mscorlib]System.Decimal)", hItem);
 					}
 					else if (newType == Datatype.Date || newType == Datatype.TextBoxDateTime || newType == Datatype.ColumnDateTime)
                                         {
-						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Unbox, "[mscorlib]System.DateTime", hItem);
+						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Unbox_Any, "[mscorlib]System.DateTime", hItem);
 						CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "valuetype [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDate [Elmerio.TD.Runtime.NumberDate]Elmerio.TD.Runtime.SalSystem.SalDate::op_Implicit(valuetype [mscorlib]System.DateTime)", hItem);
 					}
 					else if (newType == Datatype.Boolean)
