@@ -47,8 +47,8 @@ namespace Elmerio.TD.Compiler.Typhoon
         }
 
         /// <summary>
-        /// Errors are swallowed, so a bad node leaves the symbol partly filled, possibly with
-        /// values already added but no FullName or symbol name.
+        /// Errors are passed on to the caller; a bad node may leave the symbol partly filled, possibly
+        /// with values already added but no FullName or symbol name.
         /// </summary>
         internal void LoadFromXML(XmlNode enumerationNode)
         {
@@ -67,7 +67,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                         XmlAttribute name = constantNode.Attributes["name"];
                         XmlAttribute value = constantNode.Attributes["value"];
                         // A value element without name or value throws here and aborts the rest of
-                        // the load through the empty catch.
+                        // the load, passing the error to the caller.
                         newConstant.Name = name.Value;
                         newConstant.Value = value.Value;
                         newConstant.DataType = Datatype.LongNative;
@@ -105,6 +105,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             }
             catch
             {
+                throw;
             }
         }
 
