@@ -343,12 +343,11 @@ namespace Elmerio.TD.Compiler.Typhoon
                                 if (isArray != null && isArray.Value == "true")
                                     newArg.ArgType.IsArray = true;
 
-                                // Unlike the return type, the class name is used untrimmed, and
-                                // object arrays get no class name.
+                                // Unlike the return type, object arrays get no class name.
                                 if (newArg.ArgType == Datatype.Enumeration || newArg.ArgType == Datatype.ObjectNative ||
                                     newArg.ArgType == Datatype.Object)
                                 {
-                                    newArg.ClassName = childNode.InnerText;
+                                    newArg.ClassName = (childNode.InnerText).Trim();
                                 }
                                 else
                                     newArg.ClassName = "";
