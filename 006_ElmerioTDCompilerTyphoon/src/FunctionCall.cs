@@ -1853,10 +1853,10 @@ namespace Elmerio.TD.Compiler.Typhoon
             // Emit code to recover buffered variable to the proper location (which varies)
             for (i = startArg; i < mcArgs.Count; i++)
             {
-                // One-way buffers are skipped here, because the callee's value is never written
-                // back. NeedsByRefObjectBuffering marks the this-pointer, function-call results
-                // and COM proxies as one-way.
-                if (mArgInfo[i].IsByRef && mArgInfo[i].IsBuffered && !mArgInfo[i].IsBufferedOneWay)
+                // One-way buffers take their name, as in EmitArgLoadByRef, but are skipped,
+                // because the callee's value is never written back. NeedsByRefObjectBuffering
+                // marks the this-pointer, function-call results and COM proxies as one-way.
+                if (mArgInfo[i].IsByRef && mArgInfo[i].IsBuffered)
                 {
                     Datatype bufType = mArgInfo[i].ArgType;
                     string bufferName;
@@ -1866,7 +1866,9 @@ namespace Elmerio.TD.Compiler.Typhoon
                     // must give the same name for the same type sequence, or the value is read
                     // back from the wrong buffer.
                     bufferName = bufferNames.GetBufferVarName(bufType, ref bufTypeClass);
-                    
+                    if (mArgInfo[i].IsBufferedOneWay) {
+                        continue;
+                    }
                     
                     // Buffered window values are written back through a type-conversion get on the
                     // control reference.
