@@ -822,11 +822,12 @@ namespace Elmerio.TD.Compiler.Typhoon {
         }
 
         /// <summary>
-        /// HostFunction must be non-null and have a parent. This keyword only resolves inside
+        /// A null HostFunction, or one without a parent, gives false. This keyword only resolves inside
         /// methods of non-GUI classes and returns false elsewhere.
         /// </summary>
         public bool Analyze(AnalyzeContext ctx) {
-            if (ctx.HostFunction.ParentSymbol.SymbolType == SymbolType.ClassSymbol) {
+            if (ctx.HostFunction != null && ctx.HostFunction.ParentSymbol != null &&
+                ctx.HostFunction.ParentSymbol.SymbolType == SymbolType.ClassSymbol) {
                 // When this keyword is the dot form, it only switches scope to the containing
                 // item. RefType, DataType and Value are not assigned on that path.
                 if (ctx.RootReference.RefDotType == DotType.Dot) {
