@@ -107,9 +107,8 @@ namespace Elmerio.TD.Compiler.Typhoon
                         break;
 
                     case '.':
-                        // This reads the next character without a length check, so a '.' as the
-                        // last character of the input throws.
-                        int ansi = Tokenizer.Asc(strInput[lCurrPos + 1]);
+                        // A '.' as the last character of the input is a plain dot operator.
+                        int ansi = lCurrPos + 1 < lTextLen ? Tokenizer.Asc(strInput[lCurrPos + 1]) : 0;
                         if (ansi >= ANSI_0 && ansi <= ANSI_9)
                         {
                             // A dot followed by a digit is a number such as ".5". TokenizeNumber
@@ -327,8 +326,8 @@ namespace Elmerio.TD.Compiler.Typhoon
             do
             {
                 lCurrPos++;
-                // There is no end-of-input check in this loop, so an unterminated string throws
-                // when it runs off the end.
+                // An unterminated string stops at the end of the input and fails.
+                if (lCurrPos >= strInput.Length) break;
                 char lookingAt = strInput[lCurrPos];
 
                 switch (lookingAt)
@@ -405,11 +404,11 @@ namespace Elmerio.TD.Compiler.Typhoon
             // dbVolga-1892: wrong datetime precision in tokenization
             if (strInput.Length > lStartPos + 9 && Regex.IsMatch(strInput.Substring(lStartPos, 10), @"\d{4}-\d{2}-\d{2}"))
             {
-                // The checks here run on Substring lengths of 9 and 7. Since those need one more
-                // character than the length tests ensure, input that ends exactly there throws.
-                if (strInput.Length >= lStartPos + 10 + 8 && Regex.IsMatch(strInput.Substring(lStartPos + 10, 9), @"-\d{2}.\d{2}.\d{2}"))
+                // The checks here run on Substring lengths of 9 and 7, and the length tests
+                // ensure those characters are present.
+                if (strInput.Length >= lStartPos + 10 + 9 && Regex.IsMatch(strInput.Substring(lStartPos + 10, 9), @"-\d{2}.\d{2}.\d{2}"))
                 {
-                    if (strInput.Length >= lStartPos + 10 + 9 + 6 && Regex.IsMatch(strInput.Substring(lStartPos + 19, 7), @".\d{6}"))
+                    if (strInput.Length >= lStartPos + 10 + 9 + 7 && Regex.IsMatch(strInput.Substring(lStartPos + 19, 7), @".\d{6}"))
                     {
                         // complete format - consume the dot as well
                         lAdvanceBy = 26;
@@ -492,7 +491,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                 EatDigits(strInput, lCurrPos, ref lJunk);
                 lCurrPos += lJunk;
                 // "1234." becomes "1234.0" further down. The same flag also covers "1234.e-1",
-                // which becomes "1234.e-10".
+                // which becomes "1234.0e-1".
                 if (lJunk == 0) terminateWithZero = true;
                 eTokenDataType = TokenDataType.TokenDataDecimal;
             }
@@ -511,9 +510,8 @@ namespace Elmerio.TD.Compiler.Typhoon
                 //      3) they did something stupid like 123e+-2, but that gets caught next.
 
                 int lCurrPos2 = lEEstart + 1;
-                // This reads the character after the E without a bounds check, so input that ends
-                // in E throws.
-                chrSign = strInput[lCurrPos2];
+                // Input that ends in E has no character after it, so no exponent is read.
+                chrSign = lCurrPos2 < strInput.Length ? strInput[lCurrPos2] : ' ';
                 if (chrSign == '-' || chrSign == '+')
                 {
                     lCurrPos2 = lCurrPos2 + 1;
@@ -536,7 +534,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             strTokenText = strInput.Substring(lStartPos, lAdvanceBy);
 
             // Hack to get around the 1234. parsing quirk in the .net compiler.
-            if (terminateWithZero) strTokenText += "0";
+            if (terminateWithZero) strTokenText = strTokenText.Insert(strTokenText.IndexOf(STR_DOT) + 1, "0");
 
             return true;
         }
@@ -608,8 +606,8 @@ namespace Elmerio.TD.Compiler.Typhoon
         }
 
         /// <summary>
-        /// Counts the hex digits from lStartPos and puts that count in lAdvanceBy. It indexes
-        /// lStartPos before checking it, so a "0x" at the end of the input throws.
+        /// Counts the hex digits from lStartPos and puts that count in lAdvanceBy. Past the
+        /// end, the count is 0.
         /// </summary>
         private bool EatHex(ref string strInput,
                              int lStartPos,
@@ -623,7 +621,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             lTextLen = strInput.Length;
             lCurrPos = lStartPos;
 
-            while (blnDone == false)
+            while (blnDone == false && lCurrPos < lTextLen)
             {
                 ansi = Tokenizer.Asc(strInput[lCurrPos]);
                 if (ansi >= ANSI_0 && ansi <= ANSI_9)
@@ -694,8 +692,8 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         private static bool IsChar(char chr)
         {
-            // An identifier can start with a letter or U+21D4. IsDigit accepts any Unicode digit,
-            // but EatDigits counts only ASCII digits.
+            // An identifier can start with a letter or U+21D4. IsDigit accepts only ASCII digits,
+            // as EatDigits does.
             return (Char.IsLetter(chr) || chr == (char)8660); //ca 00282826 - 8660 = RightDoubleArrow
         }
 
@@ -707,7 +705,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         private static bool IsDigit(char chr)
         {
-            return (Char.IsDigit(chr));
+            return (chr >= '0' && chr <= '9');
         }
 
         #endregion Private support functions
