@@ -181,7 +181,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public static void InitializeStyle(FrameworkElement element) {
             // Makes sure some theme is loaded before a style is looked up; this can run before any
             // theme was set.
-            if (string.IsNullOrEmpty(theme)) {
+            if (string.IsNullOrEmpty(theme) && System.Windows.Application.Current != null) {
                 Application.Theme = "None";
             }
             if (System.Windows.Application.Current != null) {
@@ -242,16 +242,18 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 if (resource != null) {
                     if (resource is System.Drawing.Image) {
                         // Images and icons are written into a new MemoryStream; its position is
-                        // left at the end of the data.
+                        // reset to the start of the data.
                         stream = new MemoryStream();
                         System.Drawing.Image image = resource as System.Drawing.Image;
                         image.Save(stream, image.RawFormat);
+                        stream.Position = 0;
                         return true;
                     }
                     if (resource is Icon) {
                         stream = new MemoryStream();
                         Icon icon = resource as Icon;
                         icon.Save(stream);
+                        stream.Position = 0;
                         return true;
                     }
                     if (resource is Stream) {
