@@ -44,6 +44,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			controls = new ControlList(this);
             Application.InitializeStyle(this);
 
+            if (!String.IsNullOrEmpty(clsId))
+            {
+                ClsId = clsId;
+            }
+
             VerticalAlignment = VerticalAlignment.Top;
             HorizontalAlignment = HorizontalAlignment.Left;
 		}
@@ -321,11 +326,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		{
 			get
 			{
-				return Utils.GetTop(this);
+				return Utils.GetTop(this) + Utils.GetSize(this).Height;
 			}
 			set
 			{
-				Utils.SetTop(this, value);
+				Utils.SetTop(this, value - Utils.GetSize(this).Height);
 			}
 		}
 
