@@ -69,7 +69,6 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             controls = new ControlList(this);
             Mnemonic = Input.None;
             Focusable = true;
-            FlatStyle = FlatStyle.Standard;
             Accelerator = Input.None;
             // The brush is looked up once, from the resources visible to the first instance
             // created, and then shared by every button.
@@ -77,6 +76,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             {
                 flatButtonBrush = FindResource("FlatButtonBrush") as SolidColorBrush;
             }
+            FlatStyle = FlatStyle.Standard;
 
             Application.InitializeStyle(this);
 		}
@@ -692,7 +692,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             var sp = new TextStackPanel();
             int N = text.IndexOf('&');
             sp.Orientation = Orientation.Horizontal;
-            if (N == -1)
+            if (N == -1 || N == text.Length - 1)
             {
                 sp.Children.Add(CreateTextBlock(text, false));
                 mnemomic = "";
@@ -1039,8 +1039,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         #region IRect
         public double Bottom
         {
-            get { return Utils.GetTop(this); }
-            set { Utils.SetTop(this, value); }
+            get { return Utils.GetTop(this) + Size.Height; }
+            set { Utils.SetTop(this, value - Size.Height); }
         }
         #endregion
         #region IVisualControl
