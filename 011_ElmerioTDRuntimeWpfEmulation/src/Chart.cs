@@ -762,6 +762,10 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     for (int iSet = 0; iSet < count; iSet++)
                     {
                         int fieldIndex = table.Columns.IndexOf(DataField[iSet]);
+                        if (fieldIndex == -1)
+                        {
+                            continue;
+                        }
                         int rowCount = Math.Min(bufLen, table.Rows.Count);
                         for (int iRow = 0; iRow < rowCount; iRow++)
                         {
@@ -798,7 +802,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
                     if (xLabelIndex != -1 || legendIndex != -1)
                     {
-                        for (int iRow = 0; iRow < bufLen; iRow++)
+                        int labelRowCount = Math.Min(bufLen, table.Rows.Count);
+                        for (int iRow = 0; iRow < labelRowCount; iRow++)
                         {
                             DataRow drow = table.Rows[iRow];
                             if (xLabelIndex != -1)
@@ -827,7 +832,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
                         for (int nIndex = 0; nIndex < langCount; nIndex++)
                         {
-                            YPoints[mIndex, nIndex] = (int)g_Yset[nIndex];
+                            YPoints[mIndex, nIndex] = (double)(decimal)g_Yset[nIndex];
                         }
                     }
 
