@@ -224,7 +224,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public static bool operator !=(Message a, Message b) { return !object.Equals(a, b); }
         public static bool operator ==(Message a, Message b) { return object.Equals(a, b); }
         public override int GetHashCode() { return 1; }
-        public override bool Equals(object obj) { return object.Equals(this, obj); }
+        public override bool Equals(object obj) { if (!(obj is Message)) return false; Message m = (Message)obj; return HWnd == m.HWnd && LParam == m.LParam && Msg == m.Msg && Result == m.Result && WParam == m.WParam; }
 
         /// <summary>
         /// The WindowHandle (HWND) to which the message is directed.
