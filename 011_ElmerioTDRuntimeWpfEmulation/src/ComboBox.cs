@@ -491,14 +491,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         [System.ComponentModel.Browsable(false)]
         public double Bottom
         {
-            // Reads the top position, the same as Top.
+            // Reads the bottom edge, the top position plus the height.
             get
             {
-                return Utils.GetTop(this);
+                return Utils.GetTop(this) + Utils.GetSize(this).Height;
             }
             set
             {
-                Utils.SetTop(this, value);
+                Utils.SetTop(this, value - Utils.GetSize(this).Height);
             }
         }
 
