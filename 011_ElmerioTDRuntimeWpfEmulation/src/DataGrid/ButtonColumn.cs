@@ -167,7 +167,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
                 if (value != this.font)
                 {
                     this.font = value;
-                    (Parent as ExtendedDataGrid).Rebind();
+                    ExtendedDataGrid grid = Parent as ExtendedDataGrid;
+                    if (grid != null)
+                        grid.Rebind();
                 }
             }
         }
