@@ -86,8 +86,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid {
 				// IsChecked.Value is safe only because the template sets IsThreeState to false, so
 				// it never holds null.
 				cell.Value = emulationCheckBox.IsChecked.Value;
-				// If no handler is subscribed to OnChange, bd is null and this call throws.
-				this.bd(sender, e);
+				// If no handler is subscribed to OnChange, bd is null and no call is made.
+				if (this.bd != null) this.bd(sender, e);
 			}
 		}
 
