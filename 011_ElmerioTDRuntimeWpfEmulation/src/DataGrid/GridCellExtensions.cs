@@ -63,7 +63,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
           textBox.SelectionStart = position;
         }
         else if (element is RadDatePicker)
-          ((RadDateTimePicker)(element as RadDatePicker)).SelectedDate = Convert.ToDateTime(value);
+          ((RadDateTimePicker)(element as RadDatePicker)).SelectedDate = (value == null || value is DBNull) ? (DateTime?)null : Convert.ToDateTime(value);
         else if (element is PopupEditor)
           ((PopupEditor)element).Text = Convert.ToString(value);
         else if (element is RadComboBox)
