@@ -112,9 +112,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
     {
       foreach (var item in grid.Columns)
       {
-        // Toggles each column separately, so columns whose filtering differed stay out of step
-        // with each other and with the checkmark.
-        if (!(item is FlagColumn)) item.IsFilterable = !item.IsFilterable;
+        // Every column follows the checkmark, so all columns end up with the same setting.
+        if (!(item is FlagColumn)) item.IsFilterable = ((MenuItem)sender).IsChecked;
       }
     }
 
