@@ -38,6 +38,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
             bar.Child = label;
             Child = bar;
 
+            beginColor = ToColor(beginRGB);
+            endColor = ToColor(endRGB);
             Loaded += new RoutedEventHandler(GridProgressBar_Loaded);
 
         }
