@@ -25,7 +25,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
     private Font font;
 
     /// <summary>
-    /// One converter instance is shared by the display and edit bindings of this column.
+    /// One converter instance masks the display binding of this column.
     /// </summary>
     PasswordColumnConverter converter;
 
@@ -222,8 +222,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
       get { return bindPath; }
       set
       {
-        // One binding, with the masking converter, feeds both the display TextBlock and the edit
-        // box; the edit box's Text is the Text property of PasswordColumnTextBox.
+        // The binding with the masking converter feeds the display TextBlock; the edit box gets a
+        // plain binding on the Text property of PasswordColumnTextBox.
         Binding readBind = new Binding(value);
         this.DataMemberBinding = readBind;
         bindPath = value;
@@ -241,7 +241,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
         this.CellTemplate.Seal();
 
         FrameworkElementFactory elemFactory = new FrameworkElementFactory(typeof(PasswordColumnTextBox));
-        elemFactory.SetBinding(PasswordColumnTextBox.TextProperty, readBind);
+        elemFactory.SetBinding(PasswordColumnTextBox.TextProperty, new Binding(value));
 
         DataTemplate editTemplate = new DataTemplate();
         editTemplate.VisualTree = elemFactory;
@@ -249,7 +249,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
 
         this.CellEditTemplate.Seal();
 
-        BindingTarget = TextBox.TextProperty;
+        BindingTarget = PasswordColumnTextBox.TextProperty;
       }
     }
     public string HeaderText { get { return Header as string; } set { Header = value; } }
@@ -267,7 +267,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
 
           var grid = Parent as ExtendedDataGrid;
 
-          grid.Rebind();
+          grid?.Rebind();
         }
       }
     }
