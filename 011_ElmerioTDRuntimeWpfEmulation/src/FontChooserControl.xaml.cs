@@ -209,7 +209,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             {
                 StringListBoxItem item = (StringListBoxItem)FontSizeList.SelectedItem;
 
-                FontSizeText.Text = (string)item.Content;
+                if (item != null) FontSizeText.Text = (string)item.Content;
             }
             SetSample();
         }
