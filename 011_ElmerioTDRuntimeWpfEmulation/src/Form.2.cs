@@ -100,11 +100,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			if (!(kin is Form) && this.KeyPreview)
 			{
 				kin.ParentForm.OnKeyUp(evt);
-				if (kin is CheckBox || kin is Button || kin is RadioButton)
+				if ((arg.Key == Key.Enter || arg.Key == Key.Space) && (kin is CheckBox || kin is Button || kin is RadioButton))
 				{
 					kin.ParentForm.OnClick(arg);
 				}
-				if (kin is CheckBox)
+				if (kin is CheckBox && evt.Handled && (arg.Key == Key.Enter || arg.Key == Key.Space))
 				{
 					(kin as CheckBox).OnCheckedChanged(arg);
 				}
@@ -527,7 +527,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 								{
 									if (dataGrid != null && gridViewCell != null && !gridViewCell.IsCurrent && arg.ChangedButton != MouseButton.Right)
 									{
-										if (dataGrid != control)
+										if (dataGrid == control)
 										{
 											dataGrid.OnLostFocus(arg);
 											Emulation.Form.focusForm.activeControl = control;
