@@ -637,13 +637,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
                
             // Docking resize notifications are posted to the dispatcher so they run after the
-            // current layout pass. They read arg.NewSize, so this path needs a non-null arg.
+            // current layout pass. They use the size computed above, so a null arg is supported.
             if (GetFormType() == ParentFormType.DockingForm)
             {
+                var dockSize = new System.Windows.Size(newWidth, newHeight);
                 Dispatcher.BeginInvoke(new Action(() =>
                 {
-                    OnDoDockResize(arg.NewSize);
-                    OnDoDockResizeNotify(arg.NewSize);
+                    OnDoDockResize(dockSize);
+                    OnDoDockResizeNotify(dockSize);
                 }));
 
             }
@@ -775,7 +776,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     }
 
                     activeForm = value;
-                    activeForm.SelectParentWindowMenuItem();
+                    activeForm?.SelectParentWindowMenuItem();
 
                     //bring any restored modal form forward
                     if (activeForm != null && targetWindow != null)
