@@ -124,15 +124,13 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation {
                     if (control.Focusable && control.Visible && control.IsEnabled)
                     {
                         // A control whose index is below the running minimum becomes the
-                        // wrap-around target and is not weighed as a next candidate. A control
-                        // below 10000 that also sits at or above the current index can end up only
-                        // in firstControl.
+                        // wrap-around target and is also weighed as a next candidate.
                         if (tabIndex < firstTabIndex)
                         {
                             firstTabIndex = tabIndex;
                             firstControl = control;
                         }
-                        else if (tabIndex >= currentTabIndex && tabIndex < nextTabIndex && control != currentControl)
+                        if (tabIndex >= currentTabIndex && tabIndex < nextTabIndex && control != currentControl)
                         {
                             nextTabIndex = tabIndex;
                             retval = control;
