@@ -121,7 +121,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             }
             // Fill docking puts the form directly into the owner's workspace instead of into a
             // tool window.
-            if (isShown && dockStyle == DockStyle.Fill)
+            if (form != null && isShown && dockStyle == DockStyle.Fill)
             {
                 ClearParent();
                 form.workspace.Content = this;
