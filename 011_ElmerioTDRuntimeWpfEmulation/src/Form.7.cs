@@ -486,7 +486,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 {
                     // if floating, set floating position
                     Point? orig = ((DockingForm)containingForm).RaftingLocation;
-                    ((DockingForm)containingForm).Float(new Point(value, orig.Value.Y));
+                    ((DockingForm)containingForm).Float(new Point(value, orig.HasValue ? orig.Value.Y : top));
                 }
                 else
                 {
@@ -596,7 +596,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 {
                     // if floating, set floating position
                     Point? orig = ((DockingForm)containingForm).RaftingLocation;
-                    ((DockingForm)containingForm).Float(new Point(orig.Value.X, value));
+                    ((DockingForm)containingForm).Float(new Point(orig.HasValue ? orig.Value.X : left, value));
                 }
                 else
                 {
