@@ -244,12 +244,12 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             get
             {
-                // Reads and writes the same value as Top, so Bottom and Top can never differ.
-                return Utils.GetTop(this);
+                // Bottom is the top coordinate plus the current height; assigning it moves the label.
+                return Utils.GetTop(this) + Utils.GetSize(this).Height;
             }
             set
             {
-                Utils.SetTop(this, value);
+                Utils.SetTop(this, value - Utils.GetSize(this).Height);
             }
         }
 
