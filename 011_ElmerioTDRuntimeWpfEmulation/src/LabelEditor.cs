@@ -179,6 +179,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 			if (activeEditor!=null && activeEditor!=this) {
 				StopEditing();
+				if (activeEditor!=null) {
+					return;
+				}
 			}
 			if (list.LabelEdit) {
 				item.IsEditable = true;
