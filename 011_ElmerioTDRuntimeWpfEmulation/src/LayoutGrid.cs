@@ -41,8 +41,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
       if (isStar) element.VerticalAlignment = VerticalAlignment.Stretch;
       element.Margin = new Thickness(0);
 
-      // Non-star rows use the element's Height, which is NaN when unset.
-      def.Height = isStar ? new GridLength(1, GridUnitType.Star) : new GridLength(height, GridUnitType.Pixel);
+      // Non-star rows use the element's Height, or size to content through Auto when it is unset (NaN).
+      def.Height = isStar ? new GridLength(1, GridUnitType.Star)
+        : double.IsNaN(height) ? new GridLength(0, GridUnitType.Auto) : new GridLength(height, GridUnitType.Pixel);
       if (element.Visibility == Visibility.Collapsed) def.MaxHeight = 0;
 
       Children.Add(element);
