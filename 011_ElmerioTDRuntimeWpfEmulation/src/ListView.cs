@@ -124,7 +124,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 			// Running OnInitialized here builds the other view objects around the grid that was
 			// just copied.
-			OnInitialized(new EventArgs());
+			BeginInit();
+			EndInit();
 		}
 
 		protected override void OnSelectionChanged(SelectionChangedEventArgs e) {
@@ -141,35 +142,51 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 
 		/// <summary>
-		/// The cast requires the current View to be a GridView. It throws while a list or icon view
-		/// is active.
+		/// Changes are applied to both detail views, whichever view is currently active.
 		/// </summary>
 		void ColumnsChanged(object sender, NotifyCollectionChangedEventArgs arg) {
-			GridView gridView = (GridView)View;
+			GridView gridView = detailView;
 
 			if (arg.Action == NotifyCollectionChangedAction.Add) {
 				foreach (ColumnHeader column in arg.NewItems) {
 					GridViewColumn gridColumn = new GridViewColumn();
 					int index = gridView.Columns.Count;
-					// The cell binding index is the grid column count before the add. The first
-					// added column binds Columns[0], and with two existing columns a new one binds
-					// Columns[2]. Only index 0 gets the label editor template.
+					// The cell binding index is the grid column count before the add. With two
+					// existing columns a new one binds Columns[2]. Index 0 gets the label editor
+					// template instead of a binding.
 					Binding cellBinding = new Binding("Columns[" + index + "]");
 
 					gridColumn.Header = column.Text;
 					gridColumn.Width = column.Width;
-					gridColumn.DisplayMemberBinding = cellBinding;
 					column.GridViewColumn = gridColumn;
 					if (index == 0) {
 						gridColumn.CellTemplate = FindDataTemplate("LabelEditorCellTemplate");
 					}
+					else {
+						gridColumn.DisplayMemberBinding = cellBinding;
+					}
 					gridView.Columns.Add(gridColumn);
+
+					GridViewColumn hiddenColumn = new GridViewColumn();
+					hiddenColumn.Header = gridColumn.Header;
+					hiddenColumn.Width = gridColumn.Width;
+					hiddenColumn.CellTemplate = gridColumn.CellTemplate;
+					hiddenColumn.DisplayMemberBinding = gridColumn.DisplayMemberBinding;
+					detailViewHiddenSelection.Columns.Add(hiddenColumn);
 				}
 			}
 			else if (arg.Action == NotifyCollectionChangedAction.Remove) {
 				foreach (ColumnHeader column in arg.OldItems) {
+					int index = gridView.Columns.IndexOf(column.GridViewColumn);
 					gridView.Columns.Remove(column.GridViewColumn);
+					if (index >= 0) {
+						detailViewHiddenSelection.Columns.RemoveAt(index);
+					}
 				}
+			}
+			else if (arg.Action == NotifyCollectionChangedAction.Reset) {
+				gridView.Columns.Clear();
+				detailViewHiddenSelection.Columns.Clear();
 			}
 		}
 
@@ -232,9 +249,6 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				smallIconViewHideSelection = new PlainView(FindStyle("SmallIconListItemHideSelectionTemplate"));
 				largeIconView = new PlainView(FindStyle("LargeIconListItemTemplate"));
 				largeIconViewHideSelection = new PlainView(FindStyle("LargeIconListItemHideSelectionTemplate"));
-				// ViewType ignores the view until initialized is true. Reapplying the stored value
-				// now installs the matching view object.
-				ViewType = viewType; 
 				// Columns is rebuilt from the grid columns below. ColumnsChanged is attached only
 				// after the loop, so this rebuild does not add a second set of grid columns.
 				columns = new ColumnHeaderCollection();
@@ -287,8 +301,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					detailViewHiddenSelection.Columns.Add(detailCol);
 					// Columns mirrors the grid headers. A header that is not a string gives null
 					// text, and the width is truncated, so 120.7 becomes 120.
-					columns.Add(gc.Header as string, (int) gc.Width, HorizontalAlignment.Left);
+					columns.Add(gc.Header as string, (int) gc.Width, HorizontalAlignment.Left).GridViewColumn = gc;
 				}
+				if (headerStyle != ColumnHeaderStyle.Clickable) {
+					HeaderStyle = headerStyle;
+				}
+				// ViewType ignores the view until initialized is true. Reapplying the stored value
+				// now installs the matching view object.
+				ViewType = viewType;
 				columns.CollectionChanged += ColumnsChanged;
 			}
 			base.OnInitialized(arg);
@@ -446,6 +466,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			}
 			set {
 				headerStyle = value;
+				if (detailView == null) {
+					return;
+				}
 				if (value == ColumnHeaderStyle.None) {
 					// The header style applies only to the normal detail view, not the
 					// hide-selection one.
@@ -659,10 +682,10 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		[Browsable(false)]
 		public double Bottom {
 			get {
-				return Utils.GetTop(this);
+				return Utils.GetBottom(this);
 			}
 			set {
-				Utils.SetTop(this, value);
+				Utils.SetBottom(this, value);
 			}
 		}
 
