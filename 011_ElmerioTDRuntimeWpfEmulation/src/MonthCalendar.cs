@@ -80,7 +80,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 		public DateTime SelectionStart
 		{
-			get { return calendar.SelectedDate.Value; }
+			get { return calendar.SelectedDate.GetValueOrDefault(); }
 			set
 			{
 				calendar.SelectedDate = value;
@@ -227,7 +227,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		public bool FontStrikethrough { get; set; }
 
 		[System.ComponentModel.Browsable(false)]
-		public double Bottom { get { return Utils.GetTop(this); } set { Utils.SetTop(this, value); } }
+		public double Bottom { get { return Top + Size.Height; } set { Top = value - Size.Height; } }
 		[System.ComponentModel.Browsable(false)]
 		public ControlList Controls { get { return controls; } }
 		[System.ComponentModel.Browsable(false)]
