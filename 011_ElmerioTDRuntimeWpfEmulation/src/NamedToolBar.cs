@@ -354,8 +354,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         [Browsable(false)]
         public double Bottom
         {
-            get { return Utils.GetTop(this); }
-            set { Utils.SetTop(this, value); }
+            get { return Utils.GetTop(this) + ActualHeight; }
+            set { Utils.SetTop(this, value - ActualHeight); }
         }
 
         [Browsable(false)]
