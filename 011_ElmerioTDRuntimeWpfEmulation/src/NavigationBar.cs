@@ -190,18 +190,19 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         // NavigationPane.LoadState copies them onto the matching live pane below.
                         NavigationPane pane = new NavigationPane();
                         pane.hItem = long.Parse(GetAttribute(paneNode, "UniqueID"));
+                        NavigationPane livePane = panes[pane.hItem];
                         pane.Title = GetAttribute(paneNode, "Title");
                         pane.IsEnabled = GetBooleanAttribute(paneNode, "Enabled");
                         pane.Visibility = GetBooleanAttribute(paneNode, "Visible") ? Visibility.Visible : Visibility.Collapsed;
                         foreach (XmlNode groupNode in paneNode.ChildNodes)
                         {
-                            string title = GetAttribute(groupNode, "Title");
-                            foreach (UIElement element in pane.Children)
+                            string title = GetAttribute(groupNode, "Header");
+                            foreach (UIElement element in livePane.Children)
                             {
                                 if (element is GroupSeparator)
                                 {
                                     GroupSeparator group = element as GroupSeparator;
-                                    if (group.Title.Equals(title))
+                                    if (Convert.ToString(group.Header).Equals(title))
                                     {
                                         group.IsExpanded = GetBooleanAttribute(groupNode, "Expanded");
                                         break;
@@ -324,8 +325,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         [Browsable(false)]
         public double Bottom
         {
-            get { return Utils.GetTop(this); }
-            set { Utils.SetTop(this, value); }
+            get { return Top + ActualHeight; }
+            set { Top = value - ActualHeight; }
         }
         [Browsable(false)]
         public ControlList Controls
