@@ -446,7 +446,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 if (canvasControl.Children.Count == 1)
                 {
                     wpfLabel1 = new System.Windows.Controls.Label();
-                    imgRec = new Rect(0, 2, contentWidth - 6, this.Height - 8);
+                    imgRec = new Rect(0, 2, contentWidth - 6, contentHeight - 8);
                     textRec = new Rect(0, 0, 0, 0);
                 }
 				else
@@ -770,8 +770,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		[Browsable(false)]
 		public double Bottom
 		{
-			get{ return Utils.GetTop(this);}
-			set{ Utils.SetTop(this, value);}
+			get{ return Utils.GetTop(this) + Utils.GetSize(this).Height;}
+			set{ Utils.SetTop(this, value - Utils.GetSize(this).Height);}
 		}
 
 		[Browsable(false)]
