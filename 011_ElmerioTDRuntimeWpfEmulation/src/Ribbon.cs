@@ -8,6 +8,7 @@ using System.Windows.Controls.Primitives;
 using System.Windows.Input;
 using Elmerio.TD.Common;
 using System.Collections.Generic;
+using System.Linq;
 
 namespace Elmerio.TD.Runtime.Wpf.Emulation
 {
@@ -156,7 +157,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
       if (this.DefaultStyleKey != null)
         this.Style = System.Windows.Application.Current.TryFindResource(this.DefaultStyleKey) as Style;
       // Call it again
-      foreach (RibbonTab tab in Tabs)
+      foreach (RibbonTab tab in Tabs.OfType<RibbonTab>())
         tab.RefreshTheme();
     }
 
@@ -211,11 +212,10 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
       if (args.KeyboardDevice.Modifiers == ModifierKeys.Alt)
       {
         // We have alt keys
-        if ((ribbonBar.SelectedTab as RibbonTab).HandleMnemonics(args))
+        if ((ribbonBar.SelectedTab as RibbonTab)?.HandleMnemonics(args) == true)
           return true;
-        foreach (RibbonTab tab in ribbonBar.Items)
+        foreach (RibbonTab tab in ribbonBar.Items.OfType<RibbonTab>())
         {
-          // Needs a selected tab; with none the cast gives null and this call throws.
           if (tab.SelectIfMatchMnemonic(args))
             return true;
         }
