@@ -51,7 +51,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         /// </summary>
         internal RibbonButton(RibbonButton that)
             : this(that.item, that.large)
-        { }
+        {
+            IsClone = true;
+        }
 
         public void RefreshTheme()
         {
