@@ -47,7 +47,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         internal RibbonCheckBox(RibbonCheckBox that)
             : this(that.item, that.large)
-        { }
+        {
+            IsClone = true;
+        }
 
         internal bool IsClone { get; set; }
 
