@@ -187,7 +187,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
           }
 
           // Add Ribbon Button
-          if (childItem is RibbonButton)
+          else if (childItem is RibbonButton)
             buildList.Add(new RibbonButton(childItem as RibbonButton));
 
           // Add Ribbon Drop Down Button
@@ -200,7 +200,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         }
         // Add the tabs into the ribbon
-        foreach (RibbonButton button in buildList)
+        foreach (UIElement button in buildList)
           parentGroup.AddItem(button);
       }
       else
@@ -216,7 +216,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             buildList.Add(new RibbonCheckBox(childItem as RibbonCheckBox));
         }
         // Add the items into the ribbon group as buttons
-        foreach (RibbonButton button in buildList)
+        foreach (UIElement button in buildList)
           parentGroup.AddItem(button);
       }
     }
@@ -269,13 +269,13 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
       {
         if (item is RibbonButton && (item as RibbonButton).IsClone)
           toBeRemoved.Add(item as RibbonButton);
-        else if (item is RibbonDropDownButton && (item as RibbonButton).IsClone)
+        else if (item is RibbonDropDownButton && (item as RibbonDropDownButton).IsClone)
           toBeRemoved.Add(item as RibbonDropDownButton);
         else if (item is RibbonCheckBox && (item as RibbonCheckBox).IsClone)
           toBeRemoved.Add(item as RibbonCheckBox);
       }
       // Remove the cloned tabs
-      foreach (RibbonButton childItem in toBeRemoved)
+      foreach (UIElement childItem in toBeRemoved)
         group.Items.Remove(childItem);
     }
 #endregion
