@@ -114,10 +114,13 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     {
                         AddItem(new RibbonGroup(child as RibbonGroup));
                     }
+                    else if (child is Telerik.Windows.Controls.Separator)
+                    {
+                        AddItem(new Telerik.Windows.Controls.Separator());
+                    }
                     else
                     {
-                        // Every child that is not matched above is cast to RibbonCheckBox. A
-                        // Telerik separator makes the cast return null, so a null child is added.
+                        // Every child that is not matched above is cast to RibbonCheckBox.
                         AddItem(new RibbonCheckBox(child as RibbonCheckBox));
                     }
                 }
@@ -304,11 +307,15 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         }
 
         /// <summary>
-        /// Unlike the indexer, this always works on Items, so in panel mode index 0 removes the
-        /// panel itself.
+        /// Like the indexer, this works on the panel's controls when a panel exists.
         /// </summary>
         public void RemoveAt(int idx)
         {
+            if (panel != null)
+            {
+                panel.Children.RemoveAt(idx);
+                return;
+            }
             Items.RemoveAt(idx);
         }
 
@@ -317,6 +324,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             ImageMenuItem itemIn = new ImageMenuItem();
             itemIn.Text = text;
             itemIn.Tag = tag;
+            if (panel != null)
+            {
+                panel.Children.Insert(idx, itemIn);
+                return itemIn;
+            }
             Items.Insert(idx, itemIn);
             return itemIn;
         }
