@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 
 
 using System.Windows.Controls;
@@ -98,8 +99,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             {
                 TextBlock original = that.Header as TextBlock;
                 TextBlock clone = new TextBlock();
-                // The inlines are added from the original text block to the clone.
-                clone.Inlines.AddRange(original.Inlines);
+                // Copies of the inlines of the original text block are added to the clone.
+                foreach (System.Windows.Documents.Inline inline in new List<System.Windows.Documents.Inline>(original.Inlines))
+                {
+                    clone.Inlines.Add((System.Windows.Documents.Inline)System.Windows.Markup.XamlReader.Parse(System.Windows.Markup.XamlWriter.Save(inline)));
+                }
                 Header = clone;
             }
             else
@@ -136,8 +140,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 // gets black.
                 textBlock.Foreground = (Application.Theme.IndexOf("Blue") == -1) ? Brushes.Black : RibbonConverter.BLUE_TAB_BRUSH;
             }
-            // Same cast assumption as in the copy constructor: every item must be a RibbonGroup.
-            foreach (RibbonGroup group in Items)
+            // Only items that are a RibbonGroup are refreshed.
+            foreach (RibbonGroup group in Items.OfType<RibbonGroup>())
             {
                 group.RefreshTheme();
             }
@@ -147,7 +151,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         internal bool HandleMnemonics(System.Windows.Input.KeyEventArgs args)
         {
-            foreach (RibbonGroup group in Items)
+            foreach (RibbonGroup group in Items.OfType<RibbonGroup>())
             {
                 if (group.HandleMnemonics(args))
                 {
