@@ -470,6 +470,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 		private void LoadFile(string path)
 		{
+			pageBreaks.Clear();
 			if (Path.GetExtension(path).ToLower().Equals(".rtf"))
 			{
 				List<int> breaksList = new List<int>();
@@ -807,7 +808,6 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 						{
 							Canvas.SetTop(this, Canvas.GetTop(this) + deltaY);
 							this.Height -= deltaY;
-							this.Width += deltaX;
 						}
 						this.Width = Math.Max(1, this.Width + deltaX);
 						break;
@@ -815,9 +815,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 						if (this.Height - deltaY >= 0 && this.Width - deltaX > 0)
 						{
 							Canvas.SetTop(this, Canvas.GetTop(this) + deltaY);
-							Canvas.SetLeft(this, Canvas.GetLeft(this) + deltaX);
 							this.Height -= deltaY;
-							this.Width -= deltaX;
 						}
 						if (this.Width - deltaX > 0)
 						{
@@ -845,7 +843,6 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 						if (this.Width - deltaX > 0)
 						{
 							Canvas.SetLeft(this, Canvas.GetLeft(this) + deltaX);
-							this.Height = Math.Max(0, this.Height + deltaY);
 							this.Width -= deltaX;
 						}
 						this.Height = Math.Max(1, this.Height + deltaY);
@@ -853,7 +850,6 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					case Corner.BottomRight:
 						if (this.Height + deltaY > 0 && this.Width + deltaX > 0)
 						{
-							this.Height += deltaY;
 							this.Width += deltaX;
 						}
 						this.Height = Math.Max(1, this.Height + deltaY);
@@ -1031,9 +1027,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				double delta = pos - mouseX;
 
 				textbox.Cursor = Cursors.Hand;
-				// No lower bound is applied here, so a drag far enough left gives a width of zero
-				// or less.
-				tableColumn.Width = new GridLength(tableColumn.Width.Value + delta, GridUnitType.Pixel);
+				// The width is kept from going below zero when dragging far to the left.
+				tableColumn.Width = new GridLength(Math.Max(0, tableColumn.Width.Value + delta), GridUnitType.Pixel);
 				mouseX = pos;
 			}
 			else if (Elmerio.TD.Runtime.Wpf.Emulation.Form.HasAncestorOfType(arg.OriginalSource, typeof(TableCell)))
@@ -1476,7 +1471,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 							}
 						}
 					}
-					if (start == end)
+					if (start.CompareTo(end) >= 0)
 					{
 						break;
 					}
@@ -1504,7 +1499,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					{
 						paragraph.TextAlignment = alignment;
 					}
-					if (start == end)
+					if (start.CompareTo(end) >= 0)
 					{
 						break;
 					}
@@ -1831,19 +1826,21 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				TextPointer cursor;
 
 				// A forward search walks insertion positions and compares the text span of the
-				// search length. Case and whole-word flags are not applied on this path. It
+				// search length. The whole-word flag is not applied on this path. It
 				// returns -1 when nothing matches.
-				for (cursor = document.ContentStart; cursor != null; cursor = cursor.GetNextInsertionPosition(LogicalDirection.Forward))
+				for (cursor = document.ContentStart.GetPositionAtOffset(searchOffset) ?? document.ContentEnd; cursor != null; cursor = cursor.GetNextInsertionPosition(LogicalDirection.Forward))
 				{
 					TextPointer pointer = cursor.GetPositionAtOffset(search.Length);
 
 					if (pointer != null)
 					{
 						TextRange range = new TextRange(cursor, pointer);
+						string found = (searchFlags & SEARCH_MATCH_CASE) == 0 ? range.Text.ToLower() : range.Text;
 
-						if (range.Text == search)
+						if (found == search)
 						{
 							textbox.Selection.Select(range.Start, range.End);
+							searchOffset = document.ContentStart.GetOffsetToPosition(cursor) + 1;
 							break;
 						}
 					}
@@ -1939,9 +1936,13 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			System.Windows.Controls.Image image = new System.Windows.Controls.Image();
 			BitmapImage bitmapImage = new BitmapImage();
 
-			bitmapImage.BeginInit();
-			bitmapImage.StreamSource = new System.IO.FileStream(path, System.IO.FileMode.Open);
-			bitmapImage.EndInit();
+			using (System.IO.FileStream imageStream = new System.IO.FileStream(path, System.IO.FileMode.Open))
+			{
+				bitmapImage.BeginInit();
+				bitmapImage.CacheOption = BitmapCacheOption.OnLoad;
+				bitmapImage.StreamSource = imageStream;
+				bitmapImage.EndInit();
+			}
 			image.Source = bitmapImage;
 			image.Width = bitmapImage.Width;
 			image.Height = bitmapImage.Height;
@@ -2884,11 +2885,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		{
 			get
 			{
-				return Utils.GetTop(this);
+				return Utils.GetTop(this) + Utils.GetSize(this).Height;
 			}
 			set
 			{
-				Utils.SetTop(this, value);
+				Utils.SetTop(this, value - Utils.GetSize(this).Height);
 			}
 		}
 
