@@ -175,10 +175,10 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 }
                 else
                 {
-                    // Outside a LayoutGrid the raw offsets are applied, overwriting the values
-                    // clamped to 10 just above.
-                    formContent.Width = widthOffset;
-                    formContent.Height = heightOffset;
+                    // Outside a LayoutGrid the offsets are applied, clamped to 10 as
+                    // above.
+                    formContent.Width = Math.Max(widthOffset, 10);
+                    formContent.Height = Math.Max(heightOffset, 10);
                 }
             }
         }
