@@ -164,7 +164,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             }
         }
 
-        [TypeConverter(typeof(ColorConverter))]
+        [TypeConverter(typeof(System.Windows.Media.BrushConverter))]
         public Brush TextBrush
         {
             get
