@@ -97,8 +97,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 if (child.Visibility != Visibility.Collapsed)
                 {
                     child.Arrange(new Rect(left, top, child.DesiredSize.Width, child.DesiredSize.Height));
-                    // The cursor advances by the arranged width, not the desired width.
-                    left += child.RenderSize.Width;
+                    // The cursor advances by the desired width, margins included.
+                    left += child.DesiredSize.Width;
                 }
             }
             return arrangeSize;
