@@ -84,9 +84,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         [System.ComponentModel.Browsable(false)]
         public double Bottom
         {
-            // This reads and writes the top position, not top plus height.
-            get { return Utils.GetTop(this); }
-            set { Utils.SetTop(this, value); }
+            get { return Utils.GetBottom(this); }
+            set { Utils.SetBottom(this, value); }
         }
 
         [System.ComponentModel.Browsable(false)]
@@ -280,8 +279,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         /// </summary>
         public void Dispose()
         {
-            // Only sets the flag. The timer keeps running unless Stop is called, and handlers stay
-            // attached.
+            // Stops the timer and detaches its handler, then sets the flag.
+            this.timer.Stop();
+            this.timer.Tick -= new EventHandler(TimerTick);
             this.IsDisposed = true;
         }
 
