@@ -839,11 +839,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             get
             {
-                return Utils.GetTop(this);
+                return Utils.GetTop(this) + Utils.GetSize(this).Height;
             }
             set
             {
-                Utils.SetTop(this, value);
+                Utils.SetTop(this, value - Utils.GetSize(this).Height);
             }
         }
 
