@@ -58,8 +58,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             if (shown)
             {
                 FrameworkElement element = Content as FrameworkElement;
-                element.Width = ActualWidth;
-                element.Height = ActualHeight;
+                FrameworkElement client = System.Windows.Media.VisualTreeHelper.GetChild(this, 0) as FrameworkElement;
+                element.Width = client.ActualWidth;
+                element.Height = client.ActualHeight;
             }
         }
         public void CloseAndReleaseToolBar()
