@@ -351,14 +351,16 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
       set
       {
-        // The old node is deselected under the clearingOld guard. A null value throws after the
-        // old selection is already cleared.
+        // The old node is deselected under the clearingOld guard. A null value only clears the
+        // old selection.
         if (SelectedItem != null)
         {
           this.clearingOld = true;
           (SelectedItem as TreeNode).IsSelected = false;
           this.clearingOld = false;
         }
+        if (value == null)
+          return;
         value.IsSelected = true;
         // Scrolling is deferred to the dispatcher so it runs after the selection change has been
         // processed.
@@ -479,15 +481,45 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
       {
         // Now expand those nodes that were expanded when save state
         index++;
-        for (int i = 0; i < count; i++)
+        for (int i = 0; i < count && index < state.Length; i++)
         {
-          RestoreExpandedItem(items, state[index]);
-          index++;
-          // Recurses on the same item collection with a value index, and the advanced index is not
-          // returned, so deeper levels of the saved data are matched at this level.
-          RestoreExpandedItems(items, state, index);
+          // Restores one saved node and its own child data, then continues after that data.
+          index = RestoreExpandedEntry(items, state, index);
         }
       }
+    }
+
+    /// <summary>
+    /// Restores one saved entry (its text, then its child data) and returns the index after it.
+    /// </summary>
+    private int RestoreExpandedEntry(ItemCollection items, string[] state, int index)
+    {
+      TreeNode match = null;
+      if (items != null)
+      {
+        RestoreExpandedItem(items, state[index]);
+        foreach (TreeNode item in items)
+        {
+          if (item.Text == state[index])
+          {
+            match = item;
+            break;
+          }
+        }
+      }
+      index++;
+      if (match != null)
+      {
+        foreach (TreeNode child in match.Items)
+          child.Expanded = false;
+      }
+      int count;
+      if (index >= state.Length || !int.TryParse(state[index], out count))
+        return state.Length;
+      index++;
+      for (int i = 0; i < count && index < state.Length; i++)
+        index = RestoreExpandedEntry(match != null ? match.Items : null, state, index);
+      return index;
     }
 
     /// <summary>
@@ -512,9 +544,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
           int sc = SaveExpandedItems(treeNode.Items, nb);
           if (builder.Length != 0)
             builder.Append(";");
-          // Each entry is the text and then the child count; the child entries are appended right
-          // after that count, with no separator in between.
-          builder.Append(treeNode.Text).Append(";").Append(sc).Append(nb);
+          // Each entry is the text and then the child count; the child entries follow that count,
+          // separated by ';'.
+          builder.Append(treeNode.Text).Append(";").Append(sc);
+          if (nb.Length != 0)
+            builder.Append(";").Append(nb);
           count++;
         }
       }
@@ -634,12 +668,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
     {
       get
       {
-        // Bottom reads and writes the same value as Top.
-        return Utils.GetTop(this);
+        return Utils.GetBottom(this);
       }
       set
       {
-        Utils.SetTop(this, value);
+        Utils.SetBottom(this, value);
       }
     }
 
