@@ -194,6 +194,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				// Content is replaced before the hookup below because BindProperty reads the new
 				// Content.
 				Content = value;
+                this.methods = null;
+                this.childMethods = null;
                 if (value != null)
                 {
                     List<RoutedEvent> events = GetRoutedEvents(value);
@@ -274,7 +276,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		}
         /// <summary>
         /// Tries the child first, then the Windows Forms control inside a WindowsFormsHost child.
-        /// Method lists are cached on first call and are not refreshed when Child changes. Requires
+        /// Method lists are cached on first call and are cleared when Child changes. Requires
         /// non-null arguments and Content.
         /// </summary>
         public bool InvokeMethod(string name, string[] arguments, ref string result)
@@ -727,7 +729,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         {
                             try
                             {
-                                System.ComponentModel.TypeConverter typeConv = assembly.CreateInstance(convName) as System.ComponentModel.TypeConverter;
+                                System.ComponentModel.TypeConverter typeConv = assembly.CreateInstance(Type.GetType(convName)?.FullName ?? convName) as System.ComponentModel.TypeConverter;
                                 if (typeConv != null)
                                 {
                                     if (typeConv.CanConvertFrom(value.GetType()))
@@ -895,12 +897,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             get
             {
-                // Returns and sets the top coordinate, the same as Top.
-                return Utils.GetTop(this);
+                return Utils.GetBottom(this);
             }
             set
             {
-                Utils.SetTop(this, value);
+                Utils.SetBottom(this, value);
             }
         }
 
