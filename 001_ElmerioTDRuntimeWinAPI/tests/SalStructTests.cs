@@ -23,6 +23,16 @@ namespace Elmerio.TD.Runtime.WinAPI.Tests
         }
 
         [Fact]
+        public void ReadsBackFloatsAndDoublesThatFormatWithAnExponent()
+        {
+            byte[] buffer = new byte[12];
+            Assert.True(SalStruct.PutFloat(buffer, 0, 10000000m));
+            Assert.True(SalStruct.PutDouble(buffer, 4, 1000000000000000m));
+            Assert.Equal(10000000m, SalStruct.GetFloat(buffer, 0));
+            Assert.Equal(1000000000000000m, SalStruct.GetDouble(buffer, 4));
+        }
+
+        [Fact]
         public void RefusesToWriteOrReadPastTheBuffer()
         {
             byte[] buffer = new byte[10];
