@@ -57,6 +57,8 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 			int childID = int.Parse(child.Substring(child.IndexOf("<ObjectID>") + 10).Split('<')[0]);
 			Assert.Contains("<Class>" + SampleClass + "</Class>", child);
 			Assert.Equal("<Parameter><STRING>bob.child</STRING></Parameter>", Invoke(plain, "NameOf", Obj(childID)));
+			// an object passed for a parameter declared as a base class
+			Assert.Equal("<Parameter><BOOLEAN>TRUE</BOOLEAN></Parameter>", Invoke(plain, "Is", Obj(plain)));
 		}
 
 		[Fact]
@@ -77,6 +79,9 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 			Assert.True(gail.InvokeMethod_Overload2(SampleClass, "Twice", "<Parameters><Number numtype=\"Int32\">21</Number></Parameters>", ref size));
 			gail.GetResultPayload(ref result);
 			Assert.Equal("<Parameter><NUMBER>42</NUMBER></Parameter>", result);
+			Assert.True(gail.InvokeMethod_Overload2(SampleClass, "Nothing", "<Parameters></Parameters>", ref size));
+			gail.GetResultPayload(ref result);
+			Assert.Equal("<Parameter><ObjectNull /></Parameter>", result);
 		}
 
 		[Fact]

@@ -29,6 +29,14 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 			Assert.Contains(sample.GMethodListObject, m => m is GProperty && m.Name == "get_Name");
 			Assert.Contains(sample.GMethodListObject, m => m is GConstructor);
 			Assert.Equal("10", sample.ConstantList.Single(c => c.Name.EndsWith("_Limit")).Value);
+			Assert.Equal(-1, new GEnum(byPath, typeof(Samples.Offset)).EnumItems.Single(e => e.mItemName == "Before").mItemValue);
+
+			// each referenced assembly is listed once, however often the references are loaded
+			list.LoadReleatedAssemblies(byPath);
+			int count = list.Count;
+			list.LoadReleatedAssemblies(byPath);
+			Assert.Equal(count, list.Count);
+			Assert.Equal(byPath.NETAssembly.GetReferencedAssemblies().Length, byPath.ReferencedAssemblies.Count);
 		}
 
 		[Fact]

@@ -96,8 +96,8 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 		public void ConvertsPayloadValuesToParameterTypes()
 		{
 			object[] converted = TypeMap.ConvertToType(
-				new[] { typeof(Color), typeof(int[]), typeof(long).MakeByRefType(), typeof(bool), typeof(int), typeof(DateTime) },
-				new object[] { "5", new ObjectValueList { new ObjectValue { Value = "3" }, new ObjectValue { Value = "4" } }, "6", "True", "", "" });
+				new[] { typeof(Color), typeof(int[]), typeof(long).MakeByRefType(), typeof(bool), typeof(int), typeof(DateTime), typeof(double) },
+				new object[] { "5", new ObjectValueList { new ObjectValue { Value = "3" }, new ObjectValue { Value = "4" } }, "6", "True", "", "", "" });
 			Assert.Equal(Color.Blue, converted[0]);
 			Assert.Equal(new[] { 3, 4 }, converted[1]);
 			Assert.Equal(6L, converted[2]);
@@ -105,6 +105,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 			// an empty string stands for the kind's default
 			Assert.Equal(0, converted[4]);
 			Assert.Equal(new DateTime(), converted[5]);
+			Assert.Equal(0d, converted[6]);
 			Assert.Throws<FormatException>(() => TypeMap.ConvertToType(new[] { typeof(int) }, new object[] { "x" }));
 		}
 	}
