@@ -54,6 +54,11 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             StringRes[] table = strings.Children[0].Children.Cast<StringRes>().ToArray();
             Assert.Equal("Elmerio", table.Single(s => s.Key == "CompanyName").Value);
             Assert.Equal("ResApp.exe", table.Single(s => s.Key == "OriginalFilename").Value);
+            // A string's value length counts its characters with the terminator, not its bytes.
+            byte[] bytes = File.ReadAllBytes(resFile);
+            byte[] key = System.Text.Encoding.Unicode.GetBytes("CompanyName\0");
+            int at = Enumerable.Range(0, bytes.Length - key.Length).First(i => bytes.Skip(i).Take(key.Length).SequenceEqual(key));
+            Assert.Equal("Elmerio".Length + 1, BitConverter.ToUInt16(bytes, at - 4));
             Assert.Equal(0x04B0, version.Children.OfType<VarFileInfo>().Single().Children.Cast<Var>().Single().CodePage);
             Assert.Equal(OneIcon().Skip(22).ToArray(), read.Resources[2].RawData);
         }
