@@ -180,6 +180,9 @@ namespace Elmerio.TD.Compiler.DOM.Tests
                 "'frmMain'::'menu_File_0'", "ldsfld bool 'MenuApp'.SAL$Globals::'gbReady'", "ldc.i4.0", "ceq", emulation + "::set_Checked(bool)");
             AssertInOrder(Method(il, "frmMain__RedrawMenuBar"), "'frmMain'::'menu_File'", "'gbReady'", emulation + "::set_Enabled(bool)",
                 "MenuApp.frmMain_mnuTools::ResetEnabled()", "MenuApp.mnuEdit::ResetEnabled()");
+            // ResetEnabled is an ordinary method, which the runtime loads only without the
+            // special-name flags of a constructor.
+            Assert.DoesNotMatch(@"rtspecialname\s+instance void\s+ResetEnabled\(", il);
             Assert.Contains(".class public auto ansi beforefieldinit 'MenuApp'.'mnuEdit'\n", il.Replace("\r", ""));
             Assert.Contains(".class public auto ansi beforefieldinit 'MenuApp'.'frmMain_mnuTools'\n", il.Replace("\r", ""));
 
