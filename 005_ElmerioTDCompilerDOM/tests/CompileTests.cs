@@ -64,6 +64,9 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Line(code, StatementType.Return, @"SalStrUpperX(s) || ' \'s \\ ""!""' ! shout it");
             code = b.Function("Positive", Datatype.Decimal, Number);
             b.Line(b.Line(code, StatementType.If, "n > 0"), StatementType.Return, "n");
+            // A literal with a trailing decimal point and an exponent.
+            code = b.Function("Scale", Datatype.Decimal, Number);
+            b.Line(code, StatementType.Return, "n * 25.e-1");
 
             b.App.Compile();
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
@@ -83,6 +86,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.Equal((SalDecimal)19.5m, Call(globals, "Calc", (SalDecimal)1m));
             Assert.Equal(@"ABC 's \ ""!""", Call(globals, "Shout", "abc"));
             Assert.Equal((SalDecimal)0m, Call(globals, "Positive", (SalDecimal)(-5m)));
+            Assert.Equal((SalDecimal)5m, Call(globals, "Scale", (SalDecimal)2m));
         }
 
         [Fact]
