@@ -89,6 +89,10 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
 
             Assert.Throws<AnalyzeException>(() => stmt.Parse(StatementType.StateSet, "nA 1", new Parser(), fcn));
             Assert.Equal(ErrorCode.ParserErrMissingEQIn, CompilationContext.ErrorEngine[1].Code);
+
+            // A string literal that is not closed on its line.
+            Assert.Throws<AnalyzeException>(() => stmt.Parse(StatementType.StateSet, "nA = 'abc", new Parser(), fcn));
+            Assert.Equal(ErrorCode.SyntaxError, CompilationContext.ErrorEngine[2].Code);
         }
 
         [Fact]
