@@ -283,6 +283,38 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         }
 
         [Fact]
+        public void ReceiveObjectsAreCopiedBackFromTheirOwnBuffers()
+        {
+            ProgramBuilder b = new ProgramBuilder("BufLib", CompileTarget.Library);
+            b.Var(b.Class("cShape"), "nId", Datatype.Decimal, false, 0);
+            b.Class("cTri", "cShape");
+            CodeBlock code = b.Function("Make", Datatype.Object, new object[0], "s", Datatype.Object);
+            ((Function)code.Parent).BaseClass = "cShape";
+            ((ISALDOM)code.Parent).Children.OfType<Variable>().Single().BaseClass = "cShape";
+            b.Line(code, StatementType.Set, "s.nId = 1");
+            b.Line(code, StatementType.Return, "s");
+            code = b.Function("Mark", Datatype.Boolean, new object[] { "a", Datatype.Object, "c", Datatype.Object });
+            foreach (Variable p in ((ISALDOM)code.Parent).Children.OfType<Variable>())
+            {
+                p.BaseClass = "cShape";
+                p.IsByRef = true;
+            }
+            b.Line(code, StatementType.Set, "c.nId = a.nId + 6");
+            b.Line(code, StatementType.Return, "TRUE");
+            code = b.Function("Run", Datatype.String, new object[0], "t", Datatype.Object);
+            ((ISALDOM)code.Parent).Children.OfType<Variable>().Single().BaseClass = "cTri";
+            b.Line(code, StatementType.Call, "Mark(Make(), t)");
+            b.Line(code, StatementType.Return, "SalNumberToStrX(t.nId, 0)");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "dombuf" + Guid.NewGuid().ToString("N"))).GetType("BufLib.SAL_Globals");
+
+            // Make()'s result is buffered one way; the cTri object t comes back from its own buffer.
+            Assert.Equal("7", Call(globals, "Run", null));
+        }
+
+        [Fact]
         public void DeclaredNativeFunctionsAreCalled()
         {
             ProgramBuilder b = new ProgramBuilder("ExtLab", CompileTarget.Library);
