@@ -383,8 +383,8 @@ Public Class SalToken
                 lEndPos += 1
                 bPass = EatDigits(strInput, lEndPos, lCountDigits)
                 lEndPos += lCountDigits
-                ' A trailing "." with no fraction digits gets a "0" appended to the text, so "12."
-                ' is stored as "12.0" while only 3 characters are consumed.
+                ' A trailing "." with no fraction digits gets a "0" after it in the text, so "12."
+                ' is stored as "12.0" while only 3 characters are consumed, and "12.E1" as "12.0E1".
                 If lCountDigits = 0 Then
                     bZeroPadAtEnd = True
                 End If
@@ -396,7 +396,7 @@ Public Class SalToken
             If strInput.Chars(lEndPos) = "E"c Then
                 lExpPos = lEndPos
                 lEndPos += 1
-                cDummy = strInput.Chars(lEndPos)
+                If lCharsLeft > 1 Then cDummy = strInput.Chars(lEndPos)
                 If lCharsLeft > 1 AndAlso cDummy = "-"c _
                     Or cDummy = "+"c Then
                     lEndPos += 1
@@ -415,7 +415,7 @@ Public Class SalToken
         lAdvanceBy = lEndPos - lStartPos
         strTokenText = strInput.Substring(lStartPos, lAdvanceBy)
         If bZeroPadAtEnd Then
-            strTokenText &= "0"
+            strTokenText = strTokenText.Insert(strTokenText.IndexOf(STR_DOT) + 1, "0")
         End If
         Return True
     End Function
@@ -476,7 +476,7 @@ Public Class SalToken
 
         lEndOfStr = strInput.Length - 1
         lCurrentPos = lStartPos
-        Do
+        Do While Not bDone AndAlso lCurrentPos <= lEndOfStr
             cCurrentChar = strInput.Chars(lCurrentPos)
             If Char.IsDigit(cCurrentChar) OrElse
                 "A"c <= cCurrentChar AndAlso cCurrentChar <= "F"c OrElse
@@ -488,7 +488,7 @@ Public Class SalToken
             Else
                 bDone = True
             End If
-        Loop Until bDone
+        Loop
         lAdvanceBy = lCurrentPos - lStartPos
         Return True
     End Function
