@@ -43,6 +43,11 @@ Public Class QueryTests
         Assert.Equal("item 1", vars.sName)
         Assert.False(Sql.FetchRow(h, 5, status, vars.Context))
         Assert.Equal(1L, status.Value)
+
+        ' A literal with a trailing decimal point and an exponent keeps its value: 3.0.
+        Exec(h, "SELECT id FROM sal_items WHERE amount > 30.E-1 INTO :nId", vars)
+        Assert.True(Sql.GetResultSetCount(h, rows))
+        Assert.Equal(1L, rows.Value)
         Sql.Disconnect(h)
     End Sub
 
