@@ -392,13 +392,13 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
             set
             {
                 // Comparison is by reference, so a new Font with the same settings still causes a
-                // rebind. Rebinding rebuilds every cell, and that is what applies the font. This
-                // throws if the column is not in an ExtendedDataGrid.
+                // rebind. Rebinding rebuilds every cell, and that is what applies the font; a
+                // column not yet in an ExtendedDataGrid only keeps the font.
                 if (value != this.font)
                 {
                     this.font = value;
                     // The trick here is that the whole column will repaint
-                    ((this.Parent as ExtendedDataGrid) as Telerik.Windows.Controls.DataControl).Rebind();
+                    ((this.Parent as ExtendedDataGrid) as Telerik.Windows.Controls.DataControl)?.Rebind();
                 }
             }
         }
