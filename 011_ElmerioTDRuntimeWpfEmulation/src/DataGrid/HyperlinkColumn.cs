@@ -121,12 +121,12 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
             }
             set
             {
-                // Reference comparison; assigning a different Font object always rebinds the
-                // parent grid, which must be an ExtendedDataGrid or the call throws.
+                // Reference comparison; assigning a different Font object rebinds the parent
+                // grid when the column is in an ExtendedDataGrid.
                 if (value != font)
                 {
                     font = value;
-                    ( this.Parent as ExtendedDataGrid ).Rebind();
+                    ( this.Parent as ExtendedDataGrid )?.Rebind();
                 }
             }
         }
