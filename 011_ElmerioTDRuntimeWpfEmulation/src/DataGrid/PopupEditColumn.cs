@@ -234,7 +234,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
                 if (value != font)
                 {
                     font = value;
-                    ( this.Parent as ExtendedDataGrid ).Rebind();
+                    ( this.Parent as ExtendedDataGrid )?.Rebind();
                 }
             }
         }
