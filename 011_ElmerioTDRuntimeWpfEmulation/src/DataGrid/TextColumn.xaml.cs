@@ -304,15 +304,15 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
       get { return font; }
       set
       {
-        // Comparison is by reference; changing the font rebinds the whole parent grid so existing
-        // cells pick it up, and needs the column to be in an ExtendedDataGrid.
+        // Comparison is by reference; changing the font rebinds the whole parent grid, when the
+        // column is in an ExtendedDataGrid, so existing cells pick it up.
         if (value != font)
         {
           font = value;
 
           var grid = Parent as ExtendedDataGrid;
 
-          grid.Rebind();
+          grid?.Rebind();
         }
       }
     }
