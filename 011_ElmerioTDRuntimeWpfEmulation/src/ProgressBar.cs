@@ -150,8 +150,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
     [Browsable(false)]
     public double Bottom
     {
-      get { return Utils.GetTop(this); }
-      set { Utils.SetTop(this, value); }
+      get { return Utils.GetBottom(this); }
+      set { Utils.SetBottom(this, value); }
     }
 
     [Browsable(false)]
