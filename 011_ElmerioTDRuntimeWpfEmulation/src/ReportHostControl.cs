@@ -134,14 +134,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         public bool FontStrikethrough { get; set; }
 
-        /// <summary>
-        /// Bottom reads and writes the top coordinate, not top plus height.
-        /// </summary>
         [Browsable(false)]
         public double Bottom
         {
-            get { return Utils.GetTop(this); }
-            set { Utils.SetTop(this, value); }
+            get { return Utils.GetBottom(this); }
+            set { Utils.SetBottom(this, value); }
         }
 
         [Browsable(false)]
