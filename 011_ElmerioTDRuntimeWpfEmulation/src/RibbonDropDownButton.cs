@@ -84,7 +84,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         /// children show up in the copy.
         /// </summary>
         internal RibbonDropDownButton(RibbonDropDownButton that) : this(that.item, that.large)
-        { }
+        {
+            IsClone = true;
+        }
 
         public void RefreshTheme()
         {
