@@ -442,7 +442,7 @@ namespace Elmerio.TD.Compiler.DOM
                         }
                         else if (item.Type == Datatype.Boolean || item.Type == Datatype.LongNative)
                         {
-                            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldind_I1, "", mhItem);
+                            CompilationContext.EmitEngine.AddCodeLine(item.Type == Datatype.LongNative ? OpCodes.Ldind_I8 : OpCodes.Ldind_I1, "", mhItem);
                         }
                         else if (item.Type == Datatype.FileHandle)
                         {
@@ -483,7 +483,7 @@ namespace Elmerio.TD.Compiler.DOM
                         }
                         else if (itemAsVar.Type == Datatype.Boolean || itemAsVar.Type == Datatype.LongNative)
                         {
-                            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stind_I1, "", mhItem);
+                            CompilationContext.EmitEngine.AddCodeLine(itemAsVar.Type == Datatype.LongNative ? OpCodes.Stind_I8 : OpCodes.Stind_I1, "", mhItem);
                         }
                         else if (itemAsVar.Type == Datatype.FileHandle)
                         {
