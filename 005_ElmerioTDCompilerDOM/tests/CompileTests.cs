@@ -67,6 +67,13 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             // A literal with a trailing decimal point and an exponent.
             code = b.Function("Scale", Datatype.Decimal, Number);
             b.Line(code, StatementType.Return, "n * 25.e-1");
+            // A function of parameters alone, with no actions, still takes the window argument.
+            Function declared = new Function(b.App);
+            declared.hItem = 1000;
+            declared.Type = Datatype.Decimal;
+            declared.Name = "Declared";
+            b.App.AddChild(declared);
+            b.Var(declared, "n", Datatype.Decimal, true, 0);
 
             b.App.Compile();
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
@@ -87,6 +94,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.Equal(@"ABC 's \ ""!""", Call(globals, "Shout", "abc"));
             Assert.Equal((SalDecimal)0m, Call(globals, "Positive", (SalDecimal)(-5m)));
             Assert.Equal((SalDecimal)5m, Call(globals, "Scale", (SalDecimal)2m));
+            Assert.Equal((SalDecimal)0m, Call(globals, "Declared", (SalDecimal)1m));
         }
 
         [Fact]
