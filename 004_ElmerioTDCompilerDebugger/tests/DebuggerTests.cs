@@ -228,6 +228,7 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
             Assert.True(debugger.GetVariableAsString(result, 0, out value));
             Assert.Equal("ab", value);
             Assert.Equal(StopReason.UserError, OnMta(() => debugger.EvaluateFunctionCall("mscorlib!System.Decimal.NoSuchMethod", 0, new string[0], out result)));
+            Assert.Equal(StopReason.UserError, OnMta(() => debugger.NewObject("System.Text.StringBuilder", 0, new[] { "\"ab" }, out result)));
         }
 
         [Fact]
