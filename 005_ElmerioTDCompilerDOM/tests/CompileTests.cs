@@ -64,6 +64,16 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Line(code, StatementType.Return, @"SalStrUpperX(s) || ' \'s \\ ""!""' ! shout it");
             code = b.Function("Positive", Datatype.Decimal, Number);
             b.Line(b.Line(code, StatementType.If, "n > 0"), StatementType.Return, "n");
+            // A literal with a trailing decimal point and an exponent.
+            code = b.Function("Scale", Datatype.Decimal, Number);
+            b.Line(code, StatementType.Return, "n * 25.e-1");
+            // A function of parameters alone, with no actions, still takes the window argument.
+            Function declared = new Function(b.App);
+            declared.hItem = 1000;
+            declared.Type = Datatype.Decimal;
+            declared.Name = "Declared";
+            b.App.AddChild(declared);
+            b.Var(declared, "n", Datatype.Decimal, true, 0);
 
             b.App.Compile();
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
@@ -83,6 +93,8 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.Equal((SalDecimal)19.5m, Call(globals, "Calc", (SalDecimal)1m));
             Assert.Equal(@"ABC 's \ ""!""", Call(globals, "Shout", "abc"));
             Assert.Equal((SalDecimal)0m, Call(globals, "Positive", (SalDecimal)(-5m)));
+            Assert.Equal((SalDecimal)5m, Call(globals, "Scale", (SalDecimal)2m));
+            Assert.Equal((SalDecimal)0m, Call(globals, "Declared", (SalDecimal)1m));
         }
 
         [Fact]
@@ -276,6 +288,38 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             // own; cRight's members, qualified or not, live in cBoth's SAL$cRight object; with no
             // window, hWndItem is null.
             Assert.Equal("woof/... I am derived leftrightright21 right 1", Call(globals, "Run", null));
+        }
+
+        [Fact]
+        public void ReceiveObjectsAreCopiedBackFromTheirOwnBuffers()
+        {
+            ProgramBuilder b = new ProgramBuilder("BufLib", CompileTarget.Library);
+            b.Var(b.Class("cShape"), "nId", Datatype.Decimal, false, 0);
+            b.Class("cTri", "cShape");
+            CodeBlock code = b.Function("Make", Datatype.Object, new object[0], "s", Datatype.Object);
+            ((Function)code.Parent).BaseClass = "cShape";
+            ((ISALDOM)code.Parent).Children.OfType<Variable>().Single().BaseClass = "cShape";
+            b.Line(code, StatementType.Set, "s.nId = 1");
+            b.Line(code, StatementType.Return, "s");
+            code = b.Function("Mark", Datatype.Boolean, new object[] { "a", Datatype.Object, "c", Datatype.Object });
+            foreach (Variable p in ((ISALDOM)code.Parent).Children.OfType<Variable>())
+            {
+                p.BaseClass = "cShape";
+                p.IsByRef = true;
+            }
+            b.Line(code, StatementType.Set, "c.nId = a.nId + 6");
+            b.Line(code, StatementType.Return, "TRUE");
+            code = b.Function("Run", Datatype.String, new object[0], "t", Datatype.Object);
+            ((ISALDOM)code.Parent).Children.OfType<Variable>().Single().BaseClass = "cTri";
+            b.Line(code, StatementType.Call, "Mark(Make(), t)");
+            b.Line(code, StatementType.Return, "SalNumberToStrX(t.nId, 0)");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "dombuf" + Guid.NewGuid().ToString("N"))).GetType("BufLib.SAL_Globals");
+
+            // Make()'s result is buffered one way; the cTri object t comes back from its own buffer.
+            Assert.Equal("7", Call(globals, "Run", null));
         }
 
         [Fact]
