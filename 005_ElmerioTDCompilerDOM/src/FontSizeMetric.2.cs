@@ -1,2 +1,0 @@
-namespace Elmerio.TD.Compiler.DOM {
-}
