@@ -2167,7 +2167,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             // operand1Type to the field's value type.
             if (operand1Type.IsDate && mMinimumDateType != Datatype.NoneVoid && TypeIsLessThan(operand1Type, mMinimumDateType))
             {
-                // Additional check here for a DateNative conversion (ytdb #42)
+                // Additional check here for a DateNative conversion
                 Datatype cnvtType;
                 cnvtType = mOperand1.ConvertedType;
                 cnvtType.EmitTypeConversion(mMinimumDateType, mhItem);

@@ -367,7 +367,7 @@ Partial Public MustInherit Class SalBaseArray
 
     ''' <summary>Returns the number of elements in the specified dimension</summary>
     ''' <remarks>
-    ''' There were issues (#7553) pointing at the difference between native arrays and
+    ''' There were issues pointing at the difference between native arrays and
     ''' Sabertooth arrays.  Therefore, the 'hook' between Sabertooth and native arrays must
     ''' remain as native arrays (note it can be accessed via NativeArray proerty) and everything else
     ''' should adhere to the Sabertooth style (Lower bounds can be set in the native array, for

@@ -110,7 +110,7 @@ Partial Public Class SalChildGrid
          '                  stop growing. So we must use the max of both values and then it will work either when scrolling
          '                  down, or when fetchnext more rows.
 
-         ' Issue 318 - we now make the max of both at least 10 or greater to satisfy customer request
+         ' We now make the max of both at least 10 or greater to satisfy customer request
          '                  that the default is 10 rows so fetchnext more than once fetches 10 rows each time.
 
          Dim intBlockSize As Integer

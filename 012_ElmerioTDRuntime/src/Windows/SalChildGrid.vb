@@ -723,7 +723,6 @@ Namespace Windows
         End Sub
 
 
-        'Project notes #10100
         'Update all the strings to numbers.
         ''
         Private Sub ProcessCheckboxValues(ByVal newRowVals() As Object, ByVal checkBoxColumnIndexes As Collection)

@@ -1364,7 +1364,7 @@ Namespace Windows
     Protected Sub PopulateMessageableControlList(ByVal ctlContainer As IControl)
 
       Try
-        ' Bug #372740: FilledDataView crash when a timer event occurs during populate.  Run though all the controls and get their pointer. Bug save the pointer of the toolbar and put it in m_toolbar
+        ' FilledDataView crash when a timer event occurs during populate.  Run though all the controls and get their pointer. Bug save the pointer of the toolbar and put it in m_toolbar
         If m_MessageableControls Is Nothing Then
           ' This is only the starting capacity; the list still grows past it. It starts at 32 and
           ' doubles when the form has more than 32 controls, when its first or second control has

@@ -114,7 +114,6 @@ Namespace Windows
         Else
           curQuery = query
         End If
-        'CR41357      
         getIntos = dbHandle.PrepareAndExecute(curQuery, hContext, useErrException)
 
         If getIntos Then
