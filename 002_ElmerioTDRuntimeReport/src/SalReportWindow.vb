@@ -967,7 +967,7 @@ Public Class SalReportWindow
             ' An empty list sizes neither myInputVarXRef nor myGridSourceCols.
             myInputVars = New String() {}
         Else
-            'Feature 7255: strip blanks, tabs and line breaks.
+            'Strip blanks, tabs and line breaks.
             newInputVars = newInputVars.Replace(" ", "")
             newInputVars = newInputVars.Replace(ControlChars.Tab, "")
             newInputVars = newInputVars.Replace(ControlChars.CrLf, "")
@@ -2266,7 +2266,7 @@ Public Class SalReportWindow
         End Try
     End Sub
 
-    'CR: Fix for ID=15574 - Unable to generate report with Look-up Table <feature 5870>
+    ' Lets a report with a look-up table be generated.
     Private Function GetFieldFromExpression(ByVal strField As String) As String
         ' Takes the text between the first "!" and the first ".Value": "=Fields!CUSTNO.Value"
         ' gives "CUSTNO". Text without both markers returns "", which finds no column. If

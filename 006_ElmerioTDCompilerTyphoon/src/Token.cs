@@ -401,7 +401,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
             blnGood = true;
 
-            // dbVolga-1892: wrong datetime precision in tokenization
+            // A datetime literal is tokenized to its full precision
             if (strInput.Length > lStartPos + 9 && Regex.IsMatch(strInput.Substring(lStartPos, 10), @"\d{4}-\d{2}-\d{2}"))
             {
                 // The checks here run on Substring lengths of 9 and 7, and the length tests
@@ -569,7 +569,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                 if (lCurrPos < lTextLen)
                 {
                     chrLookahead = strInput[lCurrPos];
-                    blnBreakout = !(IsAlphaNumeric(chrLookahead) ||  //ca 00282826
+                    blnBreakout = !(IsAlphaNumeric(chrLookahead) ||
                                                        chrLookahead == '_');
                 }
                 else

@@ -128,7 +128,6 @@ Namespace Windows
                     m_numRowsPopulated -= 1
                     m_blnRowSetContextNoMsg = False
                 ElseIf numRowsFetched = 1 Then
-                    'Ed 472
                     SalWindows.SendMsg(Me, 8237, 0, CurrentRowNum)
                 End If
             End While
@@ -351,7 +350,6 @@ Namespace Windows
                 End If
             End If
 
-            ' Ed 712
             If (intFlags And 2048) <> 0 Then
                 If bSet Then
                     Me.GridLinesVisibility = Telerik.Windows.Controls.GridView.GridLinesVisibility.Both
@@ -360,7 +358,6 @@ Namespace Windows
                 End If
             End If
 
-            ' DE10097
             If (intFlags And 65536) <> 0 Then
                 ShowColumnHeaders = Not bSet
             End If
@@ -397,7 +394,6 @@ Namespace Windows
                 Me.Columns(CType(nColumnID, Int32)).SortingState = Telerik.Windows.Controls.SortingState.Descending
             End If
 
-            'Ed 557
             For intRow = 0 To Me.RowCount - 1
                 If Me.RowHasFlags(intRow, 2) Then
                     Me.AddSelectedIndex(intRow)
@@ -529,14 +525,12 @@ Namespace Windows
 #Region "Table Data colors"
 
 #Region "Column Data Colors and fonts"
-        ' Ed 826
         Public Function VisTblSetColColor(ByVal intCol As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean Implements ISalGrid.VisTblSetColColor
             Dim fcolor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(foreColor, 0)
             Dim bcolor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(backColor, 0)
             Return MyBase.SetColumnColor(CType(intCol, Int32), fcolor, bcolor)
         End Function
 
-        ' Ed 828
         Public Function VisTblGetColColor(ByVal intCol As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean Implements ISalGrid.VisTblGetColColor
             Dim dotForeColor As System.Drawing.Color
             Dim dotBackColor As System.Drawing.Color
@@ -545,14 +539,12 @@ Namespace Windows
             backColor = Elmerio.TD.Runtime.Windows.SalWindows.DotNetColorToSalColor(dotBackColor, 0)
             Return returnValue
         End Function
-        ' Ed 829
         Public Function VisTblSetColHdrColor(ByVal intCol As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean Implements ISalGrid.VisTblSetColHdrColor
             Dim fcolor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(foreColor, 0)
             Dim bcolor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(backColor, 0)
             Return MyBase.SetColumnHeaderColor(CType(intCol, Int32), fcolor, bcolor)
         End Function
 
-        ' Ed 830
         Public Function VisTblGetColHdrColor(ByVal intCol As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean Implements ISalGrid.VisTblGetColHdrColor
             Dim dotForeColor As System.Drawing.Color
             Dim dotBackColor As System.Drawing.Color
@@ -570,7 +562,6 @@ Namespace Windows
             Return True
         End Function
 
-        ' Ed 827 VisTblSetRowColorEx
         Public Function VisTblSetRowColorEx(ByVal intRow As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean Implements ISalGrid.VisTblSetRowColorEx
             If Not IsValidRowNumber(intRow) Then Return False
             Dim dotForeColor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(foreColor, 0)
@@ -579,7 +570,6 @@ Namespace Windows
             Return True
         End Function
 
-        ' Ed 870
         Public Function VisTblGetRowColor(ByVal intRow As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean Implements ISalGrid.VisTblGetRowColor
             If Not IsValidRowNumber(intRow) Then Return False
             Dim dotForeColor As System.Drawing.Color
@@ -610,7 +600,6 @@ Namespace Windows
             Return 0
         End Function
 
-        ' Ed 832 VisTblSetCellColor
         Public Function VisTblSetCellColor(ByVal intRow As Int64, ByVal intCol As Int64, ByVal foreColor As Int64, ByVal backColor As Int64) As Boolean Implements ISalGrid.VisTblSetCellColor
             If Not IsValidRowNumber(intRow) Then Return False
             Dim dotForeColor As System.Drawing.Color = SalWindows.SalColorToDotNetColor(foreColor, 0)
@@ -619,7 +608,6 @@ Namespace Windows
             Return True
         End Function
 
-        ' Ed 833 VisTblGetCellColor
         Public Function VisTblGetCellColor(ByVal intRow As Int64, ByVal intCol As Int64, ByRef foreColor As Int64, ByRef backColor As Int64) As Boolean Implements ISalGrid.VisTblGetCellColor
             If Not IsValidRowNumber(intRow) Then Return False
             Dim dotForeColor As System.Drawing.Color
@@ -826,7 +814,6 @@ Namespace Windows
                 Return rowNum
             Else
 
-                'Eng 415
                 rowNum = Me.RowCount - 1
                 ' When nothing matches, the selection moves to the last row, but only if the grid
                 ' has at least two rows.
