@@ -6,7 +6,7 @@ using Xunit;
 
 namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 {
-	// Jobs 1 and 2: explore an assembly, then generate its SAL proxy (.apl) and symbol file (.axl).
+	// Explore an assembly, then generate its SAL proxy (.apl) and symbol file (.axl).
 	public class ExplorerTests
 	{
 		static readonly string TestFile = typeof(ExplorerTests).Assembly.Location;
