@@ -217,7 +217,7 @@ Partial Public Class SalChildGrid
             m_blnCornerDblClick = False
             ' A header click restarts the header state and its click counter at 0.
             m_blnHeadClick = True
-            m_intHeadClickColIndex = colIndex  'DCLK12118
+            m_intHeadClickColIndex = colIndex
             m_intClicksAfterHeadClick = 0
         End If
     End Sub
@@ -423,7 +423,7 @@ Partial Public Class SalChildGrid
 
                 ' Auto-drag starts only on a single click off any scroll bar, and only when the
                 ' grid answers 8243 with true.
-                If Not scrollBarClicked AndAlso e.Clicks = 1 AndAlso SalMsgUtils.ToBool(SalWindows.SendMsg(Me, 8243, e.X, e.Y)) Then  ' SCR 34337
+                If Not scrollBarClicked AndAlso e.Clicks = 1 AndAlso SalMsgUtils.ToBool(SalWindows.SendMsg(Me, 8243, e.X, e.Y)) Then
                     SalWindows.StartAutoDragTimer(Me)
                 End If
             End If
@@ -464,7 +464,6 @@ Partial Public Class SalChildGrid
             SalWindows.ClearAutoDragTimer()
             m_bActiveCellClicked = (SelectedIndex = RowContaining(e.Location) AndAlso Col = ColContaining(e.Location))
             If (e.Button = Wpf.Emulation.MouseButtons.Right) Then
-                'DCLK11480
                 If Col > 0 AndAlso m_bActiveCellClicked AndAlso ColumnHandler(Col).Enabled Then
                     SalWindows.SendMsg(GetColumnWindow(Col, 1), 517, 0, SalNumber.VisNumberMakeLong(e.X, e.Y))
                 Else

@@ -679,7 +679,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
                     SetContext = True
                 End If
 
-            Catch ex As Exception ' CPD-1093 -Fix - avoid crash of GUI if there is an exception in SalTblSetContext
+            Catch ex As Exception ' Avoid crash of GUI if there is an exception in SalTblSetContext
                 SalTrace.WriteLine("SalChildGrid", "SetContext", "Exception occured: " + ex.Message, System.Diagnostics.TraceLevel.Error)
             Finally
                 m_blnContextRowInUse = False
