@@ -1157,8 +1157,8 @@ Partial Public MustInherit Class SalBaseArray
     Public Function VisArrayAppend(ByVal CopyTo As SalBaseArray, ByVal ArrayType As Long) As Long
 
         Try
-            Dim snd1sIrd1stIdx As Integer
-            Dim sndBase1stIdx As Integer
+            Dim appendCount As Integer
+            Dim baseCount As Integer
             Dim sndBaseArray As Array
 
             If (Me.Rank > 1) Then
@@ -1179,22 +1179,22 @@ Partial Public MustInherit Class SalBaseArray
 
             ' IndexDim0 of upper bound + 1 gives the item count. With lower bound 1 and upper
             ' bound 4 it gives 4.
-            sndBase1stIdx = CopyTo.IndexDim0(CopyTo.UpperBound(0) + 1)
-            snd1sIrd1stIdx = Me.IndexDim0(Me.UpperBound(0) + 1)
+            baseCount = CopyTo.IndexDim0(CopyTo.UpperBound(0) + 1)
+            appendCount = Me.IndexDim0(Me.UpperBound(0) + 1)
 
             ' Both counts are logical counts, not native lengths. Example: CopyTo holds 3
             ' items (lower 0, upper 2) and this array holds 2. The new native array has length
             ' 6, CopyTo's upper bound becomes 4, and the result is 5.
-            sndBaseArray = Array.CreateInstance(Me.m_Type, sndBase1stIdx + snd1sIrd1stIdx + 1)
-            Array.Copy(CopyTo.m_Array, 0, sndBaseArray, 0, sndBase1stIdx)
-            Array.Copy(Me.m_Array, 0, sndBaseArray, sndBase1stIdx, snd1sIrd1stIdx)
+            sndBaseArray = Array.CreateInstance(Me.m_Type, baseCount + appendCount + 1)
+            Array.Copy(CopyTo.m_Array, 0, sndBaseArray, 0, baseCount)
+            Array.Copy(Me.m_Array, 0, sndBaseArray, baseCount, appendCount)
 
             CopyTo.m_Array = sndBaseArray
             ' CopyTo.m_Array is replaced before the bound is raised. Because the new native
             ' length is the combined count plus one, the setter never calls AddCapacity here.
             ' The setter does call InitializeElements over the appended range, and those slots
             ' already hold the appended items when it runs.
-            CopyTo.UpperBound(0) = CopyTo.UpperBound(0) + snd1sIrd1stIdx
+            CopyTo.UpperBound(0) = CopyTo.UpperBound(0) + appendCount
 
             Return CopyTo.TrueLength
 
