@@ -195,7 +195,7 @@ namespace Elmerio.TD.Compiler.DOM
                      else if (arg.Type == Datatype.String)
                      {
                         CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldind_Ref);
-                        CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "class [mscorlib]System.Text.StringBuilder " + Utils.GetIL(RuntimeAssembly.eAppRuntime) + "Elmerio.TD.Common.CompilerUtil::GetNativeBuffer(string)", mhItem);
+                        CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "class [mscorlib]System.Text.StringBuilder " + Utils.GetIL(RuntimeAssembly.Common) + "Elmerio.TD.Common.CompilerUtil::GetNativeBuffer(string)", mhItem);
                         CompilationContext.EmitEngine.AddCodeLine(OpCodes.Stloc, chIdx.ToString(), mhItem);
                         chIdx++;
                         wrapperIdx++;

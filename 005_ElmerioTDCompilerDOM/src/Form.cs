@@ -195,10 +195,10 @@ namespace Elmerio.TD.Compiler.DOM
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
             // The content panel's EndInit runs before layout resumes, so the panel is fully
             // initialised when layout is recalculated.
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.ContentPanel::EndInit()", mhItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ContentPanel::EndInit()", mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
             // Layout resumes first on the content panel and then on the form. Passing false means
             // neither call forces an immediate layout pass.
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4_0, mhItem);
@@ -444,10 +444,10 @@ namespace Elmerio.TD.Compiler.DOM
                 else if (obj is Control && !(obj as Control).IsOnTab && !(obj as Control).IsOnNavigator && !(obj as Control).IsEmbedded)
                 {
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
+                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldfld, obj.TrueInheritedClass + " " + obj.FullName, mhItem);
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.ContentPanel::AddControl(class [System.Windows.Forms]System.Windows.Forms.Control)", mhItem);
+                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ContentPanel::AddControl(class [System.Windows.Forms]System.Windows.Forms.Control)", mhItem);
                     continue;
                 }
                 else if (obj is Toolbar && !(obj as Toolbar).IsEmbedded)
@@ -468,10 +468,10 @@ namespace Elmerio.TD.Compiler.DOM
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class [System.Windows.Forms]System.Windows.Forms.Control/ControlCollection [System.Windows.Forms]System.Windows.Forms.Control::get_Controls()", mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
+                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void [System.Windows.Forms]System.Windows.Forms.Control/ControlCollection::Add(class [System.Windows.Forms]System.Windows.Forms.Control)", mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
+                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance void [System.Windows.Forms]System.Windows.Forms.Control::BringToFront()", mhItem);
             }
 
@@ -532,13 +532,13 @@ namespace Elmerio.TD.Compiler.DOM
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance void [System.Windows.Forms]System.Windows.Forms.Form::set_StartPosition(valuetype [System.Windows.Forms]System.Windows.Forms.FormStartPosition)", mhItem);
 
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
             // Width and height are applied to the content panel, not the form itself.
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4, mProperties[PropertyType.Width].ILValue, mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void [System.Windows.Forms]System.Windows.Forms.Control::set_Width(int32)", mhItem);
 
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Tyobj) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
+            CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "instance class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ContentPanel " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalManagedForm::get_ContentPanelControl()", mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4, mProperties[PropertyType.Height].ILValue, mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void [System.Windows.Forms]System.Windows.Forms.Control::set_Height(int32)", mhItem);
 

@@ -456,7 +456,7 @@ namespace Elmerio.TD.Compiler.DOM
                     {
                         CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldnull, this.mhItem);
                     }
-                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "class " + Utils.GetIL(RuntimeAssembly.WindowsAssemblytype) + "Elmerio.TD.Runtime.Windows.ISalParentWindow " + Utils.GetIL(RuntimeAssembly.WindowsAssemblytype) + "Elmerio.TD.Runtime.Windows.SalWindows::GetParentContext(class " + Utils.GetIL(RuntimeAssembly.WindowsAssemblytype) + "Elmerio.TD.Runtime.Windows.ISalWindow)", this.mhItem);
+                    CompilationContext.EmitEngine.AddCodeLine(OpCodes.Call, "class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ISalParentWindow " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalWindows::GetParentContext(class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ISalWindow)", this.mhItem);
                 }
                 else
                 {
@@ -1703,7 +1703,7 @@ namespace Elmerio.TD.Compiler.DOM
                         // lookup rather than a field.
                         if (itemName == "hWndForm")
                         {
-                            newReference = "class " + Utils.GetIL(RuntimeAssembly.WindowsAssemblytype) + "Elmerio.TD.Runtime.Windows.ISalWindow " + Utils.GetIL(RuntimeAssembly.WindowsAssemblytype) + "Elmerio.TD.Runtime.Windows.SalWindows::GetWindowForm(class " + Utils.GetIL(RuntimeAssembly.WindowsAssemblytype) + "Elmerio.TD.Runtime.Windows.ISalWindow)";
+                            newReference = "class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ISalWindow " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.SalWindows::GetWindowForm(class " + Utils.GetIL(RuntimeAssembly.Windows) + "Elmerio.TD.Runtime.Windows.ISalWindow)";
                             scopeList.Add(ScopeSwitchType.ParentType);
                             if ((mParent is GUIClass) && ((mParent as GUIClass).InheritedViaDelegation))
                             {

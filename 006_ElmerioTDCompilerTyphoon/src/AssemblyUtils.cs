@@ -38,7 +38,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 		static AssemblyUtils()
 		{
 			// The WinForm table has ten slots, so enum values of 10 or above cannot be indexed
-			// here. The WPF table has two extra entries, IaxisEmulation and Automation.
+			// here. The WPF table has two extra entries, WPF and Automation.
 			winformsAssemblyMap = new string[10];
 			winformsAssemblyMap[(int)RuntimeAssembly.Common] = "Elmerio.TD.Common";
 			winformsAssemblyMap[(int)RuntimeAssembly.Database] = "Elmerio.TD.Runtime.Database";
@@ -62,7 +62,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 			wpfAssemblyMap[(int)RuntimeAssembly.Report] = "Elmerio.TD.Runtime.Wpf.Report";
 			wpfAssemblyMap[(int)RuntimeAssembly.SalWinAPI] = "Elmerio.TD.Runtime.Wpf.SalWinAPI";
 			wpfAssemblyMap[(int)RuntimeAssembly.Mail] = "Elmerio.TD.Runtime.Wpf.Mail";
-			wpfAssemblyMap[(int)RuntimeAssembly.IaxisEmulation] = "Elmerio.TD.Runtime.Wpf.Emulation";
+			wpfAssemblyMap[(int)RuntimeAssembly.WPF] = "Elmerio.TD.Runtime.Wpf.Emulation";
 			wpfAssemblyMap[(int)RuntimeAssembly.Automation] = "Elmerio.TD.Runtime.Automation";
 
 			dbRequiredLibsSet = new HashSet<String>(dbRequiredLibs);

@@ -23,15 +23,11 @@ namespace Elmerio.TD.Compiler.Typhoon
         Emulation = Forms,
         SalWinAPI = WindowsAPI,
         CompilerLinked = WindowsCS,
-        IaxisEmulation = WPF,
-        Tyobj = Windows,
         WinSupport = Windows,
         Win = Windows,
-        WindowsAssemblytype = Windows,
         TD = Windows,
         SalCore = System,
-        Wpf = Forms,
-        eAppRuntime = Common
+        Wpf = Forms
     }
 
     /// <summary>
