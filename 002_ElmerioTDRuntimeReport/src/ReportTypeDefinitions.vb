@@ -775,9 +775,9 @@ Public Class cReportColor
 	''' </summary>
 	''' <returns>True if successful, False otherwise</returns>
 	Public Function Destroy2() As Boolean
-		Dim rYakkidi As Boolean
+		Dim result As Boolean
 
-		Return rYakkidi
+		Return result
 	End Function
 	#End Region
 
@@ -956,9 +956,9 @@ Public Class cReportFont
 	''' </summary>
 	''' <returns>True if successful, False otherwise</returns>
 	Public Function Destroy2() As Boolean
-		Dim rYakkidi As Boolean
+		Dim result As Boolean
 
-		Return rYakkidi
+		Return result
 	End Function
 
 	#End Region
