@@ -465,7 +465,7 @@ Partial Public Class SalChildGrid
             m_bActiveCellClicked = (SelectedIndex = RowContaining(e.Location) AndAlso Col = ColContaining(e.Location))
             If (e.Button = Wpf.Emulation.MouseButtons.Right) Then
                 If Col > 0 AndAlso m_bActiveCellClicked AndAlso ColumnHandler(Col).Enabled Then
-                    SalWindows.SendMsg(GetColumnWindow(Col, 1), 517, 0, SalNumber.VisNumberMakeLong(e.X, e.Y))
+                    SalWindows.SendMsg(GetColumnWindow(Col, 1), SalWindows.WM_RBUTTONUP, 0, SalNumber.VisNumberMakeLong(e.X, e.Y))
                 Else
                     SalWindows.SendMsg(Me, 517, 0, SalNumber.VisNumberMakeLong(e.X, e.Y))
                 End If

@@ -681,10 +681,10 @@ Namespace Windows
 
                         'fire the fetch row event
                         If m_bFetchRowDoneMode Then
-                            SalWindows.SendMsg(Me, 8237, 0, numRowsPopulated)
+                            SalWindows.SendMsg(Me, SalWindows.SAM_FetchRowDone, 0, numRowsPopulated)
                         End If
 
-                        SalWindows.SendMsg(Me, 8278, 0, numRowsPopulated)
+                        SalWindows.SendMsg(Me, SalWindows.SAM_XMLRowDone, 0, numRowsPopulated)
                     Next
 
                     DataTable.EndLoadData()
@@ -699,7 +699,7 @@ Namespace Windows
                 CurrentRowNum = 0
                 RowSetContextNoMsg = False
                 If notifyParent Then
-                    SalWindows.SendMsg(Me, 8218, 0, 0)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_FetchDone, 0, 0)
                 End If
                 bPopulated = True
                 ' Selection and window position are restored only when the old row still exists in

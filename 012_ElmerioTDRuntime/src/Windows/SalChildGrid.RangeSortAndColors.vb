@@ -78,7 +78,7 @@ Namespace Windows
                 ' The message result decides the row's fate. Nothing counts as 1, 1 sends message
                 ' 8237 for the row, and 0 or 2 discard it. In an open-ended fill, 0 also ends the
                 ' loop.
-                Dim vSuccess = SalWindows.SendMsg(Me, 8199, 0, Me.m_SetRangeFetchCount)
+                Dim vSuccess = SalWindows.SendMsg(Me, SalWindows.SAM_FetchRow, 0, Me.m_SetRangeFetchCount)
 
                 If vSuccess IsNot Nothing Then
                     numRowsFetched = Convert.ToInt32(vSuccess)
@@ -128,7 +128,7 @@ Namespace Windows
                     m_numRowsPopulated -= 1
                     m_blnRowSetContextNoMsg = False
                 ElseIf numRowsFetched = 1 Then
-                    SalWindows.SendMsg(Me, 8237, 0, CurrentRowNum)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_FetchRowDone, 0, CurrentRowNum)
                 End If
             End While
 
@@ -186,7 +186,7 @@ Namespace Windows
                 NewRow = myTable.DataSet.Tables(0).NewRow
                 myTable.Rows.Add(NewRow)
                 Me.CurrentRowNum = m_numRowsPopulated
-                Dim blnEmpty As Object = SalWindows.SendMsg(Me, 8199, 0, FetchCount)
+                Dim blnEmpty As Object = SalWindows.SendMsg(Me, SalWindows.SAM_FetchRow, 0, FetchCount)
                 Dim blnEmpty1 As Int32
                 If blnEmpty IsNot Nothing Then
                     ' The fetch result may come back as SalDecimal or as a plain integer. Nothing
