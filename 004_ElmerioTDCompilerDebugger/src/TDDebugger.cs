@@ -1519,7 +1519,7 @@ namespace Elmerio.TD.Compiler.Debugger
             int frameNumber = (int)inputs[1];
             string value = inputs[2] as string;
             MDbgValue vr = this.GetVariable(name, frameNumber);
-            output = (bool)false;
+            output = false;
             // The call fails without changing anything if the variable is unknown or the value is
             // empty.
             if (vr == null || value.Length == 0)

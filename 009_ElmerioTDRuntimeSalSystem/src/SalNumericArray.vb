@@ -1216,9 +1216,9 @@ Public Class SalNumericArray(Of elementType)
                         Case "Boolean"
                             ' Assign value
                             If newValue = 0 Then
-                                m_Array(i) = CBool(False)
+                                m_Array(i) = False
                             Else
-                                m_Array(i) = CBool(True)
+                                m_Array(i) = True
                             End If
                     End Select
                 Else
@@ -1278,9 +1278,9 @@ Public Class SalNumericArray(Of elementType)
                         Case "Boolean"
                             ' Assign value
                             If newValue = 0 Then
-                                m_Array(i) = CBool(False)
+                                m_Array(i) = False
                             Else
-                                m_Array(i) = CBool(True)
+                                m_Array(i) = True
                             End If
                     End Select
                 Else
@@ -1339,9 +1339,9 @@ Public Class SalNumericArray(Of elementType)
                         Case "Boolean"
                             ' Assign value
                             If newValue.Value = 0 Then
-                                m_Array(i) = CBool(False)
+                                m_Array(i) = False
                             Else
-                                m_Array(i) = CBool(True)
+                                m_Array(i) = True
                             End If
                     End Select
                 Else
@@ -1416,9 +1416,9 @@ Public Class SalNumericArray(Of elementType)
                         Case "Boolean"
                             ' Assign value
                             If newValue.Value = 0 Then
-                                m_Array(i) = CBool(False)
+                                m_Array(i) = False
                             Else
-                                m_Array(i) = CBool(True)
+                                m_Array(i) = True
                             End If
                     End Select
                 Else
