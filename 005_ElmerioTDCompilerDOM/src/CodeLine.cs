@@ -1344,9 +1344,9 @@ namespace Elmerio.TD.Compiler.DOM
 
         /// <summary>
         /// Emits the catch part of a When Exception try. A SalSqlException is rethrown as is. Any
-        /// other exception is passed to Sal.ProcessException first; if its Data has no
-        /// "SALExceptionState" entry it is rethrown, otherwise the When Exception lines run as the
-        /// handler body.
+        /// other exception is passed to Sal.ProcessException first; if its Data has a
+        /// "SALExceptionState" entry (set by Break Global) it is rethrown, otherwise the When
+        /// Exception lines run as the handler body.
         /// </summary>
         private void EmitExceptionCatch(Int16 exceptionID)
         {
@@ -1394,8 +1394,8 @@ namespace Elmerio.TD.Compiler.DOM
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance bool [mscorlib]System.Collections.IDictionary::Contains(object)", mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4_0, mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ceq, mhItem);
-                // Skips 2 instructions (rethrow, nop) when the Data dictionary does contain the
-                // state key. Keep the offset in step with the lines that follow.
+                // Skips 2 instructions (rethrow, nop) when the Data dictionary does not contain
+                // the state key. Keep the offset in step with the lines that follow.
                 CompilationContext.EmitEngine.AddCodeBranchILOffset(OpCodes.Brtrue_S, mhItem, mhItem, 2);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Rethrow, mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Nop, mhItem);
