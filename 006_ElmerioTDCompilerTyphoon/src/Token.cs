@@ -694,7 +694,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         {
             // An identifier can start with a letter or U+21D4. IsDigit accepts only ASCII digits,
             // as EatDigits does.
-            return (Char.IsLetter(chr) || chr == (char)8660); //ca 00282826 - 8660 = RightDoubleArrow
+            return (Char.IsLetter(chr) || chr == (char)8660); // 8660 = RightDoubleArrow
         }
 
         private static bool IsAlphaNumeric(char chr)
