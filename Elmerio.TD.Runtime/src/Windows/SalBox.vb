@@ -224,9 +224,9 @@ Public Class SalBox
     ''' </summary>
     Friend Sub OnTick(ByVal sender As Object, ByVal e As System.EventArgs)
         If TypeOf sender Is SalTimer Then
-            SalWindows.SendMsg(Me, 275, DirectCast(sender, SalTimer).TimerID, SalMsgParam.Zero)
+            SalWindows.SendMsg(Me, SalWindows.SAM_Timer, DirectCast(sender, SalTimer).TimerID, SalMsgParam.Zero)
         Else
-            SalWindows.SendMsg(Me, 275, SalMsgParam.Zero, SalMsgParam.Zero)
+            SalWindows.SendMsg(Me, SalWindows.SAM_Timer, SalMsgParam.Zero, SalMsgParam.Zero)
         End If
     End Sub
 

@@ -49,7 +49,7 @@ Partial Public Class SalChildGrid
                 ' When the clicked header is not the current column, the grid gets 4103 before any
                 ' click message.
                 If curColNum <> Col Then
-                    SalWindows.SendMsg(Me, 4103, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_SetFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 End If
             Else
                 curColNum = Col
@@ -64,33 +64,33 @@ Partial Public Class SalChildGrid
                             ' the column and nothing to the grid. Otherwise the column gets 8198
                             ' first, then the grid.
                             If m_blnHeadClick AndAlso (TableFlags And 128) <> 0 Then
-                                SalWindows.SendMsg(columnChildGrid, 8219, 0, curRowNum)
+                                SalWindows.SendMsg(columnChildGrid, SalWindows.SAM_ColumnSelectClick, 0, curRowNum)
                             Else
-                                SalWindows.SendMsg(columnChildGrid, 8198, 0, curRowNum)
-                                SalWindows.SendMsg(Me, 8198, 0, curRowNum)
+                                SalWindows.SendMsg(columnChildGrid, SalWindows.SAM_Click, 0, curRowNum)
+                                SalWindows.SendMsg(Me, SalWindows.SAM_Click, 0, curRowNum)
                             End If
                         Else
                             ' column child grid does not exist - we only have one click firing for the entire grid, let
                             ' the column return default handling so we don't double fire.
-                            SalWindows.SendMsg(Me, 8198, 0, curRowNum)
+                            SalWindows.SendMsg(Me, SalWindows.SAM_Click, 0, curRowNum)
                         End If
                     End If
                 Case -1
                     If CurrentRowNum > -1 AndAlso Not m_blnCornerClick Then
-                        SalWindows.SendMsg(Me, 8212, 0, curRowNum)
+                        SalWindows.SendMsg(Me, SalWindows.SAM_RowHeaderClick, 0, curRowNum)
                     ElseIf CurrentRowNum = -1 Then
-                        SalWindows.SendMsg(Me, 8214, 0, curRowNum)
+                        SalWindows.SendMsg(Me, SalWindows.SAM_CornerClick, 0, curRowNum)
                     End If
                 Case 0
                     ' A right click in column 0 sends nothing here.
                     If CurrentRowNum > -1 AndAlso Not m_blnCornerClick AndAlso MouseEvent.ChangedButton <> System.Windows.Input.MouseButton.Right Then
-                        SalWindows.SendMsg(Me, 8212, 0, curRowNum)
+                        SalWindows.SendMsg(Me, SalWindows.SAM_RowHeaderClick, 0, curRowNum)
                     End If
             End Select
             ' The corner message goes after the column dispatch, always with a zero row. Clearing
             ' the flag makes it fire once per corner click.
             If m_blnCornerClick Then
-                SalWindows.SendMsg(Me, 8214, 0, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_CornerClick, 0, SalMsgParam.Zero)
                 m_blnCornerClick = False
             End If
             ' Reached only when no exception was thrown above.
@@ -115,15 +115,15 @@ Partial Public Class SalChildGrid
             If (m_ButtonClicked = Wpf.Emulation.MouseButtons.Left) Then
                 ' left button
                 If Col > 0 AndAlso m_bActiveCellClicked AndAlso Not CType(Columns(CType(Col, Integer)), IDataGridColumn).IsFrozen Then
-                    SalWindows.SendMsg(Me.ColumnHandler(Col), 515)
+                    SalWindows.SendMsg(Me.ColumnHandler(Col), SalWindows.WM_LBUTTONDBLCLK)
                 Else
-                    SalWindows.SendMsg(Me, 515)
+                    SalWindows.SendMsg(Me, SalWindows.WM_LBUTTONDBLCLK)
                 End If
             ElseIf (m_ButtonClicked = Wpf.Emulation.MouseButtons.Right) Then
                 ' right button
                 If Col > 0 AndAlso m_bActiveCellClicked AndAlso Not CType(Columns(CType(Col, Integer)), IDataGridColumn).IsFrozen Then
                 Else
-                    SalWindows.SendMsg(Me, 518)
+                    SalWindows.SendMsg(Me, SalWindows.WM_RBUTTONDBLCLK)
                 End If
             End If
 
@@ -158,7 +158,7 @@ Partial Public Class SalChildGrid
                     ColListChild = GetColumnWindow(Col, 1)
                 End If
                 If (ColListChild IsNot Nothing) Then
-                    SalWindows.SendMsg(ColListChild, 8201, 0, RowNum)
+                    SalWindows.SendMsg(ColListChild, SalWindows.SAM_DoubleClick, 0, RowNum)
                 End If
             End If
 
@@ -167,7 +167,7 @@ Partial Public Class SalChildGrid
             ' double-click. Exactly one of these messages is sent to the grid.
             Dim cellVisual As GridViewCell = Utils.FindVisualParent(Of GridViewCell)(CType(mouseEvent.OriginalSource, System.Windows.FrameworkElement))
             If cellVisual IsNot Nothing AndAlso Not TypeOf cellVisual.Column Is FlagColumn Then
-                SalWindows.SendMsg(Me, 8201, 0, RowNum)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DoubleClick, 0, RowNum)
             ElseIf m_blnHeadClick Then
                 Dim clickColIndex As Integer = m_intHeadClickColIndex
                 ' The header state is consumed here so a later double-click is not taken as a
@@ -181,16 +181,16 @@ Partial Public Class SalChildGrid
                 If ColListChild IsNot Nothing Then
                     ' Both the grid and the column get the column handler itself as wParam, in
                     ' that order.
-                    SalWindows.SendMsg(Me, 8210, ColListChild, SalMsgParam.Zero)
-                    SalWindows.SendMsg(ColListChild, 8210, ColListChild, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_CaptionDoubleClick, ColListChild, SalMsgParam.Zero)
+                    SalWindows.SendMsg(ColListChild, SalWindows.SAM_CaptionDoubleClick, ColListChild, SalMsgParam.Zero)
                 End If
             ElseIf m_blnCornerDblClick Then
                 m_blnCornerDblClick = False
-                SalWindows.SendMsg(Me, 8215, curColNum, RowNum)
+                SalWindows.SendMsg(Me, SalWindows.SAM_CornerDoubleClick, curColNum, RowNum)
             ElseIf Col = 0 AndAlso Me.SelectedIndex >= 0 Then
-                SalWindows.SendMsg(Me, 8213, 0, RowNum)
+                SalWindows.SendMsg(Me, SalWindows.SAM_RowHeaderDoubleClick, 0, RowNum)
             Else
-                SalWindows.SendMsg(Me, 8201, 0, RowNum)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DoubleClick, 0, RowNum)
             End If
         Catch ex As Exception
             SalTrace.WriteLine("SalChildGrid", "OnDoubleClick", "Exception occurred: " & ex.Message, TraceLevel.Error)
@@ -240,9 +240,9 @@ Partial Public Class SalChildGrid
         ' Exactly one target gets the key. The column handler gets it only if it exists and is
         ' Enabled, otherwise the grid does.
         If Me.Col > 0 AndAlso Me.ColumnHandler(Me.Col) IsNot Nothing AndAlso Me.ColumnHandler(Me.Col).Enabled Then
-            SalWindows.SendMsg(Me.ColumnHandler(Me.Col), 256, CType(e.KeyValue, Long), SalMsgParam.Zero)
+            SalWindows.SendMsg(Me.ColumnHandler(Me.Col), SalWindows.WM_KEYDOWN, CType(e.KeyValue, Long), SalMsgParam.Zero)
         Else
-            SalWindows.SendMsg(Me, 256, CType(e.KeyValue, Long), SalMsgParam.Zero)
+            SalWindows.SendMsg(Me, SalWindows.WM_KEYDOWN, CType(e.KeyValue, Long), SalMsgParam.Zero)
         End If
     End Sub
 
@@ -250,11 +250,11 @@ Partial Public Class SalChildGrid
         Dim MsgResult As Object
         Dim ColumnOfChild As SalColumn
         ' The grid always sees the character first, whatever the column does.
-        SalWindows.SendMsg(Me, 258, CType(Asc(e.KeyChar), Long), SalMsgParam.Zero)
+        SalWindows.SendMsg(Me, SalWindows.WM_CHAR, CType(Asc(e.KeyChar), Long), SalMsgParam.Zero)
         If Me.Col > 0 Then
             'Send the key press to the child's column handler, if any
             ColumnOfChild = GetColumnWindow(Me.Col, 1)
-            MsgResult = SalWindows.SendMsg(ColumnOfChild, 258, CType(Asc(e.KeyChar), Long), SalMsgParam.Zero)
+            MsgResult = SalWindows.SendMsg(ColumnOfChild, SalWindows.WM_CHAR, CType(Asc(e.KeyChar), Long), SalMsgParam.Zero)
             If (MsgResult IsNot Nothing) Then
                 ' A non-Nothing Boolean or numeric reply from the column consumes the key, except
                 ' Tab, and MyBase.OnKeyPress is skipped.
@@ -288,9 +288,9 @@ Partial Public Class SalChildGrid
                 ' selection.
                 If Not bModeFrozen Then
                     'UnFrozen Mode
-                    SalWindows.SendMsg(GetColumnWindow(Me.Col, 1), 8198, 0, Me.SelectedIndex)
+                    SalWindows.SendMsg(GetColumnWindow(Me.Col, 1), SalWindows.SAM_Click, 0, Me.SelectedIndex)
                 End If
-                SalWindows.SendMsg(Me, 8198, 0, Me.SelectedIndex)
+                SalWindows.SendMsg(Me, SalWindows.SAM_Click, 0, Me.SelectedIndex)
                 If bModeFrozen Then
                     AddSelectedIndex(Me.SelectedIndex)
                 End If
@@ -302,9 +302,9 @@ Partial Public Class SalChildGrid
         End If
 
         If Me.Col > 0 AndAlso Me.ColumnHandler(Me.Col) IsNot Nothing AndAlso Me.ColumnHandler(Me.Col).Enabled Then
-            SalWindows.SendMsg(Me.ColumnHandler(Me.Col), 257, CType(e.KeyValue, Long), SalMsgParam.Zero)
+            SalWindows.SendMsg(Me.ColumnHandler(Me.Col), SalWindows.WM_KEYUP, CType(e.KeyValue, Long), SalMsgParam.Zero)
         Else
-            SalWindows.SendMsg(Me, 257, CType(e.KeyValue, Long), SalMsgParam.Zero)
+            SalWindows.SendMsg(Me, SalWindows.WM_KEYUP, CType(e.KeyValue, Long), SalMsgParam.Zero)
         End If
         ' Reset on every key up, whether or not the handler is Enabled.
         If Me.Col > 0 AndAlso Me.ColumnHandler(Me.Col) IsNot Nothing Then
@@ -316,21 +316,21 @@ Partial Public Class SalChildGrid
         Dim ColumnChildGrid As SalColumn
         Try
             MyBase.OnLeave(e)
-            SalWindows.SendMsg(Me, 8, hwnd, SalMsgParam.Zero, False)
+            SalWindows.SendMsg(Me, SalWindows.WM_KILLFOCUS, hwnd, SalMsgParam.Zero, False)
             ' The 4104 wParam names the control taking focus. If the grid still holds focus, that
             ' is the control the mouse last entered (see OnMouseEnter). Otherwise it is the
             ' current focus. It is zero when there is none.
             If (SalWindows.GetFocus() Is Me) Then
                 If SalManagedForm.NextControlToGetFocus Is Nothing Then
-                    SalWindows.SendMsg(Me, 4104, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 Else
-                    SalWindows.SendMsg(Me, 4104, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
                 End If
             Else
                 If SalWindows.GetFocus Is Nothing Then
-                    SalWindows.SendMsg(Me, 4104, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 Else
-                    SalWindows.SendMsg(Me, 4104, SalWindows.GetFocus, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalWindows.GetFocus, SalMsgParam.Zero)
                 End If
             End If
             ' Overwritten below by the column when Col > 0, so the column ends up as the last
@@ -340,18 +340,18 @@ Partial Public Class SalChildGrid
             If Me.Col > 0 Then
                 ' also send the KILL_FOCUS message to the column,
                 ColumnChildGrid = Me.GetColumnWindow(Me.Col, 1)
-                SalWindows.SendMsg(ColumnChildGrid, 8, hwnd, SalMsgParam.Zero, False)
+                SalWindows.SendMsg(ColumnChildGrid, SalWindows.WM_KILLFOCUS, hwnd, SalMsgParam.Zero, False)
                 If SalWindows.GetFocus Is ColumnChildGrid Then
                     If SalManagedForm.NextControlToGetFocus Is Nothing Then
-                        SalWindows.SendMsg(ColumnChildGrid, 4104, SalMsgParam.Zero, SalMsgParam.Zero)
+                        SalWindows.SendMsg(ColumnChildGrid, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                     Else
-                        SalWindows.SendMsg(ColumnChildGrid, 4104, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
+                        SalWindows.SendMsg(ColumnChildGrid, SalWindows.SAM_KillFocus, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
                     End If
                 Else
                     If SalWindows.GetFocus Is Nothing Then
-                        SalWindows.SendMsg(ColumnChildGrid, 4104, SalMsgParam.Zero, SalMsgParam.Zero)
+                        SalWindows.SendMsg(ColumnChildGrid, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                     Else
-                        SalWindows.SendMsg(ColumnChildGrid, 4104, SalWindows.GetFocus, SalMsgParam.Zero)
+                        SalWindows.SendMsg(ColumnChildGrid, SalWindows.SAM_KillFocus, SalWindows.GetFocus, SalMsgParam.Zero)
                     End If
                 End If
                 SalManagedForm.LastControlWithFocus = ColumnChildGrid
@@ -377,7 +377,7 @@ Partial Public Class SalChildGrid
 
                     ' handle right click menu
                     If (RowNum = Me.SelectedIndex AndAlso Me.CurrentCell IsNot Nothing AndAlso Me.CurrentCell.IsCurrent = True) Then
-                        SalWindows.SendMsg(columnChildGrid, 516, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
+                        SalWindows.SendMsg(columnChildGrid, SalWindows.WM_RBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
                         If Not Me.ContextMenuColumnIndex = -1 AndAlso Me.ContextMenuColumnIndex = columnChildGrid.ColumnIndex Then
                             Me.ContextMenu = columnChildGrid.ColumnContextMenu
                         End If
@@ -386,28 +386,28 @@ Partial Public Class SalChildGrid
                         ' Inside a SalTopLevelGrid, clicks outside a column go to that parent form
                         ' instead of the grid.
                         If TypeOf ParentForm Is SalTopLevelGrid Then
-                            SalWindows.SendMsg(ParentForm, 516, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
+                            SalWindows.SendMsg(ParentForm, SalWindows.WM_RBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
                         Else
-                            SalWindows.SendMsg(Me, 516, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
+                            SalWindows.SendMsg(Me, SalWindows.WM_RBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
                         End If
                     End If
                 Else
                     If TypeOf ParentForm Is SalTopLevelGrid Then
-                        SalWindows.SendMsg(ParentForm, 516, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
+                        SalWindows.SendMsg(ParentForm, SalWindows.WM_RBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
                     Else
-                        SalWindows.SendMsg(Me, 516, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
+                        SalWindows.SendMsg(Me, SalWindows.WM_RBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
                     End If
                 End If
 
             ElseIf e.Button = Wpf.Emulation.MouseButtons.Left Then
                 If (ColContaining(e.Location) > 0) Then
                     columnChildGrid = GetColumnWindow(ColContaining(e.Location), 1)
-                    SalWindows.SendMsg(Me, 513, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
+                    SalWindows.SendMsg(Me, SalWindows.WM_LBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
                 Else
                     If TypeOf ParentForm Is SalTopLevelGrid Then
-                        SalWindows.SendMsg(ParentForm, 513, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
+                        SalWindows.SendMsg(ParentForm, SalWindows.WM_LBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
                     Else
-                        SalWindows.SendMsg(Me, 513, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
+                        SalWindows.SendMsg(Me, SalWindows.WM_LBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), SalNumber.VisNumberMakeLong(e.X, e.Y))
                     End If
                 End If
 
@@ -423,7 +423,7 @@ Partial Public Class SalChildGrid
 
                 ' Auto-drag starts only on a single click off any scroll bar, and only when the
                 ' grid answers 8243 with true.
-                If Not scrollBarClicked AndAlso e.Clicks = 1 AndAlso SalMsgUtils.ToBool(SalWindows.SendMsg(Me, 8243, e.X, e.Y)) Then
+                If Not scrollBarClicked AndAlso e.Clicks = 1 AndAlso SalMsgUtils.ToBool(SalWindows.SendMsg(Me, SalWindows.SAM_CanAutoStart, e.X, e.Y)) Then
                     SalWindows.StartAutoDragTimer(Me)
                 End If
             End If
@@ -435,10 +435,10 @@ Partial Public Class SalChildGrid
     Public Overrides Sub OnMouseMove(ByVal e As Wpf.Emulation.MouseEventArgs)
         MyBase.OnMouseMove(e)
         ' The grid gets the move first, then the column under the pointer, if any.
-        SalWindows.SendMsg(Me, 512, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+        SalWindows.SendMsg(Me, SalWindows.WM_MOUSEMOVE, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
         Dim columnNum As Integer = ColContaining(e.Location)
         If columnNum > 0 Then
-            SalWindows.SendMsg(GetColumnWindow(columnNum, 1), 512, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+            SalWindows.SendMsg(GetColumnWindow(columnNum, 1), SalWindows.WM_MOUSEMOVE, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
         End If
     End Sub
 
@@ -467,16 +467,16 @@ Partial Public Class SalChildGrid
                 If Col > 0 AndAlso m_bActiveCellClicked AndAlso ColumnHandler(Col).Enabled Then
                     SalWindows.SendMsg(GetColumnWindow(Col, 1), SalWindows.WM_RBUTTONUP, 0, SalNumber.VisNumberMakeLong(e.X, e.Y))
                 Else
-                    SalWindows.SendMsg(Me, 517, 0, SalNumber.VisNumberMakeLong(e.X, e.Y))
+                    SalWindows.SendMsg(Me, SalWindows.WM_RBUTTONUP, 0, SalNumber.VisNumberMakeLong(e.X, e.Y))
                 End If
 
                 ' determine if we should display the default context menu.
-                displayDefaultMenuResult = SalWindows.SendMsg(Me, 8264, e.X, e.Y)
+                displayDefaultMenuResult = SalWindows.SendMsg(Me, SalWindows.SAM_ContextMenu, e.X, e.Y)
                 ' The default menu is shown unless the grid's handler returns a value equal to 0.
                 ' A Nothing reply shows it. The column's reply below does not affect this choice.
                 m_ShowDefaultContextMenu = Not (displayDefaultMenuResult IsNot Nothing AndAlso CInt(displayDefaultMenuResult) = 0)
                 If Col > 0 Then
-                    SalWindows.SendMsg(GetColumnWindow(Col, 1), 8264, e.X, e.Y)
+                    SalWindows.SendMsg(GetColumnWindow(Col, 1), SalWindows.SAM_ContextMenu, e.X, e.Y)
                 End If
             End If
         Catch ex As Exception

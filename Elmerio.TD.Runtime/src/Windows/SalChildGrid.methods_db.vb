@@ -170,7 +170,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
                                 ' Message 8199 is sent before the row values are read, with the
                                 ' row index as lParam. Message 8237 is sent only after the row is
                                 ' in the table, and only in fetch-row-done mode.
-                                SalWindows.SendMsg(Me, 8199, 0, i)
+                                SalWindows.SendMsg(Me, SalWindows.SAM_FetchRow, 0, i)
 
                                 SqlQuery.GetGridRow(NewRow, rowData)
 
@@ -180,7 +180,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
                                 ' AcceptChanges call below.
                                 tb.LoadDataRow(rowData, False)
 
-                                If m_bFetchRowDoneMode Then SalWindows.SendMsg(Me, 8237, 0, i)
+                                If m_bFetchRowDoneMode Then SalWindows.SendMsg(Me, SalWindows.SAM_FetchRowDone, 0, i)
 
 
                                 i += 1
@@ -217,7 +217,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
                             ' rows 0 to 99 in this call.
                             While (i < m_FillNormalBlockSize) AndAlso (DBHandle.FetchNext(iRowCount, hContext, useErrException) = True)
 
-                                SalWindows.SendMsg(Me, 8199, 0, i)
+                                SalWindows.SendMsg(Me, SalWindows.SAM_FetchRow, 0, i)
 
                                 SqlQuery.GetGridRow(NewRow, rowData)
 
@@ -227,7 +227,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
 
                                 If m_bFetchRowDoneMode Then
                                     m_ContextRow = i
-                                    SalWindows.SendMsg(Me, 8237, 0, i)
+                                    SalWindows.SendMsg(Me, SalWindows.SAM_FetchRowDone, 0, i)
                                 End If
 
                                 i += 1
@@ -275,7 +275,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
                 If bRet Then
                     ' This message is sent only when all rows were read, meaning fast fill or a
                     ' normal fill that reached the end. It is not sent while more blocks remain.
-                    SalWindows.SendMsg(Me, 8218, 0, 0)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_FetchDone, 0, 0)
                 End If
 
                 bPopulated = True

@@ -255,7 +255,7 @@ Namespace Windows
                 CurrentRowNum = SelectedIndex
                 Dim uiCol As IDataGridColumn = CType(CurrentColumn, IDataGridColumn)
                 ' The flag column and columns with no matching handler resolve to Nothing here.
-                SalWindows.SendMsg(GetSalColumn(uiCol), 4103, SalMsgParam.Zero, SalMsgParam.Zero)
+                SalWindows.SendMsg(GetSalColumn(uiCol), SalWindows.SAM_SetFocus, SalMsgParam.Zero, SalMsgParam.Zero)
             Finally
                 ' Reset in Finally so a failed lookup or message still clears the pending focus
                 ' state.
@@ -861,7 +861,7 @@ Namespace Windows
                         'and do nothing - on flag column here
                         col = Nothing
                     Else
-                        SalWindows.SendMsg(col, 4097, 0, SalMsgParam.Zero)
+                        SalWindows.SendMsg(col, SalWindows.SAM_Create, 0, SalMsgParam.Zero)
                         col = Nothing
                     End If
                 End If
@@ -876,7 +876,7 @@ Namespace Windows
                     Dim col As SalColumn = m_SalColumnHandler(intCnt)
                     If Not col Is Nothing Then
                         ' Empty slots in the handler array are skipped.
-                        SalWindows.SendMsg(col, 4098, 0, SalMsgParam.Zero)
+                        SalWindows.SendMsg(col, SalWindows.SAM_Destroy, 0, SalMsgParam.Zero)
                     End If
                 Next
             End If

@@ -271,7 +271,7 @@ Namespace Windows
         ''' </summary>
         Private Sub HandleDropDown(ByVal sender As Object, ByVal e As System.EventArgs)
             'Needto pass 8217 the column number.
-            SalWindows.SendMsg(m_MySalGrid.GetColumnWindow(m_intColumnIndex, 1), 8217, 0, Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
+            SalWindows.SendMsg(m_MySalGrid.GetColumnWindow(m_intColumnIndex, 1), SalWindows.SAM_DropDown, 0, Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
         End Sub
 
         ''' <summary>
@@ -297,8 +297,8 @@ Namespace Windows
                         ' In edit mode only this cell is flagged, and the message goes to the
                         ' column before the grid.
                         m_MySalGrid.AddColumnEditFlag(m_MySalGrid.CurrentRowNum, Me.ColumnIndex)
-                        SalWindows.SendMsg(Me, 8196, 0, Nothing)
-                        SalWindows.SendMsg(m_MySalGrid, 8196, 0, Nothing)
+                        SalWindows.SendMsg(Me, SalWindows.SAM_AnyEdit, 0, Nothing)
+                        SalWindows.SendMsg(m_MySalGrid, SalWindows.SAM_AnyEdit, 0, Nothing)
                     Else
                         'This can cause a performance hit because all grid fields are evaluated;
                         'However it is needed when if not in edit mode, flag the row as changed.
@@ -310,8 +310,8 @@ Namespace Windows
                     ' both messages whether or not the grid is in edit mode.
                     m_MySalGrid.AddRowFlags(m_MySalGrid.CurrentRowNum, 4)
                     m_MySalGrid.AddColumnEditFlag(m_MySalGrid.CurrentRowNum, Me.ColumnIndex)
-                    SalWindows.SendMsg(Me, 8196, 0, Nothing)
-                    SalWindows.SendMsg(m_MySalGrid, 8196, 0, Nothing)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_AnyEdit, 0, Nothing)
+                    SalWindows.SendMsg(m_MySalGrid, SalWindows.SAM_AnyEdit, 0, Nothing)
                 End If
             Catch ex As Exception
                 SalTrace.WriteLine("SalColumn", "HandleCellChanged", "Exception occured: " & ex.Message, TraceLevel.Error)
@@ -480,9 +480,9 @@ Namespace Windows
         ''' </summary>
         Friend Sub OnTick(ByVal sender As Object, ByVal e As System.EventArgs) Implements ISalWindow.OnTick
             If TypeOf sender Is SalTimer Then
-                SalWindows.SendMsg(Me, 275, DirectCast(sender, SalTimer).TimerID, Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_Timer, DirectCast(sender, SalTimer).TimerID, Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
             Else
-                SalWindows.SendMsg(Me, 275, Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero, Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_Timer, Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero, Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
             End If
         End Sub
 

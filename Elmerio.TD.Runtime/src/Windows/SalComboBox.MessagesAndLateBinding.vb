@@ -620,9 +620,9 @@ Partial Public Class SalComboBox
                 ' OnTick sends message 275, which FireNativeEvent raises as the Timer event. Only
                 ' a SalTimer passes its TimerID. Any other sender passes zero, so handlers cannot
                 ' tell those senders apart.
-                SalWindows.SendMsg(Me, 275, DirectCast(sender, SalTimer).TimerID, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_Timer, DirectCast(sender, SalTimer).TimerID, SalMsgParam.Zero)
             Else
-                SalWindows.SendMsg(Me, 275, SalMsgParam.Zero, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_Timer, SalMsgParam.Zero, SalMsgParam.Zero)
             End If
         Catch ex As Exception
             SalTrace.WriteLine("SalComboBox", "OnTick", "Exception occured: " + ex.Message, TraceLevel.Error)

@@ -60,8 +60,8 @@ Partial Public Class SalComboBox
         ' File drops skip both drag messages. Only internal drags notify this control and the
         ' source.
         If (Not arg.Data.GetDataPresent("FileDrop")) Then
-            SalWindows.SendMsg(Me, 8240L, windowSource, Nothing)
-            SalWindows.SendMsg(windowSource, 8245L, Me, 8240L)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragMove, windowSource, Nothing)
+            SalWindows.SendMsg(windowSource, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragMove)
         End If
         ' Checked after the base call and the messages so that a disabled drag-drop always ends
         ' with no effect.
@@ -75,7 +75,7 @@ Partial Public Class SalComboBox
         ' no second message.
         If SalWindows.dragSource Is Nothing Then
             SalWindows.SetDragSource(Me, arg.X, arg.Y)
-            SalWindows.SendMsg(Me, 8238L, arg.X, arg.Y)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragStart, arg.X, arg.Y)
         End If
     End Sub
 
@@ -88,7 +88,7 @@ Partial Public Class SalComboBox
 
     Public Overrides Sub OnMouseMove(ByVal e As Elmerio.TD.Runtime.Wpf.Emulation.MouseEventArgs)
         MyBase.OnMouseMove(e)
-        SalWindows.SendMsg(Me, 512L, SalMsgParam.Zero, Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
+        SalWindows.SendMsg(Me, SalWindows.WM_MOUSEMOVE, SalMsgParam.Zero, Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
     End Sub
 
     Public Overrides Sub OnMouseUp(ByVal e As Elmerio.TD.Runtime.Wpf.Emulation.MouseEventArgs)
@@ -100,11 +100,11 @@ Partial Public Class SalComboBox
 
         If e.Button = Wpf.Emulation.MouseButtons.Left Then
             If e.Clicks = 1 Then
-                SalWindows.SendMsg(Me, 514L, SalWindows.GetMouseButtonUpMessageWParam(e), Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
+                SalWindows.SendMsg(Me, SalWindows.WM_LBUTTONUP, SalWindows.GetMouseButtonUpMessageWParam(e), Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
             End If
         ElseIf e.Button = Wpf.Emulation.MouseButtons.Right Then
             If e.Clicks = 1 Then
-                SalWindows.SendMsg(Me, 8264L, e.X, e.Y)
+                SalWindows.SendMsg(Me, SalWindows.SAM_ContextMenu, e.X, e.Y)
             End If
         End If
     End Sub
@@ -113,7 +113,7 @@ Partial Public Class SalComboBox
         MyBase.OnMouseDown(e)
         If e.Button = Wpf.Emulation.MouseButtons.Left Then
             If e.Clicks = 1 Then
-                SalWindows.SendMsg(Me, 513L, SalWindows.GetMouseButtonDownMessageWParam(e), Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
+                SalWindows.SendMsg(Me, SalWindows.WM_LBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
             End If
 
             ' we don't want a drag started in a Combo box if the mouse has clicked someplace 
@@ -126,13 +126,13 @@ Partial Public Class SalComboBox
 
             ' Auto-drag starts only when the style is not drop-down-list and the application
             ' answers the message with True.
-            If Me.DropDownStyle <> Wpf.Emulation.ComboBoxStyle.DropDownList AndAlso SalMsgUtils.ToBool(SalWindows.SendMsg(Me, 8243L, e.X, e.Y)) Then
+            If Me.DropDownStyle <> Wpf.Emulation.ComboBoxStyle.DropDownList AndAlso SalMsgUtils.ToBool(SalWindows.SendMsg(Me, SalWindows.SAM_CanAutoStart, e.X, e.Y)) Then
                 SalWindows.StartAutoDragTimer(Me)
             End If
 
         ElseIf e.Button = Wpf.Emulation.MouseButtons.Right Then
             If e.Clicks = 1 Then
-                SalWindows.SendMsg(Me, 516L, SalWindows.GetMouseButtonDownMessageWParam(e), Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
+                SalWindows.SendMsg(Me, SalWindows.WM_RBUTTONDOWN, SalWindows.GetMouseButtonDownMessageWParam(e), Elmerio.TD.Runtime.SalSystem.SalNumber.VisNumberMakeLong(e.X, e.Y))
             End If
         End If
 
@@ -147,7 +147,7 @@ Partial Public Class SalComboBox
 
     Public Overrides Sub OnKeyUp(ByVal e As Elmerio.TD.Runtime.Wpf.Emulation.KeyEventArgs)
         MyBase.OnKeyUp(e)
-        SalWindows.SendMsg(Me, 257L, CLng(e.KeyValue), Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
+        SalWindows.SendMsg(Me, SalWindows.WM_KEYUP, CLng(e.KeyValue), Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
         m_bUserEditing = False
     End Sub
 
@@ -157,7 +157,7 @@ Partial Public Class SalComboBox
         'handle key down message
         Try
             ' If sending fails, the exception is only traced and m_bUserEditing is left unchanged.
-            SalWindows.SendMsg(Me, 256L, CLng(e.KeyValue), Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
+            SalWindows.SendMsg(Me, SalWindows.WM_KEYDOWN, CLng(e.KeyValue), Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
 
             'to indicate mouse or keyboard will result in edit
             m_bUserEditing = True
@@ -169,7 +169,7 @@ Partial Public Class SalComboBox
     Public Overrides Sub OnKeyPress(ByVal e As Elmerio.TD.Runtime.Wpf.Emulation.KeyEventArgs)
         MyBase.OnKeyPress(e)
         Dim result As Object
-        result = SalWindows.SendMsg(Me, 258L, CLng(Asc(e.KeyChar)), Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
+        result = SalWindows.SendMsg(Me, SalWindows.WM_CHAR, CLng(Asc(e.KeyChar)), Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
 
         'Handle any special business here....
         If (result IsNot Nothing) Then
@@ -187,16 +187,16 @@ Partial Public Class SalComboBox
         MyBase.OnDoubleClick(e)
 
         ' Raise the event handlers
-        SalWindows.SendMsg(Me, 8201L)
+        SalWindows.SendMsg(Me, SalWindows.SAM_DoubleClick)
         ' The two messages are sent in this order on every double click.
-        SalWindows.SendMsg(Me, 515L, SalMsgParam.Zero, SalMsgParam.Zero)
+        SalWindows.SendMsg(Me, SalWindows.WM_LBUTTONDBLCLK, SalMsgParam.Zero, SalMsgParam.Zero)
     End Sub
 
     Protected NotOverridable Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)
         MyBase.OnSelectedIndexChanged(e)
         ' Index changes made by code raise no message and keep the user-editing state.
         If Not m_bIndexChangedByCode Then
-            SalWindows.SendMsg(Me, 8198L)
+            SalWindows.SendMsg(Me, SalWindows.SAM_Click)
             m_bUserEditing = False
         End If
     End Sub
@@ -212,9 +212,9 @@ Partial Public Class SalComboBox
         If (SalManagedForm.LastControlWithFocus Is Nothing) Then
             ' The previously focused control is passed with the message, or zero when none is
             ' known.
-            SalWindows.SendMsg(Me, 4103L, SalMsgParam.Zero, SalMsgParam.Zero)
+            SalWindows.SendMsg(Me, SalWindows.SAM_SetFocus, SalMsgParam.Zero, SalMsgParam.Zero)
         Else
-            SalWindows.SendMsg(Me, 4103L, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
+            SalWindows.SendMsg(Me, SalWindows.SAM_SetFocus, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
         End If
 
     End Sub
@@ -230,15 +230,15 @@ Partial Public Class SalComboBox
             ' VALIDATION DOES NOT OCCUR (MSG_ON_KILL_FOCUS SENT), WHEN SETFOCUS METHOD CALLED
             ' BUT, CAN rely on the NextControlToGetFocus being non-NULL
             If SalManagedForm.NextControlToGetFocus Is Nothing Then
-                SalWindows.SendMsg(Me, 4104L, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
             Else
-                SalWindows.SendMsg(Me, 4104L, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
             End If
         Else
             If (SalWindows.GetFocus Is Nothing) Then
-                SalWindows.SendMsg(Me, 4104L, SalMsgParam.Zero, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
             Else
-                SalWindows.SendMsg(Me, 4104L, SalWindows.GetFocus, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalWindows.GetFocus, SalMsgParam.Zero)
             End If
         End If
 
@@ -275,7 +275,7 @@ Partial Public Class SalComboBox
         ' never set m_bEdited or send the edit message.
         If (m_bUserEditing AndAlso Not m_bIndexChangedByCode AndAlso Me.DropDownStyle = Wpf.Emulation.ComboBoxStyle.DropDown) Then
             m_bEdited = True
-            SalWindows.SendMsg(Me, 8196L)
+            SalWindows.SendMsg(Me, SalWindows.SAM_AnyEdit)
         End If
     End Sub
 
@@ -292,15 +292,15 @@ Partial Public Class SalComboBox
                 ' VALIDATION DOES NOT OCCUR (MSG_ON_KILL_FOCUS SENT), WHEN SETFOCUS METHOD CALLED
                 ' BUT, CAN rely on the NextControlToGetFocus being non-NULL
                 If SalManagedForm.NextControlToGetFocus Is Nothing Then
-                    wResult = CLng(SalWindows.SendMsg(Me, 8204L, SalMsgParam.Zero, SalMsgParam.Zero))
+                    wResult = CLng(SalWindows.SendMsg(Me, SalWindows.SAM_Validate, SalMsgParam.Zero, SalMsgParam.Zero))
                 Else
-                    wResult = CLng(SalWindows.SendMsg(Me, 8204L, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero))
+                    wResult = CLng(SalWindows.SendMsg(Me, SalWindows.SAM_Validate, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero))
                 End If
             Else
                 If (SalWindows.GetFocus Is Nothing) Then
-                    wResult = CLng(SalWindows.SendMsg(Me, 8204L, SalMsgParam.Zero, SalMsgParam.Zero))
+                    wResult = CLng(SalWindows.SendMsg(Me, SalWindows.SAM_Validate, SalMsgParam.Zero, SalMsgParam.Zero))
                 Else
-                    wResult = CLng(SalWindows.SendMsg(Me, 8204L, SalWindows.GetFocus, SalMsgParam.Zero))
+                    wResult = CLng(SalWindows.SendMsg(Me, SalWindows.SAM_Validate, SalWindows.GetFocus, SalMsgParam.Zero))
                 End If
             End If
 
@@ -314,16 +314,16 @@ Partial Public Class SalComboBox
                 e.Cancel = True
             ElseIf wResult = 2L Then
                 m_bEdited = False
-                SalWindows.SendMsg(Me, 8197L)
+                SalWindows.SendMsg(Me, SalWindows.SAM_FieldEdit)
             Else
-                SalWindows.SendMsg(Me, 8197L)
+                SalWindows.SendMsg(Me, SalWindows.SAM_FieldEdit)
             End If
         End If
     End Sub
 
     Protected NotOverridable Overrides Sub OnDropDown(ByVal e As EventArgs)
         MyBase.OnDropDown(e)
-        SalWindows.SendMsg(Me, 8217L)
+        SalWindows.SendMsg(Me, SalWindows.SAM_DropDown)
     End Sub
 
     Protected Overrides Sub OnSelectionChangeCommitted(ByVal e As EventArgs)

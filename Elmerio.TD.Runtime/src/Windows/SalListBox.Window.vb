@@ -187,11 +187,11 @@ Namespace Windows
             ' TimerID as the first parameter so handlers can tell timers apart. Any other sender
             ' passes zero.
             If TypeOf sender Is Elmerio.TD.Runtime.Windows.SalTimer Then
-               SalWindows.SendMsg(Me, 275, _
+               SalWindows.SendMsg(Me, SalWindows.SAM_Timer, _
                                   CType(sender, Elmerio.TD.Runtime.Windows.SalTimer).TimerID, _
                                   Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
             Else
-               SalWindows.SendMsg(Me, 275, _
+               SalWindows.SendMsg(Me, SalWindows.SAM_Timer, _
                                   Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero, _
                                   Elmerio.TD.Runtime.SalSystem.SalMsgParam.Zero)
             End If

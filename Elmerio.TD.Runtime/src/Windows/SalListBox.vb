@@ -62,7 +62,7 @@ Namespace Windows
             ' The drop site is recorded before any message is sent, so handlers of those messages
             ' can read it.
             SalWindows.SetDropSite(Me, arg.X, arg.Y)
-            SalWindows.SendMsg(sourceObject, 8244, Nothing, Nothing)
+            SalWindows.SendMsg(sourceObject, SalWindows.SAM_DragEnd, Nothing, Nothing)
 
             ' File drops get WM_DROPFILES instead of 8242. The source still gets the 8245 notice
             ' below in both cases.
@@ -70,13 +70,13 @@ Namespace Windows
                 'OT 24681: Send standard Windows message for file drop
                 SalWindows.SendMsg(Me, SalConstants.WM_DROPFILES, sourceObject, Nothing)
             Else
-                SalWindows.SendMsg(Me, 8242, sourceObject, Nothing)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DragDrop, sourceObject, Nothing)
             End If
 
             ' The source is told which message the target received: 8245 carries this list as
             ' wParam and the target message number as lParam. Enter, over and leave follow the
             ' same pattern.
-            SalWindows.SendMsg(sourceObject, 8245, Me, 8242L)
+            SalWindows.SendMsg(sourceObject, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragDrop)
 
             ' This runs last, after both target and source have had their messages.
             SalWindows.DragDropDone()
@@ -92,8 +92,8 @@ Namespace Windows
 
             ' File drops skip both the target message and the 8245 notice to the source.
             If Not arg.Data.GetDataPresent("FileDrop") Then
-                SalWindows.SendMsg(Me, 8239, sourceObject, Nothing)
-                SalWindows.SendMsg(sourceObject, 8245, Me, 8239L)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DragEnter, sourceObject, Nothing)
+                SalWindows.SendMsg(sourceObject, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragEnter)
             End If
 
             ' This check runs after the messages are sent, so it sees any change they make to the
@@ -109,8 +109,8 @@ Namespace Windows
             Dim sourceObject As ISalWindow = SalWindows.GetDragSource
 
             If Not arg.Data.GetDataPresent("FileDrop") Then
-                SalWindows.SendMsg(Me, 8241, sourceObject, Nothing)
-                SalWindows.SendMsg(sourceObject, 8245, Me, 8241L)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DragExit, sourceObject, Nothing)
+                SalWindows.SendMsg(sourceObject, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragExit)
             End If
 
             CType(Me, FrameworkElement).Cursor = m_NormalCursor
@@ -129,8 +129,8 @@ Namespace Windows
             SalWindows.SetDropSite(Me, arg.X, arg.Y)
 
             If Not arg.Data.GetDataPresent("FileDrop") Then
-                SalWindows.SendMsg(Me, 8240, sourceObject, Nothing)
-                SalWindows.SendMsg(sourceObject, 8245, Me, 8240L)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DragMove, sourceObject, Nothing)
+                SalWindows.SendMsg(sourceObject, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragMove)
             End If
 
             If SalWindows.GetDragDropEnabled = False Then
@@ -145,7 +145,7 @@ Namespace Windows
             ' runs again.
             If SalWindows.dragSource Is Nothing Then
                 SalWindows.SetDragSource(Me, arg.X, arg.Y)
-                SalWindows.SendMsg(Me, 8238, arg.X, arg.Y)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DragStart, arg.X, arg.Y)
             End If
 
         End Sub
@@ -178,7 +178,7 @@ Namespace Windows
             ' used for mouse move.
             If e.Button = Forms.MouseButtons.Right Then
                 If e.Clicks = 1 Then
-                    SalWindows.SendMsg(Me, 8264, e.X, e.Y)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_ContextMenu, e.X, e.Y)
                 End If
             End If
         End Sub
@@ -198,7 +198,7 @@ Namespace Windows
 
                     ' The auto-drag timer starts only when the handler for 8243 returns true. It
                     ' runs after WM_LBUTTONDOWN has been sent.
-                    If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, 8243, e.X, e.Y)) = True Then
+                    If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, SalWindows.SAM_CanAutoStart, e.X, e.Y)) = True Then
                         SalWindows.StartAutoDragTimer(Me)
                     End If
                 End If
@@ -237,12 +237,12 @@ Namespace Windows
             MyBase.OnDoubleClick(e)
 
             ' Sent on every double click, with no parameters.
-            SalWindows.SendMsg(Me, 8201)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DoubleClick)
         End Sub
 
         Public Overrides Sub OnClick(ByVal e As System.EventArgs)
             MyBase.OnClick(e)
-            SalWindows.SendMsg(Me, 8198)
+            SalWindows.SendMsg(Me, SalWindows.SAM_Click)
         End Sub
 
         Public Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
@@ -254,9 +254,9 @@ Namespace Windows
 
             ' wParam of 4103 is the control that last had focus, or zero when there is none.
             If SalManagedForm.LastControlWithFocus Is Nothing Then
-                SalWindows.SendMsg(Me, 4103, SalMsgParam.Zero, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_SetFocus, SalMsgParam.Zero, SalMsgParam.Zero)
             Else
-                SalWindows.SendMsg(Me, 4103, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_SetFocus, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
             End If
         End Sub
 
@@ -273,15 +273,15 @@ Namespace Windows
             ' is none.
             If SalWindows.GetFocus Is Me Then
                 If SalManagedForm.NextControlToGetFocus Is Nothing Then
-                    SalWindows.SendMsg(Me, 4104, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 Else
-                    SalWindows.SendMsg(Me, 4104, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
                 End If
             Else
                 If SalWindows.GetFocus Is Nothing Then
-                    SalWindows.SendMsg(Me, 4104, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 Else
-                    SalWindows.SendMsg(Me, 4104, SalWindows.GetFocus, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalWindows.GetFocus, SalMsgParam.Zero)
                 End If
 
             End If
@@ -300,7 +300,7 @@ Namespace Windows
             ' Selection changes made while this flag is set send no 8198. That is the same message
             ' a click sends.
             If Not m_bIndexChangedByCode Then
-                SalWindows.SendMsg(Me, 8198)
+                SalWindows.SendMsg(Me, SalWindows.SAM_Click)
             End If
 
         End Sub
