@@ -21,112 +21,112 @@ Partial Public Class SalComboBox
     ''' </summary>
     Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
         Select Case MsgEventArgs.Message
-            Case 4097
+            Case SalWindows.SAM_Create
                 RaiseEvent Create(MsgEventArgs)
-            Case 4098
+            Case SalWindows.SAM_Destroy
                 RaiseEvent Destroy(MsgEventArgs)
-            Case 8198
+            Case SalWindows.SAM_Click
                 RaiseEvent Clicked(MsgEventArgs)
-            Case 8201
+            Case SalWindows.SAM_DoubleClick
                 RaiseEvent DoubleClicked(MsgEventArgs)
-            Case 4103
+            Case SalWindows.SAM_SetFocus
                 RaiseEvent SetFocus(MsgEventArgs)
-            Case 4104
+            Case SalWindows.SAM_KillFocus
                 RaiseEvent KillFocus(MsgEventArgs)
-            Case 8196
+            Case SalWindows.SAM_AnyEdit
                 RaiseEvent AnyEdit(MsgEventArgs)
-            Case 8197
+            Case SalWindows.SAM_FieldEdit
                 RaiseEvent FieldEdit(MsgEventArgs)
-            Case 8204
+            Case SalWindows.SAM_Validate
                 RaiseEvent Validate(MsgEventArgs)
-            Case 8217
+            Case SalWindows.SAM_DropDown
                 RaiseEvent DroppingDown(MsgEventArgs)
-            Case 563
+            Case SalWindows.SAM_DropFiles
                 'Windows Drop Files Event
                 RaiseEvent DropFiles(MsgEventArgs)
-            Case 275
+            Case SalWindows.SAM_Timer
                 RaiseEvent Timer(MsgEventArgs)
-            Case 8264
+            Case SalWindows.SAM_ContextMenu
                 RaiseEvent ContextMenuClick(MsgEventArgs)
-            Case 258
+            Case SalWindows.WM_CHAR
                 RaiseEvent WMChar(MsgEventArgs)
-            Case 257
+            Case SalWindows.WM_KEYUP
                 RaiseEvent WMKeyUp(MsgEventArgs)
-            Case 256
+            Case SalWindows.WM_KEYDOWN
                 RaiseEvent WMKeyDown(MsgEventArgs)
-            Case 514
+            Case SalWindows.WM_LBUTTONUP
                 RaiseEvent WMLButtonUp(MsgEventArgs)
-            Case 513
+            Case SalWindows.WM_LBUTTONDOWN
                 RaiseEvent WMLButtonDown(MsgEventArgs)
-            Case 516
+            Case SalWindows.WM_RBUTTONDOWN
                 RaiseEvent WMRButtonDown(MsgEventArgs)
-            Case 515
+            Case SalWindows.WM_LBUTTONDBLCLK
                 RaiseEvent WMLButtonDblClk(MsgEventArgs)
-            Case 512
+            Case SalWindows.WM_MOUSEMOVE
                 RaiseEvent WMMouseMove(MsgEventArgs)
 
-            Case 8207
+            Case SalWindows.SAM_ReportStart
                 RaiseEvent ReportStart(MsgEventArgs)
 
-            Case 8205
+            Case SalWindows.SAM_ReportFetchInit
                 RaiseEvent ReportFetchInit(MsgEventArgs)
 
-            Case 8206
+            Case SalWindows.SAM_ReportFetchNext
                 RaiseEvent ReportFetchNext(MsgEventArgs)
 
-            Case 8208
+            Case SalWindows.SAM_ReportFinish
                 RaiseEvent ReportFinish(MsgEventArgs)
 
-            Case 8225
+            Case SalWindows.SAM_ReportNotify
                 RaiseEvent ReportNotify(MsgEventArgs)
 
-            Case 8257
+            Case SalWindows.SAM_Activate
                 RaiseEvent ActivateForm(MsgEventArgs)
 
 
-            Case 16
+            Case SalWindows.SAM_Close
                 RaiseEvent CloseForm(MsgEventArgs)
 
 
-            Case 8219
+            Case SalWindows.SAM_ColumnSelectClick
                 RaiseEvent ColumnSelectClick(MsgEventArgs)
 
-            Case 8248
+            Case SalWindows.SAM_CreateComplete
                 RaiseEvent CreateComplete(MsgEventArgs)
 
-            Case 8237
+            Case SalWindows.SAM_FetchRowDone
                 RaiseEvent FetchRowDone(MsgEventArgs)
 
-            Case 8220
+            Case SalWindows.SAM_Help
                 RaiseEvent Help(MsgEventArgs)
 
-            Case 8247
+            Case SalWindows.SAM_RowSetContext
                 RaiseEvent RowSetContext(MsgEventArgs)
 
-            Case 8242
+            Case SalWindows.SAM_DragDrop
                 RaiseEvent DragDropped(MsgEventArgs)
 
-            Case 8243
+            Case SalWindows.SAM_CanAutoStart
                 RaiseEvent DragCanAutoStart(MsgEventArgs)
 
-            Case 8238
+            Case SalWindows.SAM_DragStart
                 RaiseEvent DragStart(MsgEventArgs)
 
 
-            Case 8244
+            Case SalWindows.SAM_DragEnd
                 RaiseEvent DragEnd(MsgEventArgs)
 
 
-            Case 8239
+            Case SalWindows.SAM_DragEnter
                 RaiseEvent DragEnter(MsgEventArgs)
 
-            Case 8245
+            Case SalWindows.SAM_DragNotify
                 RaiseEvent DragNotify(MsgEventArgs)
 
-            Case 8241
+            Case SalWindows.SAM_DragExit
                 RaiseEvent DragExit(MsgEventArgs)
 
-            Case 8240
+            Case SalWindows.SAM_DragMove
                 RaiseEvent DragMove(MsgEventArgs)
 
 
@@ -142,134 +142,134 @@ Partial Public Class SalComboBox
     Friend Sub FireClassEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireClassEvent
         Select Case MsgEventArgs.Message
 
-            Case 8198
+            Case SalWindows.SAM_Click
                 OnClicked(MsgEventArgs)
 
-            Case 8201
+            Case SalWindows.SAM_DoubleClick
                 OnDoubleClicked(MsgEventArgs)
 
-            Case 4097
+            Case SalWindows.SAM_Create
                 OnCreate(MsgEventArgs)
 
-            Case 4098
+            Case SalWindows.SAM_Destroy
                 OnDestroy(MsgEventArgs)
 
-            Case 4103
+            Case SalWindows.SAM_SetFocus
                 OnSetFocus(MsgEventArgs)
 
-            Case 4104
+            Case SalWindows.SAM_KillFocus
                 OnKillFocus(MsgEventArgs)
 
-            Case 8196
+            Case SalWindows.SAM_AnyEdit
                 OnAnyEdit(MsgEventArgs)
 
-            Case 8197
+            Case SalWindows.SAM_FieldEdit
                 OnFieldEdit(MsgEventArgs)
 
-            Case 8204
+            Case SalWindows.SAM_Validate
                 OnValidate(MsgEventArgs)
 
-            Case 8217
+            Case SalWindows.SAM_DropDown
                 OnDroppingDown(MsgEventArgs)
 
-            Case 563
+            Case SalWindows.SAM_DropFiles
                 'Windows Drop Files Event
                 OnDropFiles(MsgEventArgs)
 
-            Case 275
+            Case SalWindows.SAM_Timer
                 OnTimer(MsgEventArgs)
 
-            Case 8264
+            Case SalWindows.SAM_ContextMenu
                 OnContextMenuClick(MsgEventArgs)
 
-            Case 258
+            Case SalWindows.WM_CHAR
                 OnWMChar(MsgEventArgs)
 
-            Case 257
+            Case SalWindows.WM_KEYUP
                 OnWMKeyUp(MsgEventArgs)
 
-            Case 256
+            Case SalWindows.WM_KEYDOWN
                 OnWMKeyDown(MsgEventArgs)
 
-            Case 514
+            Case SalWindows.WM_LBUTTONUP
                 OnWMLButtonUp(MsgEventArgs)
 
-            Case 516
+            Case SalWindows.WM_RBUTTONDOWN
                 OnWMRButtonDown(MsgEventArgs)
 
-            Case 515
+            Case SalWindows.WM_LBUTTONDBLCLK
                 OnWMLButtonDblClk(MsgEventArgs)
 
-            Case 512
+            Case SalWindows.WM_MOUSEMOVE
                 OnWMMouseMove(MsgEventArgs)
 
 
-            Case 8207
+            Case SalWindows.SAM_ReportStart
                 OnReportStart(MsgEventArgs)
 
-            Case 8205
+            Case SalWindows.SAM_ReportFetchInit
                 OnReportFetchInit(MsgEventArgs)
 
-            Case 8206
+            Case SalWindows.SAM_ReportFetchNext
                 OnReportFetchNext(MsgEventArgs)
 
-            Case 8208
+            Case SalWindows.SAM_ReportFinish
                 OnReportFinish(MsgEventArgs)
 
-            Case 8225
+            Case SalWindows.SAM_ReportNotify
                 OnReportNotify(MsgEventArgs)
 
-            Case 8257
+            Case SalWindows.SAM_Activate
                 OnActivateForm(MsgEventArgs)
 
-            Case 16
+            Case SalWindows.SAM_Close
                 OnCloseForm(MsgEventArgs)
 
-            Case 8219
+            Case SalWindows.SAM_ColumnSelectClick
                 OnColumnSelectClick(MsgEventArgs)
 
-            Case 8248
+            Case SalWindows.SAM_CreateComplete
                 OnCreateComplete(MsgEventArgs)
 
-            Case 8237
+            Case SalWindows.SAM_FetchRowDone
                 OnFetchRowDone(MsgEventArgs)
 
-            Case 8220
+            Case SalWindows.SAM_Help
                 OnHelp(MsgEventArgs)
 
-            Case 8247
+            Case SalWindows.SAM_RowSetContext
                 OnRowSetContext(MsgEventArgs)
 
 
-            Case 8242
+            Case SalWindows.SAM_DragDrop
                 OnDragDropped(MsgEventArgs)
 
-            Case 8243
+            Case SalWindows.SAM_CanAutoStart
                 OnDragCanAutoStart(MsgEventArgs)
 
-            Case 8238
+            Case SalWindows.SAM_DragStart
                 OnDragStart(MsgEventArgs)
 
 
-            Case 8244
+            Case SalWindows.SAM_DragEnd
                 OnDragEnd(MsgEventArgs)
 
 
-            Case 8239
+            Case SalWindows.SAM_DragEnter
                 OnDragEnter(MsgEventArgs)
 
-            Case 8245
+            Case SalWindows.SAM_DragNotify
                 OnDragNotify(MsgEventArgs)
 
-            Case 8241
+            Case SalWindows.SAM_DragExit
                 OnDragExit(MsgEventArgs)
 
-            Case 8240
+            Case SalWindows.SAM_DragMove
                 OnDragMove(MsgEventArgs)
 
             ' This is tested after the fixed cases, and every fixed number is below 16384. No
             ' message can therefore reach both a named handler and OnUserEvent.
-            Case Is >= 16384
+            Case Is >= SalWindows.SAM_User
                 OnUserEvent(MsgEventArgs)
 
         End Select
