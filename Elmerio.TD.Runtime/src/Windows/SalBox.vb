@@ -83,7 +83,7 @@ Public Class SalBox
 
     Public Overridable ReadOnly Property ControlType() As Long Implements ISalWindow.ControlType
         Get
-            Return 256
+            Return SalWindows.TYPE_GroupBox
 
         End Get
     End Property
@@ -408,7 +408,7 @@ Public Class SalGroupBox
     ''' </summary>
     Public Overrides ReadOnly Property ControlType() As Long
         Get
-            Return 256
+            Return SalWindows.TYPE_GroupBox
 
         End Get
     End Property
@@ -505,7 +505,7 @@ Public Class SalFrame
     ''' </summary>
     Public Overrides ReadOnly Property ControlType() As Long
         Get
-            Return 65536
+            Return SalWindows.TYPE_Frame
         End Get
     End Property
 #End Region

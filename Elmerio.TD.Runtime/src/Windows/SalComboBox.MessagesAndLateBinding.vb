@@ -598,7 +598,7 @@ Partial Public Class SalComboBox
     End Function
     Public ReadOnly Property ControlType() As Long Implements ISalWindow.ControlType
         Get
-            Return 16384
+            Return SalWindows.TYPE_ComboBox
         End Get
     End Property
 

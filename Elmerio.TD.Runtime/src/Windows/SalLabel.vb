@@ -70,7 +70,7 @@ Public Class SalLabel
 
     Public ReadOnly Property ControlType() As Long Implements ISalWindow.ControlType
         Get
-            Return 2048
+            Return SalWindows.TYPE_BkgdText
         End Get
     End Property
 

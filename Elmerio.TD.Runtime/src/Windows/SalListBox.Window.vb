@@ -150,7 +150,7 @@ Namespace Windows
       ''' </summary>
       ReadOnly Property ControlType() As Long Implements ISalList.ControlType
          Get
-            Return 8192
+            Return SalWindows.TYPE_ListBox
          End Get
       End Property
 
