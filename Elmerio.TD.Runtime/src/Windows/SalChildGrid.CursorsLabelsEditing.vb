@@ -116,31 +116,31 @@ Namespace Windows
     Public Function VisWinSetFlags(WinFlags As Long, bState As Boolean) As Boolean Implements ISalWindow.VisWinSetFlags
 
       Select Case WinFlags
-        Case 1
+        Case SalWindows.WF_Required
           If bState Then
             m_Required = True
           Else
             m_Required = False
           End If
-        Case 2
+        Case SalWindows.WF_NoClear
           If bState Then
             m_NoClear = True
           Else
             m_NoClear = False
           End If
-        Case 4
+        Case SalWindows.WF_NoClearEditFlag
           If bState Then
             m_NoClearEditFlag = True
           Else
             m_NoClearEditFlag = False
           End If
-        Case 65536
+        Case SalWindows.WF_EnableWhenNotNull
           If bState Then
             m_EnableWhenNotNull = True
           Else
             m_EnableWhenNotNull = False
           End If
-        Case 8
+        Case SalWindows.WF_FitPath
           If bState Then
             m_FitPath = True
           Else
@@ -148,7 +148,7 @@ Namespace Windows
           End If
         ' The display-only flag is the only one with a side effect: it also disables or re-enables
         ' the grid, so Enabled follows the flag.
-        Case 16
+        Case SalWindows.WF_DisplayOnly
           If bState Then
             m_DisplayOnly = True
             Enabled = False
@@ -170,22 +170,22 @@ Namespace Windows
 
       Dim lFlags As Long
       If m_Required = True Then
-        lFlags = 1
+        lFlags = SalWindows.WF_Required
       End If
       If m_NoClear = True Then
-        lFlags = lFlags Or 2
+        lFlags = lFlags Or SalWindows.WF_NoClear
       End If
       If m_NoClearEditFlag = True Then
-        lFlags = lFlags Or 4
+        lFlags = lFlags Or SalWindows.WF_NoClearEditFlag
       End If
       If m_EnableWhenNotNull = True Then
-        lFlags = lFlags Or 65536
+        lFlags = lFlags Or SalWindows.WF_EnableWhenNotNull
       End If
       If m_FitPath = True Then
-        lFlags = lFlags Or 8
+        lFlags = lFlags Or SalWindows.WF_FitPath
       End If
       If m_DisplayOnly = True Then
-        lFlags = lFlags Or 16
+        lFlags = lFlags Or SalWindows.WF_DisplayOnly
       End If
       Return lFlags
 

@@ -685,31 +685,31 @@ Namespace Windows
             ' Only one flag value is handled per call. A combined mask such as 3 matches no case
             ' and changes nothing, yet the call still returns True.
             Select Case WinFlags
-                Case 1
+                Case SalWindows.WF_Required
                     If bState Then
                         Me.m_Required = True
                     Else
                         Me.m_Required = False
                     End If
-                Case 2
+                Case SalWindows.WF_NoClear
                     If bState Then
                         Me.m_NoClear = True
                     Else
                         Me.m_NoClear = False
                     End If
-                Case 4
+                Case SalWindows.WF_NoClearEditFlag
                     If bState Then
                         Me.m_NoClearEditFlag = True
                     Else
                         Me.m_NoClearEditFlag = False
                     End If
-                Case 65536
+                Case SalWindows.WF_EnableWhenNotNull
                     If bState Then
                         Me.m_EnableWhenNotNull = True
                     Else
                         Me.m_EnableWhenNotNull = False
                     End If
-                Case 8
+                Case SalWindows.WF_FitPath
                     If bState Then
                         Me.m_FitPath = True
                     Else
@@ -717,7 +717,7 @@ Namespace Windows
                     End If
                 ' This flag also writes IsReadOnly, so it changes Enabled too. The other flags are
                 ' only stored here.
-                Case 16
+                Case SalWindows.WF_DisplayOnly
                     If bState Then
                         Me.m_DisplayOnly = True
                         m_MySalColumn.IsReadOnly = True
@@ -736,22 +736,22 @@ Namespace Windows
         Public Function VisWinGetFlags() As Long Implements ISalWindow.VisWinGetFlags
             Dim ret As Long
             If Me.m_Required Then
-                ret = 1
+                ret = SalWindows.WF_Required
             End If
             If Me.m_NoClear Then
-                ret = ret Or 2
+                ret = ret Or SalWindows.WF_NoClear
             End If
             If Me.m_NoClearEditFlag Then
-                ret = ret Or 4
+                ret = ret Or SalWindows.WF_NoClearEditFlag
             End If
             If Me.m_EnableWhenNotNull Then
-                ret = ret Or 65536
+                ret = ret Or SalWindows.WF_EnableWhenNotNull
             End If
             If Me.m_FitPath Then
-                ret = ret Or 8
+                ret = ret Or SalWindows.WF_FitPath
             End If
             If Me.m_DisplayOnly Then
-                ret = ret Or 16
+                ret = ret Or SalWindows.WF_DisplayOnly
             End If
 
             Return ret

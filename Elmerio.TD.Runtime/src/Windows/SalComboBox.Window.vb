@@ -335,12 +335,12 @@ Partial Public Class SalComboBox
   Public Function VisWinGetFlags() As Long Implements ISalWindow.VisWinGetFlags
     Dim lngRetVal As Long
     ' Each set flag is ORed into one mask. Required plus display-only gives 1 Or 16 = 17.
-    If m_Required = True Then lngRetVal = 1 ' RTYP_FLG_REQUIRED
-    If m_NoClear = True Then lngRetVal = lngRetVal Or 2 ' RTYP_FLG_NO_CLEAR
-    If m_NoClearEditFlag = True Then lngRetVal = lngRetVal Or 4 ' RTYP_FLG_NO_CLEAR_EDITFLAG
-    If m_EnableWhenNotNull = True Then lngRetVal = lngRetVal Or 65536 ' RTYP_FLG_ENABLE_WHEN_NOT_NULL
-    If m_FitPath = True Then lngRetVal = lngRetVal Or 8 ' RTYP_FLG_FIT_PATH
-    If m_DisplayOnly = True Then lngRetVal = lngRetVal Or 16 ' RTYP_FLG_DISPLAY_ONLY
+    If m_Required = True Then lngRetVal = SalWindows.WF_Required ' RTYP_FLG_REQUIRED
+    If m_NoClear = True Then lngRetVal = lngRetVal Or SalWindows.WF_NoClear ' RTYP_FLG_NO_CLEAR
+    If m_NoClearEditFlag = True Then lngRetVal = lngRetVal Or SalWindows.WF_NoClearEditFlag ' RTYP_FLG_NO_CLEAR_EDITFLAG
+    If m_EnableWhenNotNull = True Then lngRetVal = lngRetVal Or SalWindows.WF_EnableWhenNotNull ' RTYP_FLG_ENABLE_WHEN_NOT_NULL
+    If m_FitPath = True Then lngRetVal = lngRetVal Or SalWindows.WF_FitPath ' RTYP_FLG_FIT_PATH
+    If m_DisplayOnly = True Then lngRetVal = lngRetVal Or SalWindows.WF_DisplayOnly ' RTYP_FLG_DISPLAY_ONLY
     Return lngRetVal
   End Function
 
@@ -349,17 +349,17 @@ Partial Public Class SalComboBox
       ' Only a single flag value matches a Case. A combined value such as 17 (1 Or 16) changes
       ' nothing, yet the method still returns True.
       Select Case WinFlags
-        Case 1 ' RTYP_FLG_REQUIRED
+        Case SalWindows.WF_Required ' RTYP_FLG_REQUIRED
           If bState = True Then m_Required = True Else m_Required = False
-        Case 2 ' RTYP_FLG_NO_CLEAR
+        Case SalWindows.WF_NoClear ' RTYP_FLG_NO_CLEAR
           If bState = True Then m_NoClear = True Else m_NoClear = False
-        Case 4 ' RTYP_FLG_NO_CLEAR_EDITFLAG
+        Case SalWindows.WF_NoClearEditFlag ' RTYP_FLG_NO_CLEAR_EDITFLAG
           If bState = True Then m_NoClearEditFlag = True Else m_NoClearEditFlag = False
-        Case 65536 ' RTYP_FLG_ENABLE_WHEN_NOT_NULL
+        Case SalWindows.WF_EnableWhenNotNull ' RTYP_FLG_ENABLE_WHEN_NOT_NULL
           If bState = True Then m_EnableWhenNotNull = True Else m_EnableWhenNotNull = False
-        Case 8 ' RTYP_FLG_FIT_PATH
+        Case SalWindows.WF_FitPath ' RTYP_FLG_FIT_PATH
           If bState = True Then m_FitPath = True Else m_FitPath = False
-        Case 16 ' RTYP_FLG_DISPLAY_ONLY
+        Case SalWindows.WF_DisplayOnly ' RTYP_FLG_DISPLAY_ONLY
           ' Display-only also drives Enabled. Clearing it always sets Enabled to True, however the
           ' control had been disabled.
           If bState = True Then

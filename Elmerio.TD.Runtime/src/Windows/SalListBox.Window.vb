@@ -693,27 +693,27 @@ Namespace Windows
          ' set this gives 1 Or 16 = 17, and adding EnableWhenNotNull gives 65553.
          VisWinGetFlags = 0
          If m_Required Then
-            VisWinGetFlags = 1
+            VisWinGetFlags = SalWindows.WF_Required
          End If
 
          If m_NoClear Then
-            VisWinGetFlags = VisWinGetFlags Or 2
+            VisWinGetFlags = VisWinGetFlags Or SalWindows.WF_NoClear
          End If
 
          If m_NoClearEditFlag Then
-            VisWinGetFlags = VisWinGetFlags Or 4
+            VisWinGetFlags = VisWinGetFlags Or SalWindows.WF_NoClearEditFlag
          End If
 
          If m_EnableWhenNotNull Then
-            VisWinGetFlags = VisWinGetFlags Or 65536
+            VisWinGetFlags = VisWinGetFlags Or SalWindows.WF_EnableWhenNotNull
          End If
 
          If m_FitPath Then
-            VisWinGetFlags = VisWinGetFlags Or 8
+            VisWinGetFlags = VisWinGetFlags Or SalWindows.WF_FitPath
          End If
 
          If m_DisplayOnly Then
-            VisWinGetFlags = VisWinGetFlags Or 16
+            VisWinGetFlags = VisWinGetFlags Or SalWindows.WF_DisplayOnly
          End If
       End Function
 
@@ -723,42 +723,42 @@ Namespace Windows
             ' (1 Or 2) matches no case, changes no flag and still returns True, so each flag needs
             ' its own call.
             Select Case WinFlags
-               Case 1
+               Case SalWindows.WF_Required
                   If bState Then
                      m_Required = True
                   Else
                      m_Required = False
                   End If
 
-               Case 2
+               Case SalWindows.WF_NoClear
                   If bState Then
                      m_NoClear = True
                   Else
                      m_NoClear = False
                   End If
 
-               Case 4
+               Case SalWindows.WF_NoClearEditFlag
                   If bState Then
                      m_NoClearEditFlag = True
                   Else
                      m_NoClearEditFlag = False
                   End If
 
-               Case 65536
+               Case SalWindows.WF_EnableWhenNotNull
                   If bState Then
                      m_EnableWhenNotNull = True
                   Else
                      m_EnableWhenNotNull = False
                   End If
 
-               Case 8
+               Case SalWindows.WF_FitPath
                   If bState Then
                      m_FitPath = True
                   Else
                      m_FitPath = False
                   End If
 
-               Case 16
+               Case SalWindows.WF_DisplayOnly
                   If bState Then
                      ' Display-only is mirrored into Enabled. Setting flag 16 disables the
                      ' control, and clearing it enables the control again, even if it had been
