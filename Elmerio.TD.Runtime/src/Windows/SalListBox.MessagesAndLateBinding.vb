@@ -283,7 +283,7 @@ Namespace Windows
         ''' <summary>
         ''' This does nothing here; derived classes override it to handle user-range messages.
         ''' </summary>
-        Protected Overridable Sub OnUserEvent(ByRef ByValMsgEventArgs As WindowsMsgEventArgs)
+        Protected Overridable Sub OnUserEvent(ByRef MsgEventArgs As WindowsMsgEventArgs)
         End Sub
 #End Region
 #Region "Sal Platform Independent"
