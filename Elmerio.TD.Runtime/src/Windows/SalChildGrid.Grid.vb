@@ -125,7 +125,7 @@ Partial Public Class SalChildGrid
         Try
             Dim columns As SalColumn() = m_SalColumnHandler.Where(Function(c) c IsNot Nothing AndAlso (Not visibleOnly OrElse c.Visible)).ToArray()
             Dim table As New List(Of String()) From {columns.Select(Function(c) If(c.Title, "")).ToArray()}
-            For row As Integer = 0 To CInt(Me.DataTable.Rows.Count) - 1
+            For row As Integer = 0 To Me.DataTable.Rows.Count - 1
                 Dim r As Integer = row
                 table.Add(columns.Select(Function(c) If(VisTblGetCell(r, c), "")).ToArray())
             Next

@@ -309,7 +309,7 @@ Namespace Windows
         If dbHandle.PrepareAndExecute(sqlstmt, hContext, useErrException) = True Then
           rec = 1
           While dbHandle.FetchNext(rec, hContext, useErrException) = True
-            sqlstmt.GetInto(CInt(1), strTemp)
+            sqlstmt.GetInto(1, strTemp)
             DropDownlist.Add(strTemp)
           End While
         End If

@@ -823,7 +823,7 @@ Partial Public Class SalComboBox
             Next
 
             If Not matched Then
-                For index = CLng(0) To StartIndex      ' Find First Match
+                For index = 0 To StartIndex      ' Find First Match
                     If DirectCast(Me.Items(index), VisComboRecord).IntValue = CInt(ValueToFind) Then
                         returnValue = index
                         Exit For

@@ -307,7 +307,7 @@ Namespace Windows
 		Public Function GetSelectedFont(ByRef fontName As String, ByRef fontType As Long) As Boolean
 			' SelectedIndex is -1 when nothing is selected. With several items selected, it is the
 			' first item of the selection.
-			Dim index = CInt(Me.SelectedIndex)
+			Dim index = Me.SelectedIndex
 			If index >= 0 Then
                 Dim tRec As VisRecord = CType(Me.Items(index), VisRecord)
 
