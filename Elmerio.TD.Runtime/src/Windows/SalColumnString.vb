@@ -751,8 +751,7 @@ Namespace Windows
                     Else
                         ' Built from Value(rowIdx), so a non-empty cell that fails to parse gives
                         ' 0 rather than Null; only an empty CellText gives Null.
-                        Dim result As SalSystem.SalDecimal = New SalSystem.SalDecimal(Me.Value(rowIdx))
-                        Return result
+                        Return New SalSystem.SalDecimal(Me.Value(rowIdx))
                     End If
                 Else
                     Return SalSystem.SalDecimal.Null
