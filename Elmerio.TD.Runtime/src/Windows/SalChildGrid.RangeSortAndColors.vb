@@ -302,7 +302,6 @@ Namespace Windows
 
 #Region "Geometry and Attributes"
 
-        ' 25254
         Public Function SetRowHeight(ByVal newPercent As Int64) As Boolean Implements ISalGrid.SetRowHeight
             ' The height at the first call becomes the base, and later percentages scale that base
             ' rather than the current height. With a base of 20, 150 gives 30 and a following 50

@@ -620,7 +620,6 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
             ' Setting -1 turns off the length check for text set by code, and the old limit is
             ' restored after the write.
             c.MaxDataLength = -1 'disable the check of the cell text length. Runtime columns don’t truncate the text entered by code 
-            ' - Fix for 999036
 
             If c.IsRunTimeColumn Then
 
