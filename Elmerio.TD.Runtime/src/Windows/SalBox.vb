@@ -256,9 +256,9 @@ Public Class SalBox
     Public Function SalColorGet(ByVal salColorIndex As Long) As Long Implements ISalWindow.SalColorGet
         ' Only the background and text indices map to WPF colours. Every other index reads as 0.
         Select Case salColorIndex
-            Case 5 '->  SAM_Color_BtnFace(Frame properties default to this color)
+            Case SalWindows.COLOR_IndexWindow '->  SAM_Color_BtnFace(Frame properties default to this color)
                 Return SalWindows.DotNetColorToSalColor(BackColor, salColorIndex)
-            Case 8 '->  SAM_Color_BtnText
+            Case SalWindows.COLOR_IndexWindowText '->  SAM_Color_BtnText
                 Return SalWindows.DotNetColorToSalColor(ForeColor, salColorIndex)
             Case 101 '->  SAM_Color_ToolBackground
                 Return 0 ' no equivalent color within .NET, yet
@@ -272,10 +272,10 @@ Public Class SalBox
     Public Function SalColorSet(ByVal salColorIndex As Long, ByVal salColor As Long) As Boolean Implements ISalWindow.SalColorSet
         ' Unmapped indices return False and leave the colours unchanged.
         Select Case salColorIndex
-            Case 5 '->  SAM_Color_BtnFace(Frame properties default to this color)
+            Case SalWindows.COLOR_IndexWindow '->  SAM_Color_BtnFace(Frame properties default to this color)
                 BackColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                 Return True
-            Case 8 '->  SAM_Color_BtnText
+            Case SalWindows.COLOR_IndexWindowText '->  SAM_Color_BtnText
                 ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                 Return True
             Case 101 '->  SAM_Color_ToolBackground

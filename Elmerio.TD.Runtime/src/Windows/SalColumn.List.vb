@@ -17,7 +17,7 @@ Namespace Windows
       Dim clrValue As System.Drawing.Color
 
       Select Case salColorIndex
-        Case 5
+        Case SalWindows.COLOR_IndexWindow
           clrValue = CType(m_MySalGrid.GetCellProperty(74, 0, ColumnId), System.Drawing.Color)
           ' Transparent and Empty both count as "no color set" and fall back to white. A caller
           ' therefore never receives a transparent background.
@@ -25,7 +25,7 @@ Namespace Windows
             clrValue = System.Drawing.Color.White
           End If
 
-        Case 8
+        Case SalWindows.COLOR_IndexWindowText
           clrValue = CType(m_MySalGrid.GetCellProperty(73, 0, ColumnId), System.Drawing.Color)
           If clrValue = System.Drawing.Color.Transparent OrElse clrValue = System.Drawing.Color.Empty Then
             clrValue = System.Drawing.Color.Black
@@ -62,11 +62,11 @@ Namespace Windows
       Dim blnResult As Boolean
 
       Select Case salColorIndex
-        Case 5
+        Case SalWindows.COLOR_IndexWindow
           m_MySalGrid.SetCellProperty(1, 74, 0, ColumnId, clrValue)
           blnResult = True
 
-        Case 8
+        Case SalWindows.COLOR_IndexWindowText
           m_MySalGrid.SetCellProperty(1, 73, 0, ColumnId, clrValue)
           blnResult = True
 

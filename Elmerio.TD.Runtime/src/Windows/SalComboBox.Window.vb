@@ -34,12 +34,12 @@ Partial Public Class SalComboBox
   Public Function SalColorSet(ByVal salColorIndex As Long, ByVal salColor As Long) As Boolean Implements ISalWindow.SalColorSet
     Try
       Select Case salColorIndex
-        Case 5  ' WIN_COLOR_BKGND
+        Case SalWindows.COLOR_IndexWindow  ' WIN_COLOR_BKGND
           ' Only background and foreground are supported. Frame, dark shadow and any other index
           ' return False without changing anything.
           Me.BackColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
           Return True
-        Case 8  ' WIN_COLOR_FCGND
+        Case SalWindows.COLOR_IndexWindowText  ' WIN_COLOR_FCGND
           Me.ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
           Return True
         Case 101  ' WIN_COLOR_FRAME
@@ -58,10 +58,10 @@ Partial Public Class SalComboBox
   Public Function SalColorGet(ByVal salColorIndex As Long) As Long Implements ISalWindow.SalColorGet
     Try
       Select Case salColorIndex
-        Case 5  ' WIN_COLOR_BKGND
+        Case SalWindows.COLOR_IndexWindow  ' WIN_COLOR_BKGND
           ' Unsupported indexes return 0 instead of raising an error.
           Return SalWindows.DotNetColorToSalColor(Me.BackColor, salColorIndex)
-        Case 8  ' WIN_COLOR_FCGND
+        Case SalWindows.COLOR_IndexWindowText  ' WIN_COLOR_FCGND
           Return SalWindows.DotNetColorToSalColor(Me.ForeColor, salColorIndex)
         Case 101  ' WIN_COLOR_FRAME
           Return 0

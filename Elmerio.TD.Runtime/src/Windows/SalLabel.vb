@@ -259,10 +259,10 @@ Public Class SalLabel
         ' Only indexes 5 and 8 map to real colours. Every other index, including 100 and 101,
         ' reports 0.
         Select Case salColorIndex
-            Case 5
+            Case SalWindows.COLOR_IndexWindow
                 Return SalWindows.DotNetColorToSalColor(Me.BackColor, salColorIndex)
 
-            Case 8
+            Case SalWindows.COLOR_IndexWindowText
                 Return SalWindows.DotNetColorToSalColor(Me.ForeColor, salColorIndex)
 
             Case 101
@@ -282,11 +282,11 @@ Public Class SalLabel
         ' Only indexes 5 and 8 change a colour and return True. Any other index leaves the colours
         ' unchanged and returns False.
         Select Case salColorIndex
-            Case 5
+            Case SalWindows.COLOR_IndexWindow
                 Me.BackColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                 Return True
 
-            Case 8
+            Case SalWindows.COLOR_IndexWindowText
                 Me.ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                 Return True
 

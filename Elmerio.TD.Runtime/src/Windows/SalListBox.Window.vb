@@ -242,11 +242,11 @@ Namespace Windows
             ' 101 and any other index return False with nothing changed. A caught exception also
             ' yields False.
             Select Case salColorIndex
-               Case 5
+               Case SalWindows.COLOR_IndexWindow
                   MyBase.BackColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                   Return True
 
-               Case 8
+               Case SalWindows.COLOR_IndexWindowText
                   MyBase.ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                   Return True
 
@@ -270,10 +270,10 @@ Namespace Windows
             ' 0 is returned for index 100, index 101, any other index, and after a caught
             ' exception.
             Select Case salColorIndex
-               Case 5
+               Case SalWindows.COLOR_IndexWindow
                   Return SalWindows.DotNetColorToSalColor(MyBase.BackColor, salColorIndex)
 
-               Case 8
+               Case SalWindows.COLOR_IndexWindowText
                   Return SalWindows.DotNetColorToSalColor(MyBase.ForeColor, salColorIndex)
 
                   ' Not Possible To Get These Properties
