@@ -315,7 +315,7 @@ Namespace Windows
     Public Sub DynamicMenuClick(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         'sender is what was clicked.
         Dim menuHandle As Long = VisMenu.menuToHandle(DirectCast(sender, IMenuItem))
-        SalWindows.SendMsg(Me, 24583, 0, menuHandle)
+        SalWindows.SendMsg(Me, SalWindows.VTM_MenuSelect, 0, menuHandle)
     End Sub
 
     ' Set Location of a control within a form
@@ -1104,8 +1104,8 @@ Namespace Windows
                 SalSystem.SalTrace.WriteLine("SalForm", "FireDestroyMessage", "Exception occurred: " & ex.Message, TraceLevel.Error)
             Finally
                 ' Send a destroy message to the form to allow for clean-up processing
-                SalWindows.SendMsg(frm, 4098, 0, 0)
-                frm.SendMsgToChildrenOfContainer(4098, 0, 0)
+                SalWindows.SendMsg(frm, SalWindows.SAM_Destroy, 0, 0)
+                frm.SendMsgToChildrenOfContainer(SalWindows.SAM_Destroy, 0, 0)
                 frm.IsClosed = True
             End Try
         End Sub
@@ -1170,7 +1170,7 @@ Namespace Windows
       Try
         Dim [oF] As Form
 
-        SalWindows.SendMsg(formToPrint, 8211, g, Nothing)
+        SalWindows.SendMsg(formToPrint, SalWindows.SAM_Print, g, Nothing)
 
         [oF] = formToPrint
         Dim strCaption As String
@@ -1298,8 +1298,8 @@ Namespace Windows
         Dim formsArray As SalManagedForm() = allForms.ToArray
         For Each f As SalManagedForm In formsArray
           If allForms.Contains(f) Then
-            SalWindows.SendMsg(f, 4098, 0, 0)
-            f.SendMsgToChildrenOfContainer(4098, 0, 0)
+            SalWindows.SendMsg(f, SalWindows.SAM_Destroy, 0, 0)
+            f.SendMsgToChildrenOfContainer(SalWindows.SAM_Destroy, 0, 0)
             f.IsClosed = True
           End If
         Next
@@ -1790,7 +1790,7 @@ Namespace Windows
                 (TypeOf container.Controls(nChildCtrlNum) Is SalForm AndAlso Not CType(container.Controls(nChildCtrlNum), SalForm).IsMdiChild) Then
               ' Send a create complete message to child grid
               childCtrl = CType(container.Controls(nChildCtrlNum), IMessageable)
-              SalWindows.SendMsg(childCtrl, 8248, wParam, lParam)
+              SalWindows.SendMsg(childCtrl, SalWindows.SAM_CreateComplete, wParam, lParam)
 
             End If
           Catch ex As Exception
@@ -1806,7 +1806,7 @@ Namespace Windows
       ' toolbar gets nothing.
       If TypeOf container Is SalManagedForm AndAlso CType(container, SalManagedForm).m_toolbar IsNot Nothing Then
         ' Send a it to the toolbar too.
-        SalWindows.SendMsg(CType(container, SalManagedForm).m_toolbar, 8248, wParam, lParam)
+        SalWindows.SendMsg(CType(container, SalManagedForm).m_toolbar, SalWindows.SAM_CreateComplete, wParam, lParam)
         SendCreateCompleteMsgToChildren(CType(container, SalManagedForm).m_toolbar, wParam, lParam)
       End If
 
@@ -1973,7 +1973,7 @@ Namespace Windows
 
                     If Not btn Is Nothing Then
                         ' Simulate a click on the button that contains the control
-                        SalWindows.SendMsg(btn, 8198)
+                        SalWindows.SendMsg(btn, SalWindows.SAM_Click)
                     End If
 
                 End If
@@ -2120,7 +2120,7 @@ Namespace Windows
                         rect = New Rectangle(pt.X, pt.Y, CInt(vc.Width), CInt(vc.Height))
 
                         If TypeOf vc Is TextBox Then
-                            SalWindows.SendMsg(vc, 8211, g, Nothing)
+                            SalWindows.SendMsg(vc, SalWindows.SAM_Print, g, Nothing)
                             Dim sal_e As TextBox = DirectCast(vc, TextBox)
 
                             Forms.ControlPaint.DrawBorder(g, rect, SystemColors.Control, 2, Forms.ButtonBorderStyle.Inset, SystemColors.Control, 2, Forms.ButtonBorderStyle.Inset, SystemColors.Control, 2, Forms.ButtonBorderStyle.Inset, SystemColors.Control, 2, Forms.ButtonBorderStyle.Inset)
@@ -2191,7 +2191,7 @@ Namespace Windows
                             End If
 
                         ElseIf TypeOf vc Is Button Then
-                            SalWindows.SendMsg(vc, 8211, g, Nothing)
+                            SalWindows.SendMsg(vc, SalWindows.SAM_Print, g, Nothing)
 
                             Dim sal_pb As Button = DirectCast(vc, Button)
                             Forms.ControlPaint.DrawButton(g, pt.X, pt.Y, CInt(sal_pb.Width), CInt(sal_pb.Height), Forms.ButtonState.Normal)
@@ -2227,7 +2227,7 @@ Namespace Windows
                             End If
 
                         ElseIf TypeOf vc Is RichTextBox Then
-                            SalWindows.SendMsg(vc, 8211, g, Nothing)
+                            SalWindows.SendMsg(vc, SalWindows.SAM_Print, g, Nothing)
                             DrawRTF(CType(vc, RichTextBox), pt, g)
 
                         ElseIf TypeOf vc Is SalChildGrid Then
@@ -2265,7 +2265,7 @@ Namespace Windows
                             g.DrawString(sal_cb.Text, sal_cb.Font, New SolidBrush(sal_cb.ForeColor), pt.X + 17, pt.Y)
 
                         ElseIf TypeOf vc Is ComboBox Then
-                            SalWindows.SendMsg(vc, 8211, g, Nothing)
+                            SalWindows.SendMsg(vc, SalWindows.SAM_Print, g, Nothing)
 
                             ' Draw the rectangle and fill it in.
                             Forms.ControlPaint.DrawBorder(g, rect, SystemColors.Control, 2, Forms.ButtonBorderStyle.Inset, SystemColors.Control, 2, Forms.ButtonBorderStyle.Inset, SystemColors.Control, 2, Forms.ButtonBorderStyle.Inset, SystemColors.Control, 2, Forms.ButtonBorderStyle.Inset)

@@ -470,9 +470,9 @@ Namespace Windows
             Try
                 'This block logic is from the MFC stub for 4103
                 If SalManagedForm.LastControlWithFocus Is Nothing Then
-                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 4103, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_SetFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 Else
-                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 4103, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
+                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_SetFocus, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
                 End If
             Catch ex As Exception
                 SalTrace.WriteLine("SalNavigationPane", "OnGotFocus", ex.Message, TraceLevel.Error)
@@ -485,22 +485,22 @@ Namespace Windows
 
             ' Unlike OnGotFocus, nothing here catches exceptions, so a failed SendMsg reaches the
             ' caller and LastControlWithFocus is not updated.
-            SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 8, hwnd, SalMsgParam.Zero)
+            SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.WM_KILLFOCUS, hwnd, SalMsgParam.Zero)
             ' When focus has moved to the navigation bar itself, the pending NextControlToGetFocus
             ' is reported instead of the bar. Otherwise the current focus owner is reported, or
             ' zero when there is none.
             If SalWindows.GetFocus() Is CType(NavigationBar, Object) Then
                 If SalManagedForm.NextControlToGetFocus Is Nothing Then
-                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 4104, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 Else
-                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 4104, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
+                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_KillFocus, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
                 End If
             Else
                 nextCtrl = SalWindows.GetFocus()
                 If nextCtrl Is Nothing Then
-                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 4104, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 Else
-                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 4104, nextCtrl, SalMsgParam.Zero)
+                    SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_KillFocus, nextCtrl, SalMsgParam.Zero)
                 End If
             End If
             'Makes sure that the control that last had focus, will have focus when the form regains focus
@@ -511,13 +511,13 @@ Namespace Windows
             MyBase.OnCollapsed(groupNumber)
             ' wParam is this pane's position in NavigationBar.Panes and lParam is the group
             ' number. FireNativeEvent maps 8287 to Collapse.
-            SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 8287, NavigationBar.Panes.IndexOf(Me), groupNumber)
+            SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_NavGroupCollapsed, NavigationBar.Panes.IndexOf(Me), groupNumber)
         End Sub
 
         Protected Overrides Sub OnExpanded(ByVal groupNumber As Integer)
             MyBase.OnCollapsed(groupNumber)
             ' Same parameters as in OnCollapsed. FireNativeEvent maps 8286 to Expand.
-            SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 8286, NavigationBar.Panes.IndexOf(Me), groupNumber)
+            SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_NavGroupExpanded, NavigationBar.Panes.IndexOf(Me), groupNumber)
         End Sub
 
         Protected Overrides Sub OnResize(ByVal size As System.Drawing.Size)
@@ -528,7 +528,7 @@ Namespace Windows
                 ' lParam is a Boolean, True when Height is less than Width plus 16. Example: 100
                 ' wide and 110 high gives True, and 120 high gives False. FireNativeEvent maps
                 ' 8283 to NavResize.
-                SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), 8283, NavigationBar.Panes.IndexOf(Me), size.Height < (16 + size.Width))
+                SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_NavResize, NavigationBar.Panes.IndexOf(Me), size.Height < (16 + size.Width))
             End If
         End Sub
 #End Region
@@ -571,9 +571,9 @@ Namespace Windows
                 Case 8287
                     RaiseEvent Collapse(MsgEventArgs)
                 Case 4097
-                    SendMsgToChildrenOfContainer(4097, 0, 0)
+                    SendMsgToChildrenOfContainer(SalWindows.SAM_Create, 0, 0)
                 Case 4098
-                    SendMsgToChildrenOfContainer(4098, 0, 0)
+                    SendMsgToChildrenOfContainer(SalWindows.SAM_Destroy, 0, 0)
             End Select
 
             ' Processed is checked after the cases above, and forwarding to children does not

@@ -242,20 +242,20 @@ Partial Public Class SalQuickGraph
         ' External file drags get message 563 and every other drag gets 8242, so a window's drop
         ' handler sees only one of the two per drop.
         If arg.Data.GetDataPresent("FileDrop") = True Then
-            SalWindows.SendMsg(Me, 563, dragSource, Nothing)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DropFiles, dragSource, Nothing)
         Else
             'This catches all other Wnd Drag Drops
-            SalWindows.SendMsg(Me, 8242, dragSource, Nothing)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragDrop, dragSource, Nothing)
         End If
 
         ' The source is told which message the target got by passing that number as lParam. The
         ' same pattern appears in enter, over and leave. Here it is always 8242, even after a file
         ' drop sent 563.
-        SalWindows.SendMsg(dragSource, 8245, Me, 8242L)
+        SalWindows.SendMsg(dragSource, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragDrop)
 
         ' DragDropDone runs last, so GetDragSource and the drop site are still valid inside every
         ' message handler above.
-        SalWindows.SendMsg(dragSource, 8244, Nothing, Nothing)
+        SalWindows.SendMsg(dragSource, SalWindows.SAM_DragEnd, Nothing, Nothing)
 
         SalWindows.DragDropDone()
 
@@ -275,8 +275,8 @@ Partial Public Class SalQuickGraph
         ' It is assumed this method gets called in response to DoDragDrop
 
         If Not arg.Data.GetDataPresent("FileDrop") Then
-            SalWindows.SendMsg(Me, 8239, dragSource, Nothing)
-            SalWindows.SendMsg(dragSource, 8245, Me, 8239L)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragEnter, dragSource, Nothing)
+            SalWindows.SendMsg(dragSource, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragEnter)
         End If
 
         ' This is checked after the messages, so a handler that turns drag-drop off while handling
@@ -294,8 +294,8 @@ Partial Public Class SalQuickGraph
         Dim dragSource As ISalWindow = SalWindows.GetDragSource()
 
         If Not arg.Data.GetDataPresent("FileDrop") Then
-            SalWindows.SendMsg(Me, 8241, dragSource, Nothing)
-            SalWindows.SendMsg(dragSource, 8245, Me, 8241L)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragExit, dragSource, Nothing)
+            SalWindows.SendMsg(dragSource, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragExit)
         End If
 
         CType(Me, System.Windows.FrameworkElement).Cursor = m_NormalCursor
@@ -318,8 +318,8 @@ Partial Public Class SalQuickGraph
         SalWindows.InitializeDragAction(arg, True)
 
         If Not arg.Data.GetDataPresent("FileDrop") Then
-            SalWindows.SendMsg(Me, 8240, dragSource, Nothing)
-            SalWindows.SendMsg(dragSource, 8245, Me, 8240L)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragMove, dragSource, Nothing)
+            SalWindows.SendMsg(dragSource, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragMove)
         End If
 
         If Not SalWindows.GetDragDropEnabled() Then
@@ -334,7 +334,7 @@ Partial Public Class SalQuickGraph
         ' clears dragSource.
         If SalWindows.dragSource Is Nothing Then
             SalWindows.SetDragSource(Me, arg.X, arg.Y)
-            SalWindows.SendMsg(Me, 8238, arg.X, arg.Y)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragStart, arg.X, arg.Y)
         End If
 
     End Sub
@@ -413,7 +413,7 @@ Partial Public Class SalQuickGraph
                 SalWindows.SendMsg (Me, CInt (WindowApi.WMs.WM_LBUTTONDOWN), SalMsgParam.Zero, SalSystem.SalNumber.VisNumberMakeLong (e.X, e.Y))
                 ' A true reply to 8243 only arms the timer. The drag itself starts when the timer
                 ' sees the mouse move.
-                If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, 8243, e.X, e.Y)) = True Then
+                If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, SalWindows.SAM_CanAutoStart, e.X, e.Y)) = True Then
                     'As in the Sal/Win32 world, we'll start the drag only after we detect the mouse moved
                     SalWindows.StartAutoDragTimer (Me)
                 End If

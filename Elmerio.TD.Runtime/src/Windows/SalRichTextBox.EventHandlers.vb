@@ -42,7 +42,7 @@ Namespace Windows
             ' until m_modified is cleared again.
             If Not m_modified Then
                 m_modified = True
-                SalWindows.SendMsg(Me, 8281L)
+                SalWindows.SendMsg(Me, SalWindows.SAM_RTFFileModified)
             End If
 
             MyBase.OnTextChanged(e)
@@ -65,7 +65,7 @@ Namespace Windows
             ' keeps the field edited.
             If Not m_bProgramChangingText Then
                 m_bEdited = True
-                SalWindows.SendMsg(Me, 8196L)
+                SalWindows.SendMsg(Me, SalWindows.SAM_AnyEdit)
             ElseIf Not m_bFormatting Then
                 m_bEdited = False
             End If
@@ -122,15 +122,15 @@ Namespace Windows
                 ' and Zero when there is none.
                 If SalWindows.GetFocus Is Me Then
                     If SalManagedForm.NextControlToGetFocus Is Nothing Then
-                        nMsgResult = CLng(SalWindows.SendMsg(Me, 8204L, SalSystem.SalMsgParam.Zero, SalSystem.SalMsgParam.Zero))
+                        nMsgResult = CLng(SalWindows.SendMsg(Me, SalWindows.SAM_Validate, SalSystem.SalMsgParam.Zero, SalSystem.SalMsgParam.Zero))
                     Else
-                        nMsgResult = CLng(SalWindows.SendMsg(Me, 8204L, SalManagedForm.NextControlToGetFocus, SalSystem.SalMsgParam.Zero))
+                        nMsgResult = CLng(SalWindows.SendMsg(Me, SalWindows.SAM_Validate, SalManagedForm.NextControlToGetFocus, SalSystem.SalMsgParam.Zero))
                     End If
                 Else
                     If SalWindows.GetFocus Is Nothing Then
-                        nMsgResult = CLng(SalWindows.SendMsg(Me, 8204L, SalSystem.SalMsgParam.Zero, SalSystem.SalMsgParam.Zero))
+                        nMsgResult = CLng(SalWindows.SendMsg(Me, SalWindows.SAM_Validate, SalSystem.SalMsgParam.Zero, SalSystem.SalMsgParam.Zero))
                     Else
-                        nMsgResult = CLng(SalWindows.SendMsg(Me, 8204L, SalWindows.GetFocus, SalSystem.SalMsgParam.Zero))
+                        nMsgResult = CLng(SalWindows.SendMsg(Me, SalWindows.SAM_Validate, SalWindows.GetFocus, SalSystem.SalMsgParam.Zero))
                     End If
                 End If
 
@@ -169,16 +169,16 @@ Namespace Windows
                     m_bValidationCancelled = True
                 ElseIf nMsgResult = 2 Then
                     m_bEdited = False
-                    SalWindows.SendMsg(Me, 8197L)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_FieldEdit)
                 ElseIf nMsgResult = 0 Then
                     If Not ValidateField(1L) Then
                         e.Cancel = True
                         m_bValidationCancelled = True
                     Else
-                        SalWindows.SendMsg(Me, 8197L)
+                        SalWindows.SendMsg(Me, SalWindows.SAM_FieldEdit)
                     End If
                 Else
-                    SalWindows.SendMsg(Me, 8197L)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_FieldEdit)
                 End If
             Else
                 ' The result is ignored, so validation of an unedited field never cancels.

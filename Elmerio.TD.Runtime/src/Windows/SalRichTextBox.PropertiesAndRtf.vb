@@ -703,7 +703,7 @@ Partial Public Class SalRichTextBox
       ' An existing file is overwritten only if the message reply is SalMsgParam.One. Otherwise 0
       ' is returned and the file is left as it was.
       If IO.File.Exists(filename) Then
-        If SalWindows.SendMsg(Me, 8282) Is SalMsgParam.One Then
+        If SalWindows.SendMsg(Me, SalWindows.SAM_RTFFileExists) Is SalMsgParam.One Then
           ' The second argument is True only for names ending in ".rtf", compared
           ' case-insensitively.
           MyBase.Save(filename, filename.ToLower.EndsWith(".rtf"))

@@ -69,19 +69,19 @@ Namespace Windows
       SalWindows.SetDropSite(Me, arg.X, arg.Y)
 
       ' Dragged from source drag end event
-      SalWindows.SendMsg(src, 8244L, Nothing, Nothing)
+      SalWindows.SendMsg(src, SalWindows.SAM_DragEnd, Nothing, Nothing)
 
       ' File-drop data gets message 563 in place of the drop message, and enter, over and leave
       ' send nothing for it.
       If (arg.Data.GetDataPresent("FileDrop")) Then
-        SalWindows.SendMsg(Me, 563L, src, Nothing)
+        SalWindows.SendMsg(Me, SalWindows.SAM_DropFiles, src, Nothing)
       Else
-        SalWindows.SendMsg(Me, 8242L, src, Nothing)
+        SalWindows.SendMsg(Me, SalWindows.SAM_DragDrop, src, Nothing)
       End If
 
       ' The source gets the target and a message number; this line passes 8242 whichever branch
       ' ran.
-      SalWindows.SendMsg(src, 8245L, Me, 8242L)
+      SalWindows.SendMsg(src, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragDrop)
       SalWindows.DragDropDone()
 
     End Sub
@@ -96,9 +96,9 @@ Namespace Windows
 
       If (arg.Data.GetDataPresent("FileDrop") = False) Then
 
-        SalWindows.SendMsg(Me, 8239L, src, Nothing)
+        SalWindows.SendMsg(Me, SalWindows.SAM_DragEnter, src, Nothing)
 
-        SalWindows.SendMsg(src, 8245L, Me, 8239L)
+        SalWindows.SendMsg(src, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragEnter)
 
       End If
 
@@ -117,9 +117,9 @@ Namespace Windows
 
       If arg.Data.GetDataPresent("FileDrop") = False Then
 
-        SalWindows.SendMsg(Me, 8241L, src, Nothing)
+        SalWindows.SendMsg(Me, SalWindows.SAM_DragExit, src, Nothing)
 
-        SalWindows.SendMsg(src, 8245L, Me, 8241L)
+        SalWindows.SendMsg(src, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragExit)
 
       End If
 
@@ -143,9 +143,9 @@ Namespace Windows
 
       If arg.Data.GetDataPresent("FileDrop") = False Then
 
-        SalWindows.SendMsg(Me, 8240L, src, Nothing)
+        SalWindows.SendMsg(Me, SalWindows.SAM_DragMove, src, Nothing)
 
-        SalWindows.SendMsg(src, 8245L, Me, 8240L)
+        SalWindows.SendMsg(src, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragMove)
 
       End If
 
@@ -162,7 +162,7 @@ Namespace Windows
       ' clears it.
       If SalWindows.dragSource Is Nothing Then
         SalWindows.SetDragSource(Me, arg.X, arg.Y)
-        SalWindows.SendMsg(Me, 8238L, arg.X, arg.Y)
+        SalWindows.SendMsg(Me, SalWindows.SAM_DragStart, arg.X, arg.Y)
       End If
 
     End Sub
@@ -186,16 +186,16 @@ Namespace Windows
 
       If e.Button = MouseButtons.Right Then
         ' The single-click check means the mouse-up message is sent only when Clicks is 1.
-        If e.Clicks = 1 Then SalWindows.SendMsg(Me, 8264L, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+        If e.Clicks = 1 Then SalWindows.SendMsg(Me, SalWindows.SAM_ContextMenu, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
       ElseIf e.Button = MouseButtons.Left Then
-        SalWindows.SendMsg(Me, 514L, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+        SalWindows.SendMsg(Me, SalWindows.WM_LBUTTONUP, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
       End If
 
     End Sub
 
     Public Overrides Sub OnDoubleClick(ByVal e As EventArgs)
       MyBase.OnDoubleClick(e)
-      SalWindows.SendMsg(Me, 515L, SalMsgParam.Zero, SalMsgParam.Zero)
+      SalWindows.SendMsg(Me, SalWindows.WM_LBUTTONDBLCLK, SalMsgParam.Zero, SalMsgParam.Zero)
     End Sub
     
 
@@ -203,21 +203,21 @@ Namespace Windows
       MyBase.OnMouseDown(e)
 
       If e.Button = MouseButtons.Left Then
-        If e.Clicks = 1 Then SalWindows.SendMsg(Me, 513L, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+        If e.Clicks = 1 Then SalWindows.SendMsg(Me, SalWindows.WM_LBUTTONDOWN, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
         ' Only a true reply to 8243 starts the auto-drag timer; it is cancelled again on mouse-up
         ' or drop.
-        If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, 8243L, e.X, e.Y)) Then
+        If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, SalWindows.SAM_CanAutoStart, e.X, e.Y)) Then
           SalWindows.StartAutoDragTimer(Me)
         End If
       ElseIf e.Button = MouseButtons.Right Then
-        If e.Clicks = 1 Then SalWindows.SendMsg(Me, 516L, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+        If e.Clicks = 1 Then SalWindows.SendMsg(Me, SalWindows.WM_RBUTTONDOWN, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
       End If
 
     End Sub
 
     Public Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
       MyBase.OnMouseMove(e)
-      SalWindows.SendMsg(Me, 512L, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+      SalWindows.SendMsg(Me, SalWindows.WM_MOUSEMOVE, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
     End Sub
 
     Public Overrides Sub OnMouseEnter(ByVal e As EventArgs)
@@ -229,7 +229,7 @@ Namespace Windows
     Public Overrides Sub OnKeyUp(ByVal e As KeyEventArgs)
       MyBase.OnKeyUp(e)
 
-      SalWindows.SendMsg(Me, 257L, CLng(e.KeyCode), SalMsgParam.Zero)
+      SalWindows.SendMsg(Me, SalWindows.WM_KEYUP, CLng(e.KeyCode), SalMsgParam.Zero)
       ' m_lastKeyCode holds a key only between its key down and key up.
       m_lastKeyCode = 0
 
@@ -238,7 +238,7 @@ Namespace Windows
     Public Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
       MyBase.OnKeyDown(e)
 
-      SalWindows.SendMsg(Me, 256L, CLng(e.KeyCode), SalMsgParam.Zero)
+      SalWindows.SendMsg(Me, SalWindows.WM_KEYDOWN, CLng(e.KeyCode), SalMsgParam.Zero)
       m_lastKeyCode = e.KeyCode
 
     End Sub
@@ -246,7 +246,7 @@ Namespace Windows
     Public Overrides Sub OnKeyPress(ByVal e As KeyEventArgs)
       MyBase.OnKeyPress(e)
 
-      Dim result As Object = SalWindows.SendMsg(Me, 258L, CLng(Asc(e.KeyChar)), SalMsgParam.Zero)
+      Dim result As Object = SalWindows.SendMsg(Me, SalWindows.WM_CHAR, CLng(Asc(e.KeyChar)), SalMsgParam.Zero)
 
       ' Any Boolean or numeric reply marks the key handled, even False or zero; only a Nothing
       ' reply lets it through.
@@ -271,9 +271,9 @@ Namespace Windows
 
         ' The control that lost focus is passed, or zero when none is recorded.
         If SalManagedForm.LastControlWithFocus Is Nothing Then
-          SalWindows.SendMsg(Me, 4103L, SalMsgParam.Zero, SalMsgParam.Zero)
+          SalWindows.SendMsg(Me, SalWindows.SAM_SetFocus, SalMsgParam.Zero, SalMsgParam.Zero)
         Else
-          SalWindows.SendMsg(Me, 4103L, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
+          SalWindows.SendMsg(Me, SalWindows.SAM_SetFocus, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
         End If
 
         ' After a cancelled validation, focus comes back with the text untouched and the flag is
@@ -307,21 +307,21 @@ Namespace Windows
         StatusSetText("")
       End If
 
-      SalWindows.SendMsg(Me, 8L, hwnd, SalMsgParam.Zero, False)
+      SalWindows.SendMsg(Me, SalWindows.WM_KILLFOCUS, hwnd, SalMsgParam.Zero, False)
 
       ' While this control still reports focus, the target is the one recorded on mouse enter;
       ' otherwise it is the current focus owner, or zero.
       If SalWindows.GetFocus() Is Me Then
         If SalManagedForm.NextControlToGetFocus Is Nothing Then
-          SalWindows.SendMsg(Me, 4104L, SalMsgParam.Zero, SalMsgParam.Zero)
+          SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
         Else
-          SalWindows.SendMsg(Me, 4104L, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
+          SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
         End If
       Else
         If SalWindows.GetFocus() Is Nothing Then
-          SalWindows.SendMsg(Me, 4104L, SalMsgParam.Zero, SalMsgParam.Zero)
+          SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
         Else
-          SalWindows.SendMsg(Me, 4104L, SalWindows.GetFocus(), SalMsgParam.Zero)
+          SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalWindows.GetFocus(), SalMsgParam.Zero)
         End If
       End If
 
@@ -331,7 +331,7 @@ Namespace Windows
 
     ' These are fired re-implemented in the subclass so that they can be properly fired as SAM.
     Public NotOverridable Overrides Sub OnFileExists(ByVal e As EventArgs)
-      SalWindows.SendMsg(Me, 8282L)
+      SalWindows.SendMsg(Me, SalWindows.SAM_RTFFileExists)
     End Sub
     Public NotOverridable Overrides Sub OnFileOpened(ByVal e As EventArgs)
       ' Opening a file clears the modified flag.

@@ -236,9 +236,9 @@ Namespace Windows
         Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
             Select Case MsgEventArgs.Message
                 Case 4097
-                    SendMsgToChildrenOfContainer(4097, 0, 0)
+                    SendMsgToChildrenOfContainer(SalWindows.SAM_Create, 0, 0)
                 Case 4098
-                    SendMsgToChildrenOfContainer(4098, 0, 0)
+                    SendMsgToChildrenOfContainer(SalWindows.SAM_Destroy, 0, 0)
             End Select
             ' FireClassEvent only traces a warning, so this branch has no further effect.
             If MsgEventArgs.Processed = False Then

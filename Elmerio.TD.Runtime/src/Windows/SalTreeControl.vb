@@ -1199,17 +1199,17 @@ Namespace Windows
 
             SalWindows.SetDropSite(Me, arg.X, arg.Y)
 
-            SalWindows.SendMsg(dragSite, 8244, Nothing, Nothing)
+            SalWindows.SendMsg(dragSite, SalWindows.SAM_DragEnd, Nothing, Nothing)
 
             If arg.Data.GetDataPresent("FileDrop") Then
-                SalWindows.SendMsg(Me, 563, dragSite, Nothing)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DropFiles, dragSite, Nothing)
             Else
-                SalWindows.SendMsg(Me, 8242, dragSite, Nothing)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DragDrop, dragSite, Nothing)
             End If
 
             ' The notify message always carries 8242, even when the drop was a file drop sent as
             ' 563.
-            SalWindows.SendMsg(dragSite, 8245, Me, 8242L)
+            SalWindows.SendMsg(dragSite, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragDrop)
             SalWindows.DragDropDone()
 
         End Sub
@@ -1225,10 +1225,10 @@ Namespace Windows
 
             SalWindows.InitializeDragAction(arg, True)
 
-            SalWindows.SendMsg(Me, 8239, dragSource, Nothing)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragEnter, dragSource, Nothing)
             ' The source is notified through 8245 with the message number of this step as its
             ' argument. Enter, over and leave all follow this pattern.
-            SalWindows.SendMsg(dragSource, 8245, Me, 8239L)
+            SalWindows.SendMsg(dragSource, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragEnter)
 
             ' The effect is cleared after the messages are sent, so a handler that turns
             ' drag-and-drop off takes effect on this same event.
@@ -1243,8 +1243,8 @@ Namespace Windows
 
             Dim dragSource As ISalWindow = SalWindows.GetDragSource()
 
-            SalWindows.SendMsg(Me, 8241, dragSource, Nothing)
-            SalWindows.SendMsg(dragSource, 8245, Me, 8241L)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragExit, dragSource, Nothing)
+            SalWindows.SendMsg(dragSource, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragExit)
 
             Me.Cursor = m_NormalCursor
 
@@ -1264,8 +1264,8 @@ Namespace Windows
 
             SalWindows.InitializeDragAction(arg, True)
 
-            SalWindows.SendMsg(Me, 8240, dragSource, Nothing)
-            SalWindows.SendMsg(dragSource, 8245, Me, 8240L)
+            SalWindows.SendMsg(Me, SalWindows.SAM_DragMove, dragSource, Nothing)
+            SalWindows.SendMsg(dragSource, SalWindows.SAM_DragNotify, Me, SalWindows.SAM_DragMove)
 
             If (Not SalWindows.GetDragDropEnabled()) Then
                 arg.Effect = System.Windows.DragDropEffects.None
@@ -1282,7 +1282,7 @@ Namespace Windows
                 ' 8238 is raised as DragStart. It is sent only for the first start, while no drag
                 ' source is set.
                 SalWindows.SetDragSource(Me, arg.X, arg.Y)
-                SalWindows.SendMsg(Me, 8238, arg.X, arg.Y)
+                SalWindows.SendMsg(Me, SalWindows.SAM_DragStart, arg.X, arg.Y)
             End If
         End Sub
 
@@ -1324,7 +1324,7 @@ Namespace Windows
 
         Public Overrides Sub OnAfterCollapse(ByVal e As Wpf.Emulation.TreeViewEventArgs)
             MyBase.OnAfterCollapse(e)
-            SalWindows.SendMsg(Me, 8285, CType(e.Node, SalTreeItem).NodeNumber, Nothing)
+            SalWindows.SendMsg(Me, SalWindows.SAM_ItemCollapsed, CType(e.Node, SalTreeItem).NodeNumber, Nothing)
         End Sub
 
         Private m_editValue As String
@@ -1336,7 +1336,7 @@ Namespace Windows
         Public Overrides Sub OnAfterLabelEdit(ByVal e As Wpf.Emulation.NodeLabelEditEventArgs)
             MyBase.OnAfterLabelEdit(e)
             m_editValue = e.Label
-            Dim result As Object = SalWindows.SendMsg(Me, 8204, CType(e.Node, SalTreeItem).NodeNumber, Nothing)
+            Dim result As Object = SalWindows.SendMsg(Me, SalWindows.SAM_Validate, CType(e.Node, SalTreeItem).NodeNumber, Nothing)
             If result IsNot Nothing Then
                 ' validation event returns an integer.
                 ' if the integer is '1', it means everything is OK
@@ -1350,7 +1350,7 @@ Namespace Windows
 
         Public Overrides Sub OnAfterExpand(ByVal e As Wpf.Emulation.TreeViewEventArgs)
             MyBase.OnAfterExpand(e)
-            SalWindows.SendMsg(Me, 8284, CType(e.Node, SalTreeItem).NodeNumber, Nothing)
+            SalWindows.SendMsg(Me, SalWindows.SAM_ItemExpanded, CType(e.Node, SalTreeItem).NodeNumber, Nothing)
         End Sub
 
         Protected Overrides Sub OnPreviewMouseLeftButtonDown(ByVal e As System.Windows.Input.MouseButtonEventArgs)
@@ -1359,7 +1359,7 @@ Namespace Windows
             ' 8243 (DragCanAutoStart) asks the application whether a drag may start at this point,
             ' in coordinates relative to this control. A start point is kept only if it answers
             ' true and the press landed inside a tree item.
-            If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, 8243, treeTtemPosition.X, treeTtemPosition.Y)) AndAlso Form.HasAncestorOfType(e.OriginalSource, GetType(System.Windows.Controls.TreeViewItem)) Then
+            If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, SalWindows.SAM_CanAutoStart, treeTtemPosition.X, treeTtemPosition.Y)) AndAlso Form.HasAncestorOfType(e.OriginalSource, GetType(System.Windows.Controls.TreeViewItem)) Then
                 m_startPoint = treeTtemPosition
             Else
                 m_startPoint = InvalidPoint

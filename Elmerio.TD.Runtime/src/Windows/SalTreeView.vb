@@ -104,7 +104,7 @@ Partial Public Class SalTreeView
             ' an autodrag timer. This timer will monitor the state of the mouse
             ' and will invoke a drag if the user moves the mouse while holding down
             ' the left mouse button for longer than the system drag time.
-            If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, 8243, e.X, e.Y)) Then
+            If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, SalWindows.SAM_CanAutoStart, e.X, e.Y)) Then
                 ' Started only when message 8243 returns true for the press point. The timer then
                 ' decides whether the press turns into a drag.
                 SalWindows.StartAutoDragTimer(Me)
@@ -169,7 +169,7 @@ Partial Public Class SalTreeView
                 ' Every node must be a SalTreeItem; any other node type makes this CType throw.
                 selectedValue = CType(e.Node, SalTreeItem).NodeNumber
             End If
-            SalWindows.SendMsg(Me, 8283, selectedValue, Nothing)
+            SalWindows.SendMsg(Me, SalWindows.SAM_ItemSelected, selectedValue, Nothing)
 
             If TypeOf Me Is SalTreeControl Then
                 'Handled in SalTreeControl's override
@@ -189,7 +189,7 @@ Partial Public Class SalTreeView
                     nIndex = VisListGetItemIndex(Me.SelectedNode)
                     nValue = VisListGetValue(nIndex)
                     SalWindows.SendMsg(Me, SalConstants.CM_CLICKED)
-                    SalWindows.SendMsg(Me, 24577)
+                    SalWindows.SendMsg(Me, SalWindows.VTM_Click)
                 End If
             End If
         End If

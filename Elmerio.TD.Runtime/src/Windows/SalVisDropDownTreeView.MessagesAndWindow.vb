@@ -373,7 +373,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' </summary>
     Friend Sub OnTick(ByVal sender As Object, ByVal e As EventArgs) Implements ISalWindow.OnTick
         x = CType(sender, SalTimer).TimerID
-        SalWindows.SendMsg(VisDropDownTreeView, 275, x, SalMsgParam.Zero)
+        SalWindows.SendMsg(VisDropDownTreeView, SalWindows.SAM_Timer, x, SalMsgParam.Zero)
     End Sub
     ''' <summary>
     ''' When m_AltRoot is set, its parent form takes precedence over the lookup from this panel.
