@@ -564,15 +564,15 @@ Namespace Windows
             ' OnExpanded and OnCollapsed. 4097 and 4098 go on to this pane's own children with
             ' both parameters replaced by 0.
             Select Case MsgEventArgs.Message
-                Case 8283
+                Case SalWindows.SAM_NavResize
                     RaiseEvent NavResize(MsgEventArgs)
-                Case 8286
+                Case SalWindows.SAM_NavGroupExpanded
                     RaiseEvent Expand(MsgEventArgs)
-                Case 8287
+                Case SalWindows.SAM_NavGroupCollapsed
                     RaiseEvent Collapse(MsgEventArgs)
-                Case 4097
+                Case SalWindows.SAM_Create
                     SendMsgToChildrenOfContainer(SalWindows.SAM_Create, 0, 0)
-                Case 4098
+                Case SalWindows.SAM_Destroy
                     SendMsgToChildrenOfContainer(SalWindows.SAM_Destroy, 0, 0)
             End Select
 
@@ -587,11 +587,11 @@ Namespace Windows
             ' Routes to the overridable hooks, whose base versions do nothing. Other numbers are
             ' only traced.
             Select Case MsgEventArgs.Message
-                Case 8283
+                Case SalWindows.SAM_NavResize
                     OnNavResize(MsgEventArgs)
-                Case 8286
+                Case SalWindows.SAM_NavGroupExpanded
                     OnNavGroupExpand(MsgEventArgs)
-                Case 8287
+                Case SalWindows.SAM_NavGroupCollapsed
                     OnNavGroupCollapse(MsgEventArgs)
                 Case Else
                     SalTrace.WriteLine("SalNavigationPane", "FireUserEvent", "Method not implemented", TraceLevel.Warning)

@@ -9,107 +9,107 @@ Partial Public Class SalQuickGraph
     Public Sub FireClassEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireClassEvent
 
         Select Case MsgEventArgs.Message
-            Case 4097
+            Case SalWindows.SAM_Create
                 Call Me.OnCreate(MsgEventArgs)
-            Case 4098
+            Case SalWindows.SAM_Destroy
                 Call Me.OnDestroy(MsgEventArgs)
-            Case 4103
+            Case SalWindows.SAM_SetFocus
                 Call Me.OnSetFocus(MsgEventArgs)
-            Case 4104
+            Case SalWindows.SAM_KillFocus
                 Call Me.OnKillFocus(MsgEventArgs)
-            Case 8196
+            Case SalWindows.SAM_AnyEdit
                 Call Me.OnAnyEdit(MsgEventArgs)
-            Case 8197
+            Case SalWindows.SAM_FieldEdit
                 Call Me.OnFieldEdit(MsgEventArgs)
-            Case 8204
+            Case SalWindows.SAM_Validate
                 Call Me.OnValidate(MsgEventArgs)
-            Case 275
+            Case SalWindows.SAM_Timer
                 Call Me.OnTimer(MsgEventArgs)
-            Case 8264
+            Case SalWindows.SAM_ContextMenu
                 Call Me.OnContextMenuClick(MsgEventArgs)
-            Case 258
+            Case SalWindows.WM_CHAR
                 Call Me.OnWMChar(MsgEventArgs)
-            Case 256
+            Case SalWindows.WM_KEYDOWN
                 Call Me.OnWMKeyDown(MsgEventArgs)
-            Case 257
+            Case SalWindows.WM_KEYUP
                 Call Me.OnWMKeyUp(MsgEventArgs)
-            Case 513
+            Case SalWindows.WM_LBUTTONDOWN
                 Call Me.OnWMLButtonDown(MsgEventArgs)
-            Case 516
+            Case SalWindows.WM_RBUTTONDOWN
                 Call Me.OnWMRButtonDown(MsgEventArgs)
-            Case 515
+            Case SalWindows.WM_LBUTTONDBLCLK
                 Call Me.OnWMLButtonDblClk(MsgEventArgs)
-            Case 512
+            Case SalWindows.WM_MOUSEMOVE
                 Call Me.OnWMMouseMove(MsgEventArgs)
-            Case 8
+            Case SalWindows.WM_KILLFOCUS
                 Call Me.OnWMKillFocus(MsgEventArgs)
-            Case 514
+            Case SalWindows.WM_LBUTTONUP
                 Call Me.OnWMLButtonUp(MsgEventArgs)
-            Case 8207
+            Case SalWindows.SAM_ReportStart
                 Call Me.OnReportStart(MsgEventArgs)
-            Case 8205
+            Case SalWindows.SAM_ReportFetchInit
                 Call Me.OnReportFetchInit(MsgEventArgs)
-            Case 8206
+            Case SalWindows.SAM_ReportFetchNext
                 Call Me.OnReportFetchNext(MsgEventArgs)
-            Case 8208
+            Case SalWindows.SAM_ReportFinish
                 Call Me.OnReportFinish(MsgEventArgs)
-            Case 8225
+            Case SalWindows.SAM_ReportNotify
                 Call Me.OnReportNotify(MsgEventArgs)
-            Case 8194
+            Case SalWindows.SAM_AppExit
                 Call Me.OnAppExit(MsgEventArgs)
-            Case 8193
+            Case SalWindows.SAM_AppStartup
                 Call Me.OnAppStartup(MsgEventArgs)
-            Case 8210
+            Case SalWindows.SAM_CaptionDoubleClick
                 Call Me.OnCaptionDoubleClick(MsgEventArgs)
-            Case 8198
+            Case SalWindows.SAM_Click
                 Call Me.OnClicked(MsgEventArgs)
-            Case 16
+            Case SalWindows.SAM_Close
                 Call Me.OnCloseForm(MsgEventArgs)
-            Case 8219
+            Case SalWindows.SAM_ColumnSelectClick
                 Call Me.OnColumnSelectClick(MsgEventArgs)
-            Case 8214
+            Case SalWindows.SAM_CornerClick
                 Call Me.OnCornerClick(MsgEventArgs)
-            Case 8215
+            Case SalWindows.SAM_CornerDoubleClick
                 Call Me.OnCornerDoubleClick(MsgEventArgs)
-            Case 8209
+            Case SalWindows.SAM_CountRows
                 Call Me.OnCountRows(MsgEventArgs)
-            Case 8201
+            Case SalWindows.SAM_DoubleClick
                 Call Me.OnDoubleClick(MsgEventArgs)
-            Case 8217
+            Case SalWindows.SAM_DropDown
                 Call Me.OnDroppingDown(MsgEventArgs)
-            Case 563
+            Case SalWindows.SAM_DropFiles
                 Call Me.OnDropFiles(MsgEventArgs)
-            Case 8216
+            Case SalWindows.SAM_EndCellTab
                 Call Me.OnEndCellTab(MsgEventArgs)
-            Case 8218
+            Case SalWindows.SAM_FetchDone
                 Call Me.OnFetchDone(MsgEventArgs)
-            Case 8199
+            Case SalWindows.SAM_FetchRow
                 Call Me.OnFetchRow(MsgEventArgs)
-            Case 8220
+            Case SalWindows.SAM_Help
                 Call Me.OnHelp(MsgEventArgs)
-            Case 8211
+            Case SalWindows.SAM_Print
                 Call Me.OnPrint(MsgEventArgs)
-            Case 8212
+            Case SalWindows.SAM_RowHeaderClick
                 Call Me.OnRowHeaderClick(MsgEventArgs)
-            Case 8213
+            Case SalWindows.SAM_RowHeaderDoubleClick
                 Call Me.OnRowHeaderDoubleClick(MsgEventArgs)
-            Case 8221
+            Case SalWindows.SAM_RowValidate
                 Call Me.OnRowValidate(MsgEventArgs)
-            Case 8202
+            Case SalWindows.SAM_ScrollBar
                 Call Me.OnScrollBar(MsgEventArgs)
-            Case 8195
+            Case SalWindows.SAM_SqlError
                 Call Me.OnSqlError(MsgEventArgs)
-            Case 275
+            Case SalWindows.SAM_Timer
                 Call Me.OnTimer(MsgEventArgs)
-            Case 8257
+            Case SalWindows.SAM_Activate
                 Call Me.OnActivateForm(MsgEventArgs)
-            Case 8248
+            Case SalWindows.SAM_CreateComplete
                 Call Me.OnCreateComplete(MsgEventArgs)
-            Case 8237
+            Case SalWindows.SAM_FetchRowDone
                 Call Me.OnFetchRowDone(MsgEventArgs)
-            Case 8247
+            Case SalWindows.SAM_RowSetContext
                 Call Me.OnRowSetContext(MsgEventArgs)
-            Case 8290
+            Case SalWindows.SAM_WPFEvent
                 Call Me.OnWPFEvent(MsgEventArgs)
             Case 1026
                 Call Me.OnHotNotify(MsgEventArgs)
@@ -130,108 +130,108 @@ Partial Public Class SalQuickGraph
 
         ' Only the first matching Case runs, so each code raises at most one event.
         Select Case MsgEventArgs.Message
-            Case 4097
+            Case SalWindows.SAM_Create
                 RaiseEvent Create(MsgEventArgs)
-            Case 4098
+            Case SalWindows.SAM_Destroy
                 RaiseEvent Destroy(MsgEventArgs)
-            Case 4103
+            Case SalWindows.SAM_SetFocus
                 RaiseEvent SetFocus(MsgEventArgs)
-            Case 4104
+            Case SalWindows.SAM_KillFocus
                 RaiseEvent KillFocus(MsgEventArgs)
-            Case 8204
+            Case SalWindows.SAM_Validate
                 RaiseEvent Validate(MsgEventArgs)
-            Case 8196
+            Case SalWindows.SAM_AnyEdit
                 RaiseEvent AnyEdit(MsgEventArgs)
-            Case 8197
+            Case SalWindows.SAM_FieldEdit
                 RaiseEvent FieldEdit(MsgEventArgs)
-            Case 275
+            Case SalWindows.SAM_Timer
                 RaiseEvent Timer(MsgEventArgs)
-            Case 8264
+            Case SalWindows.SAM_ContextMenu
                 RaiseEvent ContextMenuClick(MsgEventArgs)
-            Case 258
+            Case SalWindows.WM_CHAR
                 RaiseEvent WMChar(MsgEventArgs)
-            Case 256
+            Case SalWindows.WM_KEYDOWN
                 RaiseEvent WMKeyDown(MsgEventArgs)
-            Case 257
+            Case SalWindows.WM_KEYUP
                 RaiseEvent WMKeyUp(MsgEventArgs)
-            Case 513
+            Case SalWindows.WM_LBUTTONDOWN
                 RaiseEvent WMLButtonDown(MsgEventArgs)
-            Case 516
+            Case SalWindows.WM_RBUTTONDOWN
                 RaiseEvent WMRButtonDown(MsgEventArgs)
-            Case 515
+            Case SalWindows.WM_LBUTTONDBLCLK
                 RaiseEvent WMLButtonDblClk(MsgEventArgs)
-            Case 512
+            Case SalWindows.WM_MOUSEMOVE
                 RaiseEvent WMMouseMove(MsgEventArgs)
-            Case 8
+            Case SalWindows.WM_KILLFOCUS
                 RaiseEvent WMKillFocus(MsgEventArgs)
-            Case 514
+            Case SalWindows.WM_LBUTTONUP
                 RaiseEvent WMLButtonUp(MsgEventArgs)
-            Case 8207
+            Case SalWindows.SAM_ReportStart
                 RaiseEvent ReportStart(MsgEventArgs)
-            Case 8205
+            Case SalWindows.SAM_ReportFetchInit
                 RaiseEvent ReportFetchInit(MsgEventArgs)
-            Case 8206
+            Case SalWindows.SAM_ReportFetchNext
                 RaiseEvent ReportFetchNext(MsgEventArgs)
-            Case 8208
+            Case SalWindows.SAM_ReportFinish
                 RaiseEvent ReportFinish(MsgEventArgs)
-            Case 8225
+            Case SalWindows.SAM_ReportNotify
                 RaiseEvent ReportNotify(MsgEventArgs)
-            Case 8194
+            Case SalWindows.SAM_AppExit
                 RaiseEvent AppExit(MsgEventArgs)
-            Case 8193
+            Case SalWindows.SAM_AppStartup
                 RaiseEvent AppStartup(MsgEventArgs)
-            Case 8210
+            Case SalWindows.SAM_CaptionDoubleClick
                 RaiseEvent CaptionDoubleClick(MsgEventArgs)
-            Case 8198
+            Case SalWindows.SAM_Click
                 RaiseEvent Clicked(MsgEventArgs)
-            Case 16
+            Case SalWindows.SAM_Close
                 RaiseEvent CloseForm(MsgEventArgs)
-            Case 8219
+            Case SalWindows.SAM_ColumnSelectClick
                 RaiseEvent ColumnSelectClick(MsgEventArgs)
-            Case 8214
+            Case SalWindows.SAM_CornerClick
                 RaiseEvent CornerClick(MsgEventArgs)
-            Case 8215
+            Case SalWindows.SAM_CornerDoubleClick
                 RaiseEvent CornerDoubleClick(MsgEventArgs)
-            Case 8209
+            Case SalWindows.SAM_CountRows
                 RaiseEvent CountRows(MsgEventArgs)
             ' The event name differs from the default handler, which is OnDoubleClick. Search by
             ' code, not by name, when pairing the two methods.
-            Case 8201
+            Case SalWindows.SAM_DoubleClick
                 RaiseEvent DoubleClicked(MsgEventArgs)
             ' The event name differs from the default handler, which is OnDroppingDown.
-            Case 8217
+            Case SalWindows.SAM_DropDown
                 RaiseEvent DropDown(MsgEventArgs)
-            Case 563
+            Case SalWindows.SAM_DropFiles
                 RaiseEvent DropFiles(MsgEventArgs)
-            Case 8216
+            Case SalWindows.SAM_EndCellTab
                 RaiseEvent EndCellTab(MsgEventArgs)
-            Case 8218
+            Case SalWindows.SAM_FetchDone
                 RaiseEvent FetchDone(MsgEventArgs)
-            Case 8199
+            Case SalWindows.SAM_FetchRow
                 RaiseEvent FetchRow(MsgEventArgs)
-            Case 8220
+            Case SalWindows.SAM_Help
                 RaiseEvent Help(MsgEventArgs)
-            Case 8211
+            Case SalWindows.SAM_Print
                 RaiseEvent Print(MsgEventArgs)
-            Case 8212
+            Case SalWindows.SAM_RowHeaderClick
                 RaiseEvent RowHeaderClick(MsgEventArgs)
-            Case 8213
+            Case SalWindows.SAM_RowHeaderDoubleClick
                 RaiseEvent RowHeaderDoubleClick(MsgEventArgs)
-            Case 8221
+            Case SalWindows.SAM_RowValidate
                 RaiseEvent RowValidate(MsgEventArgs)
-            Case 8202
+            Case SalWindows.SAM_ScrollBar
                 RaiseEvent ScrollBar(MsgEventArgs)
-            Case 8195
+            Case SalWindows.SAM_SqlError
                 RaiseEvent SqlError(MsgEventArgs)
-            Case 8257
+            Case SalWindows.SAM_Activate
                 RaiseEvent ActivateForm(MsgEventArgs)
-            Case 8248
+            Case SalWindows.SAM_CreateComplete
                 RaiseEvent CreateComplete(MsgEventArgs)
-            Case 8237
+            Case SalWindows.SAM_FetchRowDone
                 RaiseEvent FetchRowDone(MsgEventArgs)
-            Case 8247
+            Case SalWindows.SAM_RowSetContext
                 RaiseEvent RowSetContext(MsgEventArgs)
-            Case 8290
+            Case SalWindows.SAM_WPFEvent
                 RaiseEvent WPFEvent(MsgEventArgs)
             ' This Select has no case for 16384 and above, so user messages raise no public event.
             ' They reach OnUserEvent only through the call below, and only when Processed is still

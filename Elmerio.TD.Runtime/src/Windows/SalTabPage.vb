@@ -235,9 +235,9 @@ Namespace Windows
         ''' </summary>
         Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
             Select Case MsgEventArgs.Message
-                Case 4097
+                Case SalWindows.SAM_Create
                     SendMsgToChildrenOfContainer(SalWindows.SAM_Create, 0, 0)
-                Case 4098
+                Case SalWindows.SAM_Destroy
                     SendMsgToChildrenOfContainer(SalWindows.SAM_Destroy, 0, 0)
             End Select
             ' FireClassEvent only traces a warning, so this branch has no further effect.

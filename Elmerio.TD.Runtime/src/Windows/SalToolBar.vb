@@ -190,7 +190,7 @@ Namespace Windows
         ''' </summary>
         Public Shadows Sub FireClassEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireClassEvent
 			Select Case MsgEventArgs.Message
-				Case 4097 'Create
+				Case SalWindows.SAM_Create 'Create
 					OnCreate(MsgEventArgs)
 			End Select
 		End Sub
@@ -201,7 +201,7 @@ Namespace Windows
 		''' </summary>
 		Public Sub FireNativeEvent(ByRef MsgEventArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
 			Select Case MsgEventArgs.Message
-				Case 4097 'Create
+				Case SalWindows.SAM_Create 'Create
 					RaiseEvent Create(MsgEventArgs)
 			End Select
 			If MsgEventArgs.Processed = False Then

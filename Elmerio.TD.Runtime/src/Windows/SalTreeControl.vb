@@ -1398,40 +1398,40 @@ Namespace Windows
         Friend Overloads Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs)
 
             Select Case MsgEventArgs.Message
-                Case 8198
+                Case SalWindows.SAM_Click
                     RaiseEvent Clicked(MsgEventArgs)
 
-                Case 8283
+                Case SalWindows.SAM_ItemSelected
                     RaiseEvent ItemSelected(MsgEventArgs)
 
-                Case 8284
+                Case SalWindows.SAM_ItemExpanded
                     RaiseEvent ItemExpanded(MsgEventArgs)
 
-                Case 8285
+                Case SalWindows.SAM_ItemCollapsed
                     RaiseEvent ItemCollapsed(MsgEventArgs)
 
-                Case 8242
+                Case SalWindows.SAM_DragDrop
                     RaiseEvent DragDropped(MsgEventArgs)
 
-                Case 8243
+                Case SalWindows.SAM_CanAutoStart
                     RaiseEvent DragCanAutoStart(MsgEventArgs)
 
-                Case 8238
+                Case SalWindows.SAM_DragStart
                     RaiseEvent DragStart(MsgEventArgs)
 
-                Case 8244
+                Case SalWindows.SAM_DragEnd
                     RaiseEvent DragEnd(MsgEventArgs)
 
-                Case 8245
+                Case SalWindows.SAM_DragNotify
                     RaiseEvent DragNotify(MsgEventArgs)
 
-                Case 8241
+                Case SalWindows.SAM_DragExit
                     RaiseEvent DragExit(MsgEventArgs)
 
-                Case 8240
+                Case SalWindows.SAM_DragMove
                     RaiseEvent DragMove(MsgEventArgs)
 
-                Case 8204
+                Case SalWindows.SAM_Validate
                     RaiseEvent Validate(MsgEventArgs)
 
                 Case Else
@@ -1453,34 +1453,34 @@ Namespace Windows
 
         Friend Overloads Sub FireClassEvent(ByRef MsgEventArgs As WindowsMsgEventArgs)
             Select Case MsgEventArgs.Message
-                Case 8283
+                Case SalWindows.SAM_ItemSelected
                     OnItemSelected(MsgEventArgs)
 
-                Case 8284
+                Case SalWindows.SAM_ItemExpanded
                     OnItemExpanded(MsgEventArgs)
 
-                Case 8285
+                Case SalWindows.SAM_ItemCollapsed
                     OnItemCollapsed(MsgEventArgs)
 
-                Case 8242
+                Case SalWindows.SAM_DragDrop
                     OnDragDropped(MsgEventArgs)
 
-                Case 8243
+                Case SalWindows.SAM_CanAutoStart
                     OnDragCanAutoStart(MsgEventArgs)
 
-                Case 8238
+                Case SalWindows.SAM_DragStart
                     OnDragStart1(MsgEventArgs)
 
-                Case 8244
+                Case SalWindows.SAM_DragEnd
                     OnDragEnd(MsgEventArgs)
 
-                Case 8245
+                Case SalWindows.SAM_DragNotify
                     OnDragNotify(MsgEventArgs)
 
-                Case 8241
+                Case SalWindows.SAM_DragExit
                     OnDragExit(MsgEventArgs)
 
-                Case 8240
+                Case SalWindows.SAM_DragMove
                     OnDragMove(MsgEventArgs)
 
                 Case Else

@@ -20,87 +20,87 @@ Partial Public Class SalVisDropDownTreeView
     ''' </summary>
     Friend Overloads Sub FireClassEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireClassEvent
         Select Case MsgEventArgs.Message
-            Case 8198
+            Case SalWindows.SAM_Click
                 Me.OnClicked(MsgEventArgs)
-            Case 8201
+            Case SalWindows.SAM_DoubleClick
                 Me.OnDoubleClicked(MsgEventArgs)
-            Case 4097
+            Case SalWindows.SAM_Create
                 Me.OnCreate(MsgEventArgs)
-            Case 4098
+            Case SalWindows.SAM_Destroy
                 Me.OnDestroy(MsgEventArgs)
-            Case 4103
+            Case SalWindows.SAM_SetFocus
                 Me.OnSetFocus(MsgEventArgs)
-            Case 4104
+            Case SalWindows.SAM_KillFocus
                 Me.OnKillFocus(MsgEventArgs)
-            Case 275
+            Case SalWindows.SAM_Timer
                 Me.OnTimer(MsgEventArgs)
-            Case 512
+            Case SalWindows.WM_MOUSEMOVE
                 Me.OnWMMouseMove(MsgEventArgs)
-            Case 8207
+            Case SalWindows.SAM_ReportStart
                 Me.OnReportStart(MsgEventArgs)
-            Case 8205
+            Case SalWindows.SAM_ReportFetchInit
                 Me.OnReportFetchInit(MsgEventArgs)
-            Case 8206
+            Case SalWindows.SAM_ReportFetchNext
                 Me.OnReportFetchNext(MsgEventArgs)
-            Case 8208
+            Case SalWindows.SAM_ReportFinish
                 Me.OnReportFinish(MsgEventArgs)
-            Case 8225
+            Case SalWindows.SAM_ReportNotify
                 Me.OnReportNotify(MsgEventArgs)
-            Case 8196
+            Case SalWindows.SAM_AnyEdit
                 Me.OnAnyEdit(MsgEventArgs)
-            Case 8194
+            Case SalWindows.SAM_AppExit
                 Me.OnAppExit(MsgEventArgs)
-            Case 8193
+            Case SalWindows.SAM_AppStartup
                 Me.OnAppStartup(MsgEventArgs)
-            Case 8210
+            Case SalWindows.SAM_CaptionDoubleClick
                 Me.OnCaptionDoubleClick(MsgEventArgs)
-            Case 16
+            Case SalWindows.SAM_Close
                 Me.OnCloseForm(MsgEventArgs)
-            Case 8219
+            Case SalWindows.SAM_ColumnSelectClick
                 Me.OnColumnSelectClick(MsgEventArgs)
-            Case 8264
+            Case SalWindows.SAM_ContextMenu
                 Me.OnContextMenuClick(MsgEventArgs)
-            Case 8214
+            Case SalWindows.SAM_CornerClick
                 Me.OnCornerClick(MsgEventArgs)
-            Case 8215
+            Case SalWindows.SAM_CornerDoubleClick
                 Me.OnCornerDoubleClick(MsgEventArgs)
-            Case 8209
+            Case SalWindows.SAM_CountRows
                 Me.OnCountRows(MsgEventArgs)
-            Case 8217
+            Case SalWindows.SAM_DropDown
                 Me.OnDroppingDown(MsgEventArgs)
-            Case 563
+            Case SalWindows.SAM_DropFiles
                 Me.OnDropFiles(MsgEventArgs)
-            Case 8216
+            Case SalWindows.SAM_EndCellTab
                 Me.OnEndCellTab(MsgEventArgs)
-            Case 8218
+            Case SalWindows.SAM_FetchDone
                 Me.OnFetchDone(MsgEventArgs)
-            Case 8199
+            Case SalWindows.SAM_FetchRow
                 Me.OnFetchRow(MsgEventArgs)
-            Case 8197
+            Case SalWindows.SAM_FieldEdit
                 Me.OnFieldEdit(MsgEventArgs)
-            Case 8220
+            Case SalWindows.SAM_Help
                 Me.OnHelp(MsgEventArgs)
-            Case 8211
+            Case SalWindows.SAM_Print
                 Me.OnFormPrint(MsgEventArgs)
-            Case 8212
+            Case SalWindows.SAM_RowHeaderClick
                 Me.OnRowHeaderClick(MsgEventArgs)
-            Case 8213
+            Case SalWindows.SAM_RowHeaderDoubleClick
                 Me.OnRowHeaderDoubleClick(MsgEventArgs)
-            Case 8221
+            Case SalWindows.SAM_RowValidate
                 Me.OnRowValidate(MsgEventArgs)
-            Case 8202
+            Case SalWindows.SAM_ScrollBar
                 Me.OnScrollBar(MsgEventArgs)
-            Case 8195
+            Case SalWindows.SAM_SqlError
                 Me.OnSqlError(MsgEventArgs)
-            Case 8204
+            Case SalWindows.SAM_Validate
                 Me.OnValidate(MsgEventArgs)
-            Case 8257
+            Case SalWindows.SAM_Activate
                 Me.OnActivateForm(MsgEventArgs)
-            Case 8248
+            Case SalWindows.SAM_CreateComplete
                 Me.OnCreateComplete(MsgEventArgs)
-            Case 8237
+            Case SalWindows.SAM_FetchRowDone
                 Me.OnFetchRowDone(MsgEventArgs)
-            Case 8247
+            Case SalWindows.SAM_RowSetContext
                 Me.OnRowSetContext(MsgEventArgs)
             Case Else
                 ' Messages at 16384 and above go straight to OnUserEvent. They don't raise

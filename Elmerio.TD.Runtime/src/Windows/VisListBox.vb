@@ -313,91 +313,91 @@ Namespace Windows
         ''' </summary>
         Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
             Select Case MsgEventArgs.Message
-                Case 8198
+                Case SalWindows.SAM_Click
                     RaiseEvent Clicked(MsgEventArgs)
-                Case 8201
+                Case SalWindows.SAM_DoubleClick
                     RaiseEvent DoubleClicked(MsgEventArgs)
-                Case 4097
+                Case SalWindows.SAM_Create
                     RaiseEvent Create(MsgEventArgs)
-                Case 4098
+                Case SalWindows.SAM_Destroy
                     RaiseEvent Destroy(MsgEventArgs)
-                Case 4103
+                Case SalWindows.SAM_SetFocus
                     RaiseEvent SetFocus(MsgEventArgs)
-                Case 4104
+                Case SalWindows.SAM_KillFocus
                     RaiseEvent KillFocus(MsgEventArgs)
-                Case 275
+                Case SalWindows.SAM_Timer
                     RaiseEvent Timer(MsgEventArgs)
-                Case 8264
+                Case SalWindows.SAM_ContextMenu
                     RaiseEvent ContextMenuClick(MsgEventArgs)
-                Case 516
+                Case SalWindows.WM_RBUTTONDOWN
                     RaiseEvent WMRButtonDown(MsgEventArgs)
-                Case 512
+                Case SalWindows.WM_MOUSEMOVE
                     RaiseEvent WMMouseMove(MsgEventArgs)
-                Case 257
+                Case SalWindows.WM_KEYUP
                     RaiseEvent WMKeyUp(MsgEventArgs)
-                Case 8207
+                Case SalWindows.SAM_ReportStart
                     RaiseEvent ReportStart(MsgEventArgs)
-                Case 8205
+                Case SalWindows.SAM_ReportFetchInit
                     RaiseEvent ReportFetchInit(MsgEventArgs)
-                Case 8206
+                Case SalWindows.SAM_ReportFetchNext
                     RaiseEvent ReportFetchNext(MsgEventArgs)
-                Case 8208
+                Case SalWindows.SAM_ReportFinish
                     RaiseEvent ReportFinish(MsgEventArgs)
-                Case 8225
+                Case SalWindows.SAM_ReportNotify
                     RaiseEvent ReportNotify(MsgEventArgs)
-                Case 8196
+                Case SalWindows.SAM_AnyEdit
                     RaiseEvent AnyEdit(MsgEventArgs)
-                Case 8194
+                Case SalWindows.SAM_AppExit
                     RaiseEvent AppExit(MsgEventArgs)
-                Case 8193
+                Case SalWindows.SAM_AppStartup
                     RaiseEvent AppStartup(MsgEventArgs)
-                Case 8210
+                Case SalWindows.SAM_CaptionDoubleClick
                     RaiseEvent CaptionDoubleClick(MsgEventArgs)
-                Case 16
+                Case SalWindows.SAM_Close
                     RaiseEvent CloseForm(MsgEventArgs)
-                Case 8219
+                Case SalWindows.SAM_ColumnSelectClick
                     RaiseEvent ColumnSelectClick(MsgEventArgs)
-                Case 8214
+                Case SalWindows.SAM_CornerClick
                     RaiseEvent CornerClick(MsgEventArgs)
-                Case 8215
+                Case SalWindows.SAM_CornerDoubleClick
                     RaiseEvent CornerDoubleClick(MsgEventArgs)
-                Case 8209
+                Case SalWindows.SAM_CountRows
                     RaiseEvent CountRows(MsgEventArgs)
-                Case 8217
+                Case SalWindows.SAM_DropDown
                     RaiseEvent DropDown(MsgEventArgs)
-                Case 563
+                Case SalWindows.SAM_DropFiles
                     RaiseEvent DropFiles(MsgEventArgs)
-                Case 8216
+                Case SalWindows.SAM_EndCellTab
                     RaiseEvent EndCellTab(MsgEventArgs)
-                Case 8218
+                Case SalWindows.SAM_FetchDone
                     RaiseEvent FetchDone(MsgEventArgs)
-                Case 8199
+                Case SalWindows.SAM_FetchRow
                     RaiseEvent FetchRow(MsgEventArgs)
-                Case 8197
+                Case SalWindows.SAM_FieldEdit
                     RaiseEvent FieldEdit(MsgEventArgs)
-                Case 8220
+                Case SalWindows.SAM_Help
                     RaiseEvent Help(MsgEventArgs)
-                Case 8211
+                Case SalWindows.SAM_Print
                     RaiseEvent Print(MsgEventArgs)
-                Case 8212
+                Case SalWindows.SAM_RowHeaderClick
                     RaiseEvent RowHeaderClick(MsgEventArgs)
-                Case 8213
+                Case SalWindows.SAM_RowHeaderDoubleClick
                     RaiseEvent RowHeaderDoubleClick(MsgEventArgs)
-                Case 8221
+                Case SalWindows.SAM_RowValidate
                     RaiseEvent RowValidate(MsgEventArgs)
-                Case 8202
+                Case SalWindows.SAM_ScrollBar
                     RaiseEvent ScrollBar(MsgEventArgs)
-                Case 8195
+                Case SalWindows.SAM_SqlError
                     RaiseEvent SqlError(MsgEventArgs)
-                Case 8204
+                Case SalWindows.SAM_Validate
                     RaiseEvent Validate(MsgEventArgs)
-                Case 8257
+                Case SalWindows.SAM_Activate
                     RaiseEvent ActivateForm(MsgEventArgs)
-                Case 8248
+                Case SalWindows.SAM_CreateComplete
                     RaiseEvent CreateComplete(MsgEventArgs)
-                Case 8237
+                Case SalWindows.SAM_FetchRowDone
                     RaiseEvent FetchRowDone(MsgEventArgs)
-                Case 8247
+                Case SalWindows.SAM_RowSetContext
                     RaiseEvent RowSetContext(MsgEventArgs)
             End Select
             ' Runs after any matching event, or when none matched. A handler stops it by setting
