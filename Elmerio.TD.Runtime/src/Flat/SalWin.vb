@@ -427,14 +427,14 @@ Partial Public NotInheritable Class SalWin
 
         ' The null and type checks above guarantee that this cast succeeds. The Nothing branch is
         ' never taken.
-        Dim addressing As Rectangle = If(nMyIParam Is Nothing, Nothing, CType(nMyIParam, Rectangle))
-        nLeft = addressing.Left
-        nTop = addressing.Top
+        Dim rect As Rectangle = If(nMyIParam Is Nothing, Nothing, CType(nMyIParam, Rectangle))
+        nLeft = rect.Left
+        nTop = rect.Top
         ' Right and bottom are inclusive edges, so the last pixel is width or height minus one.
         ' For example, Left 10 and Width 5 give nRight 14. CLng widens before adding, so large
         ' Integer values cannot overflow the sum.
-        nRight = CLng(addressing.Left) + addressing.Width - 1
-        nBottom = CLng(addressing.Top) + addressing.Height - 1
+        nRight = CLng(rect.Left) + rect.Width - 1
+        nBottom = CLng(rect.Top) + rect.Height - 1
         Return True
     End Function
 

@@ -96,17 +96,17 @@ Partial Public Class SalRichTextBox
 	Public Function VisWinSetTabOrder(ByVal insertAfterControl As ISalControl) As Boolean Implements ISalControl.VisWinSetTabOrder
         Try
             If Not insertAfterControl Is Nothing Then
-                Dim iFAT As Integer
-                Dim ifm As Elmerio.TD.Runtime.Wpf.Emulation.IControl = CType(insertAfterControl, Elmerio.TD.Runtime.Wpf.Emulation.IControl)
+                Dim myTabIndex As Integer
+                Dim related As Elmerio.TD.Runtime.Wpf.Emulation.IControl = CType(insertAfterControl, Elmerio.TD.Runtime.Wpf.Emulation.IControl)
 
-                ifm.TabStop = True
+                related.TabStop = True
                 Me.TabStop = True
 
                 ' The two controls swap tab indexes rather than shifting the others: if this field
                 ' has 3 and the other 7, they end with 7 and 3.
-                iFAT = Me.TabIndex
-                Me.TabIndex = ifm.TabIndex
-                ifm.TabIndex = iFAT
+                myTabIndex = Me.TabIndex
+                Me.TabIndex = related.TabIndex
+                related.TabIndex = myTabIndex
 
                 Return True
             Else
@@ -322,7 +322,7 @@ Partial Public Class SalRichTextBox
 			End If
 		End Get
 		Set(ByVal Value As String)
-			Dim DtTypeE As Long
+			Dim currentDataType As Long
 			Try
 				'Setting the Picture is taking precedence over setting the format
 				'If the incoming value is an empty string - ignore it
@@ -342,8 +342,8 @@ Partial Public Class SalRichTextBox
 							' Only decimal and date fields are reformatted. If CDec or CDate fails
 							' on the current text, the error is traced and the new picture is kept
 							' anyway.
-							DtTypeE = DataType
-							Select Case DtTypeE
+							currentDataType = DataType
+							Select Case currentDataType
 								Case SalArgDataTypeConst.sqlDecimal
 									FormatData(CDec(Text))
 								Case SalArgDataTypeConst.sqlDateTime

@@ -1355,12 +1355,12 @@ Namespace Windows
 
         Protected Overrides Sub OnPreviewMouseLeftButtonDown(ByVal e As System.Windows.Input.MouseButtonEventArgs)
             MyBase.OnPreviewMouseLeftButtonDown(e)
-            Dim treeTtemPosition As System.Windows.Point = e.GetPosition(Me)
+            Dim treeItemPosition As System.Windows.Point = e.GetPosition(Me)
             ' 8243 (DragCanAutoStart) asks the application whether a drag may start at this point,
             ' in coordinates relative to this control. A start point is kept only if it answers
             ' true and the press landed inside a tree item.
-            If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, SalWindows.SAM_CanAutoStart, treeTtemPosition.X, treeTtemPosition.Y)) AndAlso Form.HasAncestorOfType(e.OriginalSource, GetType(System.Windows.Controls.TreeViewItem)) Then
-                m_startPoint = treeTtemPosition
+            If SalMsgUtils.ToBool(SalWindows.SendMsg(Me, SalWindows.SAM_CanAutoStart, treeItemPosition.X, treeItemPosition.Y)) AndAlso Form.HasAncestorOfType(e.OriginalSource, GetType(System.Windows.Controls.TreeViewItem)) Then
+                m_startPoint = treeItemPosition
             Else
                 m_startPoint = InvalidPoint
             End If

@@ -374,7 +374,7 @@ Partial Public Class SalTreeView
     ''' </summary>
     Public Function Populate(ByVal dbHandle As SqlHandle, ByVal query As SqlStatement, ByVal hContext As SalContext, ByVal useErrException As Boolean) As Boolean Implements ISalList.Populate
         Dim nRowID As SalLong
-        Dim nTestID As SqlStatement
+        Dim statement As SqlStatement
         Dim nINTOs As Integer
         Dim nCount As Integer
         Dim strValue As String = String.Empty
@@ -386,19 +386,19 @@ Partial Public Class SalTreeView
             ' Without an explicit statement, the handle's current statement is prepared and
             ' executed again.
             If query Is Nothing Then
-                nTestID = dbHandle.CurrentStatement
+                statement = dbHandle.CurrentStatement
             Else
-                nTestID = query
+                statement = query
             End If
 
-            If dbHandle.PrepareAndExecute(nTestID, hContext, useErrException) Then
+            If dbHandle.PrepareAndExecute(statement, hContext, useErrException) Then
 
                 Do While dbHandle.FetchNext(nRowID, hContext, useErrException)
-                    nINTOs = nTestID.NumIntos
+                    nINTOs = statement.NumIntos
                     ' INTO positions are one-based, 1 through NumIntos.
                     For nCount = 1 To nINTOs
 
-                        If nTestID.GetInto(nCount, strValue) = True Then
+                        If statement.GetInto(nCount, strValue) = True Then
                             strAll = strAll & strValue & Chr(9)
                         Else
                             ' A failed read ends the whole fill at once, and rows already added
@@ -418,7 +418,7 @@ Partial Public Class SalTreeView
                     Me.Items.Add(Me.CreateTreeItem(strAll))
                     strAll = String.Empty
                 Loop
-                nTestID = Nothing
+                statement = Nothing
                 Return True
             End If
             Return False

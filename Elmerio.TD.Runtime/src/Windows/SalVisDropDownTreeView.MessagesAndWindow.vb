@@ -129,7 +129,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' <summary>
     ''' Empty by default; derived controls override it to handle user messages.
     ''' </summary>
-    Protected Overridable Sub OnUserEvent(ByRef ByValMsgEventArgs As WindowsMsgEventArgs)
+    Protected Overridable Sub OnUserEvent(ByRef MsgEventArgs As WindowsMsgEventArgs)
 
     End Sub
 
@@ -366,14 +366,14 @@ Partial Public Class SalVisDropDownTreeView
     ''' <summary>
     ''' Holds the ID of the most recent timer tick. It is overwritten on every tick.
     ''' </summary>
-    Dim x As Integer
+    Dim lastTimerID As Integer
     ''' <summary>
     ''' The tick is forwarded as message 275 to the inner tree, with the timer ID as the first
     ''' parameter, rather than dispatched through this panel.
     ''' </summary>
     Friend Sub OnTick(ByVal sender As Object, ByVal e As EventArgs) Implements ISalWindow.OnTick
-        x = CType(sender, SalTimer).TimerID
-        SalWindows.SendMsg(VisDropDownTreeView, SalWindows.SAM_Timer, x, SalMsgParam.Zero)
+        lastTimerID = CType(sender, SalTimer).TimerID
+        SalWindows.SendMsg(VisDropDownTreeView, SalWindows.SAM_Timer, lastTimerID, SalMsgParam.Zero)
     End Sub
     ''' <summary>
     ''' When m_AltRoot is set, its parent form takes precedence over the lookup from this panel.
