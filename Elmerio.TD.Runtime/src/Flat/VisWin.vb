@@ -230,9 +230,9 @@ Namespace Flat
                 For Each ctl As IControl In ctrl.ParentControl.Controls
                     If TypeOf (ctl) Is SalToolbar Then
                         If CType(ctl, SalToolbar).Dock = DockStyle.Top Then
-                            ctrl.Top += CType(ctl, IControl).Height
+                            ctrl.Top += ctl.Height
                         ElseIf CType(ctl, SalToolbar).Dock = DockStyle.Left Then
-                            ctrl.Left += CType(ctl, IControl).Width
+                            ctrl.Left += ctl.Width
                         End If
                     End If
                 Next

@@ -583,7 +583,7 @@ Namespace Windows
                 If index <> -1 Then
                     Dim highBound As Integer = lControls.Count - 1
                     For i As Integer = index To highBound
-                        SalWindows.SendMsg(lControls(i), CType(MessageNum, Long), wParam, lParam)
+                        SalWindows.SendMsg(lControls(i), MessageNum, wParam, lParam)
                     Next
                 End If
                 Return True

@@ -468,7 +468,7 @@ Partial Public Class SalTreeView
     Protected Overridable Sub OnValidate(ByVal WindowsMsgArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs)
 
         'Returns true by default- allow form to validate
-        WindowsMsgArgs.ReturnValue = CType(1L, Object)
+        WindowsMsgArgs.ReturnValue = 1L
 
     End Sub
 

@@ -527,7 +527,7 @@ Partial Public Class SalVisDropDownTreeView
             Return VisDropDownTreeView.VisWinGetFlags()
         Catch e As Exception
             SalTrace.WriteLine("SalVisDropDownTreeView", "VisWinGetFlags", "Exception occurred:  " + e.Message, TraceLevel.Warning)
-            Return CLng(0)
+            Return 0
         End Try
     End Function
 
@@ -572,7 +572,7 @@ Partial Public Class SalVisDropDownTreeView
             Return VisDropDownTreeView.VisWinSetFlags(WinFlags, bState)
         Catch e As Exception
             SalTrace.WriteLine("SalVisDropDownTreeView", "VisWinSetFlags", "Exception occurred:  " + e.Message, TraceLevel.Warning)
-            Return CLng(0)
+            Return False
         End Try
     End Function
 

@@ -120,7 +120,7 @@ Partial Public Class VisListBox
                 Next
             End If
 
-            Return CType(returnListIndex, Long)
+            Return returnListIndex
 
         Catch exceptionObject As System.ArgumentOutOfRangeException
             SalTrace.WriteLine("VisListBox", "VisListFindValue", "The index was greater than the count of items in the collection OR the index was less than zero.", TraceLevel.Warning)
