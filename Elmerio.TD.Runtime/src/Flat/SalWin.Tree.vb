@@ -247,8 +247,7 @@ Partial Public NotInheritable Class SalWin
             ' Convert.ToInt32 throws OverflowException for a coordinate outside the Int32 range,
             ' and the Catch below handles it. The control receives Int32 pixels, not the
             ' SalDecimal values.
-            Dim res As SalDecimal = New SalDecimal(CType(hWnd, SalTreeControl).ItemFromPoint(Convert.ToInt32(x_coord.Value), Convert.ToInt32(y_coord.Value)))
-            Return res
+            Return New SalDecimal(CType(hWnd, SalTreeControl).ItemFromPoint(Convert.ToInt32(x_coord.Value), Convert.ToInt32(y_coord.Value)))
 
         Catch ex As Exception
             SalTrace.WriteLine("Static_SalWin", "SalTreeItemFromPoint", "Exception occurred: " & ex.Message, TraceLevel.Error)

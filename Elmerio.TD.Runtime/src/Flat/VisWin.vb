@@ -151,10 +151,9 @@ Namespace Flat
                 End If
             End If
 
-            Dim top As ISalWindow = CType(obj, ISalWindow)
             ' Exactly one of these two bits is set: &HC00000 for a top-level window, &H40000000
             ' for anything else.
-            If TypeOf top Is ISalTopLevelWindow Then
+            If TypeOf obj Is ISalTopLevelWindow Then
                 flags = flags Or &HC00000
             Else
                 flags = flags Or &H40000000

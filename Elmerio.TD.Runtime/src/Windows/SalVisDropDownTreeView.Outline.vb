@@ -499,8 +499,7 @@ Partial Public Class SalVisDropDownTreeView
             End Select
         Catch e As Exception
             Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalVisDropDownTreeView", "SetItemFont", e.Message, System.Diagnostics.TraceLevel.Error)
-            Dim at As Boolean = False
-            Return at
+            Return False
         End Try
     End Function
 
