@@ -820,19 +820,19 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 }
                 else if (GraphData.Count > 0)
                 {
-                    int langCount = 0;
+                    int itemCount = 0;
                     int bufCount = Math.Min(GraphData.Count, seriesNum);
                     YPoints = new double[seriesNum, bufLen];
                     for (int mIndex = 0; mIndex < bufCount; mIndex++)
                     {
-                        SalNumericArray<SalDecimal> g_Yset = GraphData[mIndex].Point;                    
+                        SalNumericArray<SalDecimal> YSet = GraphData[mIndex].Point;                    
                         // UpperBound + 1 is the set's length. A set shorter than NumPoints leaves
                         // its remaining points at 0, and a longer one is cut to NumPoints.
-                        langCount = Math.Min(bufLen, (int)g_Yset.get_UpperBound(0) + 1);
+                        itemCount = Math.Min(bufLen, (int)YSet.get_UpperBound(0) + 1);
 
-                        for (int nIndex = 0; nIndex < langCount; nIndex++)
+                        for (int nIndex = 0; nIndex < itemCount; nIndex++)
                         {
-                            YPoints[mIndex, nIndex] = (double)(decimal)g_Yset[nIndex];
+                            YPoints[mIndex, nIndex] = (double)(decimal)YSet[nIndex];
                         }
                     }
 
@@ -843,9 +843,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         for (int mIndex = 0; mIndex < bufCount; mIndex++)
                         {
                             var XSet = XPosData[mIndex].Point;
-                            langCount = Math.Min(bufLen, XSet.get_UpperBound(0) + 1);
+                            itemCount = Math.Min(bufLen, XSet.get_UpperBound(0) + 1);
 
-                            for (int nIndex = 0; nIndex < langCount; nIndex++)
+                            for (int nIndex = 0; nIndex < itemCount; nIndex++)
                             {
                                 XPoints[mIndex, nIndex] = (int)XSet[nIndex];
                             }                       
@@ -856,7 +856,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         // and 2 copy set 0. The copy uses the length of that last set.
                         for (int mIndex = bufCount; mIndex < seriesNum; mIndex++)
                         {
-                            for (int nIndex = 0; nIndex < langCount; nIndex++)
+                            for (int nIndex = 0; nIndex < itemCount; nIndex++)
                             {
                                 XPoints[mIndex, nIndex] = XPoints[(bufCount - 1), nIndex];
                             }
@@ -872,9 +872,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         for (int mIndex = 0; mIndex < bufCount; mIndex++)
                         {
                             SalArray<string> DLabel_Set = DataLabelText[mIndex].Point;
-                            langCount = Math.Min(bufLen, DLabel_Set.get_UpperBound(0) + 1);
+                            itemCount = Math.Min(bufLen, DLabel_Set.get_UpperBound(0) + 1);
 
-                            for (int nIndex = 0; nIndex < langCount; nIndex++)
+                            for (int nIndex = 0; nIndex < itemCount; nIndex++)
                             {
                                 dlabelText[mIndex, nIndex] = DLabel_Set[nIndex];
                             }
@@ -882,17 +882,17 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     }
                     // Axis label text is padded with nulls or cut to exactly NumPoints. Legend
                     // text is copied at its own length and is not clipped to NumSets.
-                    langCount = LabelText.Count;
-                    if (langCount > 0)
+                    itemCount = LabelText.Count;
+                    if (itemCount > 0)
                     {
                         labelText = new string[bufLen];
-                        Array.Copy(LabelText.NativeArray, labelText, Math.Min(langCount, bufLen));
+                        Array.Copy(LabelText.NativeArray, labelText, Math.Min(itemCount, bufLen));
                     }
-                    langCount = LegendText.Count;
-                    if (langCount > 0)
+                    itemCount = LegendText.Count;
+                    if (itemCount > 0)
                     {
-                        legendText = new string[langCount];
-                        Array.Copy(LegendText.NativeArray, legendText, langCount);
+                        legendText = new string[itemCount];
+                        Array.Copy(LegendText.NativeArray, legendText, itemCount);
                     }
 
                     // The overlay is a single row of NumPoints values. If OverlayData is empty,
@@ -900,9 +900,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     if (OverlayGraph != 0 && OverlayData.Count > 0)
                     {
                         SecondaryYPoints = new double[1, bufLen];
-                        langCount = Math.Min(bufLen, OverlayData.get_UpperBound(0) + 1);
+                        itemCount = Math.Min(bufLen, OverlayData.get_UpperBound(0) + 1);
 
-                        for (int nIndex = 0; nIndex < langCount; nIndex++)
+                        for (int nIndex = 0; nIndex < itemCount; nIndex++)
                         {
                             SecondaryYPoints[0, nIndex] = (int)OverlayData[nIndex];
                         }

@@ -21,8 +21,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			{
 				this.statusBar.Refresh(Emulation.Form.keyboard);
 			}
-			IControl kin = GetIControl(arg.OriginalSource);
-			Elmerio.TD.Runtime.Wpf.Emulation.KeyEventArgs evt = new Elmerio.TD.Runtime.Wpf.Emulation.KeyEventArgs(arg, kin);
+			IControl sourceControl = GetIControl(arg.OriginalSource);
+			Elmerio.TD.Runtime.Wpf.Emulation.KeyEventArgs evt = new Elmerio.TD.Runtime.Wpf.Emulation.KeyEventArgs(arg, sourceControl);
 			
 			// Key-up is acted on only in the form that recorded keyDownForm, and this field is
 			// cleared after one use. A key-up with no matching key-down in this form does nothing.
@@ -31,14 +31,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			
 			// Nested MDI child and embedded forms return early, so each key-up is routed only once
 			// through the outer form.
-			if (kin == null || this.MdiParent != null || this.isEmbedded) 
+			if (sourceControl == null || this.MdiParent != null || this.isEmbedded) 
 			{
 				return;
 			}
 			
-			if (kin is ComboBox)
+			if (sourceControl is ComboBox)
 			{
-				ComboBox comboBox = kin as ComboBox;
+				ComboBox comboBox = sourceControl as ComboBox;
 				switch (arg.Key)
 				{
 					case Key.Up:
@@ -78,17 +78,17 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					}
 				}
 			}
-			else if (kin is ListBox)
+			else if (sourceControl is ListBox)
 			{
-				ListBox listBox = kin as ListBox;
+				ListBox listBox = sourceControl as ListBox;
 				if (arg.Key == Key.Space)
 				{
 					listBox.OnSelectedIndexChanged(arg);
 				}
 			}
-			else if (kin is ListView)
+			else if (sourceControl is ListView)
 			{
-				ListView grid = kin as ListView;
+				ListView grid = sourceControl as ListView;
 				if (arg.Key == Key.Up || arg.Key == Key.Down)
 				{
 					grid.OnSelectedIndexChanged(arg);
@@ -97,43 +97,43 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		
 			// With KeyPreview set, the parent form sees the key-up before the control. A handler
 			// that sets Handled stops the control's own KeyUp and its Enter or Space click.
-			if (!(kin is Form) && this.KeyPreview)
+			if (!(sourceControl is Form) && this.KeyPreview)
 			{
-				kin.ParentForm.OnKeyUp(evt);
-				if ((arg.Key == Key.Enter || arg.Key == Key.Space) && (kin is CheckBox || kin is Button || kin is RadioButton))
+				sourceControl.ParentForm.OnKeyUp(evt);
+				if ((arg.Key == Key.Enter || arg.Key == Key.Space) && (sourceControl is CheckBox || sourceControl is Button || sourceControl is RadioButton))
 				{
-					kin.ParentForm.OnClick(arg);
+					sourceControl.ParentForm.OnClick(arg);
 				}
-				if (kin is CheckBox && evt.Handled && (arg.Key == Key.Enter || arg.Key == Key.Space))
+				if (sourceControl is CheckBox && evt.Handled && (arg.Key == Key.Enter || arg.Key == Key.Space))
 				{
-					(kin as CheckBox).OnCheckedChanged(arg);
+					(sourceControl as CheckBox).OnCheckedChanged(arg);
 				}
 				if (evt.Handled) return; 
 			}
-			kin.OnKeyUp(evt);
+			sourceControl.OnKeyUp(evt);
 			if (arg.Key == Key.Enter || arg.Key == Key.Space)
 			{
-				if (kin is Button)
+				if (sourceControl is Button)
 				{
-					kin.OnClick(arg);
+					sourceControl.OnClick(arg);
 					// A button's DialogResult other than None closes the dialog with that result
 					// after the Click handlers have run.
-					DialogResult result = (kin as Button).DialogResult;
+					DialogResult result = (sourceControl as Button).DialogResult;
 					if (result != Emulation.DialogResult.None)
 					{
 						this.DialogResult = result;
 					}
 				}
-				else if (kin is CheckBox)
+				else if (sourceControl is CheckBox)
 				{
-					CheckBox checkBox = kin as CheckBox;
+					CheckBox checkBox = sourceControl as CheckBox;
 					// The check box click is posted at Input priority, so it runs after WPF has
 					// toggled the checked state. Handlers then see the new value.
 					this.Dispatcher.BeginInvoke(new System.Action( () => { checkBox.OnClick(arg); checkBox.OnCheckedChanged(arg); }), System.Windows.Threading.DispatcherPriority.Input);
 				}
-				else if (kin is RadioButton)
+				else if (sourceControl is RadioButton)
 				{
-					RadioButton radio = kin as RadioButton;
+					RadioButton radio = sourceControl as RadioButton;
 					this.Dispatcher.BeginInvoke(new System.Action( () => { radio.OnClick(arg); radio.OnCheckedChanged(arg); }), System.Windows.Threading.DispatcherPriority.Input);
 				}
 			}
@@ -142,12 +142,12 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		internal void HandlePreviewMouseDoubleClick(object sender, MouseButtonEventArgs arg)
 		{
 			BrowserForm browse = GetAncestorOfType(arg.OriginalSource, typeof(BrowserForm), false) as BrowserForm;
-			IControl kin = GetAncestorOfType(arg.OriginalSource, typeof(IControl)) as IControl;
+			IControl sourceControl = GetAncestorOfType(arg.OriginalSource, typeof(IControl)) as IControl;
 			
 			// If we doubleclick over an Index and there is a browser present at the top of the form, then ignore the double click event !
 			if ((this.mouseMode == MouseMode.None) && (browse != null))
 			{
-				if ((kin == null) || (kin is Form)) return;
+				if ((sourceControl == null) || (sourceControl is Form)) return;
 			}
 
 			this.mouseMode = MouseMode.DoubleClick;
@@ -165,7 +165,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		
 		internal void HandlePreviewMouseDown(object sender, MouseButtonEventArgs arg)
 		{
-			IControl kin = GetIControl(arg.OriginalSource);
+			IControl sourceControl = GetIControl(arg.OriginalSource);
 			
 			// Special case to capture double click
 			if (arg.ClickCount > 1)
@@ -175,14 +175,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				// If we doubleclick over an Index and there is a browser present at the top of the form, then ignore the double click event !
 				if ((this.mouseMode == MouseMode.None) && (browse != null))
 				{
-					if ((kin == null) || (kin is Form)) return;
+					if ((sourceControl == null) || (sourceControl is Form)) return;
 				}
 
 				this.mouseMode = MouseMode.DoubleClick;
 				return;
 			}
 			
-			if (kin != null) 
+			if (sourceControl != null) 
 			{
 				EventArgs evt = new EventArgs();
 				System.Windows.Controls.TabItem newTab = null;
@@ -191,9 +191,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				Form form = FindForm(arg.OriginalSource);
 				// A click whose control is the form itself, under a DockPanel, counts as a click
 				// on an embedded form.
-				bool wasEmbedded = (kin is Form) && HasAncestorOfType(arg.OriginalSource, typeof(System.Windows.Controls.DockPanel));
+				bool wasEmbedded = (sourceControl is Form) && HasAncestorOfType(arg.OriginalSource, typeof(System.Windows.Controls.DockPanel));
 				
-				ExtendedDataGrid dataGrid = (kin is ExtendedDataGrid) ? (kin as ExtendedDataGrid) : GetAncestorOfType(arg.OriginalSource, typeof(System.Windows.Controls.GridViewColumnHeader)) as ExtendedDataGrid;
+				ExtendedDataGrid dataGrid = (sourceControl is ExtendedDataGrid) ? (sourceControl as ExtendedDataGrid) : GetAncestorOfType(arg.OriginalSource, typeof(System.Windows.Controls.GridViewColumnHeader)) as ExtendedDataGrid;
 				GridViewCell gridViewCell = GetAncestorOfType(arg.OriginalSource, typeof(GridViewCell)) as GridViewCell;
 				
 				ExtendedDataGrid editDataGrid = ExtendedDataGrid.EditGrid;
@@ -238,7 +238,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				}
 				
 				// Deal with tabs
-				if (kin is TabControl)
+				if (sourceControl is TabControl)
 				{
 					if ((newTab = GetAncestorOfType(arg.OriginalSource, typeof(System.Windows.Controls.TabItem)) as System.Windows.Controls.TabItem) == null)
 					{
@@ -328,7 +328,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				IControl control = Emulation.Form.focusForm.activeControl;
 				// A click on the active MDI child from its parent only activates the docking
 				// window and updates the parent title. The focus is not routed again.
-				if (Emulation.Form.focusForm == form.MdiParent && kin == Emulation.Form.focusForm.ActiveMdiChild)
+				if (Emulation.Form.focusForm == form.MdiParent && sourceControl == Emulation.Form.focusForm.ActiveMdiChild)
 				{
 					form.OnMouseDown(arg);
 					((DockingWindow)(form.containingForm as MdiChildForm)).Activate(true);
@@ -338,9 +338,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		
 				// Only focusable controls take focus. For a tab page, focus goes to its
 				// FocusControl, and the WPF focus change is posted to run after this handler.
-				if ((Emulation.Form.focusForm.activeControl != kin) && ((kin as System.Windows.FrameworkElement).Focusable))
+				if ((Emulation.Form.focusForm.activeControl != sourceControl) && ((sourceControl as System.Windows.FrameworkElement).Focusable))
 				{
-					control = kin;
+					control = sourceControl;
 					if (control is TabPage)
 					{
 						IControl pageFocus;
@@ -351,7 +351,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 						}
 					}
 				}
-				else if (kin is Form && kin != Emulation.Form.focusForm)
+				else if (sourceControl is Form && sourceControl != Emulation.Form.focusForm)
 				{
 					control = form.activeControl;
 				}
@@ -367,9 +367,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					{
 						// Right-clicks on list boxes and on DropDownList combo boxes leave focus
 						// where it is, which keeps the context menu tied to the current field.
-						if (!(kin is ListBox) || (arg.ChangedButton != MouseButton.Right))
+						if (!(sourceControl is ListBox) || (arg.ChangedButton != MouseButton.Right))
 						{
-							if (!(kin is ComboBox) || (arg.ChangedButton != MouseButton.Right) || ((kin as ComboBox).DropDownStyle != ComboBoxStyle.DropDownList))
+							if (!(sourceControl is ComboBox) || (arg.ChangedButton != MouseButton.Right) || ((sourceControl as ComboBox).DropDownStyle != ComboBoxStyle.DropDownList))
 							{
 								CancelEventArgs cancel = new CancelEventArgs();
 								
@@ -462,9 +462,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 											form.ConfigureMdiParentMenu();
 											Form.ActiveForm = form;
 										}
-										else if (kin is CheckBox || kin is ComboBox || kin is ListBox || kin is Button || kin is RadioButton || kin is RichTextBox || kin is TreeView || Emulation.Form.focusForm != form)
+										else if (sourceControl is CheckBox || sourceControl is ComboBox || sourceControl is ListBox || sourceControl is Button || sourceControl is RadioButton || sourceControl is RichTextBox || sourceControl is TreeView || Emulation.Form.focusForm != form)
 										{
-											kin.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)kin, arg));
+											sourceControl.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
 										}
 										
 										// Once validation is cancelled and the focus form is
@@ -515,7 +515,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 											}
 											if (Form.ActiveForm.activeControl != null)
 											{
-												Form.ActiveForm.activeControl.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)kin, arg));
+												Form.ActiveForm.activeControl.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
 											}
 										}
 										this.mouseMode = MouseMode.SingleClick;
@@ -603,9 +603,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 												Emulation.Form.focusForm.activeControl.OnEnter(evt);
 												Emulation.Form.focusForm.activeControl.OnGotFocus(evt);
 												Emulation.Form.focusForm.activeControl.Focused = true;
-												if ((kin is CheckBox || kin is ComboBox || kin is ListBox || Emulation.Form.focusForm != form))
+												if ((sourceControl is CheckBox || sourceControl is ComboBox || sourceControl is ListBox || Emulation.Form.focusForm != form))
 												{
-													kin.OnMouseDown(new MouseEventArgs((System.Windows.IInputElement)kin, arg));
+													sourceControl.OnMouseDown(new MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
 												}
 												this.mouseMode = MouseMode.None;
 												arg.Handled = true;
@@ -657,9 +657,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 							this.Dispatcher.BeginInvoke(new System.Action( () => { gridViewCell.IsCurrent = true; dataGrid.OnGotFocus(arg); }), System.Windows.Threading.DispatcherPriority.Loaded);
 						}
 					}
-					else if (kin is Form && kin != Emulation.Form.focusForm)
+					else if (sourceControl is Form && sourceControl != Emulation.Form.focusForm)
 					{
-						Emulation.Form.focusForm = kin as Form;
+						Emulation.Form.focusForm = sourceControl as Form;
 						Emulation.Form.focusForm.OnActivated(evt);
 						Emulation.Form.focusForm.MarkActivated();
 						Emulation.Form.focusForm.ConfigureMdiParentMenu();
@@ -669,7 +669,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 				if (newTab != null)
 				{
-					TabControl tabControl = kin as TabControl;
+					TabControl tabControl = sourceControl as TabControl;
 					if (newTab != tabControl.SelectedItem)
 					{
 						// The tab selection is applied after the focus events, so
@@ -687,12 +687,12 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					this.mouseMode = MouseMode.SingleClick;
 				}
 				
-				if (kin is ComboBox)
+				if (sourceControl is ComboBox)
 				{
-					ComboBox comboBox = kin as ComboBox;
+					ComboBox comboBox = sourceControl as ComboBox;
 					if (comboBox.IsDropDownOpen)
 					{
-						kin.OnMouseDown(new MouseEventArgs((System.Windows.IInputElement)kin, arg));
+						sourceControl.OnMouseDown(new MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
 						return;
 					}
 					else
@@ -705,36 +705,36 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 						}
 					}
 				}
-				else if (kin is ListView)
+				else if (sourceControl is ListView)
 				{
 					System.Windows.Controls.ListViewItem item;
 					if ((item = GetAncestorOfType(arg.OriginalSource, typeof(System.Windows.Controls.ListViewItem)) as System.Windows.Controls.ListViewItem) != null)
 					{
-						ListView listView = kin as ListView;
+						ListView listView = sourceControl as ListView;
 						listView.MouseDownPoint = arg.GetPosition(listView);
 						listView.SelectedItem = item.Content; 
 					}
 				}
-				else if (kin is DateTimePicker)
+				else if (sourceControl is DateTimePicker)
 				{
 					// Read-only pickers still get focus, but the click is stopped so that the
 					// calendar does not open.
-					if ((kin as DateTimePicker).IsReadOnly)
+					if ((sourceControl as DateTimePicker).IsReadOnly)
 					{
-						DoFocus(kin);
+						DoFocus(sourceControl);
 						arg.Handled = true;
 					}
 				}
 				
 				// A click on a list view header raises ColumnClick only, with no MouseDown on the
 				// list view.
-				if (kin is ListView && columnHeader != null)
+				if (sourceControl is ListView && columnHeader != null)
 				{
-					(kin as ListView).OnColumnClick(columnHeader);
+					(sourceControl as ListView).OnColumnClick(columnHeader);
 					return;
 				}
 				
-				if (kin is DateTimePicker)
+				if (sourceControl is DateTimePicker)
 				{
 					// A click on the picker's button ends here with mouseMode reset, so no
 					// MouseDown is raised for it.
@@ -744,11 +744,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 						return;
 					}
 					
-					kin.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)kin, arg));
+					sourceControl.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
 				}
 				else if (!wasEmbedded)
 				{
-					kin.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)kin, arg));
+					sourceControl.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
 				}
 			}
 		}

@@ -412,32 +412,32 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 // ToolBarInternalWindow, and that window takes the capture instead.
                 if (Form.desktop == null)
                 {
-                    var dual = DockSite.Float(where) as ToolBarWindow;
-                    dual.PreviewMouseMove += ToolBarWindowMoveHandler;
-                    dual.PreviewMouseUp += ToolBarWindowUpHandler;
-                    dual.PreviewMouseDown += ToolBarWindowDownHandler;
+                    var floatingWindow = DockSite.Float(where) as ToolBarWindow;
+                    floatingWindow.PreviewMouseMove += ToolBarWindowMoveHandler;
+                    floatingWindow.PreviewMouseUp += ToolBarWindowUpHandler;
+                    floatingWindow.PreviewMouseDown += ToolBarWindowDownHandler;
 
                     // Track movements of the mouse over the floating window.
-                    toolbarWindowStartPosition = arg.GetPosition(dual);
+                    toolbarWindowStartPosition = arg.GetPosition(floatingWindow);
 
                     // Direction.None marks the toolbar as floating. WindowLocationChanged redocks
                     // only from this state.
                     direction = Direction.None;
-                    dual.Activate();
-                    dual.Focus();
+                    floatingWindow.Activate();
+                    floatingWindow.Focus();
                     CaptureMouse();
                 }
                 else
                 { 
-                    var dual = DockSite.Float(where) as ToolBarInternalWindow;
-                    dual.PreviewMouseMove += ToolBarWindowMoveHandler;
-                    dual.PreviewMouseUp += ToolBarWindowUpHandler;
-                    dual.PreviewMouseDown += ToolBarWindowDownHandler;
+                    var floatingWindow = DockSite.Float(where) as ToolBarInternalWindow;
+                    floatingWindow.PreviewMouseMove += ToolBarWindowMoveHandler;
+                    floatingWindow.PreviewMouseUp += ToolBarWindowUpHandler;
+                    floatingWindow.PreviewMouseDown += ToolBarWindowDownHandler;
                                  
                     direction = Direction.None;
-                    dual.CaptureMouse();
-                    dual.Activate();
-                    dual.Focus();
+                    floatingWindow.CaptureMouse();
+                    floatingWindow.Activate();
+                    floatingWindow.Focus();
                 }
 
                 // The size is read after any rotation above, so the form is told the floating
