@@ -110,7 +110,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation {
 			if (formContent != null)
 			{
 				// The width loses 10: the borders 2 * 4 plus 2 more. For example, 608 becomes 598.
-				double width = size.Width - (2*4 + 2);
+				double width = size.Width - (2*BORDER_WIDTH + 2);
 				// The height loses 35 (38 - 3); a visible status bar also takes away its
 				// ActualHeight.
 				double height = size.Height - (TITLE_BAR_HEIGHT - 3);

@@ -65,7 +65,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 {
                     // A release in the top 38 units of an MDI child form is treated as the title
                     // area and raises no event.
-                    if (arg.GetPosition((IInputElement)control).Y < 38)
+                    if (arg.GetPosition((IInputElement)control).Y < TITLE_BAR_HEIGHT)
                     {
                         return;
                     }

@@ -730,7 +730,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             // horizontal one follows the width, less border and padding.
             if (toolbar.rotated)
             {
-               toolbar.Height = ActualHeight - 35;
+               toolbar.Height = ActualHeight - TITLE_BAR_HEIGHT;
             }
             else
             {
