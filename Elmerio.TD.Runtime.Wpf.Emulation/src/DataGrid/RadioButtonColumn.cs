@@ -318,7 +318,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
             get
             {
                 // Returns the numeric part of the width regardless of its unit type.
-                return (double)this.Width.Value;
+                return this.Width.Value;
             }
             set
             {
