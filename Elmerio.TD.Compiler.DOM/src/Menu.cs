@@ -1741,7 +1741,7 @@ namespace Elmerio.TD.Compiler.DOM
             {
                 if (child is IResourceable)
                 {
-                    ((child as IResourceable) as IResourceable).GenerateResource(resWriter, ref resFileCreated);
+                    (child as IResourceable).GenerateResource(resWriter, ref resFileCreated);
                 }
             }
         }

@@ -454,7 +454,7 @@ namespace Elmerio.TD.Compiler.DOM
             {
                 if (child is IResourceable)
                 {
-                    ((IResourceable)child as IResourceable).GenerateResource(resWriter, ref resFileCreated);
+                    (child as IResourceable).GenerateResource(resWriter, ref resFileCreated);
                 }
             }
         }

@@ -217,7 +217,7 @@ namespace Elmerio.TD.Compiler.DOM
             // which EmitArgStructures writes as the class charset.
             if (useMarshal && mParent is Variable)
             {
-                Variable parentVar = (Variable)(mParent as Variable);
+                Variable parentVar = mParent as Variable;
                 if (parentVar.DataType == Datatype.Struct || parentVar.DataType == Datatype.StructPtr)
                 {
                     parentVar.StructIsAnsi = false;
