@@ -831,8 +831,7 @@ namespace Elmerio.TD.Compiler.DOM
         /// <returns></returns>
         public SALContext GetContext()
         {
-            SALContext oContext = new SALContext(mName);
-            return oContext;
+            return new SALContext(mName);
         }
 
 

@@ -501,8 +501,7 @@ namespace Elmerio.TD.Compiler.DOM
 
         public Typhoon.SALContext GetContext()
         {
-            Typhoon.SALContext sc = new Typhoon.SALContext(mName);
-            return sc;
+            return new Typhoon.SALContext(mName);
         }
 
         public override void WriteChildrenWithoutContainer(List<ISALDOM> wpfControlList)

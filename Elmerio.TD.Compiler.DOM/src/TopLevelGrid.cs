@@ -757,9 +757,7 @@ namespace Elmerio.TD.Compiler.DOM
         //------------------------------------------------------------------------------------------
         public SALContext GetContext()
         {
-            SALContext context = new SALContext(mName);
-
-            return context;
+            return new SALContext(mName);
         }
 
         private void GenerateComboBoxItemsXaml(string prefix, IList<string> items)

@@ -1109,8 +1109,7 @@ namespace Elmerio.TD.Compiler.Debugger
                 return StopReason.UserError;
             }
             eval.CallFunction(f.CorFunction, parameters);
-            StopReason r2 = this.WaitForEvalToComplete(out variableName);
-            return r2;
+            return this.WaitForEvalToComplete(out variableName);
         }
         /// <summary>
         /// Gets all the local variable names.

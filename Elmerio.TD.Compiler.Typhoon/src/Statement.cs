@@ -1655,8 +1655,7 @@ namespace Elmerio.TD.Compiler.Typhoon
         {
             // This throws NullReferenceException when no handler is subscribed. With several
             // handlers, only the last handler's result is returned.
-            bool ret = EmitSqlCatchEvent();
-            return ret;
+            return EmitSqlCatchEvent();
         }
 
         public override string ToString()
