@@ -784,8 +784,8 @@ namespace Elmerio.TD.Compiler.Debugger
             {
                 parentChild = theApp;
  
-                // Static methods of SAL$App are mapped back to their application message names.
-                // SAM_AppStartup keeps its own name, and any other name throws.
+                // A static method is searched for among the application's children. For a method of
+                // SAL$App other than SAM_AppStartup the block below is empty, so the name stays as it is.
                 if (typeName == "SAL$App" && methodName != "SAM_AppStartup")
                 {
                     if (methodName == "StopApplicatoin")
