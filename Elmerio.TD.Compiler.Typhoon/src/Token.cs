@@ -397,7 +397,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                                                 ref string strTokenText)
         {
             bool blnGood;
-            int lJunk = 0;
+            int lDigitCount = 0;
 
             blnGood = true;
 
@@ -429,16 +429,16 @@ namespace Elmerio.TD.Compiler.Typhoon
                 strInput.Substring(lStartPos, 2).Equals(gstrHexLitPrefix, StringComparison.OrdinalIgnoreCase))
             {
                 // Hex number e.g. 0x123 - prefix is case insensitive
-                EatHex(ref strInput, lStartPos + 2, ref lJunk);
+                EatHex(ref strInput, lStartPos + 2, ref lDigitCount);
                 // "0x" with no hex digits after it leaves the token state unset while still
                 // returning true. Only a non-empty digit run gives a hex token.
-                if (lJunk > 0)
+                if (lDigitCount > 0)
                 {
                     eTokenDataType = TokenDataType.TokenDataHex;
                     // For example, "0x1F" gives an advance of 2 + 2 = 4, and the prefix is written
                     // in lower case.
-                    lAdvanceBy = gstrHexLitPrefix.Length + lJunk;
-                    strTokenText = gstrHexLitPrefix + strInput.Substring(lStartPos + 2, lJunk);
+                    lAdvanceBy = gstrHexLitPrefix.Length + lDigitCount;
+                    strTokenText = gstrHexLitPrefix + strInput.Substring(lStartPos + 2, lDigitCount);
                 }
             }
             else
@@ -470,7 +470,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                                      ref int lAdvanceBy,
                                      ref string strTokenText)
         {
-            int lJunk = 0;
+            int lDigitCount = 0;
             int lCurrPos;
             int lEEstart;
             char chrSign;
@@ -480,19 +480,19 @@ namespace Elmerio.TD.Compiler.Typhoon
             eTokenDataType = TokenDataType.TokenDataint;
 
             // get the numbers before the dot if there are any
-            EatDigits(strInput, lStartPos, ref lJunk);
-            lCurrPos = lStartPos + lJunk;
+            EatDigits(strInput, lStartPos, ref lDigitCount);
+            lCurrPos = lStartPos + lDigitCount;
 
             // look for a decimal
             if (lCurrPos < strInput.Length && strInput[lCurrPos] == '.')
             {
                 // eat the dot and the digits following it
                 lCurrPos++;
-                EatDigits(strInput, lCurrPos, ref lJunk);
-                lCurrPos += lJunk;
+                EatDigits(strInput, lCurrPos, ref lDigitCount);
+                lCurrPos += lDigitCount;
                 // "1234." becomes "1234.0" further down. The same flag also covers "1234.e-1",
                 // which becomes "1234.0e-1".
-                if (lJunk == 0) terminateWithZero = true;
+                if (lDigitCount == 0) terminateWithZero = true;
                 eTokenDataType = TokenDataType.TokenDataDecimal;
             }
 
@@ -516,8 +516,8 @@ namespace Elmerio.TD.Compiler.Typhoon
                 {
                     lCurrPos2 = lCurrPos2 + 1;
                 }
-                EatDigits(strInput, lCurrPos2, ref lJunk);
-                if (lJunk == 0)
+                EatDigits(strInput, lCurrPos2, ref lDigitCount);
+                if (lDigitCount == 0)
                 {    // No digits after E lAdvanceBy determines everything else.
                     // An E with no digits after it is not part of the number. For "123else" the
                     // token is "123" and the identifier that follows starts at the E.
@@ -525,7 +525,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                 }
                 else
                 {
-                    lCurrPos = lCurrPos2 + lJunk;
+                    lCurrPos = lCurrPos2 + lDigitCount;
                     // token format changed when was float changes into double
                     eTokenDataType = TokenDataType.TokenDataFloat;
                 }
