@@ -421,7 +421,7 @@ namespace Elmerio.TD.Compiler.DOM
 				}
 				
 				// End = -1 means dynamic array, so push SAL MinLong value
-				if (mArrayDimSize[i].End == -1) 
+				if (mArrayDimSize[i].End == DYNAMIC_DIMENSION) 
 				{
 					// For arrays of OBJECT no more than a single dim of 0 allowed
 					if (mType.ElementType != Datatype.ObjectNative)
