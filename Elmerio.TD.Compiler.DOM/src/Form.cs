@@ -806,20 +806,20 @@ namespace Elmerio.TD.Compiler.DOM
         }
 
         /// <summary>
-        /// Returns true if this object is derived from the passed object.
+        /// A form is not tested for derivation here: this always returns false.
         /// </summary>
         /// <param name="obj">The object to test for.</param>
-        /// <returns>True if derived.</returns>
+        /// <returns>Always false.</returns>
         public bool DerivesFrom(ISymbol obj)
         {
             return false;
         }
 
         /// <summary>
-        /// Returns true if this object is derived from the passed object.
+        /// A form is not tested for derivation here: this always returns false.
         /// </summary>
         /// <param name="obj">The object to test for.</param>
-        /// <returns>True if derived.</returns>
+        /// <returns>Always false.</returns>
         public bool DerivesFromIndirect(ISymbol obj, ref List<ISymbol> delegateSymbols)
         {
             return false;
