@@ -524,7 +524,7 @@ namespace Elmerio.TD.Compiler.DOM
 		/// </summary>
 		public string GetIL()
 		{
-			string mSmlClassWithTrueInheritance = mTrueInheritedClass;
+			string ilType = mTrueInheritedClass;
 			string name = Utils.GetILSafeValue(mName);
 
 			if ((mIsStatic) && (mParent is Function))
@@ -549,7 +549,7 @@ namespace Elmerio.TD.Compiler.DOM
 				{
 					sb.Append("static ");
 				}
-				return sb.Append(mSmlClassWithTrueInheritance).Append(" ").Append(name).ToString();
+				return sb.Append(ilType).Append(" ").Append(name).ToString();
 			}
 			else if ((mParent is Function) || (mParent is ExternalFunction))
 			{
@@ -557,13 +557,13 @@ namespace Elmerio.TD.Compiler.DOM
 				{
 					if (mIsByRef)
 					{
-						mSmlClassWithTrueInheritance += "&";
+						ilType += "&";
 					}
-					return mSmlClassWithTrueInheritance + " " + name;
+					return ilType + " " + name;
 				}
 				else
 				{
-					return "[" + mPosition.ToString() + "] " + mSmlClassWithTrueInheritance + " " + name;
+					return "[" + mPosition.ToString() + "] " + ilType + " " + name;
 				}
 			}
 			return "";
