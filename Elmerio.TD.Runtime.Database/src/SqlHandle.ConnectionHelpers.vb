@@ -95,7 +95,7 @@ Partial Public Class SqlHandle
 				' never match.
 				Dim remoteDbName = ReturnRemoteDbName(line)
 
-				'starting with remote db name? (see KBA# 00008146)
+				'starting with remote db name?
 
 				If (line.ToLower().StartsWith(remoteDbName & strDatabaseName.ToLower() & ",") _
 					 OrElse line.ToLower().StartsWith(remoteDbName & "*,")) Then

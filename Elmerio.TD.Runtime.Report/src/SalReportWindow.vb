@@ -2102,7 +2102,7 @@ Public Class SalReportWindow
                 ' columns than the input list.
                 Dim currentInput As Object = m_RB_Doc.GetInputFromName(input)
                 'When Grid is changed to not display, an error occurs in this if control.
-                'Has to be coded to handle the errors. SIR# 112451
+                'Has to be coded to handle the errors.
                 If Not currentInput Is Nothing Then
                     Dim newColumn As New DataColumn()
                     newColumn.ColumnName = input.ToUpper()
