@@ -1109,26 +1109,26 @@ Public Class SalReport
 
     ' Extended file path search logic for Visual Studio solutions.
     If reportFile.Contains("\bin\") Then
-      Dim strMtDrive As String
+      Dim projectReportFile As String
       ' Maps a build-output path back to the project folder. "\bin\Debug\" must be replaced
       ' before "\bin\": C:\App\bin\Debug\Sales.qrp becomes C:\App\Sales.qrp, while the reverse
       ' order would leave C:\App\Debug\Sales.qrp.
-      strMtDrive = reportFile.Replace("\bin\Debug\", "\")
-      strMtDrive = strMtDrive.Replace("\bin\", "\")
+      projectReportFile = reportFile.Replace("\bin\Debug\", "\")
+      projectReportFile = projectReportFile.Replace("\bin\", "\")
 
       Select Case SalReport.ReportingTool
         Case ReportingToolName.CrystalReports
           ' Left(..., Length - 4) assumes the path ends in a dot plus a three-letter extension,
           ' so C:\App\Sales.qrp becomes C:\App\Sales.RPT.
-          possibleReportFile.Add(Left(strMtDrive, (strMtDrive.Length - 4)) & ".RPT")
+          possibleReportFile.Add(Left(projectReportFile, (projectReportFile.Length - 4)) & ".RPT")
         Case ReportingToolName.MicrosoftRDL
-          possibleReportFile.Add(Left(strMtDrive, (strMtDrive.Length - 4)) & ".RDLC")
+          possibleReportFile.Add(Left(projectReportFile, (projectReportFile.Length - 4)) & ".RDLC")
         Case ReportingToolName.ReportBuilder
-          possibleReportFile.Add(strMtDrive)
+          possibleReportFile.Add(projectReportFile)
         Case ReportingToolName.Unspecified
-          possibleReportFile.Add(Left(strMtDrive, (strMtDrive.Length - 4)) & ".RPT")
-          possibleReportFile.Add(Left(strMtDrive, (strMtDrive.Length - 4)) & ".RDLC")
-          possibleReportFile.Add(strMtDrive)
+          possibleReportFile.Add(Left(projectReportFile, (projectReportFile.Length - 4)) & ".RPT")
+          possibleReportFile.Add(Left(projectReportFile, (projectReportFile.Length - 4)) & ".RDLC")
+          possibleReportFile.Add(projectReportFile)
       End Select
     End If
 

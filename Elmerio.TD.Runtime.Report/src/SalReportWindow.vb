@@ -496,15 +496,15 @@ Public Class SalReportWindow
                     ' For ReportBuilder the value must be a String with one byte per
                     ' character. A character above 255 makes Convert.ToByte throw, and the
                     ' Catch returns False.
-                    Dim vartcBMP As String = CType(varValue, String)
+                    Dim varBMPText As String = CType(varValue, String)
                     Dim varBMPArray() As Byte = {0}
-                    If vartcBMP Is Nothing Or vartcBMP = String.Empty Then
+                    If varBMPText Is Nothing Or varBMPText = String.Empty Then
                         Return False
                     End If
-                    ReDim varBMPArray(vartcBMP.Length)
+                    ReDim varBMPArray(varBMPText.Length)
                     Dim I As Integer
-                    For I = 0 To vartcBMP.Length - 1
-                        varBMPArray(I) = Convert.ToByte(vartcBMP(I))
+                    For I = 0 To varBMPText.Length - 1
+                        varBMPArray(I) = Convert.ToByte(varBMPText(I))
                     Next
 
                     Dim varStream As New MemoryStream(varBMPArray, 0, varBMPArray.Length)
@@ -1824,7 +1824,7 @@ Public Class SalReportWindow
                 Me.Refresh()
 
                 If myReportType = ReportTypeEnum.StandardReport Then
-                    Dim yoke As Object = SalWindows.SendMsg(myDrivingWindow, 8206L, m_handle, SalMsgParam.Zero)
+                    Dim fetchReply As Object = SalWindows.SendMsg(myDrivingWindow, 8206L, m_handle, SalMsgParam.Zero)
                     ' For Crystal Reports and Microsoft RDL the table keeps every row, so a
                     ' count of zero means the first fetch added nothing.
                     ' In EvalAtRuntime mode the row is only built further down from the bind variables.
@@ -1835,7 +1835,7 @@ Public Class SalReportWindow
                     ' A Nothing or zero reply ends the loop. In EvalAtRuntime mode the row is built
                     ' here from the bind variables; otherwise the message handler must have
                     ' added it itself.
-                    If yoke Is Nothing OrElse CInt(yoke) = 0 Then
+                    If fetchReply Is Nothing OrElse CInt(fetchReply) = 0 Then
                         noDataFlag = True
                     Else
                         If SalReport.BindingMode = EvalBindingMode.EvalAtRuntime AndAlso Not myDrivingWindow Is Nothing Then

@@ -443,7 +443,7 @@ Public Class SalEvaluator
     Dim isStaticElement As Boolean
     Dim onNestedControl As Boolean
     Dim myMemInfo As MemberInfo = Nothing
-    Dim isStaticPtr As Boolean
+    Dim inFunctionContext As Boolean
     Dim foundClassName As String = ""
 
     'Lookup the current SAL Self Context
@@ -457,9 +457,9 @@ Public Class SalEvaluator
 
     'Test 0  a function's own context
     If TypeOf (currSelfCtx) Is SalFunctionContext Then
-      ' isStaticPtr records that the code runs in a function context. Later scopes then reach
+      ' inFunctionContext records that the code runs in a function context. Later scopes then reach
       ' the window through the function's parent instead of loading the context directly.
-      isStaticPtr = True
+      inFunctionContext = True
       staticFound = DataDict.LookupVariable(currSelfCtx.GetType(), salRef.Name, myMemInfo, dataType, isStaticElement)
       If staticFound Then
         ' An instance member needs the function context on the stack; a static member needs
@@ -485,7 +485,7 @@ Public Class SalEvaluator
       staticFound = DataDict.LookupVariable(currSelfCtx.GetType(), salRef.Name, myMemInfo, dataType, isStaticElement, currSelfCtx.GetType(), staticList)
       If staticFound Then
         If isStaticElement = False Then
-          If isStaticPtr Then
+          If inFunctionContext Then
             evaluationSteps.Add(New EvalOpLoadContext(currSelfCtx.GetType(), EvalContextType.FunctionCtxParent)) 'the function's parent
           Else
             evaluationSteps.Add(New EvalOpLoadContext(currSelfCtx.GetType(), EvalContextType.ChildWindowObj))
@@ -508,7 +508,7 @@ Public Class SalEvaluator
       If staticFound Then
         fcnInfo = CType(myMemInfo, MethodInfo)
         If isStaticElement = False Then
-          If isStaticPtr Then
+          If inFunctionContext Then
             evaluationSteps.Add(New EvalOpLoadContext(currSelfCtx.GetType(), EvalContextType.FunctionCtxParent))
           Else
             evaluationSteps.Add(New EvalOpLoadContext(currSelfCtx.GetType(), EvalContextType.ChildWindowObj))
@@ -566,7 +566,7 @@ Public Class SalEvaluator
             ' IVarLookupWindow when the control is not a parent, or to the top-level type when
             ' it is. Otherwise the parent window is loaded directly, and only a control that is
             ' itself a parent climbs one more level.
-            If isStaticPtr Then
+            If inFunctionContext Then
               evaluationSteps.Add(New EvalOpLoadContext(GetType(IVarLookupControl), EvalContextType.ParentWindowObj))
               If Not myBool Then evaluationSteps.Add(New EvalOpGetParent(GetType(IVarLookupWindow)))
             Else
@@ -591,7 +591,7 @@ Public Class SalEvaluator
           staticFound = DataDict.LookupVariable(currSelfTopLevelBaseCtx.GetType(), salRef.Name, myMemInfo, dataType, isStaticElement)
           If staticFound Then
             If isStaticElement = False Then
-              If isStaticPtr Then
+              If inFunctionContext Then
                 evaluationSteps.Add(New EvalOpLoadContext(GetType(IVarLookupControl), EvalContextType.ParentWindowObj))
                 evaluationSteps.Add(New EvalOpGetParent(currSelfTopLevelBaseCtx.GetType))
               Else
@@ -649,7 +649,7 @@ Public Class SalEvaluator
       End If
       If staticFound Then
         If isStaticElement = False Then
-          If isStaticPtr Then
+          If inFunctionContext Then
             evaluationSteps.Add(New EvalOpLoadContext(GetType(IVarLookupControl), EvalContextType.ParentWindowObj))
             evaluationSteps.Add(New EvalOpGetParent(currSelfCtx.GetType()))
           Else

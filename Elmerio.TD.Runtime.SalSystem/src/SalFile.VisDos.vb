@@ -69,15 +69,15 @@ Partial Public Class SalFile
 
         Try
 
-            Dim regFileScripting As RegistryKey = Registry.ClassesRoot
-            Dim regFileType As RegistryKey = regFileScripting.OpenSubKey(ext)
+            Dim regClassesRoot As RegistryKey = Registry.ClassesRoot
+            Dim regFileType As RegistryKey = regClassesRoot.OpenSubKey(ext)
 
             If regFileType IsNot Nothing Then
 
                 ' When the extension key has no default value, GetValue returns Nothing and
                 ' ToString throws. The Catch then logs a warning and the result stays False.
                 Dim fileAssociation As String = regFileType.GetValue(String.Empty, Nothing, RegistryValueOptions.DoNotExpandEnvironmentNames).ToString()
-                regFileType = regFileScripting.OpenSubKey(fileAssociation)
+                regFileType = regClassesRoot.OpenSubKey(fileAssociation)
 
                 If regFileType IsNot Nothing Then
 
