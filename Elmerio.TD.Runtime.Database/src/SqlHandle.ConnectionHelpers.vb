@@ -40,7 +40,7 @@ Partial Public Class SqlHandle
 				End If
 				' Error 401 is signalled and recorded through lastKnownError whenever the section
 				' cannot be read.
-				errorCode = CInt(401)
+				errorCode = 401
 				SignalError(Me, errorCode, "Cannot connect to database", Nothing, lastKnownError, False, "CONNECT", bLongError)
 				SalTrace.WriteLine("SqlHandle", "FetchOracleConnectString", "Missing oragtwy section from db.ini.", System.Diagnostics.TraceLevel.Info)
 

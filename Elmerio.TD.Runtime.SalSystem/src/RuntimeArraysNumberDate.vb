@@ -256,7 +256,7 @@ Public Class DecimalArray
                 If (i < count) Then
                     DirectCast(m_Array, Decimal())(i) = newValue
                 Else
-                    DirectCast(m_Array, Decimal())(i) = CType(0, Decimal)
+                    DirectCast(m_Array, Decimal())(i) = 0D
                 End If
             Next
 

@@ -172,7 +172,7 @@ Public Class StringArray
 
         Try
             If Me.Rank > 1 Then
-                Return CInt(-1)
+                Return -1
             End If
             ' Walks logical indexes so the result can be passed straight back to Item.
             For index = Me.LowerBound(0) To Me.UpperBound(0)
@@ -180,7 +180,7 @@ Public Class StringArray
                     Return index
                 End If
             Next
-            Return CInt(-1)
+            Return -1
         Catch ex As Exception
             SalTrace.WriteLine("StringArray", "VisArrayFindString", String.Concat("Exception Occurred: ", ex.Message), TraceLevel.Error)
         End Try

@@ -327,7 +327,7 @@ namespace Elmerio.TD.Runtime.WinAPI
 		{
 			try
 			{
-				Byte[] strArray = GetBytes(strBuffer, nOffset, (int) strBuffer.Length - (int)nOffset);
+				Byte[] strArray = GetBytes(strBuffer, nOffset, strBuffer.Length - (int)nOffset);
 				if (strArray != null)
 				{
 					strExtract = ByteArrayToString(strArray);
