@@ -51,7 +51,7 @@ Public Class SalReportWindow
                 components.Dispose()
             End If
             ' DestroyMe may already have run from OnCloseForm. A second call sends no second
-            ' 8208 and deletes no file, because both references were cleared.
+            ' SAM_ReportFinish and deletes no file, because both references were cleared.
             If m_bDestroyMe Then
                 DestroyMe()
             End If
@@ -67,12 +67,12 @@ Public Class SalReportWindow
         End If
     End Sub
     ''' <summary>
-    ''' Sends 8208 to the driving window at most once, then deletes the temporary report copy.
+    ''' Sends SAM_ReportFinish to the driving window at most once, then deletes the temporary report copy.
     ''' </summary>
     Public Sub DestroyMe()
         If m_RB_Doc IsNot Nothing Then
             If Not myDrivingWindow Is Nothing Then
-                SalWindows.SendMsg(myDrivingWindow, 8208L, m_handle, SalMsgParam.Zero)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFinish, m_handle, SalMsgParam.Zero)
                 myDrivingWindow = Nothing
             End If
             If m_RB_App IsNot Nothing Then
@@ -1101,24 +1101,24 @@ Public Class SalReportWindow
                     ' If the report is Crystal then this is a good place to check if an autocreated report
                     ' is being used.
                     Call CheckForAutocreatedReport()
-                    ' The order is important here because the event handler for 8207 is allowed to 
+                    ' The order is important here because the event handler for SAM_ReportStart is allowed to 
                     ' add or delete bind variables from the report, so the break group information
                     ' is gathered afterwards.
-                    SalWindows.SendMsg(myDrivingWindow, 8207L, m_handle, SalMsgParam.Zero)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportStart, m_handle, SalMsgParam.Zero)
                     Call GatherBreakGroupInfoForCrystalReports()
 
                 ElseIf SalReport.currentReportingTool = SalReport.ReportingToolName.MicrosoftRDL Then
-                    ' The order is important here because the event handler for 8207 is allowed to 
+                    ' The order is important here because the event handler for SAM_ReportStart is allowed to 
                     ' add or delete bind variables from the report, so the break group information
                     ' is gathered afterwards.
-                    SalWindows.SendMsg(myDrivingWindow, 8207L, m_handle, SalMsgParam.Zero)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportStart, m_handle, SalMsgParam.Zero)
                     Call GatherBreakGroupInfoForMicrosoftRDL()
                 End If
 
                 ' Determine if we have data at the root report level so we can send the before report header events
                 If myReportType = ReportTypeEnum.StandardReport Then
-                    Dim retValue As Object = SalWindows.SendMsg(myDrivingWindow, 8205L, m_handle, SalMsgParam.Zero)
-                    ' A zero reply to 8205 ends the run with no rows and no events. A Nothing
+                    Dim retValue As Object = SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFetchInit, m_handle, SalMsgParam.Zero)
+                    ' A zero reply to SAM_ReportFetchInit ends the run with no rows and no events. A Nothing
                     ' reply carries on.
                     If retValue IsNot Nothing AndAlso CLng(retValue) = 0 Then
                         Exit Sub
@@ -1262,7 +1262,7 @@ Public Class SalReportWindow
                     AddHandler PrintDoc.PrintPage, AddressOf Me.PrintPage
                     PrintDoc.Print()
                     ' Sent only after PrintDoc.Print has returned.
-                    SalWindows.SendMsg(myDrivingWindow, 8208L, m_handle, SalMsgParam.Zero)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFinish, m_handle, SalMsgParam.Zero)
                 Case ReportAct.Print
                     myRDLLocalReport = New LocalReport
                     myRDLLocalReport.ReportPath = SalReport.ReportPath
@@ -1276,7 +1276,7 @@ Public Class SalReportWindow
                     PrintDoc.PrinterSettings.PrinterName = SalReport.PrinterName
                     AddHandler PrintDoc.PrintPage, AddressOf Me.PrintPage
                     PrintDoc.Print()
-                    SalWindows.SendMsg(myDrivingWindow, 8208L, m_handle, SalMsgParam.Zero)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFinish, m_handle, SalMsgParam.Zero)
                 Case ReportAct.PrintToFile
                     SalTrace.WriteLine("SalReportWindow", "ExecuteMicrosoftRDL", "PrintToFile not yet implemented.", TraceLevel.Warning)
             End Select
@@ -1367,13 +1367,13 @@ Public Class SalReportWindow
                     Else
                         ReportDocument.PrintToPrinter(CInt(myPrintCopies.Value), False, 0, 0)
                     End If
-                    SalWindows.SendMsg(myDrivingWindow, 8208L, m_handle, SalMsgParam.Zero)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFinish, m_handle, SalMsgParam.Zero)
 
                 Case ReportAct.PrintToFile
                     If Not myReportErrorFlag AndAlso Not myCancelledFlag Then
                         ReportDocument.PrintOptions.PrinterName = SalReport.PrinterName
                     End If
-                    SalWindows.SendMsg(myDrivingWindow, 8208L, m_handle, SalMsgParam.Zero)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFinish, m_handle, SalMsgParam.Zero)
             End Select
         End If
 
@@ -1557,9 +1557,9 @@ Public Class SalReportWindow
 
                     rc = m_RB_Doc.Print(Not m_bPrintRange, FirstPage.Value, LastPage.Value, PrintDraft, False, _
                         PrintCopies.Value, 0, bstrPrinterDev, bstrPrinterDriver, bstrPrinterPort)
-                    ' The driving window is cleared after 8208, so DestroyMe does not send it
+                    ' The driving window is cleared after SAM_ReportFinish, so DestroyMe does not send it
                     ' again.
-                    SalWindows.SendMsg(myDrivingWindow, 8208L, m_handle, SalMsgParam.Zero)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFinish, m_handle, SalMsgParam.Zero)
                     myDrivingWindow = Nothing
                 Case ReportAct.PrintToFile
                     Dim _RB_PrintFormat As Integer = CType(Me.ReportBuildPrintFormat, Integer)
@@ -1584,7 +1584,7 @@ Public Class SalReportWindow
                         rc = m_RB_Doc.SavePagesAs(Not m_bPrintRange, FirstPage.Value, LastPage.Value, _
                             _RB_PrintFormat, OutputFile)
                     End If
-                    SalWindows.SendMsg(myDrivingWindow, 8208L, m_handle, SalMsgParam.Zero)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFinish, m_handle, SalMsgParam.Zero)
                     myDrivingWindow = Nothing
             End Select
 
@@ -1824,7 +1824,7 @@ Public Class SalReportWindow
                 Me.Refresh()
 
                 If myReportType = ReportTypeEnum.StandardReport Then
-                    Dim fetchReply As Object = SalWindows.SendMsg(myDrivingWindow, 8206L, m_handle, SalMsgParam.Zero)
+                    Dim fetchReply As Object = SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFetchNext, m_handle, SalMsgParam.Zero)
                     ' For Crystal Reports and Microsoft RDL the table keeps every row, so a
                     ' count of zero means the first fetch added nothing.
                     ' In EvalAtRuntime mode the row is only built further down from the bind variables.
@@ -1864,13 +1864,13 @@ Public Class SalReportWindow
                 If r = 0 Then
                     ' Process before report header events if detail exists
                     myBeforeReportHeaderFlag = True
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 3L)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 3L)
                     myBeforeReportHeaderFlag = False
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 24L)
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 45L)
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 1L)
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 22L)
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 43L)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 24L)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 45L)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 1L)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 22L)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 43L)
                 End If
                 If Not noDataFlag Then
                     If myNumBreakGroups > 0 Then
@@ -1883,9 +1883,9 @@ Public Class SalReportWindow
                                 ' change in an outer group does not by itself close the inner
                                 ' groups.
                                 If Not (ObjectAsString(myDataTable.Rows(r).Item(myBreakGroupXRef(I))) = breakGroupValues(I)) Then
-                                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 14L + I)
-                                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 35L + I)
-                                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 56L + I)
+                                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 14L + I)
+                                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 35L + I)
+                                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 56L + I)
                                 End If
                             Next I
                         End If
@@ -1897,9 +1897,9 @@ Public Class SalReportWindow
                                 ' whose first value renders as "" therefore gets no opening
                                 ' messages on that row.
                                 If Not (ObjectAsString(myDataTable.Rows(r).Item(myBreakGroupXRef(I))) = breakGroupValues(I)) Then
-                                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 6L + I)
-                                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 27L + I)
-                                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 48L + I)
+                                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 6L + I)
+                                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 27L + I)
+                                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 48L + I)
                                 End If
                             Next I
                         End If
@@ -1912,9 +1912,9 @@ Public Class SalReportWindow
                     End If
                     ' Detail messages go out for every row that produced data, after any group
                     ' messages for that row.
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 5L)
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 26L)
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 47L)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 5L)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 26L)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 47L)
                 End If
                 r = r + 1
             Loop
@@ -1923,14 +1923,14 @@ Public Class SalReportWindow
             'If there's still no error and the operation wasn't cancelled
             If Not myReportErrorFlag And Not myCancelledFlag Then
                 For I = myNumBreakGroups - 1 To 0 Step -1
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 14L + I)
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 35L + I)
-                    SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 56L + I)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 14L + I)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 35L + I)
+                    SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 56L + I)
                 Next I
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 4L)
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 2L)
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 23L)
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 44L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 4L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 2L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 23L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 44L)
             End If
 
         Catch ex As Exception
@@ -2620,20 +2620,20 @@ Public Class SalReportWindow
     Private Delegate Function HandleFetchDelegate() As Boolean
 
     ''' <summary>
-    ''' First fetch for ReportBuilder. A reply to 8205 that is present and false ends the report
+    ''' First fetch for ReportBuilder. A reply to SAM_ReportFetchInit that is present and false ends the report
     ''' before any row is fetched. A Nothing reply carries on.
     ''' </summary>
     Private Function HandleFirstFetch() As Boolean
         Try
             If myReportType = ReportTypeEnum.StandardReport Then
-                Dim retValue As Object = SalWindows.SendMsg(myDrivingWindow, 8205L, m_handle, SalMsgParam.Zero)
+                Dim retValue As Object = SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFetchInit, m_handle, SalMsgParam.Zero)
                 If retValue IsNot Nothing AndAlso Not ToBoolean(retValue) Then
                     Return False
                 End If
-                retValue = SalWindows.SendMsg(myDrivingWindow, 8206L, m_handle, SalMsgParam.Zero)
+                retValue = SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFetchNext, m_handle, SalMsgParam.Zero)
                 ' An empty table is expected in EvalAtRuntime mode, because the row is only built
                 ' further down from the bind variables. With immediate binding the handler of
-                ' 8206 must already have added the row.
+                ' SAM_ReportFetchNext must already have added the row.
                 If myDataTable.Rows.Count = 0 Then
                     'If zero rows inserted in the first pass, then get out. Since there is no data.
                     If Not SalReport.BindingMode = EvalBindingMode.EvalAtRuntime Then
@@ -2725,7 +2725,7 @@ Public Class SalReportWindow
     Private Function HandleFetchNext() As Boolean
         Try
             If myReportType = ReportTypeEnum.StandardReport Then
-                Dim retValue As Object = SalWindows.SendMsg(myDrivingWindow, 8206L, m_handle, SalMsgParam.Zero)
+                Dim retValue As Object = SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFetchNext, m_handle, SalMsgParam.Zero)
                 If Not ToBoolean(retValue) Then
                     Return False
                 Else
@@ -2734,7 +2734,7 @@ Public Class SalReportWindow
                         myGetDataArrayDelegate(myDrivingWindow, CType(myDrivingWindow, IVarLookupWindow), varsArray)
                         AddRowOfDataToDataset(varsArray)
                     End If
-                    ' With immediate binding the 8206 handler must add the row. An empty table
+                    ' With immediate binding the SAM_ReportFetchNext handler must add the row. An empty table
                     ' ends the fetch even when the reply was true.
                     If myDataTable.Rows.Count = 0 Then
                         Return False
@@ -2766,8 +2766,8 @@ Public Class SalReportWindow
     Private Delegate Sub HandleGenerationNotifyDelegate(ByVal lNotify As Integer)
 
     ''' <summary>
-    ''' Maps server notification n from 4 to 66 onto message 8225 with parameter n - 3. For
-    ''' example, 4 gives 1, 49 gives 46 and 66 gives 63. Notification 1 sends 8207 instead, and
+    ''' Maps server notification n from 4 to 66 onto SAM_ReportNotify with parameter n - 3. For
+    ''' example, 4 gives 1, 49 gives 46 and 66 gives 63. Notification 1 sends SAM_ReportStart instead, and
     ''' 2, 3 and 67 send nothing.
     ''' </summary>
     Private Sub HandleGenerationNotify(ByVal lNotify As Integer)
@@ -2776,136 +2776,136 @@ Public Class SalReportWindow
                 ' Cleared at notification 1 and set again after notification 49 has been
                 ' passed on.
                 bReportFooterDone = False
-                SalWindows.SendMsg(myDrivingWindow, 8207L, m_handle, SalMsgParam.Zero)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportStart, m_handle, SalMsgParam.Zero)
             Case 2
             Case 3
             Case 4
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 1L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 1L)
             Case 5
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 2L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 2L)
             Case 6
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 3L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 3L)
             Case 7
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 4L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 4L)
             Case 8
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 5L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 5L)
             Case 9
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 6L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 6L)
             Case 10
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 7L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 7L)
             Case 11
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 8L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 8L)
             Case 12
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 9L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 9L)
             Case 13
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 10L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 10L)
             Case 14
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 11L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 11L)
             Case 15
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 12L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 12L)
             Case 16
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 13L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 13L)
             Case 17
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 14L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 14L)
             Case 18
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 15L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 15L)
             Case 19
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 16L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 16L)
             Case 20
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 17L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 17L)
             Case 21
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 18L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 18L)
             Case 22
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 19L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 19L)
             Case 23
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 20L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 20L)
             Case 24
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 21L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 21L)
             Case 25
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 22L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 22L)
             Case 26
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 23L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 23L)
             Case 27
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 24L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 24L)
             Case 28
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 25L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 25L)
             Case 29
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 26L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 26L)
             Case 30
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 27L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 27L)
             Case 31
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 28L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 28L)
             Case 32
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 29L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 29L)
             Case 33
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 30L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 30L)
             Case 34
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 31L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 31L)
             Case 35
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 32L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 32L)
             Case 36
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 33L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 33L)
             Case 37
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 34L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 34L)
             Case 38
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 35L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 35L)
             Case 39
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 36L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 36L)
             Case 40
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 37L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 37L)
             Case 41
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 38L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 38L)
             Case 42
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 39L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 39L)
             Case 43
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 40L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 40L)
             Case 44
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 41L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 41L)
             Case 45
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 42L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 42L)
             Case 46
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 43L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 43L)
             Case 47
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 44L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 44L)
             Case 48
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 45L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 45L)
             Case 49
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 46L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 46L)
                 bReportFooterDone = True
             Case 50
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 47L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 47L)
             Case 51
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 48L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 48L)
             Case 52
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 49L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 49L)
             Case 53
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 50L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 50L)
             Case 54
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 51L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 51L)
             Case 55
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 52L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 52L)
             Case 56
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 53L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 53L)
             Case 57
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 54L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 54L)
             Case 58
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 55L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 55L)
             Case 59
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 56L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 56L)
             Case 60
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 57L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 57L)
             Case 61
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 58L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 58L)
             Case 62
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 59L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 59L)
             Case 63
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 60L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 60L)
             Case 64
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 61L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 61L)
             Case 65
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 62L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 62L)
             Case 66
-                SalWindows.SendMsg(myDrivingWindow, 8225L, m_handle, 63L)
+                SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportNotify, m_handle, 63L)
             Case 67
         End Select
     End Sub
