@@ -171,17 +171,17 @@ Public Class SalReportWindow
                 If Not newBinds(I) Is Nothing Then
                     nBindType = newBinds(I).GetType()
                     If nBindType Is GetType(String) Then
-                        Dim nString As String
+                        Dim bindString As String
                         If myStripCrLf Then
                             ' Only the CrLf pair is replaced, by one space per pair: "a" &
                             ' CrLf & "b" becomes "a b". A lone Cr or Lf stays.
-                            nString = CStr(newBinds(I)).Replace(ControlChars.CrLf, " ")
+                            bindString = CStr(newBinds(I)).Replace(ControlChars.CrLf, " ")
                         Else
-                            nString = CStr(newBinds(I))
+                            bindString = CStr(newBinds(I))
                         End If
                         ' myInputVarXRef(I) is the data table column for bind position I, as
                         ' filled in by CreateInputVarXRef.
-                        newRow.Item(myInputVarXRef(I)) = nString
+                        newRow.Item(myInputVarXRef(I)) = bindString
                     ElseIf nBindType Is GetType(Boolean) Then
                         ' Stored as a Long, 1 for True and 0 for False.
                         newRow.Item(myInputVarXRef(I)) = CType(IIf(CType(newBinds(I), Boolean), 1, 0), Long)

@@ -100,7 +100,7 @@ Partial Public Class SalFile
         Else
             'Use an ini file
             Try
-                Dim strSectionFound As Boolean = False
+                Dim blnSectionFound As Boolean = False
 
                 'Look in the windows 'windir' folder if no path was given
                 If strFileName.IndexOf("\") = -1 Then
@@ -134,7 +134,7 @@ Partial Public Class SalFile
                             'this is a comment
                         ElseIf strCurrentLine.Substring(0, 1) = "[" Then
                             'we found a section
-                            If strSectionFound Then
+                            If blnSectionFound Then
                                 'we found the next section w/o the entry we were after
                                 Exit Do
                             End If
@@ -145,12 +145,12 @@ Partial Public Class SalFile
                             strCurrentLine = strCurrentLine.Trim
                             If strCurrentLine.ToUpper = strSection Then
                                 'this is the section we were looking for
-                                strSectionFound = True
+                                blnSectionFound = True
                             End If
                         Else
                             ' Lines before the wanted section are ignored. The first matching
                             ' entry wins, and the search stops at the next section header.
-                            If strSectionFound Then
+                            If blnSectionFound Then
                                 'Split the line into Keys and Values
                                 Dim Keyvalue As String() = strCurrentLine.Split("=".ToCharArray(), 2)
                                 If Keyvalue(0).Trim.ToUpper = strEntryToBeFound Then
@@ -319,9 +319,9 @@ Partial Public Class SalFile
                 ' FileNotFoundException and the default is returned.
                 Dim SR As IO.TextReader = New IO.StreamReader(strFilePath)
                 Dim strCurrentLine As String
-                Dim strSectionFound As Boolean = False
+                Dim blnSectionFound As Boolean = False
                 ' This stays the default when the section or entry is absent.
-                Dim strValueRet As Long = lngDefault
+                Dim lngValueRet As Long = lngDefault
 
                 strSection = strSection.Trim.ToUpper
                 strEntryToBeFound = strEntryToBeFound.Trim.ToUpper
@@ -338,7 +338,7 @@ Partial Public Class SalFile
                             'This is a comment
                         ElseIf strCurrentLine.Substring(0, 1) = "[" Then
                             'We found a section
-                            If strSectionFound Then
+                            If blnSectionFound Then
                                 'We found the next section w/o the entry we were after
                                 Exit Do
                             End If
@@ -347,15 +347,15 @@ Partial Public Class SalFile
                             strCurrentLine = strCurrentLine.Trim
                             If strCurrentLine.ToUpper = strSection Then
                                 'We have found the section we were looking for
-                                strSectionFound = True
+                                blnSectionFound = True
                             End If
                         Else
-                            If strSectionFound Then
+                            If blnSectionFound Then
                                 'Split the line into Keys and Values
                                 Dim Keyvalue As String() = strCurrentLine.Split("=".ToCharArray(), 2)
                                 If Keyvalue(0).Trim.ToUpper = strEntryToBeFound Then
                                     'We found the entry we were looking for, Return its value
-                                    strValueRet = CLng(Keyvalue(1).Trim)
+                                    lngValueRet = CLng(Keyvalue(1).Trim)
                                     Exit Do
                                 End If
                             End If
@@ -364,7 +364,7 @@ Partial Public Class SalFile
 
                 Loop
                 SR.Close()
-                Return strValueRet
+                Return lngValueRet
 
             Catch fne As IO.FileNotFoundException 'no permissions
                 'No error is generated

@@ -394,7 +394,7 @@ Partial Public Class SalFile
   Public Shared Function VisFileCopy(ByVal sSourceFile As String, ByVal sTargetFile As String) As Long
 
     Dim wasTargetDir As Boolean
-    Dim sSourceFiles As Boolean
+    Dim sourceFiles As Boolean
     Dim targetFiles As Boolean
     Dim sourceDir As String
     Dim sourceFile As String
@@ -404,7 +404,7 @@ Partial Public Class SalFile
     Dim lFile As Long = 0
 
     Try
-      sSourceFiles = sSourceFile.Contains("*") Or sSourceFile.Contains("?")
+      sourceFiles = sSourceFile.Contains("*") Or sSourceFile.Contains("?")
       targetFiles = sTargetFile.Contains("*") Or sTargetFile.Contains("?")
       sourceDir = String.Empty
       sourceFile = String.Empty
@@ -441,7 +441,7 @@ Partial Public Class SalFile
         End If
       End If
 
-      If sSourceFiles Then
+      If sourceFiles Then
         sourceDir = sSourceFile.Substring(0, sSourceFile.LastIndexOf("\") + 1)
         Dim di As New DirectoryInfo(sourceDir)
         If Not di.Exists Then
@@ -525,7 +525,7 @@ Partial Public Class SalFile
   Public Shared Function VisFileExpand(ByVal sSourceFile As String, ByVal sTargetFile As String) As Long
 
     Dim wasTargetDir As Boolean
-    Dim sSourceFiles As Boolean
+    Dim sourceFiles As Boolean
     Dim targetFiles As Boolean
     Dim sourceDir As String
     Dim sourceFile As String
@@ -535,7 +535,7 @@ Partial Public Class SalFile
     Dim lFile As Long = 0
 
     Try
-      sSourceFiles = sSourceFile.Contains("*") Or sSourceFile.Contains("?")
+      sourceFiles = sSourceFile.Contains("*") Or sSourceFile.Contains("?")
       targetFiles = sTargetFile.Contains("*") Or sTargetFile.Contains("?")
       sourceDir = String.Empty
       sourceFile = String.Empty
@@ -561,7 +561,7 @@ Partial Public Class SalFile
         End If
       End If
 
-      If sSourceFiles Then
+      If sourceFiles Then
         sourceDir = sSourceFile.Substring(0, sSourceFile.LastIndexOf("\") + 1)
         Dim di As New DirectoryInfo(sourceDir)
         If Not di.Exists Then

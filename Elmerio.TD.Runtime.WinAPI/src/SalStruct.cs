@@ -398,8 +398,8 @@ namespace Elmerio.TD.Runtime.WinAPI
 		internal static Byte[] WordToByteArray(UInt16 wrd)
 		{
 			MemoryStream stream = new MemoryStream();
-			BinaryWriter reader = new BinaryWriter(stream);
-			reader.Write(wrd);
+			BinaryWriter writer = new BinaryWriter(stream);
+			writer.Write(wrd);
 			return stream.ToArray();
 		}
 
@@ -416,8 +416,8 @@ namespace Elmerio.TD.Runtime.WinAPI
 		internal static Byte[] DoubleToByteArray(double dbl)
 		{
 			MemoryStream stream = new MemoryStream();
-			BinaryWriter reader = new BinaryWriter(stream);
-			reader.Write(dbl);
+			BinaryWriter writer = new BinaryWriter(stream);
+			writer.Write(dbl);
 			return stream.ToArray();
 		}
 
@@ -431,8 +431,8 @@ namespace Elmerio.TD.Runtime.WinAPI
 		internal static Byte[] FloatToByteArray(float flt)
 		{
 			MemoryStream stream = new MemoryStream();
-			BinaryWriter reader = new BinaryWriter(stream);
-			reader.Write(flt);
+			BinaryWriter writer = new BinaryWriter(stream);
+			writer.Write(flt);
 			return stream.ToArray();
 		}
 
@@ -446,8 +446,8 @@ namespace Elmerio.TD.Runtime.WinAPI
 		internal static Byte[] IntToByteArray(Int32 intgr)
 		{
 			MemoryStream stream = new MemoryStream();
-			BinaryWriter reader = new BinaryWriter(stream);
-			reader.Write(intgr);
+			BinaryWriter writer = new BinaryWriter(stream);
+			writer.Write(intgr);
 			return stream.ToArray();
 		}
 
@@ -461,8 +461,8 @@ namespace Elmerio.TD.Runtime.WinAPI
 		internal static Byte[] LongToByteArray(Int64 lng)
 		{
 			MemoryStream stream = new MemoryStream();
-			BinaryWriter reader = new BinaryWriter(stream);
-			reader.Write(lng);
+			BinaryWriter writer = new BinaryWriter(stream);
+			writer.Write(lng);
 			return stream.ToArray();
 		}
 
@@ -476,8 +476,8 @@ namespace Elmerio.TD.Runtime.WinAPI
 		internal static Byte[] FarPointerToByteArray(UInt32 fp)
 		{
 			MemoryStream stream = new MemoryStream();
-			BinaryWriter reader = new BinaryWriter(stream);
-			reader.Write(fp);
+			BinaryWriter writer = new BinaryWriter(stream);
+			writer.Write(fp);
 			return stream.ToArray();
 		}
 
@@ -495,8 +495,8 @@ namespace Elmerio.TD.Runtime.WinAPI
 		internal static Byte[] StringToByteArray(string str)
 		{
 			MemoryStream stream = new MemoryStream();
-			BinaryWriter reader = new BinaryWriter(stream);
-			reader.Write(str);
+			BinaryWriter writer = new BinaryWriter(stream);
+			writer.Write(str);
 			return stream.ToArray();
 		}
 
