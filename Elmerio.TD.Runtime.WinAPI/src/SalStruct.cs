@@ -47,7 +47,7 @@ namespace Elmerio.TD.Runtime.WinAPI
 		{
 			try
 			{
-				return (byte) strBuffer[nOffset];
+				return strBuffer[nOffset];
 			}
 			catch (Exception ex)
 			{
