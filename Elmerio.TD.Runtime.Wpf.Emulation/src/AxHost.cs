@@ -326,11 +326,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		{
 			get
 			{
-				return Utils.GetTop(this) + Utils.GetSize(this).Height;
+				return Utils.GetBottom(this);
 			}
 			set
 			{
-				Utils.SetTop(this, value - Utils.GetSize(this).Height);
+				Utils.SetBottom(this, value);
 			}
 		}
 

@@ -1039,8 +1039,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         #region IRect
         public double Bottom
         {
-            get { return Utils.GetTop(this) + Size.Height; }
-            set { Utils.SetTop(this, value - Size.Height); }
+            get { return Utils.GetBottom(this); }
+            set { Utils.SetBottom(this, value); }
         }
         #endregion
         #region IVisualControl

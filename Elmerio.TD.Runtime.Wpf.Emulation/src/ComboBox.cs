@@ -494,11 +494,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             // Reads the bottom edge, the top position plus the height.
             get
             {
-                return Utils.GetTop(this) + Utils.GetSize(this).Height;
+                return Utils.GetBottom(this);
             }
             set
             {
-                Utils.SetTop(this, value - Utils.GetSize(this).Height);
+                Utils.SetBottom(this, value);
             }
         }
 

@@ -245,11 +245,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             get
             {
                 // Bottom is the top coordinate plus the current height; assigning it moves the label.
-                return Utils.GetTop(this) + Utils.GetSize(this).Height;
+                return Utils.GetBottom(this);
             }
             set
             {
-                Utils.SetTop(this, value - Utils.GetSize(this).Height);
+                Utils.SetBottom(this, value);
             }
         }
 

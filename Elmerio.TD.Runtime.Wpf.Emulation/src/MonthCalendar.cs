@@ -227,7 +227,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		public bool FontStrikethrough { get; set; }
 
 		[System.ComponentModel.Browsable(false)]
-		public double Bottom { get { return Top + Size.Height; } set { Top = value - Size.Height; } }
+		public double Bottom { get { return Utils.GetBottom(this); } set { Utils.SetBottom(this, value); } }
 		[System.ComponentModel.Browsable(false)]
 		public ControlList Controls { get { return controls; } }
 		[System.ComponentModel.Browsable(false)]

@@ -770,8 +770,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		[Browsable(false)]
 		public double Bottom
 		{
-			get{ return Utils.GetTop(this) + Utils.GetSize(this).Height;}
-			set{ Utils.SetTop(this, value - Utils.GetSize(this).Height);}
+			get{ return Utils.GetBottom(this);}
+			set{ Utils.SetBottom(this, value);}
 		}
 
 		[Browsable(false)]
