@@ -442,16 +442,17 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
     /// Expands only the first node with matching text among siblings; duplicate labels restore just
     /// the first.
     /// </summary>
-    private void RestoreExpandedItem(ItemCollection items, string text)
+    private TreeNode RestoreExpandedItem(ItemCollection items, string text)
     {
       foreach (TreeNode item in items)
       {
         if (item.Text == text)
         {
           item.Expanded = true;
-          return;
+          return item;
         }
       }
+      return null;
     }
 
     /// <summary>
@@ -466,59 +467,31 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
     /// <summary>
     /// Collapses this level first so only saved nodes end up expanded. A non-numeric entry at index
-    /// stops restoring here.
+    /// stops restoring here. Items is null below a saved node that no longer exists: its data is
+    /// read past. Returns the index after this level's data.
     /// </summary>
-    private void RestoreExpandedItems(ItemCollection items, string[] state, int index)  
+    private int RestoreExpandedItems(ItemCollection items, string[] state, int index)  
     {
       // First collapse any expanded nodes
-      foreach (TreeNode treeNode in items)
-      {
-        treeNode.Expanded = false;
-      }
-
-      int count;
-      if (int.TryParse(state[index], out count))
-      {
-        // Now expand those nodes that were expanded when save state
-        index++;
-        for (int i = 0; i < count && index < state.Length; i++)
-        {
-          // Restores one saved node and its own child data, then continues after that data.
-          index = RestoreExpandedEntry(items, state, index);
-        }
-      }
-    }
-
-    /// <summary>
-    /// Restores one saved entry (its text, then its child data) and returns the index after it.
-    /// </summary>
-    private int RestoreExpandedEntry(ItemCollection items, string[] state, int index)
-    {
-      TreeNode match = null;
       if (items != null)
       {
-        RestoreExpandedItem(items, state[index]);
-        foreach (TreeNode item in items)
+        foreach (TreeNode treeNode in items)
         {
-          if (item.Text == state[index])
-          {
-            match = item;
-            break;
-          }
+          treeNode.Expanded = false;
         }
       }
-      index++;
-      if (match != null)
-      {
-        foreach (TreeNode child in match.Items)
-          child.Expanded = false;
-      }
+
       int count;
       if (index >= state.Length || !int.TryParse(state[index], out count))
         return state.Length;
+      // Now expand those nodes that were expanded when save state
       index++;
       for (int i = 0; i < count && index < state.Length; i++)
-        index = RestoreExpandedEntry(match != null ? match.Items : null, state, index);
+      {
+        // Restores one saved node, then its own child data, and continues after that data.
+        TreeNode match = items != null ? RestoreExpandedItem(items, state[index]) : null;
+        index = RestoreExpandedItems(match != null ? match.Items : null, state, index + 1);
+      }
       return index;
     }
 
