@@ -44,6 +44,15 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
             return false;
         }
 
+        /// <summary>
+        /// The name a parameter takes in the generated SAL code: a reserved word gets a leading "_",
+        /// so "Set" becomes "_Set".
+        /// </summary>
+        public static string SalParameterName(string name)
+        {
+            return IsReserveWord(name) ? "_" + name : name;
+        }
+
         public static bool IsReserveWord(string value)
         {
             foreach (string word in TD_RESERVE_WORDS)

@@ -464,7 +464,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
         protected virtual bool SerializeSimpleType(CSalFunction function, ParameterInfo parameter, SalDataType salType)
         {
             bool rc = false;
-            string p_name = Common.IsReserveWord(parameter.Name) ? "_" + parameter.Name : parameter.Name;
+            string p_name = Common.SalParameterName(parameter.Name);
             Type parameterType = parameter.ParameterType;
             if (parameterType.IsByRef)
             {
@@ -692,7 +692,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
         protected virtual bool DeserializeComplexType(CSalFunction function, ParameterInfo parameter, SalDataType salType)
         {
             bool rc = true;
-            string p_name = string.IsNullOrEmpty(parameter.Name) ? SAL_RETURN_PARAMETER_NAME : Common.IsReserveWord(parameter.Name) ? "_" + parameter.Name : parameter.Name;
+            string p_name = string.IsNullOrEmpty(parameter.Name) ? SAL_RETURN_PARAMETER_NAME : Common.SalParameterName(parameter.Name);
             Type parameterType = parameter.ParameterType;
             if (parameterType.IsByRef)
             {

@@ -51,7 +51,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 							// Out and by-ref parameters both become reference variables in TD.
 							isRef = param.IsOut || param.ParameterType.IsByRef;
 
-							sclVariable = ConvertParameterToSalVariable( Common.IsReserveWord( param.Name ) ? "_" + param.Name : param.Name, param.ParameterType, isRef );
+							sclVariable = ConvertParameterToSalVariable( Common.SalParameterName(param.Name), param.ParameterType, isRef );
 
 							function.AddParameter( sclVariable );
 						}

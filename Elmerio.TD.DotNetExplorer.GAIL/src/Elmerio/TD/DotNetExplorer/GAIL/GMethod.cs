@@ -222,7 +222,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 						else
 						{
 							this.DeserializeSimpleType(function, SalDataType.Binary,
-								Common.IsReserveWord(parameter.Name) ? "_" + parameter.Name : parameter.Name, 0);
+								Common.SalParameterName(parameter.Name), 0);
 						}						
 					}
 					else if (TypeMap.ToSalType(elementType) == SalDataType.ADK)
@@ -232,7 +232,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 					else
 					{
 						this.DeserializeSimpleType(function, TypeMap.ToSalType(elementType),
-							Common.IsReserveWord(parameter.Name) ? "_" + parameter.Name : parameter.Name, 0);
+							Common.SalParameterName(parameter.Name), 0);
 					}
 				}
 			}

@@ -64,7 +64,7 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 						outOrRef = parameter.IsOut || parameter.ParameterType.IsByRef;
 
 						//* Convert the parameter type to Elmerio Sal data type respresented by SalVariable
-						CSalVariable salParameter = this.ConvertParameterToSalVariable(Common.IsReserveWord(parameter.Name) ? "_" + parameter.Name : parameter.Name,
+						CSalVariable salParameter = this.ConvertParameterToSalVariable(Common.SalParameterName(parameter.Name),
 							parameter.ParameterType, outOrRef);
 
 						//* Add the parameter to salFunction
