@@ -111,7 +111,7 @@ Public NotInheritable Class SalRep
             MSS.SalTrace.WriteLine("SalRep", "ReportDlgOptions", "Object is null", Diagnostics.TraceLevel.Warning)
             Return False
         End If
-        If Not TypeOf obj Is Report.ISalReportWindow Then
+        If Not TypeOf obj Is SalReportWindow Then
             MSS.SalTrace.WriteLine("SalRep", "ReportDlgOptions", "Object is not the correct type", Diagnostics.TraceLevel.Warning)
             Return False
         End If
