@@ -28,7 +28,7 @@ Public Class cReportFormulas
     ''' Returns False when no document is attached, when no expression comes back, or when the
     ''' call throws.
     ''' </summary>
-    Public Function CreateFormula(ByVal formula As cReportFormula, ByVal sName As String, ByVal sExpression As String) As Boolean
+    Public Function CreateFormula(ByRef formula As cReportFormula, ByVal sName As String, ByVal sExpression As String) As Boolean
         Dim bResult As Boolean = False
         Try
             If Not myReport Is Nothing Then
@@ -52,7 +52,7 @@ Public Class cReportFormulas
     ''' Looks up an existing expression by index. The index is not range checked here; a Nothing
     ''' result gives False rather than an error.
     ''' </summary>
-    Public Function AttachFormula(ByVal formula As cReportFormula, ByVal nIndex As Long) As Boolean
+    Public Function AttachFormula(ByRef formula As cReportFormula, ByVal nIndex As Long) As Boolean
         Dim bResult As Boolean = False
         Try
             If Not myReport Is Nothing Then
@@ -111,7 +111,7 @@ Public Class cReportGroup
     ''' the document must be attached, and the block is given the same document this group
     ''' holds.
     ''' </summary>
-    Public Function AttachBlock(ByVal block As cReportBlock, ByVal nBlockType As Long) As Boolean
+    Public Function AttachBlock(ByRef block As cReportBlock, ByVal nBlockType As Long) As Boolean
         Dim bResult As Boolean = False
         Try
             If Not myGroup Is Nothing And Not myReport Is Nothing Then
@@ -134,7 +134,7 @@ Public Class cReportGroup
     ''' Makes a new block of the given type in the group. The preconditions and the document
     ''' hand-off are the same as in AttachBlock.
     ''' </summary>
-    Public Function CreateBlock(ByVal block As cReportBlock, ByVal nBlockType As Long) As Boolean
+    Public Function CreateBlock(ByRef block As cReportBlock, ByVal nBlockType As Long) As Boolean
         Dim bResult As Boolean = False
         Try
             If Not myGroup Is Nothing And Not myReport Is Nothing Then
@@ -274,7 +274,7 @@ Public Class cReportLine
     ''' Looks up a field on the line by index. No range check is done here, and a Nothing result
     ''' returns False.
     ''' </summary>
-    Public Function AttachField(ByVal field As cReportField, ByVal nFieldIndex As Long) As Boolean
+    Public Function AttachField(ByRef field As cReportField, ByVal nFieldIndex As Long) As Boolean
         Dim bResult As Boolean = False
         Try
             If Not myLine Is Nothing Then
@@ -297,7 +297,7 @@ Public Class cReportLine
     ''' Wraps the formula currently set on the line; returns False when the line gives back
     ''' none.
     ''' </summary>
-    Public Function AttachObjectFormula(ByVal formula As cReportFormula) As Boolean
+    Public Function AttachObjectFormula(ByRef formula As cReportFormula) As Boolean
         Dim bResult As Boolean = False
         Try
             If Not myLine Is Nothing Then
@@ -320,7 +320,7 @@ Public Class cReportLine
     ''' Adds a new field to the line and wraps it; returns False when the line gives back no
     ''' field.
     ''' </summary>
-    Public Function CreateField(ByVal field As cReportField) As Boolean
+    Public Function CreateField(ByRef field As cReportField) As Boolean
         Dim bResult As Boolean = False
         Try
             If Not myLine Is Nothing Then
@@ -483,7 +483,7 @@ Public Class cPrinters
     ''' without throwing. On an exception the wrapper keeps its earlier values and False is
     ''' returned.
     ''' </summary>
-    Public Function GetDefaultPrinter(ByVal printer As cPrinter) As Boolean
+    Public Function GetDefaultPrinter(ByRef printer As cPrinter) As Boolean
         Dim bResult As Boolean = False
         Try
             Dim sDevice As String = String.Empty
