@@ -759,7 +759,7 @@ Public Class SalReport
 
     Dim myGrid As Windows.ISalGrid
     Dim leftSide As Boolean = True
-    Dim rptTable As ReportDocument
+    Dim rptTable As ReportDocument = Nothing
     Dim labelNumber As Integer
     Dim aColumn As Windows.SalColumn
     Dim labelName As String = String.Empty
@@ -846,6 +846,11 @@ Public Class SalReport
     Catch ex As Exception
       SalTrace.WriteLine("SalReport", "TableCreate", ex.Message, TraceLevel.Warning)
       Return (False)
+    Finally
+      If rptTable IsNot Nothing Then
+        rptTable.Close()
+        rptTable.Dispose()
+      End If
     End Try
 
   End Function
@@ -1140,12 +1145,11 @@ Public Class SalReport
       If File.Exists(candidateFile) Then
         fileExists = True
         reportFile = candidateFile
-        ' The .RPT and .RDLC tests are case-sensitive and match the upper-case extensions
-        ' appended above; .QRP and .CQT are compared upper-cased. A found file that matches none
+        ' All extension tests compare the upper-cased file name. A found file that matches none
         ' of these leaves currentReportingTool at its previous value.
-        If candidateFile.EndsWith(".RPT") Then
+        If candidateFile.ToUpper.EndsWith(".RPT") Then
           SalReport.currentReportingTool = SalReport.ReportingToolName.CrystalReports
-        ElseIf candidateFile.EndsWith(".RDLC") Then
+        ElseIf candidateFile.ToUpper.EndsWith(".RDLC") Then
           SalReport.currentReportingTool = SalReport.ReportingToolName.MicrosoftRDL
         ElseIf candidateFile.ToUpper.EndsWith(".QRP") OrElse candidateFile.ToUpper.EndsWith(".CQT") Then
           SalReport.currentReportingTool = SalReport.ReportingToolName.ReportBuilder
@@ -1187,6 +1191,9 @@ Public Class SalReport
 
     ' Each visible column appends a comma and its index; Substring(1) drops the leading comma,
     ' so visible indexes 1, 3 and 4 give "1,3,4".
+    If result.Length = 0 Then
+      Return String.Empty
+    End If
     Return result.Substring(1)
   End Function
 

@@ -63,6 +63,14 @@ Public Class SalReportFileTests
         Assert.Equal(Path.Combine(Folder, "Sales.qrp"), reportFile)
         Assert.Equal(SalReport.ReportingToolName.ReportBuilder, CurrentTool())
         Assert.Equal(0D, lngErr.Value)
+
+        ' A Crystal file found where it was named is told by its extension in any case.
+        SalReport.ReportingTool = SalReport.ReportingToolName.Unspecified
+        Directory.CreateDirectory("sub")
+        File.WriteAllText(Path.Combine("sub", "Orders.rpt"), "")
+        reportFile = Path.Combine(Folder, "sub", "Orders.rpt")
+        Assert.True(Validate(reportFile, lngErr))
+        Assert.Equal(SalReport.ReportingToolName.CrystalReports, CurrentTool())
     End Sub
 
     <Fact>

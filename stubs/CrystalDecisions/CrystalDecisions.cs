@@ -59,6 +59,11 @@ namespace CrystalDecisions.CrystalReports.Engine
 			}
 		}
 
+		/// <summary>Load reads the whole file and keeps no handle open, so there is nothing to release.</summary>
+		public void Close() { }
+
+		public void Dispose() { }
+
 		public void SetDataSource(DataSet dataSet) { DataSource = dataSet; }
 
 		/// <summary>Parameter names match without regard to case.</summary>
