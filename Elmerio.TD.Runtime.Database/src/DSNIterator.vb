@@ -31,6 +31,8 @@ End Class
 Friend Class DSNIterator
     Private Const ERROR_SUCCESS As Long = 0
 
+    Private Declare Function RegCloseKey Lib "advapi32.dll" (hKey As UIntPtr) As Integer
+
     ''' <summary>
     ''' Appends every non-empty value name under the ODBC Data Sources key of one hive and
     ''' registry view. If the key cannot be opened, the list is left unchanged.
@@ -88,6 +90,7 @@ Friend Class DSNIterator
                   IntPtr.Zero,
                   IntPtr.Zero)
             End While
+            RegCloseKey(openedKey)
         End If
     End Sub
 
