@@ -10,11 +10,9 @@ Public Class Db2OleDbADOImplementation
 
     Public Overrides Function OriginalTypeToProviderType(ByVal orig As OriginalParamType, ByVal serverVersion As String) As Integer
         Select Case orig
-            Case OriginalParamType.NumberParam
-            Case OriginalParamType.FloatParam
+            Case OriginalParamType.NumberParam, OriginalParamType.FloatParam
                 Return OleDb.OleDbType.Double
-            Case OriginalParamType.RealParam
-            Case OriginalParamType.IntegerParam
+            Case OriginalParamType.RealParam, OriginalParamType.IntegerParam
                 Return OleDb.OleDbType.BigInt
             Case OriginalParamType.DateParam
                 ' Compared as strings, so the version must be zero-padded: "07.02.0000"
@@ -35,6 +33,7 @@ Public Class Db2OleDbADOImplementation
         Return OleDb.OleDbType.Double
     End Function
     Public Overrides Function GetOleDBLongType() As DbType
+        ' Read as an OleDbType, 20 is OleDbType.BigInt, the signed 64-bit type.
         Return DbType.UInt64
     End Function
     Public Overrides Function GetOleDbDateType() As OleDb.OleDbType
