@@ -188,9 +188,8 @@ Public Class GenericADOImplementation
                     Case OriginalParamType.DateParam : providerDatatype = 93 'SQL_TYPE_TIMESTAMP
                     Case OriginalParamType.StringParam : providerDatatype = 12 'SQL_VARCHAR
                 End Select
-            End If
-            ' When a provider type is known, the DbType set above is replaced.
-            If providerDatatype <> 0 Then
+            Else
+                ' When a provider type is given, the DbType set above is replaced.
                 param.DbType = CType(OriginalTypeToProviderType(CType(providerDatatype, OriginalParamType), ""), DbType)
             End If
         End If
