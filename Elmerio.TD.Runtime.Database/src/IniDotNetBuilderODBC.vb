@@ -43,6 +43,7 @@ Public Class IniDotNetBuilderODBC
 
 					If theRest.ToUpper.StartsWith("DSN") Then
 						bdsnEntry = True
+						theRest = theRest.Substring(theRest.IndexOf("=") + 1).Trim()
 					Else
 						' do nothing for now.  This is where we would determine whether the odbcEntry is a database, server, 
 						' password string like 'DATABASE="SQLODB32\ODBCLeakCheck\my_link.mdb";UID="Admin";PWD=""'
