@@ -30,7 +30,7 @@ Public Class IniDotNetBuilderOracle
 							Throw New Exception("Error in sql.ini ORAGTWY section, unknown format specified for remotedbname setting.   Known formats are 'remotedbname=<alias>,@tns:<tnsname>' and 'remotedbname=<alias>,@<tnsname>'.")
 						End If
 
-						oracleTnsName.Trim()
+						oracleTnsName = oracleTnsName.Trim()
 
 						For Each remoteName As String In remoteDbName
 							If remoteName.Trim.ToLower = databaseName.Trim.ToLower Then
