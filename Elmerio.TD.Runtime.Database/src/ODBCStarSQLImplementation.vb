@@ -10,6 +10,7 @@ Public Class ODBCStarSQLImplementation
     Public Overrides Function OriginalTypeToProviderType(ByVal orig As OriginalParamType, ByVal serverVersion As String) As Integer
         Select Case orig
             Case OriginalParamType.RealParam
+                Return Odbc.OdbcType.Int
             Case OriginalParamType.IntegerParam
                 Return Odbc.OdbcType.Int
             Case Else
@@ -26,7 +27,7 @@ Public Class ODBCStarSQLImplementation
     End Function
 
     ''' <summary>
-    ''' Widths match the strings from TweakDateParam: "yyyy-MM-dd hh:mm:ss.ffffff" is 26
+    ''' Widths match the strings from TweakDateParam: "yyyy-MM-dd HH:mm:ss.ffffff" is 26
     ''' characters and "yyyy-MM-dd" is 10.
     ''' </summary>
     Public Overrides Sub ResetDateSizeAsNeeded(ByVal providerDatatype As Integer, ByRef paramSize As Integer)
@@ -42,7 +43,7 @@ Public Class ODBCStarSQLImplementation
     ''' </summary>
     Public Overrides Sub TweakDateParam(ByRef param As System.Data.IDataParameter, ByRef inValue As SalSystem.SalDate, ByVal ProviderDbType As Integer, ByVal nullData As Boolean, ByVal remoteConnection As Boolean)
         If ProviderDbType = Odbc.OdbcType.DateTime Then
-            param.Value = inValue.Value.ToString("yyyy-MM-dd hh:mm:ss.ffffff")
+            param.Value = inValue.Value.ToString("yyyy-MM-dd HH:mm:ss.ffffff")
         ElseIf ProviderDbType = Odbc.OdbcType.Date Then
             param.Value = inValue.Value.ToString("yyyy-MM-dd")
         End If
