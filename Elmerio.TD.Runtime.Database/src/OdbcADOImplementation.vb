@@ -92,11 +92,9 @@ Public Class OdbcADOImplementation
         Select Case orig
             Case OriginalParamType.BlobParam
                 Return Odbc.OdbcType.VarBinary
-            Case OriginalParamType.FloatParam
-            Case OriginalParamType.NumberParam
+            Case OriginalParamType.FloatParam, OriginalParamType.NumberParam
                 Return Odbc.OdbcType.Decimal
-            Case OriginalParamType.RealParam
-            Case OriginalParamType.IntegerParam
+            Case OriginalParamType.RealParam, OriginalParamType.IntegerParam
                 Return Odbc.OdbcType.Numeric
             Case OriginalParamType.DateParam
                 Return Odbc.OdbcType.DateTime
