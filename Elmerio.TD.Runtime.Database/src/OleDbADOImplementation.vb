@@ -92,11 +92,9 @@ Public Class OleDbADOImplementation
         Select Case orig
             Case OriginalParamType.BlobParam
                 Return OleDb.OleDbType.VarBinary
-            Case OriginalParamType.FloatParam
-            Case OriginalParamType.NumberParam
+            Case OriginalParamType.FloatParam, OriginalParamType.NumberParam
                 Return OleDb.OleDbType.Decimal
-            Case OriginalParamType.RealParam
-            Case OriginalParamType.IntegerParam
+            Case OriginalParamType.RealParam, OriginalParamType.IntegerParam
                 Return OleDb.OleDbType.Numeric
             Case OriginalParamType.DateParam
                 Return OleDb.OleDbType.Date
@@ -231,7 +229,7 @@ Public Class OleDbADOImplementation
     ''' left as it is.
     ''' </summary>
     Public Overrides Sub TweakDateParam(ByRef param As System.Data.IDataParameter, ByRef inValue As SalSystem.SalDate, ByVal ProviderDbType As Integer, ByVal nullData As Boolean, ByVal remoteConnection As Boolean)
-        If inValue.IsNull AndAlso CType(param, OleDb.OleDbParameter).OleDbType = OleDb.OleDbType.Date Then
+        If inValue.IsNull AndAlso If(remoteConnection, param.DbType = DbType.Date, CType(param, OleDb.OleDbParameter).OleDbType = OleDb.OleDbType.Date) Then
             param.Value = DBNull.Value
         End If
     End Sub
