@@ -69,7 +69,7 @@ Friend Structure SalParameter
             ' that Store has already set are returned unchanged.
             If myADODatatype = DbType.AnsiString Then
                 Select Case myOriginalDatatype
-                    Case OriginalParamType.LongParam
+                    Case OriginalParamType.LongParam, OriginalParamType.SalLongParam
                         Select Case myProviderType
                             Case ProviderType.Sybase
                                 myADODatatype = DbType.Int64
@@ -193,8 +193,11 @@ Friend Structure SalParameter
             myValue = newValue
             If newSize Then
                 mySize = newSize
+            ElseIf TypeOf newValue Is Byte() Then
+                ' With no size given, a byte array uses its own length.
+                mySize = DirectCast(newValue, Byte()).Length
             Else
-                ' With no size given, the length of the value's text form is used.
+                ' Other values with no size given use the length of their text form.
                 mySize = newValue.ToString().Length
             End If
             myADODatatype = DbType.Binary

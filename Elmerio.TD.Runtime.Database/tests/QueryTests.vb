@@ -48,6 +48,14 @@ Public Class QueryTests
         Exec(h, "SELECT id FROM sal_items WHERE amount > 30.E-1 INTO :nId", vars)
         Assert.True(Sql.GetResultSetCount(h, rows))
         Assert.Equal(1L, rows.Value)
+
+        ' A Binary variable is bound whole.
+        Exec(h, "CREATE TEMPORARY TABLE sal_data (data " & If(database = PG, "bytea", "blob") & ")")
+        vars.bData = New Byte(19) {}
+        Exec(h, "INSERT INTO sal_data (data) VALUES (:bData)", vars)
+        Exec(h, "SELECT octet_length(data) FROM sal_data INTO :nCount", vars)
+        Assert.True(Sql.FetchNext(h, status, vars.Context))
+        Assert.Equal(20L, vars.nCount.Value)
         Sql.Disconnect(h)
     End Sub
 

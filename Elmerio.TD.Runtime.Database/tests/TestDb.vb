@@ -13,6 +13,7 @@ Public Class SalVars
     Public nAmount As SalDecimal
     Public dtWhen As SalDate
     Public nCount As SalLong
+    Public bData As Byte()
 
     Public Function LateGet(ByVal varName As String) As Object Implements IVariableLookup.LateGet
         Return LateGet(varName, True)
