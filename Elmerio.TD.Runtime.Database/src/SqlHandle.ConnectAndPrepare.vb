@@ -124,6 +124,8 @@ Partial Public Class SqlHandle
                                 SalConnection.UseRemoteConnections = True
                                 myConnection = New SalConnection(strOldConnectStr, myDataProvider, connection)
                                 myConnection.Open()
+                            Else
+                                Throw
                             End If
                         End Try
                     Else
@@ -787,7 +789,7 @@ l2:                 retVal = False
             myCurStatement.ReplaceIntos(intoList)
 
         Catch e As Exception
-            Return retVal
+            Return False
         End Try
 
         Return retVal
@@ -842,6 +844,9 @@ l2:                 retVal = False
     Public Function OraPLSQLPrepare(ByVal curPLSQL As SqlStatement, ByVal useErrException As Boolean) As Boolean
         Dim retVal As Boolean
         If curPLSQL IsNot Nothing Then
+            If myConnection Is Nothing Then
+                Return False
+            End If
             Dim strPLSQL As String
             curPLSQL.ProviderType = myConnection.DataProvider
             ' Only ORACLE and ORAOLEDB are handled. Other databases return False without
@@ -894,6 +899,7 @@ l2:                 retVal = False
 
                     retVal = CInt(dbParam.Value)
                     status.Value = retVal
+                    OdrGetReturnStatus = True
                 End If
             End If
         End If
