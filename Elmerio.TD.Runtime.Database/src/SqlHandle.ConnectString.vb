@@ -82,7 +82,7 @@ Partial Public Class SqlHandle
     Public Function GetResultSetCount(ByRef rowCount As Elmerio.TD.Runtime.SalSystem.SalDecimal, _
                                       ByVal useErrException As Boolean) As Boolean
         Dim lngRowCount As SalLong = New SalLong(0)
-        Dim flag As Boolean = Me.GetResultSetCount(lngRowCount)
+        Dim flag As Boolean = Me.GetResultSetCount(lngRowCount, useErrException)
         rowCount.Value = lngRowCount.Value
         Return flag
     End Function
@@ -295,6 +295,7 @@ Partial Public Class SqlHandle
                 ' and myDataProvider.
                 myConnection.dbImplementation.GetDatabaseType(myDatabase, myConnection, myDataProvider)
             End If
+            Return True
         Catch ex As Exception
             SalTrace.WriteLine("SqlHandle", "RetrieveDatabaseType", ex.Message, TraceLevel.Error)
             Return False
@@ -326,11 +327,12 @@ Partial Public Class SqlHandle
         ' before the flag is set, so the box can appear again on the next call.
         Static blnErrorShown As Boolean
         Dim blnResult As Boolean
+        Dim iniFile As Integer = 0
         Try
             ' Reset first so that only a Retry answer in one of the message boxes below makes
             ' the caller try again.
             retry = False
-            Dim iniFile As Integer = FreeFile()
+            iniFile = FreeFile()
             Dim connectionFilePath As String = DBINI
 
             ' The file is looked up in this order: the DBINI property, then the DbIniFullPath
@@ -407,6 +409,7 @@ Partial Public Class SqlHandle
                 End If
                 SignalError(Me, 3703, "Missing configuration file entry", Nothing, lastKnownError, False, "CONNECT", blnResult)
                 SalTrace.WriteLine("SqlHandle", "FetchDBConnectString", "Missing win32client.dll section from db.ini.", TraceLevel.Info)
+                FileClose(iniFile)
 
                 Return False
             End If
@@ -414,6 +417,7 @@ Partial Public Class SqlHandle
             If colLines.Count = 0 Then
                 SignalError(Me, 9275, "No COMDLL configuration parameter specified", Nothing, lastKnownError, False, "CONNECT", blnResult)
                 SalTrace.WriteLine("SqlHandle", "FetchDBConnectString", "Missing win32client.dll section from db.ini.", TraceLevel.Info)
+                FileClose(iniFile)
                 Return False
             End If
 
@@ -527,6 +531,7 @@ Partial Public Class SqlHandle
             Return True
         Catch ex As Exception
             SalTrace.WriteLine("SqlHandle", "FetchDBConnectString", ex.Message, TraceLevel.Error)
+            If iniFile <> 0 Then FileClose(iniFile)
             Return False
         End Try
     End Function
