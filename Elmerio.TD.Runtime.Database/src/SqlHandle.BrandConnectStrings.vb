@@ -125,9 +125,9 @@ Partial Public Class SqlHandle
             remoteDbPrefix = ReturnRemoteDbName(strTemp)
             If (strTemp.ToLower.StartsWith(remoteDbPrefix + strDatabaseName.ToLower + ",")) OrElse (strTemp.ToLower.StartsWith(remoteDbPrefix + "*,")) Then
                If strTemp.ToLower.StartsWith(remoteDbPrefix + "*,") Then
-                  strTemp = strTemp.Substring(remoteDbPrefix.Length)
+                  strTemp = strTemp.Substring(remoteDbPrefix.Length + 1)
                Else
-                  strTemp = strTemp.Substring(remoteDbPrefix.Length - 1 + strDatabaseName.Length)
+                  strTemp = strTemp.Substring(remoteDbPrefix.Length + strDatabaseName.Length)
                End If
                If Not strTemp.StartsWith(",dsn=") Then
                   ' Produce a data source name based on the alias name
@@ -166,7 +166,7 @@ Partial Public Class SqlHandle
             Sal.ShowError("No SERVERPATH has been specified in the DB.INI file. At least one SERVERPATH is required.", "SQLWS32")
             SignalError(Me, 9282, "General error", Nothing, lastKnownError, False, "CONNECT", False)
             SalTrace.WriteLine("SqlHandle", "FetchSQLBaseConnectString", "Empty win32client.ws32 section in db.ini.", TraceLevel.Info)
-            Return (mustFindDB)
+            Return (Not mustFindDB)
          End If
          ' Same substitute collection rebuild as in the other lookups.
          substituteList = Nothing
