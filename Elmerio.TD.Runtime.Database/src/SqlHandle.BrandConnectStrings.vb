@@ -57,9 +57,9 @@ Partial Public Class SqlHandle
             ' section order decides between a specific entry and a wildcard.
             If (strTemp.ToLower.StartsWith(remoteDbPrefix + strDatabaseName.ToLower + ",")) OrElse (strTemp.ToLower.StartsWith(remoteDbPrefix + "*,")) Then
                If strTemp.ToLower.StartsWith(remoteDbPrefix + "*,") Then
-                  strTemp = strTemp.Substring(remoteDbPrefix.Length + 1)
+                  strTemp = strTemp.Substring(remoteDbPrefix.Length + 2)
                Else
-                  strTemp = strTemp.Substring(remoteDbPrefix.Length + strDatabaseName.Length)
+                  strTemp = strTemp.Substring(remoteDbPrefix.Length + strDatabaseName.Length + 1)
                End If
                ' Without a comma there is no server/catalog split. This returns False even when
                ' mustFindDB is False.
@@ -324,9 +324,9 @@ Partial Public Class SqlHandle
             ' A line naming the alias or *, whichever comes first, matches.
             If (strTemp.ToLower.StartsWith(remoteDbPrefix + strDatabaseName.ToLower + ",")) OrElse (strTemp.ToLower.StartsWith(remoteDbPrefix + "*,")) Then
                If strTemp.ToLower.StartsWith(remoteDbPrefix + "*,") Then
-                  strTemp = strTemp.Substring(remoteDbPrefix.Length + 1)
+                  strTemp = strTemp.Substring(remoteDbPrefix.Length + 2)
                Else
-                  strTemp = strTemp.Substring(remoteDbPrefix.Length + strDatabaseName.Length)
+                  strTemp = strTemp.Substring(remoteDbPrefix.Length + strDatabaseName.Length + 1)
                End If
                If InStr(strTemp, ",") <= 0 Then
                   SignalError(Me, 3703, "Misformed remotedbname line in ifxgtwy section of db.ini", Nothing, lastKnownError, False, "CONNECT", False)
@@ -391,9 +391,9 @@ Partial Public Class SqlHandle
             ' A line naming the alias or *, whichever comes first, matches.
             If (strTemp.ToLower.StartsWith(remoteDbPrefix + strDatabaseName.ToLower + ",")) OrElse (strTemp.ToLower.StartsWith(remoteDbPrefix + "*,")) Then
                If strTemp.ToLower.StartsWith(remoteDbPrefix + "*,") Then
-                  strTemp = strTemp.Substring(remoteDbPrefix.Length + 1)
+                  strTemp = strTemp.Substring(remoteDbPrefix.Length + 2)
                Else
-                  strTemp = strTemp.Substring(remoteDbPrefix.Length + strDatabaseName.Length)
+                  strTemp = strTemp.Substring(remoteDbPrefix.Length + strDatabaseName.Length + 1)
                End If
                ' This error text names sqlgtwdy although the line came from sybgtwy.
                If InStr(strTemp, ",") <= 0 Then

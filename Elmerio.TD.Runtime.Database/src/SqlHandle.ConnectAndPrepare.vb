@@ -568,11 +568,12 @@ l2:                 retVal = False
 
         Try
 
-            ' Grid queries need a connection of their own. GetExclusiveConnection can replace
-            ' myConnection, which is why it is checked again below.
+            ' Grid queries need a connection of their own. When none can be opened the query
+            ' fails and the shared connection stays in place.
             If (myCurStatement.Type = SqlStatement.SQLType.GridQuery) OrElse (myCurStatement.Type = SqlStatement.SQLType.GridQueryMixed) Then
                 If Not bHaveExclusiveConnection Then
                     GetExclusiveConnection()
+                    If Not bHaveExclusiveConnection Then Return False
                 End If
 
             End If

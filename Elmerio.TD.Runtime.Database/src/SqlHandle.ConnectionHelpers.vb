@@ -196,9 +196,8 @@ Partial Public Class SqlHandle
 	End Function
 
 	''' <summary>
-	''' Returns the key text before the first "=", for example "RemoteDBName=ORCL01" gives
-	''' "RemoteDBName". A line that starts with the key but has no "=" makes Substring throw. Inside
-	''' FetchOracleConnectString that ends in the catch block and a False result.
+	''' Returns the key text up to and including the first "=", for example "RemoteDBName=ORCL01"
+	''' gives "RemoteDBName=". A line that starts with the key but has no "=" gives an empty string.
 	''' </summary>
 	Public Shared Function ReturnRemoteDbName(ByRef Line As String) As String
 		Dim Ln As String = Line
@@ -210,7 +209,7 @@ Partial Public Class SqlHandle
 		Ln.Trim()
 
 		'Return RemoteDBName=
-		Ln = Ln.Substring(0, Ln.IndexOf("="))
+		Ln = Ln.Substring(0, Ln.IndexOf("=") + 1)
 
 		Return Ln
 	End Function
@@ -350,14 +349,17 @@ Partial Public Class SqlHandle
 				Me.bHaveExclusiveConnection = True
 			End If
 		Else
-			' If connecting fails, myConnection stays Nothing and the flag stays False. The shared
-			' connection is then held only in myOriginalConnection.
+			' If connecting fails, the flag stays False and the shared connection is put back in
+			' myConnection.
 			connected = Connect(False, True)
 			'to avoid collision with existing cursor.
 			If (connected) Then
 				Me.myConnection.Reserved = True
 				Me.bHaveExclusiveConnection = True
 			End If
+		End If
+		If (Not connected) Then
+			Me.myConnection = Me.myOriginalConnection
 		End If
 	End Sub
 	''' <summary>
