@@ -267,6 +267,7 @@ Friend Class SqlIniConnectionBuilder
 				Dim mapOfSections As HybridDictionary = New HybridDictionary
 				Dim currentListOfSectionLines As ArrayList = New ArrayList
 
+				Try
 				While iniFileHandle.Peek <> -1
 					lineContent = iniFileHandle.ReadLine
 					' Lines are trimmed before the blank, comment and section tests, so indented
@@ -322,7 +323,9 @@ Friend Class SqlIniConnectionBuilder
 					currentListOfSectionLines = New ArrayList
 				End If
 
-				iniFileHandle.Close()
+				Finally
+					iniFileHandle.Close()
+				End Try
 
 				Return mapOfSections
 			End Function
