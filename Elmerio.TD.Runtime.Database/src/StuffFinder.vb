@@ -55,7 +55,7 @@ Public Class StuffFinder
                 ' folder with a backslash.
                 Return m_TDReleaseDir & "Sqlbase"
             Else
-                Dim sqlbaseDirFromTDParent As String = Path.Combine(Directory.GetParent(m_TDReleaseDir).FullName, "Sqlbase")
+                Dim sqlbaseDirFromTDParent As String = Path.Combine(Directory.GetParent(m_TDReleaseDir.TrimEnd("\"c)).FullName, "Sqlbase")
                 If CheckSqlbase116Directory(sqlbaseDirFromTDParent) Then
                     Return sqlbaseDirFromTDParent
                 End If
@@ -79,7 +79,7 @@ Public Class StuffFinder
         Dim fileName As String = Path.Combine(dir, "sqlbapw.dll")
         If File.Exists(fileName) Then
             Dim info As FileVersionInfo = FileVersionInfo.GetVersionInfo(fileName)
-            Return info.FileMajorPart >= 11 And info.FileMinorPart >= 6
+            Return info.FileMajorPart > 11 OrElse (info.FileMajorPart = 11 AndAlso info.FileMinorPart >= 6)
         End If
 
         Return False
@@ -125,14 +125,15 @@ Public Class StuffFinder
             retVal = iniFilePath
         Else
             Dim keyStr As String = "Software\\Elmerio\\SQLWindows 6.1\\Settings"
-            Dim subKey As RegistryKey = Registry.CurrentUser.OpenSubKey(keyStr)
+            Using subKey As RegistryKey = Registry.CurrentUser.OpenSubKey(keyStr)
 
-            If Not subKey Is Nothing Then
-                Dim iniPath As Object = subKey.GetValue("IniFilePath")
-                If Not iniPath Is Nothing Then
-                    retVal = iniPath.ToString()
+                If Not subKey Is Nothing Then
+                    Dim iniPath As Object = subKey.GetValue("IniFilePath")
+                    If Not iniPath Is Nothing Then
+                        retVal = iniPath.ToString()
+                    End If
                 End If
-            End If
+            End Using
         End If
 
         Return retVal
@@ -151,14 +152,15 @@ Public Class StuffFinder
         Else
             Dim keyStr As String = "Software\\Elmerio\\SQLWindows 6.1\\"
 
-            Dim subKey As RegistryKey = Registry.CurrentUser.OpenSubKey(keyStr)
+            Using subKey As RegistryKey = Registry.CurrentUser.OpenSubKey(keyStr)
 
-            If Not subKey Is Nothing Then
-                Dim workDir As Object = subKey.GetValue("WorkDir")
-                If Not workDir Is Nothing Then
-                    retVal = workDir.ToString()
+                If Not subKey Is Nothing Then
+                    Dim workDir As Object = subKey.GetValue("WorkDir")
+                    If Not workDir Is Nothing Then
+                        retVal = workDir.ToString()
+                    End If
                 End If
-            End If
+            End Using
         End If
 
         If Not String.IsNullOrEmpty(retVal) Then
