@@ -70,8 +70,7 @@ Public Class SybaseADOImplementation
         Select Case orig
             Case OriginalParamType.BlobParam
                 Return Sybase.Data.AseClient.AseDbType.VarBinary
-            Case OriginalParamType.FloatParam
-            Case OriginalParamType.NumberParam
+            Case OriginalParamType.FloatParam, OriginalParamType.NumberParam
                 Return Sybase.Data.AseClient.AseDbType.Decimal
             Case OriginalParamType.RealParam
                 Return Sybase.Data.AseClient.AseDbType.Integer
