@@ -159,6 +159,8 @@ Namespace Global.Elmerio.TD.Runtime.Flat
             If (newEx.[GetType]().Name.Equals("SalAbortException") OrElse TypeOf newEx Is SalQuitException) Then
                 LastExceptionInfo.isAbort = True
             Else
+                LastExceptionInfo.isAbort = False
+
                 ' When the debug environment variable is set to any non-empty value, the innermost
                 ' exception is written to a log file. A debugger break is then requested.
                 If Not String.IsNullOrEmpty(enableDebug) Then
@@ -499,7 +501,7 @@ Namespace Global.Elmerio.TD.Runtime.Flat
                 Else
                     For Each referenced As AssemblyName In entryAssembly.GetReferencedAssemblies()
                         If referenced.Name = assemblyName Then
-                            Return Path.Combine(Path.GetDirectoryName(referenced.CodeBase.Substring(8)), filename)
+                            Return Path.Combine(Path.GetDirectoryName(Assembly.Load(referenced).Location), filename)
                         End If
                     Next
 
