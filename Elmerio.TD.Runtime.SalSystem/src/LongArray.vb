@@ -285,7 +285,7 @@ Public Class LongArray  '' Long Array
     Public Function VisArraySort(ByVal sortOrder As Long) As Long
         ' Any nonzero sortOrder sorts descending. Storage positions 0 through
         ' IndexDim0(UpperBound(0)) are sorted. On any rank but one the Long() cast throws, and
-        ' that is traced and swallowed like any other exception here.
+        ' that is traced and reported as -1 like any other exception here.
         Try
             '' Implementation of the Quick Sort Algorithm
             If (sortOrder = 0) Then
@@ -296,6 +296,7 @@ Public Class LongArray  '' Long Array
             Return IndexDim0(UpperBound(0)) + 1
         Catch ex As Exception
             SalTrace.WriteLine("SalNumberArray", "VisArraySort", "Exception Occurred: " + ex.Message, TraceLevel.Error)
+            Return -1
         End Try
     End Function
 
