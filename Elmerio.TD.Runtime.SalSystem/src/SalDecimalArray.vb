@@ -600,7 +600,7 @@ Public Class SalDecimalArray : Inherits SalNumberArray
                 right = right - 1
             Loop
             If left <> right Then
-                CType(m_Array, SalDecimal())(left).Value = CType(m_Array, SalDecimal())(right).Value
+                CType(m_Array, SalDecimal())(left) = CType(m_Array, SalDecimal())(right)
                 left = left + 1
             End If
 
@@ -608,7 +608,7 @@ Public Class SalDecimalArray : Inherits SalNumberArray
                 left = left + 1
             Loop
             If left <> right Then
-                CType(m_Array, SalDecimal())(right).Value = CType(m_Array, SalDecimal())(left).Value
+                CType(m_Array, SalDecimal())(right) = CType(m_Array, SalDecimal())(left)
                 right = right - 1
             End If
         Loop
