@@ -49,9 +49,10 @@ Public Class SalConstantsLookUp
             Next
             If ConstantFound = True Then
 
-                Dim streamResource As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(name)
                 Dim doc As XmlDocument = New XmlDocument
-                doc.Load(streamResource)
+                Using streamResource As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(name)
+                    doc.Load(streamResource)
+                End Using
 
 
                 Dim NodeList As XmlNodeList = doc.SelectNodes("/Constants/Constants")
