@@ -157,8 +157,8 @@ Friend Class SalDataDictRunTime
     End Sub
 
     ''' <summary>
-    ''' Scans the assemblies already loaded, then subscribes to later loads. Each call adds another
-    ''' AssemblyLoad handler.
+    ''' Scans the assemblies already loaded, then subscribes to later loads. A repeated call keeps a
+    ''' single AssemblyLoad handler for this instance.
     ''' </summary>
     Private Sub InitializeCurrentTypeInfo()
         ' pre scan all executing assemblies for variable and global namespace information
@@ -169,6 +169,7 @@ Friend Class SalDataDictRunTime
 
         ' as AppDomains get modules appended to the list of available modules, the type
         ' information should be added to the search list here as it becomes available
+        RemoveHandler AppDomain.CurrentDomain.AssemblyLoad, AddressOf MyAssemblyLoadEventHandler
         AddHandler AppDomain.CurrentDomain.AssemblyLoad, AddressOf MyAssemblyLoadEventHandler
     End Sub
 
@@ -231,7 +232,7 @@ Friend Class SalDataDictRunTime
             document.XmlResolver = Nothing
             document.LoadXml(renamingTableXML)
             If document.HasChildNodes Then
-                documentElement = document.FirstChild("renamingTable")
+                documentElement = document.DocumentElement
                 For Each removeItem In documentElement.ChildNodes
                     ' Reset per entry so values from the previous entry don't carry into one that
                     ' omits an element.
@@ -267,6 +268,7 @@ Friend Class SalDataDictRunTime
                 Next
             End If
         Catch ex As Exception
+            SalTrace.WriteLine("SalDataDictionary", "LoadRenamingTableFromXML", "Failure loading renaming table" + ex.Message, Diagnostics.TraceLevel.Error)
         End Try
     End Sub
 
@@ -484,14 +486,14 @@ Friend Class SalDataDictRunTime
             lookupItem = variableName
         End If
 
-        If Not _globalDataDictCache.TryGetValue(lookupItem, memInfo) Then
+        If Not _globalDataDictCache.TryGetValue(lookupItem, memInfo) OrElse memInfo Is Nothing Then
             ' if not in the cache, try to lookup the item now
             memInfo = Nothing
             firstLookupFailure = True
         End If
 
-        ' A Nothing entry left by a failed global function lookup also counts as a previous miss,
-        ' so no field search is made for that name.
+        ' A Nothing entry left by a failed global function lookup is not a previous miss here,
+        ' so the field search still runs for that name.
         If (Not (memInfo Is Nothing)) AndAlso (Not TypeOf memInfo Is MethodInfo) Then
             ' variable lookup should not resolve to method, only global variable can be lated bound to a method in Functions class
             GetTypeAndStatic(memInfo, dataType, isStatic)
@@ -506,7 +508,9 @@ Friend Class SalDataDictRunTime
                 For Each classType In _globalClasses
                     memInfoAr = classType.GetMember(lookupItem, MemberTypes.Field, BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.GetField)
                     If (Not (memInfoAr Is Nothing)) And (memInfoAr.GetLength(0) > 0) Then
-                        _globalDataDictCache.Add(lookupItem, memInfoAr(0))
+                        If Not _globalDataDictCache.ContainsKey(lookupItem) Then
+                            _globalDataDictCache.Add(lookupItem, memInfoAr(0))
+                        End If
                         memInfo = memInfoAr(0)
                         GetTypeAndStatic(memInfo, dataType, isStatic)
                         lookupFound = True
