@@ -1092,6 +1092,7 @@ Public Class SalEvaluator
 
         Dim getValueDel As GetObjectValDelegate = CType(myMethod.CreateDelegate(GetType(GetObjectValDelegate)), GetObjectValDelegate)
         Dim retValue As Object = getValueDel(strContext.CodeContext, strContext.hWndItem)
+        If retValue Is Nothing Then Return 0
 
         ' try again to see if we have a more specific cast.
         methodRetType = TypeToReturnType(retValue.GetType, evalBaseType)
@@ -1936,7 +1937,7 @@ Public Class SalEvaluator
 
   Private Shared Function GetArrayMemberType(ByVal arrayType As Type) As Type
     Dim argTypes() As Type
-    Dim tempType As Type = arrayType.GetGenericTypeDefinition
+    Dim tempType As Type = If(arrayType.IsGenericType, arrayType.GetGenericTypeDefinition, Nothing)
     ' Example: SalArray(Of SalDate) gives SalDate.
     If tempType Is GetType(SalArray(Of )) Or tempType Is GetType(SalNumericArray(Of )) Then
       argTypes = arrayType.GetGenericArguments
@@ -2091,7 +2092,6 @@ Public Class SalEvaluator
           Case Else
             Throw New SalEvaluatorException("Parenthesis within expression only supported for template expressions.")
         End Select
-        LookupRefRight(refComplexItem, currContextType, outContextType, generalContext, evaluationSteps, inEvalState, outEvalState, currBaseClassType, outBaseClassType)
       End If
     End If
   End Sub

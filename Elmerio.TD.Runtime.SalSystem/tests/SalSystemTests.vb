@@ -10,6 +10,7 @@ Public Class Account
     Public dtOpened As SalDate = New SalDate(New DateTime(2024, 3, 15))
     Public nLimit As Long = 7
     Public vStamp As Object = New DateTime(2024, 4, 1)
+    Public vUnset As Object
 
     Public Function Twice(ByVal n As SalDecimal) As SalDecimal
         Return New SalDecimal(n.Value * 2)
@@ -323,6 +324,8 @@ Public Class EvaluationJobTests
         Assert.Equal(New DateTime(2024, 3, 15), dtReturn.Value)
         Assert.Equal(SalEvaluator.EVAL_Date, Evaluate("vStamp", acct, nError, nReturn, strReturn, dtReturn))
         Assert.Equal(New DateTime(2024, 4, 1), dtReturn.Value)
+        Assert.Equal(0L, Evaluate("vUnset", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(0D, nError.Value)
 
         Assert.Equal(SalEvaluator.EVAL_Set, Evaluate("Set nCount = nLimit + 1", acct, nError, nReturn, strReturn, dtReturn))
         Assert.Equal(8D, acct.nCount.Value)
