@@ -91,7 +91,7 @@ Partial Public Class SalFile
             ' With more than one dot, the last segment is the extension, so "a.b.c" gives base
             ' "a.b" and ext ".c".
             sExt = "." & aTempArray(iStack)
-            sBase = Replace(sFileSpec, sExt, String.Empty, 1, -1, Microsoft.VisualBasic.CompareMethod.Binary)
+            sBase = Left(sFileSpec, sFileSpec.Length - sExt.Length)
           End If
           Return True
         End If
@@ -108,7 +108,7 @@ Partial Public Class SalFile
             ' "work\data" gives dir "work\" and base "data".
             iPos = InStrRev(sFileSpec, "\")
             sBase = Right(sFileSpec, sFileSpec.Length - iPos)
-            sDir = Replace(sFileSpec, sBase, String.Empty, 1, -1, Microsoft.VisualBasic.CompareMethod.Binary)
+            sDir = Left(sFileSpec, iPos)
             sDrive = String.Empty
             sExt = String.Empty
           End If
@@ -123,7 +123,7 @@ Partial Public Class SalFile
       If iEndOf2ndArg > 0 And iEndOf3rdArg > 0 And iEndOf2ndArg < iEndOf3rdArg Then
         sDriveLabel = Left(sFileSpec, 1)
         strTemp = Mid(sFileSpec, 2, 1)
-        If (sDriveLabel Like "[A-Z]") And (strTemp = ":") Then
+        If (sDriveLabel Like "[A-Za-z]") And (strTemp = ":") Then
           sDrive = sDriveLabel & ":"
           sBaseExt = Mid(sFileSpec, 3)
           aTempArray = Split(sBaseExt, ".", -1, Microsoft.VisualBasic.CompareMethod.Binary)
@@ -190,7 +190,7 @@ SplitPathAtBackslash:
           ElseIf Right(sTemp2, 1) <> "\" Then
             iPos = InStrRev(sTemp2, "\")
             sBase = Right(sTemp2, sTemp2.Length - iPos)
-            sDir = Replace(sTemp2, sBase, String.Empty, 1, -1, Microsoft.VisualBasic.CompareMethod.Binary)
+            sDir = Left(sTemp2, iPos)
           End If
           iEndOf3rdArg = InStr(sTemp2, ".")
         ElseIf iEndOf3rdArg > 0 And iEndOf2ndArg < temp And temp < iEndOf3rdArg Then
@@ -393,7 +393,7 @@ SplitPathAtlastField:
               'if not in the installation directory then search the PATH
               Dim asPathNames() As String, N As Integer
               asPathNames = Split(Environment.GetEnvironmentVariable("PATH"), ";")
-              For N = 0 To asPathNames.GetUpperBound(0) - 1
+              For N = 0 To asPathNames.GetUpperBound(0)
                 If VisDosExist(asPathNames(N) & "\" & sFileName) = True Then
                   Return asPathNames(N) & "\" & sFileName
                 End If
