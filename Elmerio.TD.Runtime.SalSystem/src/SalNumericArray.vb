@@ -1047,9 +1047,8 @@ Public Class SalNumericArray(Of elementType)
         Dim ret As SalDecimal = GetValue1(Me.LowerBound(0)), i As Integer, value As SalDecimal
         For i = Me.LowerBound(0) To Me.UpperBound(0)
             value = GetValue1(i)
-            ' A null element ends the minimum at once with Null. The maximum has no such check and
-            ' keeps scanning.
-            If value.IsNull AndAlso minusOneIfMin = -1 Then Return SalDecimal.Null
+            ' A null element ends the maximum or the minimum at once with Null.
+            If value.IsNull Then Return SalDecimal.Null
             ' The sign lets one test serve both directions. For the maximum (+1), ret is replaced
             ' when ret.CompareTo(value) is -1. For the minimum (-1), the product is negative only
             ' when CompareTo is +1. Example: ret 5 and value 3 while seeking the minimum gives
