@@ -52,7 +52,7 @@ Public Class SalReflection
 
 				' Pull the other object out of the field and check it.
 				Dim refObj As Object = fi.GetValue(obj)
-				If (ObjIsDerived(refObj, type)) Then Return True
+				If (refObj IsNot Nothing AndAlso ObjIsDerived(refObj, type)) Then Return True
 			End If
 		Next
 

@@ -17,6 +17,13 @@ Public Class Account
     End Function
 End Class
 
+''' <summary>
+''' A class whose delegation link is not set yet.
+''' </summary>
+Public Class Branch
+    <SalDelegationLink> Public Parent As Account
+End Class
+
 Public Class Quotes
     Inherits SalWebService
     Public sSymbol As String = "ELM"
@@ -371,6 +378,7 @@ Public Class LateBindingJobTests
         Assert.Equal("late", acct.LateGet("sName"))
         Assert.Throws(Of SalReflectionException)(Function() SalReflection.LateGetEvaluator(acct, "nope", Nothing, True))
         Assert.True(SalReflection.ObjIsDerived(acct, GetType(SalFunctionalClass)))
+        Assert.False(SalReflection.ObjIsDerived(New Branch(), GetType(Quotes)))
         Assert.Equal("Account", SalReflection.ObjGetType(acct))
     End Sub
 
