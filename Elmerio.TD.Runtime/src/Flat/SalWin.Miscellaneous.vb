@@ -33,7 +33,7 @@ Partial Public NotInheritable Class SalWin
         ' come out below -1.
         If (num < -1) Then
             ' Is a column or a control in a cell or a control in a message box
-            Dim sgNum As Long = ((num * -1) / 1000)
+            Dim sgNum As Long = ((num * -1) \ 1000)
             Dim colNum As Object = (num * -1) Mod 1000
             Dim sg As SalChildGrid = CType(NumberToWindowHandle(sgNum), SalChildGrid)
             Return sg.MyColumns(CInt(colNum))
@@ -291,7 +291,7 @@ Partial Public NotInheritable Class SalWin
         Return Nothing
     End Function
 
-    Public Shared Function SalWindowGetDockSetting(ByVal hWnd As ISalWindow, lpDockStyle As Long) As Boolean
+    Public Shared Function SalWindowGetDockSetting(ByVal hWnd As ISalWindow, ByRef lpDockStyle As Long) As Boolean
         If hWnd Is Nothing Then
             SalTrace.WriteLine("SalWin", "SalWindowGetDockSetting", "Object is null", TraceLevel.Warning)
             Return False
@@ -304,6 +304,7 @@ Partial Public NotInheritable Class SalWin
 
         Dim form As SalForm = CType(hWnd, SalForm)
         lpDockStyle = (form.DockStyle)
+        Return True
     End Function
 
     Public Shared Function SalPicGetDescription(ByVal hWnd As ISalWindow, ByRef lphBuf As String, ByVal nBufLen As Long) As Long
