@@ -435,19 +435,19 @@ Partial Public NotInheritable Class SalWin
     End Function
 
     ''' <summary>
-    ''' Unlike the other Boolean helpers, this one returns True, not False, for a null or non-tree
-    ''' handle. Only the control's own SetSelectedItem result can report False.
+    ''' Like the other Boolean helpers, this one returns False for a null or non-tree
+    ''' handle. Otherwise it returns the control's own SetSelectedItem result.
     ''' </summary>
     Public Shared Function SalTreeSetSelectedItem(ByVal handle As ISalWindow, ByVal itemNumber As Long) As Boolean
 
         If handle Is Nothing Then
             SalTrace.WriteLine("SalWin", "SalTree", "Object is null", TraceLevel.Warning)
-            Return True
+            Return False
         End If
 
         If Not TypeOf (handle) Is SalTreeControl Then
             SalTrace.WriteLine("SalWin", "SalTree", "Object is null", TraceLevel.Warning)
-            Return True
+            Return False
         End If
 
         Dim treeObject As SalTreeControl
