@@ -143,11 +143,11 @@ Partial Public NotInheritable Class SalWin
 	Public Shared Function SalTreeMoveDownItem(ByVal handle As Elmerio.TD.Runtime.Windows.ISalWindow, ByVal index As Long) As Boolean
 		If (handle Is Nothing) Then
 		 	Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreeMoveDownItem", "Object is null", System.Diagnostics.TraceLevel.Warning)
-		 	Return True
+		 	Return False
 		Else
 			If Not (TypeOf handle Is Elmerio.TD.Runtime.Windows.SalTreeControl) Then
 		 	 	Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreeMoveDownItem", "Object is not tree", System.Diagnostics.TraceLevel.Warning)
-		  		Return True
+		  		Return False
 			Else
 				Dim obj As Elmerio.TD.Runtime.Windows.SalTreeControl
 				obj = CType(handle,Elmerio.TD.Runtime.Windows.SalTreeControl)
@@ -172,11 +172,11 @@ Partial Public NotInheritable Class SalWin
 	Public Shared Function SalTreeMoveUpItem(ByVal handle As Elmerio.TD.Runtime.Windows.ISalWindow, ByVal index As Long) As Boolean
         If (handle Is Nothing) Then
 			Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreeMoveUpItem", "Object is null", System.Diagnostics.TraceLevel.Warning)
-			Return True
+			Return False
         Else
 	 	 	If Not (TypeOf handle Is Elmerio.TD.Runtime.Windows.SalTreeControl) Then
 	 	 		Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreeMoveUpItem", "Object is not tree", System.Diagnostics.TraceLevel.Warning)
-	 	 		Return True
+	 	 		Return False
 			Else
 		  		Dim obj As Elmerio.TD.Runtime.Windows.SalTreeControl
 		   		obj = CType(handle,Elmerio.TD.Runtime.Windows.SalTreeControl)
@@ -200,11 +200,11 @@ Partial Public NotInheritable Class SalWin
 	Public Shared Function SalTreePromoteItem(ByVal handle As Elmerio.TD.Runtime.Windows.ISalWindow, ByVal index As Long) As Boolean
 	  	If (handle Is Nothing) Then
 	  		Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreePromoteItem", "Object is null", System.Diagnostics.TraceLevel.Warning)
-	   		Return True
+	   		Return False
 		Else
 			If Not (TypeOf handle Is Elmerio.TD.Runtime.Windows.SalTreeControl) Then
 				Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreePromoteItem", "Object is not tree", System.Diagnostics.TraceLevel.Warning)
-				Return True
+				Return False
 			Else
 				Dim obj As Elmerio.TD.Runtime.Windows.SalTreeControl
 				obj = CType(handle,Elmerio.TD.Runtime.Windows.SalTreeControl)
@@ -227,11 +227,11 @@ Partial Public NotInheritable Class SalWin
 	Public Shared Function SalTreeDemoteItem(ByVal handle As Elmerio.TD.Runtime.Windows.ISalWindow, ByVal index As Long) As Boolean
 	  	If (handle Is Nothing) Then
 	  		Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreeDemoteItem", "Object is null", System.Diagnostics.TraceLevel.Warning)
-	   		Return True
+	   		Return False
 		Else
 			If Not (TypeOf handle Is Elmerio.TD.Runtime.Windows.SalTreeControl) Then
 			   	Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreeDemoteItem", "Object is not tree", System.Diagnostics.TraceLevel.Warning)
-				Return True
+				Return False
 		   	Else
 				Dim obj As Elmerio.TD.Runtime.Windows.SalTreeControl
 				obj = CType(handle,Elmerio.TD.Runtime.Windows.SalTreeControl)
@@ -262,13 +262,13 @@ Partial Public NotInheritable Class SalWin
         ' for either side.
         If ((srcTree Is Nothing) OrElse (dstTree Is Nothing)) Then
             Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreeDragDropItem", "Object is null", System.Diagnostics.TraceLevel.Warning)
-            Return True
+            Return False
         Else
             ' Source and destination must both be tree controls, including the case where the same
             ' window is passed for both.
             If (Not (TypeOf srcTree Is Elmerio.TD.Runtime.Windows.SalTreeControl) OrElse Not (TypeOf dstTree Is Elmerio.TD.Runtime.Windows.SalTreeControl)) Then
                 Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalWin", "SalTreeDragDropItem", "Object is not tree", System.Diagnostics.TraceLevel.Warning)
-                Return True
+                Return False
             Else
                 ' srcIndex, dstIndex and flag pass through as Long with no range check in this
                 ' wrapper. The handling of flag values 0 to 3 is left to DragDropItem.
