@@ -518,7 +518,7 @@ Partial Public NotInheritable Class SalWin
                 Case 3 ' CS_IBEAM
                     arg1 = System.Windows.Input.Cursors.IBeam
                 Case 4 ' CS_NO
-                    arg1 = System.Windows.Input.Cursors.None
+                    arg1 = System.Windows.Input.Cursors.No
                 Case 5 ' CS_SIZEALL
                     arg1 = System.Windows.Input.Cursors.SizeAll
                 Case 6 ' CS_SIZENESW
