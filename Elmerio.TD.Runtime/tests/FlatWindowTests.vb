@@ -55,4 +55,12 @@ Public Class FlatWindowTests
         Assert.Equal(7L, color)
         Assert.Equal(8L, textColor)
     End Sub
+
+    <Fact>
+    Public Sub DragDropSwitchesReportSuccess()
+        Assert.True(SalWin.SalDragDropDisableDrop())
+        Assert.False(SalWindows.GetDragDropEnabled())
+        Assert.True(SalWin.SalDragDropEnableDrop())
+        Assert.True(SalWindows.GetDragDropEnabled())
+    End Sub
 End Class

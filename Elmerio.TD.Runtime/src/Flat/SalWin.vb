@@ -261,7 +261,7 @@ Partial Public NotInheritable Class SalWin
     End Function
 
     Public Shared Function SalDlgSetDockStatusEx(hWndSrc As ISalWindow, hWndDst As ISalWindow, uDockExtStyle As Long) As Boolean
-        SalDlgSetDockTabAt(hWndSrc, hWndDst, -1)
+        Return SalDlgSetDockTabAt(hWndSrc, hWndDst, -1)
     End Function
 
     Public Shared Function SalDlgApplyDockState(hWnd As Windows.ISalWindow, file As String) As Boolean
@@ -298,6 +298,7 @@ Partial Public NotInheritable Class SalWin
         ' Only SalForm is accepted here, while the getter also takes SalTopLevelGrid.
         If TypeOf hWnd Is SalForm Then
             Dim theForm As Wpf.Emulation.Form = CType(hWnd, Wpf.Emulation.Form)
+            If theForm.Owner Is Nothing Then Return False
 
             ' When docking is not allowed, the form is detached and shown floating rather than
             ' just refused. The call still returns False, so the caller cannot tell this from a
@@ -543,14 +544,17 @@ Partial Public NotInheritable Class SalWin
 
     Public Shared Function SalDragDropDisableDrop() As Boolean
         SalWindows.SetDragDropEnabled(False)
+        Return True
     End Function
 
     Public Shared Function SalDragDropEnableDrop() As Boolean
         SalWindows.SetDragDropEnabled(True)
+        Return True
     End Function
 
     Public Shared Function SalDragDropGetSource(ByRef hWndSource As ISalWindow, ByRef nX As Long, ByRef nY As Long) As Boolean
         SalWindows.GetDragSource(hWndSource, nX, nY)
+        Return hWndSource IsNot Nothing
     End Function
 
     Public Shared Function SalDragDropTarget(hWndSource As ISalWindow, nX As Long, nY As Long) As Boolean
@@ -559,6 +563,7 @@ Partial Public NotInheritable Class SalWin
 
     Public Shared Function SalDragDropStart(hWndSource As ISalWindow) As Boolean
         SalWindows.DragDropStart(hWndSource)
+        Return True
     End Function
 
     Public Shared Function SalDragDropStop() As Boolean
