@@ -128,7 +128,7 @@ Namespace Flat
         ''' Builds a Long of style bits from the control's current state. The parameter must be both
         ''' a WPF UIElement and an IControl, because the casts below throw InvalidCastException for
         ''' anything else. Only Nothing is caught, and it returns 0. For a visible, enabled child
-        ''' control whose border value is a nonzero Double, the result is &amp;H800000 Or
+        ''' control whose border thickness is nonzero on any side, the result is &amp;H800000 Or
         ''' &amp;H40000000 Or &amp;H10000000 = &amp;H50800000, which is 1350565888.
         ''' </summary>
         Public Shared Function VisWinGetStyle(ByVal obj As ISalWindow) As Long
@@ -141,10 +141,11 @@ Namespace Flat
             Dim fg As Form
 
             Dim val As Object = CType(obj, Global.System.Windows.UIElement).GetValue(Global.System.Windows.Controls.Control.BorderThicknessProperty)
-            ' The border bit is set only when the property value comes back as a Double and that
-            ' Double is nonzero. Any other value type leaves the bit clear.
-            If TypeOf val Is Double Then
-                If CDbl(val) <> 0 Then
+            ' The border bit is set only when the property value comes back as a Thickness and at
+            ' least one of its sides is nonzero. Any other value type leaves the bit clear.
+            If TypeOf val Is Global.System.Windows.Thickness Then
+                Dim th As Global.System.Windows.Thickness = CType(val, Global.System.Windows.Thickness)
+                If th.Left <> 0 OrElse th.Top <> 0 OrElse th.Right <> 0 OrElse th.Bottom <> 0 Then
                     ' Plain assignment is enough here because flags is still 0. Every later step
                     ' ORs into it, so this step must stay first or it would wipe bits already set.
                     flags = &H800000
@@ -166,7 +167,7 @@ Namespace Flat
             End If
 
             ' These are the Form-only bits. Maximized and minimized are exclusive, so at most one
-            ' of &H1000000 and &H20000000 appears. A resizable Form adds &H10000 and &H2000
+            ' of &H1000000 and &H20000000 appears. A resizable Form adds &H10000 and &H20000
             ' together, and &H80000 is added to every Form whatever its state.
             If TypeOf (obj) Is Form Then
                 fg = CType(obj, Form)
@@ -176,7 +177,7 @@ Namespace Flat
                     flags = flags Or &H20000000
                 End If
                 If fg.Resizable Then
-                    flags = flags Or &H10000 Or &H2000
+                    flags = flags Or &H10000 Or &H20000
                 End If
                 flags = flags Or &H80000
 
