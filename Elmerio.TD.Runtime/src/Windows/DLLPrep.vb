@@ -14,13 +14,13 @@ Module DLLPrep
 
     Declare Auto Function SendMessage Lib "user32" Alias "SendMessageA" _
     (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-    Declare Auto Function GetKeyState Lib "user32" (ByVal nVirtKey As Long) As Integer
+    Declare Auto Function GetKeyState Lib "user32" (ByVal nVirtKey As Integer) As Integer
 
     ''' <summary>
     ''' Every nonzero handle returned here must be released with FreeLibrary.
     ''' </summary>
     Declare Auto Function LoadLibraryEx Lib "kernel32" _
-    (ByVal lpFileName As String, ByVal hFile As IntPtr, ByVal dwFlags As UInt64) As IntPtr
+    (ByVal lpFileName As String, ByVal hFile As IntPtr, ByVal dwFlags As UInt32) As IntPtr
 
     ''' <summary>
     ''' SetLastError lets Marshal.GetLastWin32Error report why a release failed.
