@@ -97,7 +97,7 @@ Namespace Windows
                 Do While m_blnSetRangeNormal AndAlso Not found
                     m_blnSetRangeNormal = LazySetRangeNext(True, True)
                     intStartRow = lastRow + 1
-                    lastRow = RowCount
+                    lastRow = RowCount - 1
                     For rowIndex = CInt(intStartRow) To lastRow
                         For colIndex = firstCol To lastCol
                             If TypeOf m_SalColumnHandler(colIndex) Is SalColumnDate Then
@@ -414,6 +414,7 @@ Namespace Windows
                     Return rowIndex
                 Catch ex As Exception
                     SalTrace.WriteLine("SalChildGrid", "InsertRow", "Exception occurred: " & ex.Message, TraceLevel.Error)
+                    result = 2147483633
                 End Try
             Finally
                 m_blnRowSetContextNoMsg = False
@@ -466,7 +467,6 @@ Namespace Windows
                 End If
             End If
             intFlags = CType(CDec(flags), SalDecimal)
-            result = False
             Return result
         End Function
 
@@ -501,7 +501,7 @@ Namespace Windows
                         newRow(0) = 8L
                         line = lines(lineIndex)
                         cells = Split(line, vbTab)
-                        For colIndex = 0 To UBound(cells) - 1
+                        For colIndex = 0 To UBound(cells)
                             If cells(colIndex) Is String.Empty OrElse cells(colIndex) = "" Then
                                 newRow(colIndex + 1) = DBNull.Value
                             ElseIf TypeOf m_SalColumnHandler(colIndex) Is SalColumnBinary Then
@@ -592,15 +592,18 @@ Namespace Windows
                         Dim schema As String = schemaAttr.Value
                         Dim indexOfSplit As Integer = schema.IndexOf(":")
                         If indexOfSplit = -1 Then
+                            DataTable.EndLoadData()
+                            RowSetContextNoMsg = False
+                            m_bNotAnUpdate = False
                             Return False
                         End If
 
                         Dim schemaFile As String
-                        Dim lastFileSep As Integer = file.LastIndexOf("\\")
+                        Dim lastFileSep As Integer = file.LastIndexOf("\")
                         If lastFileSep = -1 Then
                             schemaFile = schema.Substring(indexOfSplit + 1)
                         Else
-                            schemaFile = file.Substring(0, lastFileSep) & "\\" & schema.Substring(indexOfSplit + 1)
+                            schemaFile = file.Substring(0, lastFileSep) & "\" & schema.Substring(indexOfSplit + 1)
                         End If
                         If (Not SetFromXMLSchema(schemaFile)) Then
                             Elmerio.TD.Runtime.Flat.Sal.ShowError("Schema file" + schemaFile + " could not be opened ", "Team Developer")
@@ -685,6 +688,7 @@ Namespace Windows
                         End If
 
                         SalWindows.SendMsg(Me, SalWindows.SAM_XMLRowDone, 0, numRowsPopulated)
+                        numRowsPopulated += 1
                     Next
 
                     DataTable.EndLoadData()
