@@ -65,6 +65,7 @@ Public Class SalBox
 
     Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
         Me.BringToFront()
+        Return True
     End Function
 
 
