@@ -156,9 +156,9 @@ Partial Public Class SalChildGrid
             End If
             If (Not blnLazyOpenEnded) Then
                ' Stops once the populated count reaches the maximum: with m_SetRangeMaxRow 5 the
-               ' loop ends after the fifth row. In this mode status 0 drops the row but does not
-               ' end the loop.
-               If (Me.m_numRowsPopulated + 1) > Me.m_SetRangeMaxRow Then
+               ' loop ends after the fifth row. In this mode status 0 drops the row and also
+               ' ends the loop.
+               If (Me.m_numRowsPopulated + 1) > Me.m_SetRangeMaxRow OrElse intFetchStatus = 0 Then
                   fContinue = False	'' no more fetchnext to be done.
                   retVal = False
                End If
@@ -191,9 +191,10 @@ Partial Public Class SalChildGrid
 
       Catch excp As Exception
          SalTrace.WriteLine("SalChildGrid", "LazySetRangeNext", excp.Message, TraceLevel.Error)
+         retVal = False
       Finally
          ' EndLoadData and AcceptChanges run only when this call began the load. Exceptions are
-         ' logged and swallowed, and retVal keeps its last value.
+         ' logged and swallowed, and retVal is then False.
          If blnLoadData Then
             Me.DataTable.EndLoadData()
             Me.DataTable.AcceptChanges()
@@ -268,6 +269,7 @@ Partial Public Class SalChildGrid
          End If
          Return True       ' tell Runtime that more rows are pending
       End If
+      If Not bulkLoad Then DataTable.EndLoadData()
       Return False         ' tell Runtime that no more rows are pending
 
    End Function
