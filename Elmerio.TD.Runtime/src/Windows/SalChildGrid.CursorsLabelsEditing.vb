@@ -852,6 +852,8 @@ Namespace Windows
         End If
       Next
 
+      Return True
+
     End Function
 
 #End Region
