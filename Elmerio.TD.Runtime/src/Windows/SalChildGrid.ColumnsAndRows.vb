@@ -199,9 +199,9 @@ Namespace Windows
                     ' Column 0, the row header, is not copied.
                     For intCol = 1 To lngNumColumns - 1
                         strText = strText & (ColumnHandler(intCol)).CellText(intRow)
-                        ' intCol never reaches lngNumColumns, so every line ends with a tab before
-                        ' the CRLF. With two data columns a line is "a", tab, "b", tab, CR, LF.
-                        If intCol < lngNumColumns Then
+                        ' The last column, lngNumColumns - 1, gets no tab after it. With two data
+                        ' columns a line is "a", tab, "b", CR, LF.
+                        If intCol < lngNumColumns - 1 Then
                             strText = strText & vbTab
                         End If
                     Next intCol
@@ -389,7 +389,7 @@ Namespace Windows
                     Columns.Add(myColumn)
 
                     'Create an instance of the column class.
-                    Dim colArguments(2) As Object
+                    Dim colArguments(1) As Object
                     colArguments(0) = Me
                     colArguments(1) = Columns.Count - 1
 
@@ -505,7 +505,7 @@ Namespace Windows
             End While
 
             If lngCurr >= RowCount Then
-                CurrentRowNum = RowCount
+                CurrentRowNum = RowCount - 1
             Else
                 CurrentRowNum = lngCurr
             End If
@@ -599,20 +599,23 @@ Namespace Windows
             Dim objContext As New SalContext(Me)
             Dim bStatus As Boolean = False
             Dim bRefresh As Boolean = False
+            Dim bIsValidating = m_bIsValidating
             ' Flag 8 marks rows to insert, and the loop bound is fixed at entry.
             For lngCurrentRow = 0 To RowCount - 1
                 If Me.RowHasFlags(lngCurrentRow, 8) = True Then
                     Me.CurrentRowNum = CInt(lngCurrentRow)
-                    ' m_bIsValidating is set before each statement and is still set when the
-                    ' method returns.
+                    ' m_bIsValidating is set before each statement and is restored to its value
+                    ' at entry once the statement has run.
                     m_bIsValidating = True
                     ' A failure shows an error and returns False. With bClearFlag set, earlier
                     ' rows already have flag 8 cleared, so a second run skips them.
                     If Not (objDBHandle.Execute(objContext)) Then
+                        m_bIsValidating = bIsValidating
                         Sal.ShowError("Execute statement failed in DoInserts function." & vbCrLf & " Error Number: ", "Team Developer")
                         bStatus = False
                         Return bStatus
                     End If
+                    m_bIsValidating = bIsValidating
                     If bClearFlag = True Then
                         Me.ClearRowFlags(lngCurrentRow, 8)
                         bRefresh = True
