@@ -76,8 +76,7 @@ Namespace Windows
                 End If
 
                 ' The message result decides the row's fate. Nothing counts as 1, 1 sends message
-                ' 8237 for the row, and 0 or 2 discard it. In an open-ended fill, 0 also ends the
-                ' loop.
+                ' 8237 for the row, and 0 or 2 discard it. A result of 0 also ends the loop.
                 Dim vSuccess = SalWindows.SendMsg(Me, SalWindows.SAM_FetchRow, 0, Me.m_SetRangeFetchCount)
 
                 If vSuccess IsNot Nothing Then
@@ -89,7 +88,7 @@ Namespace Windows
                 If dFillDynamic = False Then
                     ' This range is inclusive. With intMinRow 2 and intMaxRow 4, rows 2, 3 and 4
                     ' are fetched and the loop stops when the count reaches 5.
-                    If m_numRowsPopulated > intMaxRow Then
+                    If m_numRowsPopulated > intMaxRow OrElse numRowsFetched = 0 Then
                         okToContinue = False
                     End If
                 Else
@@ -185,7 +184,7 @@ Namespace Windows
             While FetchCount <= intMaxRow AndAlso Not returnValue
                 NewRow = myTable.DataSet.Tables(0).NewRow
                 myTable.Rows.Add(NewRow)
-                Me.CurrentRowNum = m_numRowsPopulated
+                Me.CurrentRowNum = FetchCount
                 Dim blnEmpty As Object = SalWindows.SendMsg(Me, SalWindows.SAM_FetchRow, 0, FetchCount)
                 Dim blnEmpty1 As Int32
                 If blnEmpty IsNot Nothing Then
@@ -202,6 +201,9 @@ Namespace Windows
 
                 If bDynamic And (blnEmpty1 = 0) Then
                     returnValue = True
+                    m_blnRowSetContextNoMsg = True
+                    myTable.Rows.RemoveAt(myTable.Rows.Count - 1)
+                    m_blnRowSetContextNoMsg = False
                 End If
                 FetchCount += 1
             End While
@@ -310,6 +312,7 @@ Namespace Windows
                 m_BaseRowHeight = RowHeight
             End If
             RowHeight = m_BaseRowHeight * (newPercent / 100)
+            Return True
         End Function
 
         ''' <summary>
