@@ -464,7 +464,7 @@ Partial Public Class SalChildGrid
             SalWindows.ClearAutoDragTimer()
             m_bActiveCellClicked = (SelectedIndex = RowContaining(e.Location) AndAlso Col = ColContaining(e.Location))
             If (e.Button = Wpf.Emulation.MouseButtons.Right) Then
-                If Col > 0 AndAlso m_bActiveCellClicked AndAlso ColumnHandler(Col).Enabled Then
+                If Col > 0 AndAlso m_bActiveCellClicked AndAlso ColumnHandler(Col) IsNot Nothing AndAlso ColumnHandler(Col).Enabled Then
                     SalWindows.SendMsg(GetColumnWindow(Col, 1), SalWindows.WM_RBUTTONUP, 0, SalNumber.VisNumberMakeLong(e.X, e.Y))
                 Else
                     SalWindows.SendMsg(Me, SalWindows.WM_RBUTTONUP, 0, SalNumber.VisNumberMakeLong(e.X, e.Y))
