@@ -228,7 +228,7 @@ Partial Public Class SalChildGrid
                 Else
                     strFile = sPath & ".xml"
                 End If
-                Dim writer As New XmlTextWriter(strFile, System.Text.Encoding.GetEncoding("ISO-8859-1"))
+                Using writer As New XmlTextWriter(strFile, System.Text.Encoding.GetEncoding("ISO-8859-1"))
 
                 writer.Formatting = Formatting.Indented
                 writer.WriteStartDocument()
@@ -291,6 +291,7 @@ Partial Public Class SalChildGrid
                 writer.WriteEndDocument()
                 ' Close the XmlTextWriter
                 writer.Close()
+                End Using
                 ' Success is set before the schema is written. The schema result is not checked,
                 ' so True is returned even if the .xsd cannot be written.
                 bSuccess = True
@@ -326,7 +327,7 @@ Partial Public Class SalChildGrid
             Else
                 strFile = sPath & ".xsd"
             End If
-            Dim writer As New XmlTextWriter(strFile, System.Text.Encoding.GetEncoding("ISO-8859-1"))
+            Using writer As New XmlTextWriter(strFile, System.Text.Encoding.GetEncoding("ISO-8859-1"))
             writer.Formatting = Formatting.Indented
             writer.WriteStartDocument()
             ' Write Schema declaration
@@ -434,6 +435,7 @@ Partial Public Class SalChildGrid
             ' This closes the Schema element.
             writer.WriteEndElement()
             writer.Close()
+            End Using
             bSuccess = True
         Catch ex As System.Exception
         End Try
@@ -458,7 +460,7 @@ Partial Public Class SalChildGrid
                 strFile = sPath & ".xml"
             End If
 
-            Dim writer As New XmlTextWriter(strFile, System.Text.Encoding.GetEncoding("ISO-8859-1"))
+            Using writer As New XmlTextWriter(strFile, System.Text.Encoding.GetEncoding("ISO-8859-1"))
             writer.Formatting = Formatting.Indented
             writer.WriteStartDocument()
 
@@ -496,6 +498,7 @@ Partial Public Class SalChildGrid
             writer.WriteEndElement()
             writer.WriteEndDocument()
             writer.Close()
+            End Using
             ExportAsXML = True
         Catch ex As System.Exception
             Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalChildGrid", "ExportAsXML", ex.Message, System.Diagnostics.TraceLevel.Error)
@@ -525,16 +528,16 @@ Partial Public Class SalChildGrid
                 If Not ((intColFlags And 2) <> 2 AndAlso col.m_MySalColumn.IsFrozen) Then
                     colFlags = colFlags & " " & "COL_Editable"
                 End If
-                If ((intColFlags And 2) = 4) Then
+                If ((intColFlags And 4) = 4) Then
                     colFlags = colFlags & " " & "COL_Selected"
                 End If
-                If ((intColFlags And 2) = 256) Then
+                If ((intColFlags And 256) = 256) Then
                     colFlags = colFlags & " " & "COL_CenterJustify"
                 End If
-                If ((intColFlags And 2) = 128) Then
+                If ((intColFlags And 128) = 128) Then
                     colFlags = colFlags & " " & "COL_RightJustify"
                 End If
-                If ((intColFlags And 2) = 4096) Then
+                If ((intColFlags And 4096) = 4096) Then
                     colFlags = colFlags & " " & "COL_IndicateOverflow"
                 End If
                 ' Drop the leading separator added before the first name.
@@ -543,6 +546,7 @@ Partial Public Class SalChildGrid
                 If Not col.m_MySalColumn.IsFrozen Then
                     colFlags = colFlags & " " & "COL_Editable"
                 End If
+                If colFlags <> String.Empty Then colFlags = colFlags.Substring(1)
             End If
         Catch ex As System.Exception
             Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalChildGrid", "GetColumnFlagNames", ex.Message, System.Diagnostics.TraceLevel.Error)
