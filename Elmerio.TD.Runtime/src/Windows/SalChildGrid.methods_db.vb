@@ -294,6 +294,9 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
                 RowSetContextNoMsg = False
                 m_bNotAnUpdate = False
                 Return False
+            Finally
+                RowSetContextNoMsg = False
+                m_bNotAnUpdate = False
             End Try
 
         End Function
@@ -327,7 +330,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
 
             If hCol IsNot Nothing Then
 
-                For i = 0 To Columns.Count
+                For i = 0 To Columns.Count - 1
                     If ColumnHandler(i) Is hCol Then
                         QueryColumnID = i
                         Exit Function
@@ -400,7 +403,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
 
             ' The row header title and width are read from column 0.
             strTitle = DataTable.Columns(0).Caption
-            If Len(strTitle) <= intMaxTitle Then intMaxTitle = Len(strTitle)
+            If intMaxTitle >= 0 AndAlso Len(strTitle) > intMaxTitle Then strTitle = strTitle.Substring(0, CInt(intMaxTitle))
             intWidth.Value = CLng(DirectCast(Columns(0), Common.IDataGridColumn).ColumnWidth)
             hCol = m_colRowHeader
             intFlags.Value = RowHeaderFlags
@@ -627,6 +630,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
                 c(Me.CurrentRowNum) = strText
                 Me.SetValueByCode = False
 
+                c.MaxDataLength = maxDataLength
                 c = Nothing
                 Return True
 
@@ -762,6 +766,7 @@ ByVal intFillMethod As Int64, ByVal useErrException As Boolean) As Boolean Imple
             ByVal intEditMin As Int64, ByVal intEditMax As Int64) As Boolean Implements ISalGrid.SetFocusCell
             Dim index As Integer = CType(QueryColumnPos(hCol), Integer)
             FocusOnCell(intRow, index)
+            Return True
 
         End Function 'SetFocusCell
 
