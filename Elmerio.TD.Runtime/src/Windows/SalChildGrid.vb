@@ -903,7 +903,7 @@ Namespace Windows
 
                 ' Row flags live in column 0 of the default view. A negative row returns True
                 ' without touching any data.
-                If intRow > -1 AndAlso intRow <= RowCount Then
+                If intRow > -1 AndAlso intRow <= RowCount - 1 Then
                     '' First set the flags for the indicated row
                     ''
                     varNewFlag = DataTable.DefaultView.Item(CInt(intRow))(0)
