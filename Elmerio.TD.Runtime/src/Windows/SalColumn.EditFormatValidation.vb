@@ -335,7 +335,7 @@ Partial Public Class SalColumn
 
     Private Function GetFormattedText(ByVal value As Object, ByVal format As SalFormat.Format) As String
         ' A null cell value cannot be formatted (nor cast to boolean for CheckBox columns).
-        If value Is Nothing Then
+        If value Is Nothing OrElse TypeOf value Is DBNull Then
             Return String.Empty
         End If
         ' It is not safe to display a CheckBox column as "text" which is not user editable anyway.
@@ -527,6 +527,7 @@ Partial Public Class SalColumn
         End Get
         Set(ByVal Value As String)
             If Value Is Nothing OrElse Value = String.Empty Then
+                KeepMaskLocal = False
                 m_strMask = String.Empty
             Else
                 ' update KeepMaskLocal according to the mask content
