@@ -142,6 +142,7 @@ Namespace Windows
         ' The menu is remembered and the grid is told which column it belongs to. A Nothing menu
         ' keeps the previous one.
         m_MySalGrid.SetContextMenuColumnIndex(Me.ColumnIndex)
+        Return True
       End If
     End Function
 
@@ -245,6 +246,7 @@ Namespace Windows
       If (TypeOf m_MySalColumn Is DropDownColumn) Then
         Dim DropDownColumn As DropDownColumn = CType(m_MySalColumn, DropDownColumn)
         DropDownColumn.Items.Clear()
+        Return True
       End If
     End Function
 
@@ -265,6 +267,7 @@ Namespace Windows
       If (TypeOf m_MySalColumn Is DropDownColumn) Then
         Dim DropDownColumn As DropDownColumn = CType(m_MySalColumn, DropDownColumn)
         DropDownColumn.Items.Insert(CType(intIndex, Integer), strAdd)
+        Return intIndex
       End If
     End Function
 
@@ -574,16 +577,18 @@ Namespace Windows
         Dim ddColumn As DropDownColumn = CType(Me.m_MySalColumn, DropDownColumn)
         ddColumn.Clear()
         Dim value As String
+        Dim addedCount As Long = 0
 
-        ' Null and empty entries are skipped, but the returned count still includes them. {"a",
-        ' "", "b"} adds 2 items and returns 3.
+        ' Null and empty entries are skipped and not counted. {"a",
+        ' "", "b"} adds 2 items and returns 2.
         For Each value In sText
           If Not String.IsNullOrEmpty(value) Then
             ddColumn.Add(value)
+            addedCount += 1
           End If
         Next
 
-        Return sText.Count
+        Return addedCount
       End If
       Return 0
     End Function
@@ -667,7 +672,7 @@ Namespace Windows
     ''' position in the list at which the string was inserted. Otherwise -1
     ''' </returns>
     Public Function VisListInsertValue(ByVal IndexToInsert As Long, ByVal strTextToInsert As String, ByVal intValueToInsert As Long) As Long Implements ISalList.VisListInsertValue
-      Dim lngReturn As Long
+      Dim lngReturn As Long = -1
       Dim DropDownColumn As DropDownColumn
 
       Try
@@ -686,6 +691,9 @@ Namespace Windows
         SalTrace.WriteLine("SalListBox", "VisListInsertValue", "The index was greater than the count of items in the collection" & _
         "OR the index was less than zero.", TraceLevel.Error)
         lngReturn = -1
+      Catch icex As InvalidCastException
+        SalTrace.WriteLine("SalListBox", "VisListInsertValue", "The column is not a dropdown column.", TraceLevel.Error)
+        lngReturn = -1
       End Try
 
       Return lngReturn
@@ -703,19 +711,22 @@ Namespace Windows
       Dim result As Long = -1
       Dim found As Boolean = False
 
-      If intStartIndex > -2 Then
+      If intStartIndex > -2 AndAlso TypeOf m_MySalColumn Is DropDownColumn Then
         With CType(m_MySalColumn, DropDownColumn).Items
 
           Dim idx As Long
+          Dim itemValue As Long
 
 
-          ' Items are parsed as Long while they are compared, so every item scanned must hold
-          ' numeric text. The search wraps around in the same way as SelectString.
+          ' Items are parsed as Long while they are compared, and items without numeric text
+          ' are skipped. The search wraps around in the same way as SelectString.
           For idx = intStartIndex + 1 To .Count - 1
-            If intValue = Long.Parse(.Item(CInt(idx))) Then
-              ' Unlike SelectString, this write does not set SetValueByCode, so the grid sees it
-              ' as an ordinary change.
+            If Long.TryParse(.Item(CInt(idx)), itemValue) AndAlso intValue = itemValue Then
+              ' As in SelectString, this write sets SetValueByCode, so the grid treats it as
+              ' programmatic.
+              m_MySalGrid.SetValueByCode = True
               Me.CurrentCellValue = intValue
+              m_MySalGrid.SetValueByCode = False
               result = idx
               found = True
               Exit For
@@ -729,8 +740,10 @@ Namespace Windows
             End If
 
             For idx = 0 To intStartIndex
-              If intValue = Long.Parse(.Item(CInt(idx))) Then
+              If Long.TryParse(.Item(CInt(idx)), itemValue) AndAlso intValue = itemValue Then
+                m_MySalGrid.SetValueByCode = True
                 Me.CurrentCellValue = intValue
+                m_MySalGrid.SetValueByCode = False
                 result = idx
                 Exit For
               End If
@@ -753,7 +766,7 @@ Namespace Windows
       Try
         text = CType(Me.m_MySalColumn, DropDownColumn).Items.Item(CInt(index))
         ' The associated value is the item's own text read as a number, so an item with
-        ' non-numeric text raises a FormatException rather than returning -1.
+        ' non-numeric text raises a FormatException, which is caught and gives -1.
         result = Long.Parse(text)
         text = Nothing
       Catch aoorex As ArgumentOutOfRangeException
@@ -761,6 +774,9 @@ Namespace Windows
         result = -1
       Catch nre As NullReferenceException
         SalTrace.WriteLine("SalListBOx", "VisListGetValue", "Null Reference Exception.", TraceLevel.Error)
+        result = -1
+      Catch fex As FormatException
+        SalTrace.WriteLine("SalListBox", "VisListGetValue", "The item text is not a number.", TraceLevel.Error)
         result = -1
       End Try
 
