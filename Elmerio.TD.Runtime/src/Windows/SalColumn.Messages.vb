@@ -54,7 +54,7 @@ Namespace Windows
                 Case WM_Types.WM_USER_VALIDATE
                     RaiseEvent Validate(MsgEventArgs)
                 Case WM_Types.WM_USER_CONTEXTMENUCLICK
-                    OnContextMenuClick(MsgEventArgs)
+                    RaiseEvent ContextMenuClick(MsgEventArgs)
                 Case WM_Types.WM_CHAR
                     RaiseEvent WMChar(MsgEventArgs)
                 Case WM_Types.WM_KEYDOWN
