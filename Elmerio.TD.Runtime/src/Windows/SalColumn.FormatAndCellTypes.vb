@@ -55,7 +55,7 @@ Partial Public Class SalColumn
             Exit Select
          Case SalFormat.Format.FMT_SQLyyyy_mm_dd
             sValue = Val.ToString("yyyy-MM-dd-HH.mm.ss")
-            If (Val.Millisecond <> 0) Then sValue += "." + Val.Millisecond.ToString("D6")
+            If (Val.Millisecond <> 0) Then sValue += "." + (Val.Millisecond * 1000).ToString("D6")
          Case Else
             sValue = Val.ToString()
       End Select
@@ -91,6 +91,7 @@ Partial Public Class SalColumn
       If m_MySalGrid.CurrentRowNum >= m_MySalGrid.DataTable.Rows.Count Then Return
       If String.IsNullOrEmpty(Val) Then
          m_MySalGrid.DataTable.DefaultView(m_MySalGrid.CurrentRowNum)(m_intColumnIndex) = DBNull.Value
+         Return
       End If
       ' Zero or less means no length limit. A limit above Int32.MaxValue makes CInt throw
       ' OverflowException.
