@@ -562,9 +562,8 @@ Namespace Windows
                 Return ret
             End Get
             Set(ByVal value As String)
-                ' The caller's skip-event flag is saved here and put back on every text and typed
-                ' path, so a nested call leaves the outer setting as it found it. The check box
-                ' path leaves the flag set when it returns.
+                ' The caller's skip-event flag is saved here and put back on every text, typed and
+                ' check box path, so a nested call leaves the outer setting as it found it.
                 Dim origSkipEventFlag As Boolean = m_MySalGrid.SetValueByCode
                 ''set skip event flag
                 m_MySalGrid.SetValueByCode = True
@@ -577,6 +576,8 @@ Namespace Windows
                     Else
                         Me.CurrentCellValue = "false"
                     End If
+                    ''reset skip event flag
+                    m_MySalGrid.SetValueByCode = origSkipEventFlag
                 Else
                     ''reset skip event flag
                     m_MySalGrid.SetValueByCode = origSkipEventFlag
