@@ -149,7 +149,7 @@ Namespace Windows
                 ' UnCheckBoxValue.
                 If rowIdx >= 0 AndAlso rowIdx < m_MySalGrid.RowCount Then
                     If TypeOf m_MySalColumn Is Wpf.Emulation.DataGrid.CheckBoxColumn OrElse TypeOf m_MySalColumn Is Wpf.Emulation.DataGrid.RadioButtonColumn Then
-                        If (Me.Value(CInt(rowIdx)) IsNot DBNull.Value) Then
+                        If (Me.CellText(CInt(rowIdx)) IsNot DBNull.Value) Then
                             ' Only cell text equal to "True" counts as checked; any other text
                             ' gives UnCheckBoxValue.
                             If CellText(CInt(rowIdx)) = "True" Then
@@ -617,9 +617,9 @@ Namespace Windows
             Get
                 Dim v As Decimal
                 If rowIdx >= 0 AndAlso rowIdx < m_MySalGrid.RowCount Then
-                    ' An empty Text, or one holding only a sign and/or a decimal point, is
+                    ' An empty cell text, or one holding only a sign and/or a decimal point, is
                     ' incomplete input and reads as 0 without parsing.
-                    If Text <> String.Empty AndAlso Text <> "." AndAlso Text <> "-" AndAlso Text <> "-." Then
+                    If CellText(CInt(rowIdx)) <> String.Empty AndAlso CellText(CInt(rowIdx)) <> "." AndAlso CellText(CInt(rowIdx)) <> "-" AndAlso CellText(CInt(rowIdx)) <> "-." Then
                         Try
                             ' Here any % in the picture, quoted or not, scales the value. CellText
                             ' is parsed with the % removed, so "12.5%" gives 0.125; other formats
