@@ -449,11 +449,13 @@ Partial Public Class SalComboBox
   ''' byterray as typed in RC file, first argument is object
   ''' </summary>
   Public Overloads Function CursorSet(ByVal curResource As Object, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
-    ' Only a Cursor instance is forwarded. Any other object, including Nothing and a byte array,
+    ' Only a Cursor instance or a byte array is forwarded. Any other object, including Nothing,
     ' falls through and returns False.
     If Not curResource Is Nothing Then
       If TypeOf curResource Is System.Windows.Input.Cursor Then
         Return CursorSet(CType(curResource, System.Windows.Input.Cursor), lngType)
+      ElseIf TypeOf curResource Is Byte() Then
+        Return CursorSet(CType(curResource, Byte()), lngType)
       End If
     End If
   End Function
