@@ -363,6 +363,17 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         }
 
         [System.ComponentModel.Browsable(false)]
+        public int SelectionLength
+        {
+            // Returns 0 when there is no template or edit box.
+            get
+            {
+                TextBox textbox = this.FindTextBox();
+                return textbox != null ? textbox.SelectionLength : 0;
+            }
+        }
+
+        [System.ComponentModel.Browsable(false)]
         public bool Sorted
         {
             get

@@ -68,13 +68,16 @@ Partial Public Class SalComboBox
                 otherControl.TabStop = True
                 MyBase.TabStop = True
 
-                ' The two controls swap tab indexes rather than shifting the rest of the order.
-                ' For example, this combo at 5 and insertAfterControl at 2 end up at 2 and 5.
+                ' The two controls swap tab indexes, only when this combo comes first, rather than
+                ' shifting the rest of the order.
+                ' For example, this combo at 2 and insertAfterControl at 5 end up at 5 and 2.
                 Dim ordinal As Integer = MyBase.TabIndex
                 Dim otherOrdinal As Integer = otherControl.TabIndex
 
-                MyBase.TabIndex = otherOrdinal
-                otherControl.TabIndex = ordinal
+                If ordinal < otherOrdinal Then
+                    MyBase.TabIndex = otherOrdinal
+                    otherControl.TabIndex = ordinal
+                End If
                 Return True
             Else
                 ' Passing Nothing removes this control from tab navigation instead of moving it,
@@ -317,9 +320,7 @@ Partial Public Class SalComboBox
     ' The function returns True when text is selected  and thus can be deleted.
     '--------------------------------------------------------------------------------------------------
     Public Function Can_Cut() As Boolean Implements ISalControl.Can_Cut
-        ' Every call empties the clipboard, even when nothing is selected and False is returned. A
-        ' caller that only wants to enable a menu item also loses the clipboard contents.
-        Wpf.Emulation.Clipboard.SetDataObject(String.Empty)
+        ' The clipboard is left untouched; only the selection is inspected.
         If MyBase.SelectedText <> String.Empty Then
             Return True
 
@@ -334,8 +335,8 @@ Partial Public Class SalComboBox
     '--------------------------------------------------------------------------------------------------
     Public Function Can_Undo() As Boolean Implements ISalControl.Can_Undo
         ' Undo here means restoring the text held on the clipboard, so it is possible whenever the
-        ' clipboard yields a non-empty string. Can_Cut and Copied clear the clipboard first, so
-        ' this reflects whatever they last copied.
+        ' clipboard yields a non-empty string. Copied clears the clipboard first, so
+        ' this reflects whatever was last copied.
         Dim charString As String = String.Empty
         SalWindows.PasteString(charString)
         If charString <> String.Empty Then
@@ -363,11 +364,11 @@ Partial Public Class SalComboBox
     ' Returns a boolean dynamic.
     '--------------------------------------------------------------------------------------------------
     Public Function C_u_t() As Boolean Implements ISalControl.C_u_t
-        ' Can_Cut empties the clipboard as a side effect before the selected text is copied.
+        ' The selected text is copied to the clipboard before it is removed.
         If Me.Can_Cut() = True Then
             SalWindows.CopyString(MyBase.SelectedText)
-            ' Replace removes every occurrence of the selected text from Text, not only the
-            ' selected span. For example, Text "abcab" with "ab" selected becomes "c".
+            ' The emulated combo box reports its whole Text as SelectedText, so the cut
+            ' empties the field.
             MyBase.Text = Replace(MyBase.Text, MyBase.SelectedText, String.Empty)
             Return True
         Else
@@ -382,9 +383,13 @@ Partial Public Class SalComboBox
     Public Function Pasted() As Boolean Implements ISalControl.Pasted
         Dim clip As String = String.Empty
         SalWindows.PasteString(clip)
-        ' The clipboard text replaces the whole Text rather than being inserted at the caret, and
-        ' the call always reports True.
-        MyBase.Text = clip
+        ' The clipboard text replaces the selection of the edit box, or is inserted at its caret;
+        ' with no edit box it replaces the whole Text. The call always reports True.
+        If MyBase.FindTextBox() Is Nothing Then
+            MyBase.Text = clip
+        Else
+            MyBase.Text = MyBase.Text.Remove(MyBase.SelectionStart, MyBase.SelectionLength).Insert(MyBase.SelectionStart, clip)
+        End If
         Return True
     End Function
     '--------------------------------------------------------------------------------------------------
@@ -393,7 +398,7 @@ Partial Public Class SalComboBox
     ' Returns a boolean dynamic.
     '--------------------------------------------------------------------------------------------------
     Public Function Copied() As Boolean Implements ISalControl.Copied
-        ' The clipboard is emptied here and again inside Can_Cut. With no selection the call
+        ' The clipboard is emptied here. With no selection the call
         ' returns False and leaves the clipboard empty.
         Wpf.Emulation.Clipboard.SetDataObject(String.Empty)
         If Can_Cut() = True Then
