@@ -244,7 +244,10 @@ Namespace Windows
                             If rec.Text.ToUpper.StartsWith(strWithBrackets) = True Then
                                 intSelect = i
 
+                                ' Mark this as code activated
+                                m_bIndexChangedByCode = True
                                 Me.SelectedIndex = i
+                                m_bIndexChangedByCode = False
                                 Exit For
                             End If
                         Next
@@ -440,8 +443,14 @@ Namespace Windows
             Catch oEx As SecurityException
                 SalTrace.WriteLine("SalListBox", "Files", "The caller does not have the required permission.", TraceLevel.Error)
                 Return False
+            Catch oEx As UnauthorizedAccessException
+                SalTrace.WriteLine("SalListBox", "Files", "The caller does not have the required permission.", TraceLevel.Error)
+                Return False
             Catch oEx As ArgumentNullException
                 SalTrace.WriteLine("SalListBox", "Files", "FileName is a null reference.", TraceLevel.Error)
+                Return False
+            Catch oEx As ArgumentException
+                SalTrace.WriteLine("SalListBox", "Files", "Pathname is empty or contains invalid characters.", TraceLevel.Error)
                 Return False
             Catch oEx As IndexOutOfRangeException
                 SalTrace.WriteLine("SalListBox", "Files", "Index Out Of Range Exception occured.", TraceLevel.Error)
@@ -586,9 +595,9 @@ Namespace Windows
         End Function
 
         Public Function VisListClearSelection() As Boolean Implements ISalList.VisListClearSelection
-            Me.SelectedIndex = 0
+            Me.SelectedIndex = -1
 
-            Return Nothing
+            Return True
         End Function
 
         Public Function VisListDeleteSelected() As Long Implements ISalList.VisListDeleteSelected
@@ -643,7 +652,8 @@ Namespace Windows
         End Function
         Public Function VisListInsertPictureValue(ByVal index As Long, ByVal sText As String, ByVal hPicNormal As Integer, ByVal hPicSelect As Integer, ByVal value As Long) As Long Implements ISalList.VisListInsertPictureValue
             VisListInsertValue(index, sText, value)
-            Dim cbr As VisComboRecord = DirectCast(Me.Items.Item(index), VisComboRecord)
+            Dim lPos As Long = If(index = -1, Me.Items.Count - 1, index)
+            Dim cbr As VisComboRecord = DirectCast(Me.Items.Item(lPos), VisComboRecord)
             cbr.ImageIndex = hPicNormal
             cbr.SelectedImageIndex = hPicSelect
             ' The caller's index is returned as given, not a value reported by VisListInsertValue.
