@@ -154,6 +154,7 @@ Namespace Windows
             End Get
             Set(ByVal Value As String)
                 If Value Is Nothing OrElse Value = String.Empty Then
+                    KeepMaskLocal = False
                     m_strMask = String.Empty
                 Else
                     If Value.Chars(0) = "^"c Then
@@ -358,7 +359,7 @@ Namespace Windows
                         ' Decimal keeps trailing zeros, so "1.50" still has two fraction digits. A
                         ' leading minus sign is counted in the integer part, so "-123" is rejected
                         ' at precision 5, scale 2.
-                        strInput = decTemp.ToString()
+                        strInput = decTemp.ToString(System.Globalization.CultureInfo.InvariantCulture)
                         Dim strParts() As String = strInput.Split(CType(".", Char()))
                         If strParts.Length = 2 Then
                             If strParts(0).Length <= intPrecision - intScale AndAlso strParts(1).Length <= intScale Then
