@@ -50,6 +50,7 @@ Namespace Windows
       Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
          Try
             Me.BringToFront()
+            Return True
          Catch ex As Exception
             SalTrace.WriteLine("SalListBox", "BringWindowToTop", "Exception occured: " + ex.Message, TraceLevel.Error)
          End Try
