@@ -154,6 +154,9 @@ Partial Public Class SalListBox
                 myIndex = MyBase.Items.Add(myItem)
                 MyBase.Refresh()
                 Return myIndex
+            Else
+                SalTrace.WriteLine("SalListBox", "VisListInsertValue", "The index was greater than the count of items in the collection OR the index was less than zero.", TraceLevel.Error)
+                Return -1L
             End If
         Catch ex As System.ArgumentOutOfRangeException
             SalTrace.WriteLine("SalListBox", "VisListInsertValue", "The index was greater than the count of items in the collection OR the index was less than zero.", TraceLevel.Error)
@@ -427,8 +430,8 @@ Partial Public Class SalListBox
                     If m_LastSelectedIndex <> -999 Then
                         MyBase.SetSelected(m_LastSelectedIndex, False)
                     End If
-                    m_LastSelectedIndex = CInt(intIndex)
                     MyBase.SetSelected(CInt(intIndex), True)
+                    m_LastSelectedIndex = CInt(intIndex)
                 ElseIf intIndex = -1 Then
                     ' -1 selects every item and records that, so the next single selection clears
                     ' them first.
