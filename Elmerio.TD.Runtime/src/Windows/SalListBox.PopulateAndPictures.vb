@@ -87,7 +87,7 @@ Namespace Windows
                             ' matches the bracketed form. For example "DOC" finds "[DOCS]" when no
                             ' plain item starts with "DOC".
                             If lngToReturn = -1 Then
-                                strTextToSelect = "[" + strTextToSelect + "]"
+                                strTextToSelect = "[" + strTextToSelect
                                 For nCount2 = 0 To Me.Items.Count - 1
                                     LBItem = Me.Items(nCount2)
                                     If (LBItem.Text.ToUpper.StartsWith(strTextToSelect)) Then
