@@ -208,6 +208,7 @@ Namespace Windows
         End Sub
 
         Public Overrides Sub OnMouseEnter(ByVal e As System.EventArgs)
+            MyBase.OnMouseEnter(e)
             ' Records this list as the likely next focus target, so the control losing focus can
             ' name it in its 4104 message.
             SalManagedForm.NextControlToGetFocus = Me
