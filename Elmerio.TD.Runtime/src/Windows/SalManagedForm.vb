@@ -481,7 +481,9 @@ Namespace Windows
         ' assemblies.
         dlgForm = SalManagedForm.CreateFormInstance(dlgName, "")
         DirectCast(dlgForm, SalManagedForm).ShowDialog(parentForm)
-        Return DirectCast(dlgForm, SalForm).ReturnValue
+        Dim result As Long = DirectCast(dlgForm, SalForm).ReturnValue
+        DirectCast(dlgForm, SalForm).Dispose()
+        Return result
 
       Catch ex As Exception
         SalSystem.SalTrace.WriteLine("SalManagedForm", "SalModalDialogStr", "Exception occurred: " & ex.Message, TraceLevel.Error)
@@ -706,7 +708,8 @@ Namespace Windows
           Next
         End If
         Return frmNewForm
-      Catch
+      Catch ex As Exception
+        SalSystem.SalTrace.WriteLine("SalManagedForm", "CreateFormInstance", "Exception occurred: " & ex.Message, TraceLevel.Error)
         Return Nothing
       End Try
     End Function
@@ -1034,16 +1037,15 @@ Namespace Windows
     Public Shared Function SetWaitCursor(ByVal bOnOff As Boolean) As Boolean
             Try
 
-                ' Mouse.OverrideCursor applies to the whole WPF application. Off sets Arrow rather
-                ' than Nothing, so an override stays in place and controls' own cursors are still
-                ' not shown.
+                ' Mouse.OverrideCursor applies to the whole WPF application. Off clears the
+                ' override, so controls show their own cursors again.
                 If bOnOff Then
                     ' Turning the cursor on
 
                     System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
                 Else
                     ' Turning the cursor off
-                    System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
+                    System.Windows.Input.Mouse.OverrideCursor = Nothing
 
 
                 End If
@@ -1145,8 +1147,11 @@ Namespace Windows
       End If
       AddHandler pdocToPrint.PrintPage, AddressOf PrintPage_Event
       ' Print runs synchronously, so the handler and formToPrint can be cleared right after it.
-      pdocToPrint.Print()
-      RemoveHandler pdocToPrint.PrintPage, AddressOf PrintPage_Event
+      Try
+        pdocToPrint.Print()
+      Finally
+        RemoveHandler pdocToPrint.PrintPage, AddressOf PrintPage_Event
+      End Try
       formToPrint = Nothing
       Return bPrintingSucceeded
     End Function
@@ -1213,17 +1218,17 @@ Namespace Windows
         ' draw the minimize/maximize/close buttons
         Dim cbtn As Forms.CaptionButton
         If [oF].WindowState = FormWindowState.Maximized Then
-          cbtn = Forms.CaptionButton.Maximize
-        Else
           cbtn = Forms.CaptionButton.Restore
+        Else
+          cbtn = Forms.CaptionButton.Maximize
 
         End If
         ' Button tops subtract the caption height because ptOffset is already below the caption.
-        ' With 16 by 14 buttons, the left edges sit 16, 33 and 47 pixels in from the form's right
+        ' With 16 by 14 buttons, the left edges sit 16, 33 and 49 pixels in from the form's right
         ' edge: close, then maximize or restore, then minimize.
         Forms.ControlPaint.DrawCaptionButton(g, ptOffset.X + [oF].Width - sizeButton.Width, ptOffset.Y + rectCaption.Height / 2 - sizeButton.Height / 2 - rectCaption.Height, sizeButton.Width, sizeButton.Height, Forms.CaptionButton.Close, Forms.ButtonState.Normal)
         Forms.ControlPaint.DrawCaptionButton(g, ptOffset.X + CInt([oF].Width) - sizeButton.Width * 2 - 1, ptOffset.Y + (rectCaption.Height / 2 - sizeButton.Height / 2) - rectCaption.Height, sizeButton.Width, sizeButton.Height, cbtn, Forms.ButtonState.Normal)
-        Forms.ControlPaint.DrawCaptionButton(g, ptOffset.X + CInt([oF].Width) - (sizeButton.Width * 3 - 1), ptOffset.Y + rectCaption.Height / 2 - sizeButton.Height / 2 - rectCaption.Height, sizeButton.Width, sizeButton.Height, Forms.CaptionButton.Minimize, Forms.ButtonState.Normal)
+        Forms.ControlPaint.DrawCaptionButton(g, ptOffset.X + CInt([oF].Width) - sizeButton.Width * 3 - 1, ptOffset.Y + rectCaption.Height / 2 - sizeButton.Height / 2 - rectCaption.Height, sizeButton.Width, sizeButton.Height, Forms.CaptionButton.Minimize, Forms.ButtonState.Normal)
         g.DrawRectangle(Pens.Black, ptOffset.X, ptOffset.Y - rectCaption.Height, CInt([oF].Width), CInt([oF].Height) + rectCaption.Height)
       Catch ex As Exception
         bPrintingSucceeded = False
@@ -1422,7 +1427,7 @@ Namespace Windows
             End If
           Else
             'SalForm can only have one toolbar.
-            m_toolbar = TryCast(newChild, SalToolbar)
+            If TypeOf (newChild) Is SalToolbar Then m_toolbar = DirectCast(newChild, SalToolbar)
           End If
         Next
 
@@ -1656,11 +1661,11 @@ Namespace Windows
         For Each frm In activeForms
           If frm.ContainsFocus AndAlso Not (frm.ActiveControl Is Nothing) Then
             If frm.ActiveControl.Focused Then
-              Exit For
+              Return frm
             End If
           End If
         Next
-        Return frm
+        Return Nothing
       Catch ex As Exception
         SalSystem.SalTrace.WriteLine("SalManagedForm", "GetFormWithFocus", "Exception occurred: " & ex.Message, TraceLevel.Error)
         Return Nothing
@@ -1893,6 +1898,7 @@ Namespace Windows
                     If ctlControl.Controls.Count > 0 Then
                         win = FindWindowOfContainerControl(windowName, ctlControl)
                     End If
+                    If win IsNot Nothing Then Exit For
 
                 Next
 
@@ -2342,7 +2348,7 @@ Namespace Windows
                         End If
                     End If
 
-                    If vc.Controls.Count > 0 Then
+                    If vc.Visible AndAlso vc.Controls.Count > 0 Then
                         DrawControls(vc, pt, g)
                     End If
                 Next
