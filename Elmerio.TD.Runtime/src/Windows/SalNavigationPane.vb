@@ -41,6 +41,7 @@ Namespace Windows
                         If Io.Path.GetExtension(Value).ToLower = ".ico" Then
                             Dim oIcon As New System.Drawing.Icon(Value, 16, 16)
                             MyBase.CollapsedImage = oIcon.ToBitmap
+                            oIcon.Dispose()
                         Else
                             MyBase.CollapsedImage = New System.Drawing.Bitmap(Value)
                         End If
@@ -58,6 +59,7 @@ Namespace Windows
                             ' Expanded icons are requested at 32 by 32, twice the collapsed size.
                             Dim oIcon As New System.Drawing.Icon(Value, 32, 32)
                             MyBase.ExpandedImage = oIcon.ToBitmap
+                            oIcon.Dispose()
                         Else
                             MyBase.ExpandedImage = New System.Drawing.Bitmap(Value)
                         End If
@@ -125,9 +127,17 @@ Namespace Windows
                 If TypeOf Me.Content Is SalCanvas Then
                     'Transform
                     cnvPage = CType(Me.Content, SalCanvas)
+                    Dim movedCtls As New List(Of UIElement)
+                    For Each ctl In cnvPage.Children
+                        movedCtls.Add(ctl)
+                    Next
+                    cnvPage.Children.Clear()
                     lytGrdPage = New LayoutGrid()
                     Me.Content = lytGrdPage
                     Me.hasExpanders = True
+                    For Each ctl In movedCtls
+                        AddToGroup(CType(ctl, System.Windows.FrameworkElement), 0)
+                    Next
                 End If
 
                 ' Counting separators from 0, idx stops on separator groupIdx. The new separator
@@ -176,8 +186,8 @@ Namespace Windows
             Dim curGroupNbr As Integer
 
             ' The Canvas cast is only evaluated while hasExpanders is False. If Content is not a
-            ' Canvas then, it throws, and nothing here catches it. SwitchToLayoutGrid sets
-            ' hasExpanders, so the grouped branch below also runs for this control.
+            ' Canvas then, it throws, and nothing here catches it. This path adds the control
+            ' and returns, so the grouped branch below does not run for it.
             If (Not hasExpanders AndAlso CType(Me.Content, System.Windows.Controls.Canvas).Children.Count = 0) Then
                 'When moving a control out of a tabs group, the tab group only has one element and then is deleted to save a layer of containers.  In the process, the element is moved out of the group and automatically remove itself.
                 'Because of this, when we add the element back, the tab group is empty and we convert the layout to LayoutGrid.
@@ -191,6 +201,8 @@ Namespace Windows
 
                 CType(Me.Content, LayoutGrid).Add(control, True)
                 CType(Me.Content, LayoutGrid).SetElementVisibility(control, System.Windows.Visibility.Visible)
+                Me.Arrange()
+                Exit Sub
             End If
 
             If hasExpanders Then
@@ -208,6 +220,7 @@ Namespace Windows
 
                 ' Group 0 is the rows ahead of the first separator, so the control is inserted
                 ' directly before it.
+                isExpanded = True
                 If group = 0 Then
                     For idx = 0 To (Me.Children.Count - 1)
                         ctl = Me.Children(idx)
@@ -515,7 +528,7 @@ Namespace Windows
         End Sub
 
         Protected Overrides Sub OnExpanded(ByVal groupNumber As Integer)
-            MyBase.OnCollapsed(groupNumber)
+            MyBase.OnExpanded(groupNumber)
             ' Same parameters as in OnCollapsed. FireNativeEvent maps 8286 to Expand.
             SalWindows.SendMsg(DirectCast(NavigationBar, IMessageable), SalWindows.SAM_NavGroupExpanded, NavigationBar.Panes.IndexOf(Me), groupNumber)
         End Sub
