@@ -23,9 +23,9 @@ Public Class SalPictureTests
         Assert.Equal(SalPicture.PIC_FormatBitmap, format)
         Assert.Equal(AscW("B"c), CInt(bmp(0)))
 
-        ' A MemoryBmp request is reported as the icon format and written as PNG.
+        ' A MemoryBmp request is written as PNG and reported with PNG's code.
         Dim memory As Byte() = SalPicture.ImageToBinary(NewPicture(), ImageFormat.MemoryBmp, format)
-        Assert.Equal(SalPicture.PIC_FormatIcon, format)
+        Assert.Equal(SalPicture.PIC_ImageTypeNone, format)
         Assert.Equal(CByte(&H89), memory(0))
 
         ' Bytes that are no icon fall back to the general decoder.

@@ -145,7 +145,7 @@ Namespace Windows
                 PictureFormat = PIC_FormatBitmap
             ElseIf MyImageFormat.Equals(ImageFormat.MemoryBmp) Then
                 ' MemoryBmp Format
-                PictureFormat = PIC_FormatIcon
+                PictureFormat = PIC_ImageTypeNone
                 ' Saving through here as a PNG.  This is done to eliminate an issue with the 
                 ' classes. Both the Classes and SAL assume that callers first write the Image without checking to 
                 ' determine if the format is supported.  Now, it is no harder to choose a Format that exists than it
