@@ -184,16 +184,12 @@ Public Class SalPrinter
                 Case PRT_nCopyCount
                     nPrtValue.Value = m_printDoc.PrinterSettings.Copies
                 Case PRT_nDraftMode
-                    ' Only the first entry of the printer's resolution list is examined. An empty
-                    ' list leaves nPrtValue unchanged.
-                    For Each printQuality As Drawing.Printing.PrinterResolution In m_printDoc.PrinterSettings.PrinterResolutions
-                        If printQuality.Kind = Drawing.Printing.PrinterResolutionKind.Draft Then
-                            nPrtValue.Value = 1
-                        Else
-                            nPrtValue.Value = 0
-                        End If
-                        Exit For
-                    Next
+                    ' The resolution currently set on the document is examined.
+                    If m_printDoc.DefaultPageSettings.PrinterResolution.Kind = Drawing.Printing.PrinterResolutionKind.Draft Then
+                        nPrtValue.Value = 1
+                    Else
+                        nPrtValue.Value = 0
+                    End If
                 Case PRT_nFromPage
                     nPrtValue.Value = m_printDoc.PrinterSettings.FromPage
                 Case PRT_nMarginLeft
@@ -277,14 +273,14 @@ Public Class SalPrinter
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function GetPrinterTrays(ByVal strDevice As String, ByVal strDriver As String, ByVal strPort As String, ByRef iTrays As SalNumericArray(Of SalDecimal), ByRef sTrays As SalArray(Of String)) As SalDecimal
+        Dim strOld As String = Nothing
         Try
-            Dim strOld As String
             If m_printDoc Is Nothing Then
                 m_printDoc = New Drawing.Printing.PrintDocument
             End If
 
             With m_printDoc.PrinterSettings
-                ' The previous name is restored if strDevice turns out not to be a valid printer.
+                ' The previous name is restored before the function returns.
                 strOld = .PrinterName
                 .PrinterName = strDevice
                 If .IsValid Then
@@ -307,6 +303,9 @@ Public Class SalPrinter
                 End If
             End With
         Catch ex As Exception
+            SalTrace.WriteLine("SalPrinter", "GetPrinterTrays", ex.Message, TraceLevel.Warning)
+        Finally
+            If strOld IsNot Nothing Then m_printDoc.PrinterSettings.PrinterName = strOld
         End Try
 
         ' Reached for an invalid printer or any caught exception, including one after the arrays
