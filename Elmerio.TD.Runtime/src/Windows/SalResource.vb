@@ -69,6 +69,7 @@ Public Class SalResource
     ''' </summary>
     Private Shared nextId As Integer = 1
     Private Shared nullId As Integer = 0
+    Private Declare Function DeleteObject Lib "gdi32.dll" (ByVal hObject As IntPtr) As Boolean
     Private Sub New()
     End Sub
     ''' <summary>
@@ -134,7 +135,12 @@ Public Class SalResource
             Dim imageSource As System.Windows.Media.Imaging.BitmapSource = Nothing
 
             If TypeOf icon Is System.Drawing.Bitmap Then
-                imageSource = Interop.Imaging.CreateBitmapSourceFromHBitmap(CType(icon, System.Drawing.Bitmap).GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, Media.Imaging.BitmapSizeOptions.FromEmptyOptions())
+                Dim hBitmap As IntPtr = CType(icon, System.Drawing.Bitmap).GetHbitmap()
+                Try
+                    imageSource = Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, Media.Imaging.BitmapSizeOptions.FromEmptyOptions())
+                Finally
+                    DeleteObject(hBitmap)
+                End Try
             ElseIf TypeOf icon Is System.Drawing.Icon Then
                 imageSource = Interop.Imaging.CreateBitmapSourceFromHIcon(CType(icon, System.Drawing.Icon).Handle, Int32Rect.Empty, Media.Imaging.BitmapSizeOptions.FromEmptyOptions())
             End If
@@ -211,7 +217,9 @@ Public Class SalResource
                 retval = SalWindows.DotNetColorToSalColor(nColor, 0)
             ElseIf TypeOf (hImage) Is System.Drawing.Icon Then
                 ' Each call converts the icon into a new bitmap before reading the pixel.
-                nColor = CType(hImage, System.Drawing.Icon).ToBitmap.GetPixel(CInt(nX), CInt(nY))
+                Using iconBitmap As System.Drawing.Bitmap = CType(hImage, System.Drawing.Icon).ToBitmap()
+                    nColor = iconBitmap.GetPixel(CInt(nX), CInt(nY))
+                End Using
                 retval = SalWindows.DotNetColorToSalColor(nColor, 0)
             Else
                 SalSystem.SalTrace.WriteLine("SalResource", "MImgGetPixelColor", _
@@ -314,7 +322,9 @@ Public Class SalResource
                     Case ".ICO"
                         ' Icons are converted here, so a file load always yields a Bitmap or
                         ' Nothing.
-                        Return New System.Drawing.Icon(strPictureFileNameToLoad).ToBitmap()
+                        Using ico As New System.Drawing.Icon(strPictureFileNameToLoad)
+                            Return ico.ToBitmap()
+                        End Using
                     Case Else
                         SalSystem.SalTrace.WriteLine("SalResource", "VisPicLoad", "Unsupported file extension.", TraceLevel.Warning)
                         Return Nothing
@@ -364,7 +374,6 @@ Public Class SalResource
                     Try
                         If (formatFlags And 1) = 1 Then
                             phImage = System.Drawing.Bitmap.FromResource(instance, strResourceNameToLoad)
-                            DLLPrep.FreeLibrary(instance)
                             Return phImage
                         Else
                             Return phIcon
