@@ -38,9 +38,9 @@ Namespace Windows
             Dim nSelStart As Integer
             Dim str As String
 
-            ' Fires on any text change, programmatic ones included, so message 8281 goes out once
-            ' until m_modified is cleared again.
-            If Not m_modified Then
+            ' Fires on user text changes only, so message 8281 goes out once until m_modified is
+            ' cleared again.
+            If Not m_modified AndAlso Not m_bProgramChangingText Then
                 m_modified = True
                 SalWindows.SendMsg(Me, SalWindows.SAM_RTFFileModified)
             End If
@@ -116,6 +116,7 @@ Namespace Windows
                         End If
                     End If
                 Catch ex As Exception
+                    m_bFormatting = False
                 End Try
                 ' The second message parameter is the control expected to get focus. That is
                 ' NextControlToGetFocus while focus is still here, otherwise the focused control,
@@ -316,14 +317,13 @@ Namespace Windows
 
 #Region "Accessors"
         ''' <summary>
-        ''' Unlike Text, this strips the mask only when it is kept in the text, either globally or
+        ''' Unlike Text, this strips the mask whether or not it is kept in the text, either globally or
         ''' for this control. The date type is not checked here.
         ''' </summary>
         Protected ReadOnly Property StrippedText As String
             Get
-                ' With no mask, or with the mask not kept, the base text already lacks the mask
-                ' characters.
-                If m_strMask = "" OrElse Not (SalFormat.KeepMask OrElse KeepMaskLocal) Then
+                ' With no mask, the base text has no mask characters to strip.
+                If m_strMask = "" Then
                     Return MyBase.Text
                 Else
                     Dim str As String = MyBase.Text
