@@ -475,11 +475,15 @@ Partial Public Class SalRichTextBox
                     'Convert the text in the text box to a value of the specified type
                     Select Case DataType
                         Case SalArgDataTypeConst.sqlDateTime
-                            ' Dates must parse with the Country provider. Any type other than date
-                            ' and 5 is reported as invalid.
+                            ' Dates must parse with the Country provider, and decimals must unformat as
+                            ' in ValidateField. The string types 0, 5 and 7 are always valid; any other
+                            ' type is reported as invalid.
                             System.DateTime.Parse(strText, SalFormat.GetFormatProvider(Country))
                             bRet = True
-                        Case 5
+                        Case SalArgDataTypeConst.sqlDecimal
+                            Dim decValue As Decimal
+                            bRet = TryUnformatDecimal(strText, decValue)
+                        Case 0, 5, 7
                             bRet = True
                         Case Else
                             SalTrace.WriteLine("SalTextBox", "IsValidField", "Unexpected type encountered", System.Diagnostics.TraceLevel.Error)
@@ -636,7 +640,7 @@ Partial Public Class SalRichTextBox
                 If Not TryUnformatDecimal(strText, strVal) Then
                     Return (False)
                 End If
-                strText = strVal.ToString()
+                strText = strVal.ToString(SalFormat.GetFormatProvider(Country))
                 SalDecimal.Value = Decimal.Parse(strText, Globalization.NumberStyles.Any, SalFormat.GetFormatProvider(Country))
                 m_bFormatting = True
                 FormatData(SalDecimal)
@@ -807,6 +811,8 @@ Partial Public Class SalRichTextBox
             If MaxDataLength > 0 Then
                 If MaxDataLength < Int32.MaxValue Then
                     Text = Microsoft.VisualBasic.Left(Val, CInt(MaxDataLength))
+                Else
+                    Text = Val
                 End If
             Else
                 Text = Val
