@@ -595,10 +595,9 @@ Namespace Windows
             With Children
                 Dim i As Integer
                 For i = 0 To .Count - 1
-                    ' Each child is cast to ISalWindow before comparing. A child that does not
-                    ' implement it throws InvalidCastException here, and nothing in this method
-                    ' catches it.
-                    If CType(.Item(i), ISalWindow) Is curChild Then
+                    ' Each child is compared by reference. A child that does not implement
+                    ' ISalWindow never matches and is passed over.
+                    If .Item(i) Is curChild Then
                         i += 1 'Increment this to start searching with the next element
                         Exit For
                     End If
