@@ -64,8 +64,12 @@ Public Class SalTextBoxDate
                     ' Each run of one picture character takes as many input characters at the same
                     ' offset, so the input must line up with the picture exactly. For example,
                     ' picture "hh:nn" on "09:45" gives hour 9 and minute 45, and the colon matches
-                    ' no case. Input shorter than the picture makes Substring throw out of
-                    ' ParseDate.
+                    ' no case. Input shorter than the picture logs a warning and gives
+                    ' DateTime.MinValue.
+                    If fcNext > buf.Length Then
+                        SalTrace.WriteLine("SalTextBoxDate", "Value,Get", ex.Message, TraceLevel.Warning)
+                        Return DateTime.MinValue
+                    End If
                     intpart = buf.Substring(posFmt, fcNext - posFmt)
 
                     Try
