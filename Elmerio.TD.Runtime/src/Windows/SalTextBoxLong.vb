@@ -76,7 +76,7 @@ Public Class SalTextBoxLong
         Return NullableValue
     End Function
     Public Sub SetValue(ByVal value As SalLong) Implements SalSystem.IVarLookupFieldLong.SetValue
-        NullableValue = CType(value.Value, Long)
+        NullableValue = value
     End Sub
 
 #End Region
