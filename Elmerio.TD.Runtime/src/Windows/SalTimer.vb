@@ -59,7 +59,7 @@ Namespace Windows
 					If CurrentTimer.nTimerId = timerId AndAlso hWnd Is CurrentTimer.mySalWindow Then
 						' update the interval
 						CurrentTimer.Stop()
-						CurrentTimer.Interval = CInt(milliSecToElapse)
+						CurrentTimer.Interval = CInt(Math.Min(milliSecToElapse, MAX_INTERVAL))
 						CurrentTimer.Start()
 						fSuccess = True
 					End If
@@ -70,8 +70,8 @@ Namespace Windows
 					CurrentTimer = New SalTimer(timerId, hWnd)
 					AddHandler CurrentTimer.Tick, AddressOf hWnd.OnTick 'assign event handler
 
-					' A new timer's interval wraps at MAX_INTERVAL: 70000 ms gives 4465 ms.
-					CurrentTimer.Interval = CInt(milliSecToElapse Mod MAX_INTERVAL)
+					' A new timer's interval is capped at MAX_INTERVAL: 70000 ms gives 65535 ms.
+					CurrentTimer.Interval = CInt(Math.Min(milliSecToElapse, MAX_INTERVAL))
 					CurrentTimer.Enabled = True
 					m_TimerArray.Add(CurrentTimer)
 					fSuccess = True
