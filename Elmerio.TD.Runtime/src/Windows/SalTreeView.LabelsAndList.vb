@@ -224,10 +224,10 @@ Partial Public Class SalTreeView
         Dim listIndex As Long = -1
         Try
             Dim i As Integer
-            For i = 0 To sText.Length
+            For i = 0 To sText.TrueLength - 1
                 Me.Insert(i, sText(i))
             Next
-            listIndex = i
+            listIndex = i - 1
             Return listIndex
         Catch exc As System.ArgumentOutOfRangeException
             SalTrace.WriteLine("VisListBox", "VisListArrayPopulate", "The index was greater than the count of items in the collection OR the index was less than zero.", TraceLevel.Warning)
@@ -243,10 +243,10 @@ Partial Public Class SalTreeView
         Dim listIndex As Long = -1
         Try
             Dim i As Integer
-            For i = 0 To sText.Length
+            For i = 0 To sText.TrueLength - 1
                 Me.Insert(i, sText(i))
             Next
-            listIndex = i
+            listIndex = i - 1
             Return listIndex
         Catch exc As System.ArgumentOutOfRangeException
             SalTrace.WriteLine("VisListBox", "VisListArrayPopulate", "The index was greater than the count of items in the collection OR the index was less than zero.", TraceLevel.Warning)
@@ -339,6 +339,8 @@ Partial Public Class SalTreeView
                     Return intIndex
                 ElseIf intIndex = -1 Then
                     Return Me.Items.Add(Me.CreateTreeItem(strAdd))
+                Else
+                    Return -1
                 End If
             Else
                 ' In a sorted tree the requested position is ignored and the item is appended.
@@ -512,9 +514,9 @@ Partial Public Class SalTreeView
     ''' <returns>the index of the only selected item. If more than one item is selected, the method returns -1.</returns>
     Public Function QuerySelection() As Long Implements ISalList.QuerySelection
         Try
-            If MyBase.SelectedNode.Items.Count = 1 Then
+            If Not MyBase.SelectedNode Is Nothing Then
                 Return MyBase.SelectedNode.Index
-            ElseIf MyBase.SelectedNode.Items.Count > 1 Then
+            Else
                 Return -1
             End If
         Catch exc As Exception
@@ -611,9 +613,9 @@ Partial Public Class SalTreeView
     Public Function Redraw(ByVal bRedraw As Boolean) As Boolean Implements ISalList.Redraw
         Try
             If bRedraw = True Then
-                MyBase.BeginUpdate()
-            Else
                 MyBase.EndUpdate()
+            Else
+                MyBase.BeginUpdate()
             End If
 
             Return True
@@ -630,9 +632,10 @@ Partial Public Class SalTreeView
     ''' <returns>TRUE if successful.</returns>
     Public Function SetSelect(ByVal intIndex As Long) As Boolean Implements ISalList.SetSelect
         Try
-            If Me.Items.Count = 1 Then
+            If Me.Items.Count > 0 Then
                 If intIndex <> -1 Then
                     Dim nItem As TreeNode = Me.Items.Item(intIndex)
+                    Me.SelectedNode = nItem
                     nItem = Nothing
                 ElseIf intIndex = -1 Then
                     MyBase.Select(False, False)
