@@ -532,25 +532,29 @@ Namespace Windows
 
             Select Case nFont
                 Case 8
-                    hItem.NodeFont = New Font(CStr(1), 1)
+                    hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Bold)
                     Return True
                 Case 1
-                    hItem.NodeFont = New Font(CStr(0), 0)
+                    hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Regular)
                     Return True
                 Case 2
-                    hItem.NodeFont = New Font(CStr(2), 2)
+                    hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Italic)
                     Return True
                 Case 0
-                    hItem.NodeFont = New Font(CStr(0), 0)
+                    hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Regular)
                     Return True
                 Case 16
-                    hItem.NodeFont = New Font(CStr(8), 8)
+                    hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Strikeout)
                     Return True
                 Case 4
-                    hItem.NodeFont = New Font(CStr(4), 4)
+                    hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Underline)
                     Return True
             End Select
 
+        End Function
+
+        Private Shared Function StyledFont(ByVal baseFont As Font, ByVal style As System.Drawing.FontStyle) As Font
+            Return New Font(If(baseFont, System.Drawing.SystemFonts.DefaultFont), style)
         End Function
 
         Public Function SetItemPicture(ByVal hItem As TreeNode, ByVal hPicNormal As Object, ByVal hPicSelect As Object) As Boolean
