@@ -48,6 +48,16 @@ Partial Public Class SalTreeView
         Return item
     End Function
 
+    ''' <summary>
+    ''' Goes through the overridable overload, so a derived tree still sets up the item, and then
+    ''' sets the text.
+    ''' </summary>
+    Protected Function CreateTreeItem(text As String) As SalTreeItem
+        Dim item As SalTreeItem = CreateTreeItem(False)
+        item.Text = text
+        Return item
+    End Function
+
     Protected Overridable Sub InitializeTreeItem(item As SalTreeItem, initEditable As Boolean)
         ' Registers the node and, recursively, its whole subtree.
         m_items(item.NodeNumber) = item

@@ -55,13 +55,14 @@ Namespace Windows
         Public Function MoveDown(nIndex As Long) As Boolean
             Dim bSucess As Boolean = False
             Dim nSelectedNode As Integer = -1
+            Dim selNode As TreeNode = DirectCast(SelectedNode, TreeNode)
             Try
                 Dim item As TreeNode = FindNode(nIndex)
                 If item IsNot Nothing Then
                     Dim node As TreeNode = item.NextNode
                     If node IsNot Nothing Then
                         ' The selection is recorded as a position before the items are taken out
-                        ' and reinserted. It is set again from that position once the swap is
+                        ' and reinserted. It is set again to the same item once the swap is
                         ' done.
                         If SelectedNode IsNot Nothing Then
                             nSelectedNode = CInt(FindNodeIdx(SelectedNode))
@@ -93,7 +94,7 @@ Namespace Windows
                 ' This runs only when something was selected before the swap. A tree with no
                 ' selection is left without one.
                 If nSelectedNode <> -1 Then
-                    SelectedNode = FindNode(nSelectedNode)
+                    SelectedNode = selNode
                 End If
             Catch ex As Exception
                 SalTrace.WriteLine("SalTreeView", "MoveDown", ex.Message, System.Diagnostics.TraceLevel.Error)
@@ -104,6 +105,7 @@ Namespace Windows
         Public Function MoveUp(nIndex As Long) As Boolean
             Dim bSuccess As Boolean
             Dim nSelectedNode As Integer = -1
+            Dim selNode As TreeNode = DirectCast(SelectedNode, TreeNode)
             bSuccess = False
             Try
                 Dim item As TreeNode = FindNode(nIndex)
@@ -135,7 +137,7 @@ Namespace Windows
                     End If
                 End If
                 If nSelectedNode <> -1 Then
-                    SelectedNode = FindNode(nSelectedNode)
+                    SelectedNode = selNode
                 End If
             Catch ex As Exception
                 SalTrace.WriteLine("SalTreeView", "MoveUp", ex.Message, System.Diagnostics.TraceLevel.Error)
@@ -172,9 +174,9 @@ Namespace Windows
             If node Is Nothing Then
                 Return 0
             End If
-            Dim nodes As SalArray(Of TreeNode)
+            Dim nodes As New SalArray(Of TreeNode)
             Dim tn As Long = VisListEnumChildren(node, nodes)
-            For index As Integer = 0 To nodes.Length - 1
+            For index As Integer = 0 To node.GetNodeCount(False) - 1
                 ' Each child must be a SalTreeItem. DirectCast throws for any other TreeNode,
                 ' since the node number is read from the subclass.
                 hItems(index) = DirectCast(nodes(index), SalTreeItem).NodeNumber
@@ -224,9 +226,9 @@ Namespace Windows
             If node Is Nothing Then
                 Return 0
             End If
-            Dim nodes As SalArray(Of TreeNode)
+            Dim nodes As New SalArray(Of TreeNode)
             Dim tn As Long = VisListEnumDescendents(node, nodes)
-            For index As Integer = 0 To nodes.Length - 1
+            For index As Integer = 0 To node.GetNodeCount(True) - 1
                 hItems(index) = DirectCast(nodes(index), SalTreeItem).NodeNumber
             Next
             Return tn
@@ -276,6 +278,7 @@ Namespace Windows
                                         hItems(nCounter) = DirectCast(ItemsThirdChild.Item(IdxOfLastItem), TreeNode)
                                         IdxOfLastItem += 1
                                         nCounter += 1
+                                        AddDeeperDescendents(lastOfLast, hItems, nCounter)
                                     Next
                                 End If
                             Next
@@ -296,6 +299,14 @@ Namespace Windows
             ItemsSecondChild = Nothing
             Return hItems.Count
         End Function
+
+        Private Sub AddDeeperDescendents(hItem As TreeNode, hItems As SalBaseArray, ByRef nCounter As Integer)
+            For Each child As TreeNode In hItem.Items
+                hItems.SetValue(child, nCounter)
+                nCounter += 1
+                AddDeeperDescendents(child, hItems, nCounter)
+            Next
+        End Sub
 
 
         Public Function VisListEnumDescendents(hItem As TreeNode, hItems As SalArray(Of TreeNode)) As Long
@@ -343,6 +354,7 @@ Namespace Windows
                                         hItems(nCounter) = DirectCast(ItemsThirdChild.Item(IdxOfLastItem), TreeNode)
                                         IdxOfLastItem += 1
                                         nCounter += 1
+                                        AddDeeperDescendents(lastOfLast, hItems, nCounter)
                                     Next
                                 End If
                             Next
@@ -634,7 +646,10 @@ Namespace Windows
             Return tni.NodeNumber
         End Function
         Public Function VisListGetRoot() As TreeNode
-            Return DirectCast(MyBase.SelectedNode.Parent, TreeNode)
+            If Items.Count > 0 Then
+                Return DirectCast(Items.Item(0), TreeNode)
+            End If
+            Return Nothing
         End Function
 
         Public Function VisListGetTreeView(ndTreeNode As TreeNode) As SalTreeView
@@ -652,7 +667,7 @@ Namespace Windows
                                            sText As String, nValue As Long, nItemFlags As Long) As TreeNode
             Dim tni As SalTreeItem
 
-            tni = CreateTreeItem(CBool(sText))
+            tni = CreateTreeItem(sText)
             ' A Nothing parent places the new item at the top level of the tree.
             If hItemParent Is Nothing Then
                 Items.Add(tni)
