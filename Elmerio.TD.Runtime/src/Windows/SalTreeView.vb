@@ -55,6 +55,8 @@ Partial Public Class SalTreeView
 
     Public Overrides Sub OnMouseEnter(e As System.EventArgs)
 
+        MyBase.OnMouseEnter(e)
+
         ' Records this tree as the likely next focus owner, so the control losing focus can name
         ' it in WM_KILLFOCUS before focus actually moves.
         SalManagedForm.NextControlToGetFocus = Me
