@@ -199,8 +199,8 @@ Public Class SalColumnDate
                 If CellText(CInt(rowIdx)) = String.Empty Then
                     Return SalSystem.SalDate.Null
                 Else
-                    Me.Value = CDate(Replace(Me.Value(rowIdx).ToString, "#", "0"))
-                    Return New SalSystem.SalDate(Me.Value(rowIdx))
+                    Dim rowValue As Date = CDate(Replace(Me.Value(rowIdx).ToString, "#", "0"))
+                    Return New SalSystem.SalDate(rowValue)
                 End If
             Else
                 Return SalSystem.SalDate.Null
@@ -621,6 +621,7 @@ Public Class SalLine
     Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
 
         Me.BringToFront()
+        Return True
     End Function
 
     ''' <summary>
@@ -888,7 +889,7 @@ Public Class SalLine
         ' Reads MyBase.Text because the overridden Text always returns Nothing. A Length beyond
         ' the text returns the whole text, and the result is the count actually copied: "Hello"
         ' with 3 gives "Hel" and returns 3.
-        strText = Strings.Left(MyBase.Text, CInt(Length))
+        strText = Strings.Left(MyBase.Text, If(Length = -1, Len(MyBase.Text), CInt(Length)))
         Return strText.Length
     End Function
 
