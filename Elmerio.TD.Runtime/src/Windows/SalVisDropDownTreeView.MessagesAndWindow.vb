@@ -519,7 +519,7 @@ Partial Public Class SalVisDropDownTreeView
             Return VisDropDownTreeView.VisWinGetText()
         Catch e As Exception
             SalTrace.WriteLine("SalVisDropDownTreeView", "VisWinGetText", "Exception occurred:  " + e.Message, TraceLevel.Warning)
-            Return False
+            Return String.Empty
         End Try
     End Function
     Public Function VisWinGetFlags() As Long Implements ISalWindow.VisWinGetFlags
