@@ -211,6 +211,7 @@ Partial Public Class SalVisDropDownTreeView
             Return VisDropDownTreeView.VisListSetFocusIndex(listItemIndex)
         Catch ex As Exception
             SalSystem.SalTrace.WriteLine("SalVisDropDownTreeView", "VisListSetFocusIndex", ex.Message, TraceLevel.Error)
+            Return -1
         Finally
             ' The flag is reset in Finally, so it is False afterwards whether the inner call
             ' succeeds or throws.
@@ -545,6 +546,7 @@ Partial Public Class SalVisDropDownTreeView
 
     Public Function SetOutlineRedraw(newRedrawFlag As Boolean) As Boolean
         m_blnSetOutlineRedraw = newRedrawFlag
+        Return True
     End Function
 
     ''' <summary>
