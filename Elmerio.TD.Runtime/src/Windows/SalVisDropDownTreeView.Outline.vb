@@ -293,11 +293,11 @@ Partial Public Class SalVisDropDownTreeView
                 Return hItem.ParentNode
             End If
 
-            ' Passing True counts descendants at every depth, not just direct children. Any count
-            ' above zero is enough, so only a childless top-level node goes on to return Nothing.
+            ' Passing True counts descendants at every depth, not just direct children. A top-level
+            ' node has no parent, so it returns Nothing whether or not it has children.
             Dim nodeCount As Integer = hItem.GetNodeCount(True)
             If (nodeCount > 0) Then
-                Return hItem
+                Return Nothing
             End If
 
 
@@ -462,37 +462,38 @@ Partial Public Class SalVisDropDownTreeView
             If (hItem Is Nothing) Then
                 Return False
             End If
+            Dim baseFont As System.Drawing.Font = If(hItem.NodeFont, System.Drawing.SystemFonts.DefaultFont)
             ' Any nFont value not listed here leaves the Select without a Return, so the function
             ' returns False, the Boolean default. An unknown value is reported as a failure with
             ' no trace entry.
             Select Case nFont
                 Case 8
-                    Dim italicFont As New System.Drawing.Font(CStr(1), 1)
+                    Dim italicFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Bold)
                     hItem.NodeFont = italicFont
                     italicFont = Nothing
                     Return True
                 Case 1
-                    Dim boldFont As New System.Drawing.Font(CStr(0), 0)
+                    Dim boldFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Regular)
                     hItem.NodeFont = boldFont
                     boldFont = Nothing
                     Return True
                 Case 2
-                    Dim underlineFont As New System.Drawing.Font(CStr(2), 2)
+                    Dim underlineFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Italic)
                     hItem.NodeFont = underlineFont
                     underlineFont = Nothing
                     Return True
                 Case 0
-                    Dim noneFont As New System.Drawing.Font(CStr(0), 0)
+                    Dim noneFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Regular)
                     hItem.NodeFont = noneFont
                     noneFont = Nothing
                     Return True
                 Case 16
-                    Dim strikeFont As New System.Drawing.Font(CStr(8), 8)
+                    Dim strikeFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Strikeout)
                     hItem.NodeFont = strikeFont
                     strikeFont = Nothing
                     Return True
                 Case 4
-                    Dim largeFont As New System.Drawing.Font(CStr(4), 4)
+                    Dim largeFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Underline)
                     hItem.NodeFont = largeFont
                     largeFont = Nothing
                     Return True
