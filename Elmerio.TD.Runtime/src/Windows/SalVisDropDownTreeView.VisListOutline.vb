@@ -224,7 +224,7 @@ Namespace Windows
                 Return VisDropDownTreeView.VisListEnumChildren(hItem, hItems)
             Catch ex As Exception
                 SalSystem.SalTrace.WriteLine("SalVisDropDownTreeView", "VisListDemote", "Exception occurred:  " & ex.Message, TraceLevel.[Error])
-                Return False
+                Return -1
             End Try
 
         End Function
@@ -502,7 +502,7 @@ Namespace Windows
                 Return VisDropDownTreeView.VisListGetItemText(hItem)
             Catch ex As Exception
                 SalSystem.SalTrace.WriteLine("SalVisDropDownTreeView", "VisListGetItemPicture", "Exception occurred:  " & ex.Message, TraceLevel.[Error])
-                Return False
+                Return String.Empty
             End Try
         End Function
 
