@@ -57,6 +57,7 @@ Namespace Windows
         Public Delegate Sub SqlErrorEventHandler(ByVal WindowsMsgArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs)
         Public Delegate Sub TimerEventHandler(ByVal WindowsMsgArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs)
         Public Delegate Sub UserEventEventHandler(ByVal WindowsMsgArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs)
+        Public Delegate Sub ValidateEventHandler(ByVal WindowsMsgArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs)
         Public Delegate Sub WMMouseMoveEventHandler(ByVal WindowsMsgArgs As Elmerio.TD.Runtime.SalSystem.WindowsMsgEventArgs)
 	End Class
 End Namespace

@@ -23,6 +23,7 @@ Partial Public Class SalVisDropDownTreeView
 
     Public Event ScrollBar As ScrollBarEventHandler
     Public Event SqlError As SqlErrorEventHandler
+    Public Event Validate As ValidateEventHandler
     Public Event ActivateForm As ActivateFormEventHandler
     Public Event CreateComplete As CreateCompleteEventHandler
     Public Event FetchRowDone As FetchRowDoneEventHandler
@@ -52,7 +53,6 @@ Partial Public Class SalVisDropDownTreeView
     End Sub
 
     Public Overridable Sub OnAfterSelect(ByVal e As Elmerio.TD.Runtime.Wpf.Emulation.TreeViewEventArgs)
-        OnAfterSelect(e)
         ' While m_bOnCreate is set, one selection is swallowed and the flag is cleared, so that
         ' selection sends no click message.
         If m_bOnCreate Then m_bOnCreate = False : Return
@@ -384,6 +384,7 @@ Partial Public Class SalVisDropDownTreeView
             Case &H2003
                 RaiseEvent SqlError(MsgEventArgs)
             Case &H200C
+                RaiseEvent Validate(MsgEventArgs)
             Case &H2041
                 RaiseEvent ActivateForm(MsgEventArgs)
             Case &H2038
