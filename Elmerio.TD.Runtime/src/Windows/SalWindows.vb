@@ -513,7 +513,7 @@ Public Class SalWindows
     Public Const VK_NumPad1 As Long = &H61
     Public Const VK_NumPad2 As Long = &H62
     Public Const VK_NumPad3 As Long = &H63
-    Public Const VK_NumPad4 As Long = &H100
+    Public Const VK_NumPad4 As Long = &H64
     Public Const VK_NumPad5 As Long = &H65
     Public Const VK_NumPad6 As Long = &H66
     Public Const VK_NumPad7 As Long = &H67
@@ -709,9 +709,9 @@ Public Class SalWindows
     Public Const MK_RBUTTON As Long = &H2
     Public Const MK_SHIFT As Long = &H4
     Public Const MK_CONTROL As Long = &H8
-    Public Const MK_MBUTTON As Long = 10
-    Public Const MK_XBUTTON1 As Long = 20
-    Public Const MK_XBUTTON2 As Long = 40
+    Public Const MK_MBUTTON As Long = &H10
+    Public Const MK_XBUTTON1 As Long = &H20
+    Public Const MK_XBUTTON2 As Long = &H40
 #End Region
 
     Friend Shared dragSource As ISalWindow
@@ -1657,11 +1657,11 @@ Public Class SalWindows
             Return TPM_CursorY
         ElseIf (flags And TPM_CenterAlign) = TPM_CenterAlign Then
             Return TPM_CenterAlign
-        ElseIf (flags And TPM_LeftAlign) = TPM_LeftAlign Then
+        ElseIf flags = TPM_LeftAlign Then
             Return TPM_LeftAlign
         ElseIf (flags And TPM_RightAlign) = TPM_RightAlign Then
             Return TPM_RightAlign
-        ElseIf (flags And TPM_LeftButton) = TPM_LeftButton Then
+        ElseIf (flags And TPM_RightButton) = TPM_LeftButton Then
             Return TPM_LeftButton
         ElseIf (flags And TPM_RightButton) = TPM_RightButton Then
             Return TPM_RightButton
@@ -2271,7 +2271,10 @@ Public Class SalWindows
     Public Shared Function DlgOpenFile(ByVal objWindow As ISalWindow, ByVal strDlgTitle As String _
       , ByVal strFilters As SalArray(Of String), ByVal intFilters As Long, ByRef intIndex As SalDecimal _
       , ByRef strFile As String, ByRef strPath As String) As Boolean
-        Return DlgOpenFile(objWindow, strDlgTitle, strFilters, intFilters, intIndex.ToSalLong, strFile, strPath)
+        Dim intermediateIndex As SalLong = intIndex.ToSalLong
+        Dim returnVal As Boolean = DlgOpenFile(objWindow, strDlgTitle, strFilters, intFilters, intermediateIndex, strFile, strPath)
+        intIndex = intermediateIndex.ToSalDecimal
+        Return returnVal
     End Function
     ''' <summary>
     ''' Follows the same rules as the StringArray overload, for SalArray(Of String) filters.
@@ -2773,6 +2776,8 @@ Public Class SalWindows
             Return True
         Catch e As Exception
             SalTrace.WriteLine("SalWindows", "LoadAppAndWait", e.Message, TraceLevel.Error)
+        Finally
+            If p IsNot Nothing Then p.Dispose()
         End Try
         Return ret
     End Function
@@ -2891,9 +2896,9 @@ Public Class SalWindows
                         Return True
                 End Select
                 Dim nullControl As System.Windows.Forms.Control = Nothing
-                ' lngData is passed to ShowHelp only for HELP_HelpOnHelp; strData is not passed
+                ' lngData is passed to ShowHelp only for HELP_Context; strData is not passed
                 ' for any command.
-                If lngCommand = HELP_HelpOnHelp Then
+                If lngCommand = HELP_Context Then
                     System.Windows.Forms.Help.ShowHelp(nullControl, strFile, hlpType, lngData)
                 Else
                     System.Windows.Forms.Help.ShowHelp(nullControl, strFile, hlpType)
@@ -2992,7 +2997,7 @@ Public Class SalWindows
                 ' the grid, not the column.
                 Dim fm As Form = CType(FocusControl.ParentForm, Form)
                 ' Execute only if the control and the form that contains the control is already active
-                If Not fm Is Nothing And fm.ActiveControl Is FocusControl Then
+                If Not fm Is Nothing AndAlso fm.ActiveControl Is FocusControl Then
                     ' Send the set focus to the SAM and pass the control that had focus last
                     ' if this value is nothing then pass an empty SalMsgParam
                     If SalManagedForm.LastControlWithFocus Is Nothing Then
