@@ -186,8 +186,12 @@ Partial Public Class VisListBox
                 Dim item As VisListItem
                 If mBehaviorType = VisListType.Picture Then
                     item = New VisListItem(strInsert, Nothing, Nothing)
+                ElseIf mBehaviorType = VisListType.Checkbox Then
+                    item = New VisListItem(strInsert, True)
+                ElseIf mBehaviorType = VisListType.Radiobutton Then
+                    item = New VisListItem(strInsert, False)
                 Else
-                    item = New VisListItem(strInsert, Nothing, Nothing)
+                    item = New VisListItem(strInsert, Drawing.Color.Transparent)
                 End If
 
                 ' As in VisListInsertValue, -1 appends and 0 or more inserts. Both paths report
@@ -253,6 +257,7 @@ Partial Public Class VisListBox
                     ' Only picture lists move the control's own SelectedIndex.
                     Me.SelectedIndex = CType(intIndex, Integer)
                 End If
+                SetSelect = True
             End If
         Catch exceptionObject As System.ArgumentOutOfRangeException
             SalTrace.WriteLine("VisListBox", "SetSelect", "The specified index was outside the range of valid values.", TraceLevel.Warning)
@@ -360,7 +365,7 @@ Partial Public Class VisListBox
                     If mBehaviorType = VisListType.Radiobutton Then
                         ' INITIAL_INDEX_VALUE means no radio item has been marked yet, so there is
                         ' no previous icon to clear.
-                        If m_LastSelectedRadioItemIndex <> INITIAL_INDEX_VALUE Then
+                        If m_LastSelectedRadioItemIndex <> INITIAL_INDEX_VALUE AndAlso m_LastSelectedRadioItemIndex < Me.Items.Count Then
                             theRadioItem = CType(Me.Items(m_LastSelectedRadioItemIndex), Wpf.Emulation.ListViewItem)
                             theRadioItem.ImageList(theRadioItem.ImageIndex) = theStaticIconClear
                         End If
@@ -528,9 +533,9 @@ Partial Public Class VisListBox
                 Case &H0&
                     For i = 0 To out.GetUpperBound(0)
                         myAttr = FileSystem.GetAttr(out(i).FullName)
-                        ' With no flags, a file is listed only when its attributes do not include
-                        ' the Normal bit.
-                        If (myAttr And FileAttribute.Normal) = 0 Then
+                        ' With no flags, a file is listed only when its attributes include neither
+                        ' the Hidden nor the System bit.
+                        If (myAttr And (FileAttribute.Hidden Or FileAttribute.System)) = 0 Then
                             Me.Items.Add(out(i).Name)
                         End If
                     Next i
