@@ -182,6 +182,7 @@ Namespace Windows
 
     Function VisListClearSelection() As Boolean Implements ISalList.VisListClearSelection
       SetSelect(-1)
+      Return True
     End Function
 
     ''' <summary>
@@ -193,7 +194,7 @@ Namespace Windows
       Dim iRC As Boolean
       Dim i As Integer
       For i = 0 To Me.SelectedIndices.Count - 1
-        Me.Delete(Me.SelectedIndices(i))
+        Me.Delete(Me.SelectedIndices(Me.SelectedIndices.Count - 1))
         iRC = True
       Next
       If iRC Then Return i Else Return -1
@@ -356,7 +357,7 @@ Namespace Windows
       Try
         MyBase.Refresh()
         If mBehaviorType = VisListType.Picture Then
-          Dim newItem As New VisListItem(strText, CType(picNormal, Bitmap), CType(picSelect, Bitmap))
+          Dim newItem As New VisListItem(strText, CType(picSelect, Bitmap), CType(picNormal, Bitmap))
           If index = -1 Then
             Me.Items.Add(newItem)
             index = (Me.Items.Count - 1)
@@ -549,6 +550,7 @@ Namespace Windows
         If mBehaviorType = VisListType.Radiobutton Or mBehaviorType = VisListType.Checkbox Then
           newItem = New VisListItem(strText, (mBehaviorType = VisListType.Checkbox))
           newItem.Value = itemValue
+          newItem.SetChecked(bChecked)
           If mBehaviorType = VisListType.Checkbox Then
             If bChecked Then
             End If
@@ -608,7 +610,12 @@ Namespace Windows
           Else
             newItem = New VisListItem(strText, False)
           End If
-          Items.Insert(index, newItem)
+          If index = -1 Then
+            Items.Add(newItem)
+            index = (Items.Count - 1)
+          Else
+            Items.Insert(index, newItem)
+          End If
           newItem.Value = itemValue
           newItem.SetChecked(bChecked)
           Return index
