@@ -146,7 +146,7 @@ Public Class VisMenu
             For i = 0 To theMenu.Count - 1
                 item = theMenu(i)
                 ' Recursion...
-                If item IsNot Nothing AndAlso item.IsMenu Then
+                If item IsNot Nothing Then
                     RemoveMenuItems(item)
                 End If
             Next
@@ -443,7 +443,7 @@ Public Class VisMenu
         End If
 
         Dim itm As Emulation.ImageMenuItem = New Emulation.ImageMenuItem
-        ' The new item is mapped before it is inserted, so if the insert fails it stays mapped.
+        ' The new item is mapped before it is inserted; if the insert fails it is unmapped again.
         VisMenu.AddMenuItems(itm)
         itm.Text = menuText
         Emulation.Utils.SetFont(itm, fnt)
@@ -468,6 +468,7 @@ Public Class VisMenu
             End If
 
         Catch ex As Exception
+            VisMenu.RemoveMenuItems(itm)
             SalSystem.SalTrace.WriteLine("VisMenu", "Insert", Err.Description, TraceLevel.Warning)
         End Try
 
