@@ -52,11 +52,11 @@ Public Class VisMessageBox
 
         If Not ArryVisMsgBox Is Nothing Then
             upperBound = ArryVisMsgBox.GetUpperBound(0)
-            For i = 0 To upperBound
-                If ArryVisMsgBox.GetValue(i) Is Nothing Then
+            For i = 0 To upperBound - 1
+                If ArryVisMsgBox(i).LabelType Is Nothing Then
                     MB.ReturnType = nReturn
                     MB.LabelType = sLabel
-                    ArryVisMsgBox(upperBound) = MB
+                    ArryVisMsgBox(i) = MB
                     Retval = True
                     RetBtnNum = i
                     Exit For
@@ -127,7 +127,7 @@ Public Class VisMessageBox
 
         Dim j As Integer
 
-        MsgIcon = SalResource.GetResource(CInt(hPicIcon))
+        If TypeOf hPicIcon Is Integer Then MsgIcon = SalResource.GetResource(CInt(hPicIcon))
 
         frmMsgBox = New Emulation.Form
 
@@ -221,6 +221,8 @@ Public Class VisMessageBox
         frmMsgBox.StartPosition = Emulation.StartPosition.CenterScreen
         ' Modal: returns only after a button click closes the form.
         frmMsgBox.ShowDialog()
+        RetButton = CLng(CType(frmMsgBox, System.Windows.FrameworkElement).Tag)
+        f.Dispose()
 
         Return RetButton
 
