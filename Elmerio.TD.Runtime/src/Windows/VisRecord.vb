@@ -223,7 +223,7 @@ Namespace Windows
             MyBase.OnUnselected(e)
 
             If m_image IsNot Nothing Then
-                If m_selectedImage.Source IsNot Nothing Then
+                If m_image.Source IsNot Nothing Then
                     m_image.Visibility = Visibility.Visible
                 End If
                 m_selectedImage.Visibility = Visibility.Collapsed
