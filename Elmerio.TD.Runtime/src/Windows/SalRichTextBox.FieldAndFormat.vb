@@ -267,9 +267,10 @@ Partial Public Class SalRichTextBox
 			End If
 		End Get
 		Set(ByVal Value As String)
-			' An empty or Nothing mask clears the mask but leaves MaxLength and KeepMaskLocal as
-			' they were.
+			' An empty or Nothing mask clears the mask and KeepMaskLocal but leaves MaxLength as it
+			' was.
 			If Value Is Nothing OrElse Value = String.Empty Then
+				KeepMaskLocal = False
 				m_strMask = String.Empty
 			Else
 				' A leading ^ marks the mask as local. It is stripped here and added back by the
