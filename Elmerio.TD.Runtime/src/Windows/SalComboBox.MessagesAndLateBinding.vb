@@ -497,6 +497,7 @@ Partial Public Class SalComboBox
 
     Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
         Me.BringToFront()
+        Return True
     End Function
 
 #End Region

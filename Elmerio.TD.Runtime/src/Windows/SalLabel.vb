@@ -51,6 +51,7 @@ Public Class SalLabel
 
     Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
         Me.BringToFront()
+        Return True
     End Function
 
     Public Function Center() As Boolean Implements ISalWindow.Center

@@ -179,7 +179,7 @@ Partial Public Class SalVisDropDownTreeView
     Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
 
         Me.BringToFront()
-        Return False
+        Return True
 
     End Function
     Public Function StatusGetText(ByRef Text As String, ByVal MaxLen As Long) As Long Implements ISalWindow.StatusGetText
