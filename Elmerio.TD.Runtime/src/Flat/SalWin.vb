@@ -568,6 +568,7 @@ Partial Public NotInheritable Class SalWin
 
     Public Shared Function SalDragDropStop() As Boolean
         SalWindows.SetDragDropStopped(True)
+        Return True
     End Function
 
     Public Shared Function SalOutlineItemSetPropertyBuffer(arg0 As Long, arg1 As Long, arg2 As String, arg3 As String, arg4 As Long) As Boolean
