@@ -193,10 +193,10 @@ Public Class SalBox
     End Function
 
     Public Function GetText(ByRef strText As String, ByVal Length As Long) As Long Implements ISalWindow.GetText
-        ' Left returns the whole text when Length is longer than the text, and an empty string
-        ' when Length is 0. A negative Length throws ArgumentException. The return value is the
-        ' number of characters actually copied.
-        strText = Microsoft.VisualBasic.Left(MyBase.Text, CInt(Length))
+        ' Left returns the whole text when Length is longer than the text or -1, and an empty
+        ' string when Length is 0. Any other negative Length throws ArgumentException. The return
+        ' value is the number of characters actually copied.
+        strText = Microsoft.VisualBasic.Left(MyBase.Text, If(Length = -1, Len(MyBase.Text), CInt(Length)))
         Return strText.Length
     End Function
 

@@ -454,12 +454,12 @@ Namespace Windows
 
         ''' <summary>
         ''' The text is formatted with m_intFormat and cut to Length characters. The return value is
-        ''' the length after cutting: "12345.67" with Length 5 gives "12345" and returns 5. Length
-        ''' must not be negative, or Substring throws.
+        ''' the length after cutting: "12345.67" with Length 5 gives "12345" and returns 5. A Length
+        ''' of -1 keeps the whole text; any other negative Length makes Substring throw.
         ''' </summary>
         Public Function GetText(ByRef sText As String, ByVal Length As Long) As Long Implements ISalWindow.GetText
             sText = GetFormattedText(CurrentCellValue, Me.m_intFormat)
-            If sText.Length > Length Then
+            If Length <> -1 AndAlso sText.Length > Length Then
                 sText = sText.Substring(0, CInt(Length))
             End If
             Return sText.Length

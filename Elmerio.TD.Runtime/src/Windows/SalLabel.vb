@@ -228,8 +228,8 @@ Public Class SalLabel
 
     Public Function GetText(ByRef strText As String, ByVal Length As Long) As Long Implements ISalWindow.GetText
         ' The result may be shorter than Length when the text is shorter. A Length of 0 yields an
-        ' empty string, and a negative Length makes Strings.Left throw.
-        strText = Strings.Left(Me.Text, CInt(Length))
+        ' empty string, -1 the whole text, and any other negative Length makes Strings.Left throw.
+        strText = Strings.Left(Me.Text, If(Length = -1, Len(Me.Text), CInt(Length)))
         Return strText.Length
     End Function
 
