@@ -208,13 +208,16 @@ Namespace Windows
 #Region "ISalWindow Cursor Members"
 
     ''' <summary>
-    ''' Anything other than a Cursor, including Nothing, returns False without tracing.
+    ''' Anything other than a Cursor or a byte array, including Nothing, returns False without
+    ''' tracing.
     ''' </summary>
     Public Function CursorSet(curResource As Object, lngType As Long) As Boolean Implements Windows.ISalWindow.CursorSet
 
       If curResource IsNot Nothing Then
         If (TypeOf curResource Is System.Windows.Input.Cursor) Then
           Return Me.CursorSet(CType(curResource, System.Windows.Input.Cursor), lngType)
+        ElseIf TypeOf curResource Is Byte() Then
+          Return Me.CursorSet(CType(curResource, Byte()), lngType)
         End If
       End If
 

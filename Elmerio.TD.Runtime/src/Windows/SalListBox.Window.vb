@@ -880,8 +880,8 @@ Namespace Windows
       End Function
 
       ''' <summary>
-      ''' Only a System.Windows.Input.Cursor is passed on to the typed overload. Nothing or any
-      ''' other object changes nothing and returns False, the Boolean default.
+      ''' Only a System.Windows.Input.Cursor or a byte array is passed on to the typed overload.
+      ''' Nothing or any other object changes nothing and returns False, the Boolean default.
       ''' </summary>
       Public Function CursorSet(ByVal curResource As Object, ByVal lngType As Long) As Boolean Implements ISalWindow.CursorSet
          If curResource Is Nothing Then
@@ -889,6 +889,8 @@ Namespace Windows
 
          ElseIf TypeOf curResource Is System.Windows.Input.Cursor Then
             Return CursorSet(CType(curResource, System.Windows.Input.Cursor), lngType)
+         ElseIf TypeOf curResource Is Byte() Then
+            Return CursorSet(CType(curResource, Byte()), lngType)
          Else
             ' Do nothing.
          End If
