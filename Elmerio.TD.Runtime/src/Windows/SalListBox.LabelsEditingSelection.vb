@@ -350,14 +350,16 @@ Partial Public Class SalListBox
                                                                                         Elmerio.TD.Runtime.Wpf.Emulation.IControl)
                 relatedControl.TabStop = True
                 Me.TabStop = True
-                ' The two tab indices are swapped, not shifted. If this control has 5 and the
-                ' other has 2, afterwards this control has 2 and the other has 5. Both controls
-                ' are made tab stops first.
+                ' The two tab indices are swapped, only when this control comes first, not
+                ' shifted. If this control has 2 and the other has 5, afterwards this control has
+                ' 5 and the other has 2. Both controls are made tab stops first.
                 myControlTabIndex = Me.TabIndex
                 Dim relatedControltabIndex As Integer = relatedControl.TabIndex
                 Dim tempTabIndex As Integer = myControlTabIndex
-                Me.TabIndex = relatedControltabIndex
-                relatedControl.TabIndex = tempTabIndex
+                If myControlTabIndex < relatedControltabIndex Then
+                    Me.TabIndex = relatedControltabIndex
+                    relatedControl.TabIndex = tempTabIndex
+                End If
                 Return True
             Else
                 ' Passing Nothing takes this control out of the tab order and still counts as

@@ -231,14 +231,16 @@ Partial Public Class SalQuickGraph
                 ctr.TabStop = True
                 Me.TabStop = True
 
-                ' The two tab positions are swapped, not inserted after. Example: this control at
-                ' 3 and the other at 7 end up at 7 and 3. Both controls are forced to be tab
-                ' stops.
+                ' The two tab positions are swapped, only when this control comes first, not
+                ' inserted after. Example: this control at 3 and the other at 7 end up at 7 and
+                ' 3. Both controls are forced to be tab stops.
                 Dim sourceTabIndex As Integer = Me.TabIndex
                 Dim otherTabIndex As Integer = ctr.TabIndex
 
-                Me.TabIndex = otherTabIndex
-                ctr.TabIndex = sourceTabIndex
+                If sourceTabIndex < otherTabIndex Then
+                    Me.TabIndex = otherTabIndex
+                    ctr.TabIndex = sourceTabIndex
+                End If
 
                 Return True
 

@@ -102,11 +102,13 @@ Partial Public Class SalRichTextBox
                 related.TabStop = True
                 Me.TabStop = True
 
-                ' The two controls swap tab indexes rather than shifting the others: if this field
-                ' has 3 and the other 7, they end with 7 and 3.
+                ' The two controls swap tab indexes, only when this field comes first, rather than
+                ' shifting the others: if this field has 3 and the other 7, they end with 7 and 3.
                 myTabIndex = Me.TabIndex
-                Me.TabIndex = related.TabIndex
-                related.TabIndex = myTabIndex
+                If myTabIndex < related.TabIndex Then
+                    Me.TabIndex = related.TabIndex
+                    related.TabIndex = myTabIndex
+                End If
 
                 Return True
             Else

@@ -348,8 +348,10 @@ Partial Public Class SalTabControl
         related.TabStop = True
         Me.TabStop = True
         Dim myTabIndex As Integer = Me.TabIndex
-        Me.TabIndex = related.TabIndex
-        related.TabIndex = myTabIndex
+        If myTabIndex < related.TabIndex Then
+            Me.TabIndex = related.TabIndex
+            related.TabIndex = myTabIndex
+        End If
         Return True
     End Function
 

@@ -54,8 +54,10 @@ Partial Public Class SalTreeView
         related.TabStop = True
         Me.TabStop = True
         Dim myTabIndex As Integer = Me.TabIndex
-        Me.TabIndex = related.TabIndex
-        related.TabIndex = myTabIndex
+        If myTabIndex < related.TabIndex Then
+            Me.TabIndex = related.TabIndex
+            related.TabIndex = myTabIndex
+        End If
         Return True
     End Function
 

@@ -371,8 +371,10 @@ Public Class SalWPFHost
         related.TabStop = True
         Me.TabStop = True
         Dim myTabIndex As Integer = Me.TabIndex
-        Me.TabIndex = related.TabIndex
-        related.TabIndex = myTabIndex
+        If myTabIndex < related.TabIndex Then
+            Me.TabIndex = related.TabIndex
+            related.TabIndex = myTabIndex
+        End If
         Return True
     End Function
 
