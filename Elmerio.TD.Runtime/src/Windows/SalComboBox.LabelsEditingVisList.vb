@@ -771,6 +771,8 @@ Partial Public Class SalComboBox
                 Dim newIndex As Integer
                 newIndex = Me.Items.Add(vcl)
                 Return newIndex
+            Else
+                Return -1
             End If
 
         Catch ex As System.ArgumentOutOfRangeException
