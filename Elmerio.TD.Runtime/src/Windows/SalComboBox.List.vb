@@ -236,7 +236,7 @@ Namespace Windows
                         ' Directory entries from Files are stored as "[name]", so this pass lets a
                         ' plain name match such an entry. It scans the whole list from item 0
                         ' whatever the start index.
-                        Dim strWithBrackets As String = "[" + strTextToSelect + "]"
+                        Dim strWithBrackets As String = "[" + strTextToSelect
 
                         For i As Integer = 0 To Me.Items.Count - 1
                             Dim rec As VisComboRecord = DirectCast(Me.Items.Item(i), VisComboRecord)
