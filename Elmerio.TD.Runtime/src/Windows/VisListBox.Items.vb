@@ -561,8 +561,14 @@ Partial Public Class VisListBox
         Catch exceptionObject As System.Security.SecurityException
             SalTrace.WriteLine("VisListBox", "Files", "The caller does not have the required permission.", TraceLevel.Warning)
             Return False
+        Catch exceptionObject As System.UnauthorizedAccessException
+            SalTrace.WriteLine("VisListBox", "Files", "The caller does not have the required permission.", TraceLevel.Warning)
+            Return False
         Catch exceptionObject As System.ArgumentNullException
             SalTrace.WriteLine("VisListBox", "Files", "FileName is a null reference.", TraceLevel.Warning)
+            Return False
+        Catch exceptionObject As System.ArgumentException
+            SalTrace.WriteLine("VisListBox", "Files", "Pathname is empty or contains invalid characters.", TraceLevel.Warning)
             Return False
         Catch exceptionObject As System.IndexOutOfRangeException
             SalTrace.WriteLine("VisListBox", "Files", "Index Out Of Range Exception occurred.", TraceLevel.Warning)
