@@ -546,32 +546,32 @@ Partial Public Class SalTreeView
         ' A combined code such as 10 matches no case, and the function returns the default False.
         Select Case nFont
             Case 8
-                curFont = New Font(CStr(Drawing.FontStyle.Bold), Drawing.FontStyle.Bold)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Bold)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 1
-                curFont = New Font(CStr(Drawing.FontStyle.Regular), Drawing.FontStyle.Regular)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Regular)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 2
-                curFont = New Font(CStr(Drawing.FontStyle.Italic), Drawing.FontStyle.Italic)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Italic)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 0
-                curFont = New Font(CStr(Drawing.FontStyle.Regular), Drawing.FontStyle.Regular)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Regular)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 16
-                curFont = New Font(CStr(Drawing.FontStyle.Strikeout), Drawing.FontStyle.Strikeout)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Strikeout)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 4
-                curFont = New Font(CStr(Drawing.FontStyle.Underline), Drawing.FontStyle.Underline)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Underline)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
