@@ -694,14 +694,13 @@ Namespace Windows
         Public Function GetParent(ByVal hItem As Wpf.Emulation.TreeNode) As Wpf.Emulation.TreeNode
             If hItem Is Nothing Then : Return Nothing
             Else
-                ' A top-level node with descendants returns itself, and a top-level leaf returns
-                ' Nothing.
+                ' A top-level node returns Nothing, whether or not it has descendants.
                 If (hItem.Parent IsNot Nothing) Then
                     Return hItem.Parent
                 Else
                     Dim nCount As Integer = hItem.GetNodeCount(True)
                     If (nCount > 0) Then
-                        Return hItem
+                        Return Nothing
                     Else
                         Return hItem.Parent
                     End If

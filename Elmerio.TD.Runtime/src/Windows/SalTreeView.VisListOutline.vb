@@ -611,7 +611,7 @@ Namespace Windows
                 Dim nodeCount As Integer = hItem.GetNodeCount(True)
                 If nodeCount > 0 Then
 
-                    Return DirectCast(hItem, TreeNode)
+                    Return Nothing
 
                 End If
                 Return DirectCast(hItem.Parent, TreeNode)
