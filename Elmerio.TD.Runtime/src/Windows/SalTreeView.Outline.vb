@@ -48,6 +48,7 @@ Namespace Windows
 
         Public Function VisListClearSelection() As Boolean Implements ISalList.VisListClearSelection
             Me.SelectedNode = Nothing
+            Return True
         End Function
 
 
@@ -264,6 +265,7 @@ Namespace Windows
             Else
                 Me.SuspendLayout()
             End If
+            Return True
         End Function
 
         Public Function Collapse(ByVal nIndex As Long) As Boolean
