@@ -292,7 +292,7 @@ Partial Public Class SalTreeView
             ByVal sText As StringArray, ByVal nValue As SalLongArray, ByVal nItemFlags As SalLongArray) As Long
         Dim retval As Integer = sText.Count
         For Idx As Int32 = 0 To retval - 1
-            Dim newItem As SalTreeItem = CreateTreeItem(CBool(sText(Idx)))
+            Dim newItem As SalTreeItem = CreateTreeItem(sText(Idx))
             Dim curNode As Wpf.Emulation.TreeNode
             If hItemParent Is Nothing Then
                 Items.Add(newItem)
@@ -322,7 +322,7 @@ Partial Public Class SalTreeView
             ByVal sText As SalArray(Of String), ByVal nValue As SalNumericArray(Of SalLong), ByVal nItemFlags As SalNumericArray(Of SalLong)) As Long
         Dim retval As Integer = sText.Count
         For Idx As Int32 = 0 To retval - 1
-            Dim newItem As SalTreeItem = CreateTreeItem(CBool(sText(Idx)))
+            Dim newItem As SalTreeItem = CreateTreeItem(sText(Idx))
             Dim curNode As Wpf.Emulation.TreeNode
             If hItemParent IsNot Nothing Then
                 hItemParent.Items.Add(newItem)
