@@ -37,7 +37,7 @@ Public Class cReport
 		''' </summary>
 		''' <param name="formulas"> Formula object to attach.</param>
 		''' <returns> Boolean value indicating success or failure of the operation.</returns>
-		Public Function AttachFormulas(ByVal formulas As cReportFormulas) As Boolean
+		Public Function AttachFormulas(ByRef formulas As cReportFormulas) As Boolean
 			Dim bResult As Boolean
 			bResult = False
 			Try
@@ -62,7 +62,7 @@ Public Class cReport
 		''' <param name="group">Group object to attach.</param>
 		''' <param name="nGroupType">Group object type (i.e. GROUPTYPE_PAGEHEADER).</param>
 		''' <returns> Boolean value indicating success or failure of the operation.</returns>
-		Public Function AttachGroup(ByVal group As cReportGroup, ByVal nGroupType As Int64) As Boolean
+		Public Function AttachGroup(ByRef group As cReportGroup, ByVal nGroupType As Int64) As Boolean
 			Dim bResult As Boolean
 			Dim oCppGroup As ReportGroup
 			bResult = False
@@ -91,7 +91,7 @@ Public Class cReport
 		''' <param name="input">Input object to attach.</param>
 		''' <param name="nIndex">Index of the report input.</param>
 		''' <returns> Boolean value indicating success or failure of the operation.</returns>
-		Public Function AttachInput(ByVal input As cReportInput, ByVal nIndex As Int64) As Boolean
+		Public Function AttachInput(ByRef input As cReportInput, ByVal nIndex As Int64) As Boolean
 			Dim bResult As Boolean
 			Dim cppInput As Elmerio.TD.Interop.ReportBuilder.ReportInput
 			Dim sName As String
@@ -158,7 +158,7 @@ Public Class cReport
 		''' <param name="variable">Variable object to attach.</param>
 		''' <param name="nIndex">Index of the variable.</param>
 		''' <returns> Boolean value indicating success or failure of the operation.</returns>
-		Public Function AttachVariable(ByVal variable As cReportVariable, ByVal nIndex As Int64) As Boolean
+		Public Function AttachVariable(ByRef variable As cReportVariable, ByVal nIndex As Int64) As Boolean
 			Dim bResult As Boolean
 			Dim cppVar As ReportVariable
 			Dim sName As String
@@ -252,7 +252,7 @@ Public Class cReport
 	''' <param name="groupType">Integer. The type of group to be created. Can be one of the GROUPTYPE_* constants.</param>
 	''' <param name="input">Input object. The data will be sorted/grouped by the value contained in the input.</param>
 	''' <returns>Boolean value indicating success or failure of the operation.</returns>
-	Public Function CreateGroup(ByVal group As cReportGroup, ByVal groupType As Long, ByVal input As cReportInput) As Boolean
+	Public Function CreateGroup(ByRef group As cReportGroup, ByVal groupType As Long, ByVal input As cReportInput) As Boolean
 
 		Dim result As Boolean
 		Dim oCppGroup As Object
@@ -304,7 +304,7 @@ Public Class cReport
        ''' <param name="nDataType">Integer. The data type of the input to be created.</param>
        ''' <param name="nInputIndexInsertAfter">Integer. The index of the Report Input after which to insert the new input. 0 corresponds to the first report input. The index may be negative. For example, giving an index of -1 would insert the new Report Input at the very top of the list.</param>
        ''' <returns> Boolean value indicating success or failure of the operation.</returns>
-       Public Function CreateInput(ByVal input As cReportInput, ByVal sName As String, ByVal nDataType As Int64, ByVal nInputIndexInsertAfter As Int64) As Boolean
+       Public Function CreateInput(ByRef input As cReportInput, ByVal sName As String, ByVal nDataType As Int64, ByVal nInputIndexInsertAfter As Int64) As Boolean
            Dim result As Boolean
            Dim oCppInput As Object
            Dim cppInput As ReportInput
@@ -340,7 +340,7 @@ Public Class cReport
        ''' <param name="sName">String. The name of the variable to be created. Enclose expression within bracket &lt;&gt; delimiters.</param>
        ''' <param name="nDataType">Integer. The data type of the variable to be created.</param>
        ''' <returns> Boolean value indicating success or failure of the operation.</returns>
-       Public Function CreateVariable(ByVal variable As cReportVariable, ByVal sName As String, ByVal nDataType As Int64) As Boolean
+       Public Function CreateVariable(ByRef variable As cReportVariable, ByVal sName As String, ByVal nDataType As Int64) As Boolean
            Dim result As Boolean
            Dim cppVar As ReportVariable
            result = False
@@ -595,7 +595,7 @@ Public Class cReportBlock
 	''' <param name="line"> Line object to attach.</param>
 	''' <param name="nLineIndex">  Index of the line.</param>
 	''' <returns> Boolean value indicating success or failure of the operation.</returns>
-	Public Function AttachLine(ByVal line As cReportLine, ByVal nLineIndex As Int64) As Boolean
+	Public Function AttachLine(ByRef line As cReportLine, ByVal nLineIndex As Int64) As Boolean
 		Dim bResult As Boolean
 		Dim oCppLine As ReportLine
 		bResult = False
@@ -623,7 +623,7 @@ Public Class cReportBlock
 	''' </summary>
 	''' <param name="formula">The formula object to attach.</param>
 	''' <returns> Boolean value indicating success or failure of the operation.</returns>
-	Public Function AttachObjectFormula(ByVal formula As cReportFormula) As Boolean
+	Public Function AttachObjectFormula(ByRef formula As cReportFormula) As Boolean
 		Dim bResult As Boolean
 		Dim oCppExpr As ReportExpression
 		bResult = False
@@ -652,7 +652,7 @@ Public Class cReportBlock
 	''' <param name="line">The line object.</param>
 	''' <param name="nLineIndexInsertAfter">The index of the line after which to insert the new line. 0 corresponds to the first line. The index may be negative. For example, giving an index of -1 would insert the new line at the very top of the list. This parameter is ignored if 0 lines are present.</param>
 	''' <returns>Boolean value indicating success or failure of the operation.</returns>
-	Public Function CreateLine(ByVal line As cReportLine, ByVal nLineIndexInsertAfter As Int64) As Boolean
+	Public Function CreateLine(ByRef line As cReportLine, ByVal nLineIndexInsertAfter As Int64) As Boolean
 		Dim result As Boolean
 		Dim nLineCount As Integer
 		Dim oLine As Object
@@ -835,7 +835,7 @@ Public Class cReportField
 	''' </summary>
 	''' <param name="formula">The formula object to attach.</param>
 	''' <returns> Boolean value indicating success or failure of the operation.</returns>
-	Public Function AttachDataFormula(ByVal formula As cReportFormula) As Boolean
+	Public Function AttachDataFormula(ByRef formula As cReportFormula) As Boolean
 		Dim bResult As Boolean
 		Dim nExpression As Object
 		Dim cppExpr As ReportExpression

@@ -178,6 +178,13 @@ Public Class ReportClassTests
         Dim lines As Long
         Assert.True(block.GetLineCount(lines))
         Assert.Equal(2L, lines)
+
+        ' A wrapper left Nothing comes back made.
+        Dim footer As cReportBlock = Nothing
+        Assert.True(group.CreateBlock(footer, SalReport.CGRE_BT_Footer))
+        Dim added As cReportLine = Nothing
+        Assert.True(footer.CreateLine(added, -1))
+        Assert.NotNull(added)
         Assert.True(group.Destroy2())
         Assert.False(group.Destroy2())
     End Sub
