@@ -294,9 +294,10 @@ Public Class DecimalArray
             End If
             Return Me.IndexDim0(UpperBound(0)) + 1
         Catch e As Exception
-            ' Exceptions from the sort are logged and not passed on. The array may then be
-            ' left partly reordered.
+            ' Exceptions from the sort are logged and not passed on, and -1 is returned. The array
+            ' may then be left partly reordered.
             WriteLine("SalDecimalArray", "VisArraySort", "Exception Occurred: " + e.Message, TraceLevel.Error)
+            Return -1
         End Try
     End Function
 

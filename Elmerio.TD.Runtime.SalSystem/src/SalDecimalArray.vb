@@ -511,8 +511,9 @@ Public Class SalDecimalArray : Inherits SalNumberArray
             End If
             retVal = IndexDim0(UpperBound(0)) + 1
         Catch ex As Exception
-            ' Exceptions are traced at Error level and not rethrown; a failed sort returns 0.
+            ' Exceptions are traced at Error level and not rethrown; a failed sort returns -1.
             SalTrace.WriteLine("SalDecimalArray", "VisArraySort", "Exception Occurred: " & ex.Message, TraceLevel.[Error])
+            retVal = -1
         End Try
         Return retVal
     End Function

@@ -138,6 +138,6 @@ Public Class SalLongArray : Inherits SalNumberArray
         Catch ex As Exception
             SalTrace.WriteLine("SalLongArray", "VisArraySort", "Exception Occurred: " & ex.Message, TraceLevel.Error)
         End Try
-        Return 0
+        Return -1
     End Function
 End Class

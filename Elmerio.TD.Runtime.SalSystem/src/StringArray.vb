@@ -218,7 +218,7 @@ Public Class StringArray
     ''' <summary>
     ''' sortOrder 0 sorts ascending and any other value sorts descending, over physical slots 0
     ''' to IndexDim0(UpperBound(0)). A multi-dimensional array fails the String() cast inside
-    ''' the sort, and the exception is only logged.
+    ''' the sort; the exception is logged and -1 returned.
     ''' </summary>
     Public Function VisArraySort(ByVal sortOrder As Long) As Long
         Try
@@ -230,6 +230,7 @@ Public Class StringArray
             Return IndexDim0(Me.UpperBound(0)) + 1
         Catch ex As Exception
             SalTrace.WriteLine("StringArray", "VisArraySort", String.Concat("Exception Occurred: ", ex.Message), TraceLevel.Error)
+            Return -1
         End Try
     End Function
 

@@ -308,6 +308,10 @@ Public Class ArrayJobTests
         Assert.Equal(1L, salLongs.Value(2))
         Assert.Equal(3L, Vis.ArraySort(strings, SalBaseArray.SORT_Descending))
         Assert.Equal(3L, Vis.ArraySort(dates, SalBaseArray.SORT_Descending))
+
+        For Each grid As Object In New Object() {New DecimalArray(2, 2), New LongArray(2, 2), New SalDecimalArray(2, 2), New SalLongArray(2, 2), New StringArray(2, 2)}
+            Assert.Equal(-1L, Vis.ArraySort(grid, SalBaseArray.SORT_Descending))
+        Next
     End Sub
 End Class
 
