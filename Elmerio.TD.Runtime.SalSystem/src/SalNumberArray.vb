@@ -146,13 +146,13 @@ Public MustInherit Class SalNumberArray
     End Function
 
     ''' <summary>
-    ''' The maximum for +1 and the minimum for -1. A NULL element makes the minimum NULL.
+    ''' The maximum for +1 and the minimum for -1. A NULL element makes either one NULL.
     ''' </summary>
     Private Function MaxMin(ByVal minusOneIfMin As Integer) As SalDecimal
         Dim ret As SalDecimal = SalDecimal.Zero
         Dim first As Boolean = True
         For Each value As SalDecimal In Elements()
-            If value.IsNull AndAlso minusOneIfMin = -1 Then Return SalDecimal.Null
+            If value.IsNull Then Return SalDecimal.Null
             If first OrElse minusOneIfMin * ret.Value.CompareTo(value.Value) < 0 Then
                 ret = New SalDecimal(value.Value)
                 first = False

@@ -258,12 +258,21 @@ Public Class ArrayJobTests
     End Sub
 
     <Fact>
-    Public Sub MinimumOfNullElementIsNullAndMaximumSkipsIt()
+    Public Sub MinimumAndMaximumOfNullElementAreNull()
         Dim numbers As New SalDecimalArray()
         numbers(0) = New SalDecimal(3D)
         numbers(1) = SalDecimal.Null
         Assert.True(Sal.ArrayMin(numbers).IsNull)
-        Assert.Equal(3D, Sal.ArrayMax(numbers).Value)
+        Assert.True(Sal.ArrayMax(numbers).IsNull)
+        Dim generic As New SalNumericArray(Of SalDecimal)()
+        generic(0) = New SalDecimal(-5D)
+        generic(1) = SalDecimal.Null
+        Assert.True(Sal.ArrayMax(generic).IsNull)
+
+        ' A sort moves the null state with its element.
+        numbers(2) = New SalDecimal(5D)
+        Vis.ArraySort(numbers, SalBaseArray.SORT_Descending)
+        Assert.True(numbers(2).IsNull)
     End Sub
 
     <Fact>
