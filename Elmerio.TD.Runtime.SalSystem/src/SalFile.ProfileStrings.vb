@@ -307,7 +307,7 @@ Partial Public Class SalFile
                 If Not FI.Exists Then
                     'Search the system path if the file was not found
                     Dim aFiles() As String = Split(Environment.GetEnvironmentVariable("PATH"), ";")
-                    For f As Integer = 0 To aFiles.GetUpperBound(0) - 1
+                    For f As Integer = 0 To aFiles.GetUpperBound(0)
                         If (VisDosExist(aFiles(f) & "\" & strFileName)) Then
                             strFilePath = aFiles(f) & "\" & strFileName
                             Exit For

@@ -55,7 +55,7 @@ Partial Public Class SalFile
       If InStr(sFileSpec, ".") = 0 And InStr(sFileSpec, "\") = 0 Then
         If InStr(sFileSpec, ":") > 0 Then
           aDriveArray = Split(sFileSpec, ":")
-          If aDriveArray(0).Length = 1 And aDriveArray(0) Like "[A-Z]" Then
+          If aDriveArray(0).Length = 1 And aDriveArray(0) Like "[A-Za-z]" Then
             sDrive = aDriveArray(0) & ":"
             sBase = aDriveArray(1)
             sDir = String.Empty
@@ -136,7 +136,7 @@ Partial Public Class SalFile
             sTempBase = Left(sBaseExt, sBaseExt.Length - sExt.Length)
             iPos = InStrRev(sTempBase, "\")
             sBase = Right(sTempBase, sTempBase.Length - iPos)
-            sDir = Replace(sBaseExt, sBase & sExt, String.Empty, 1, -1, Microsoft.VisualBasic.CompareMethod.Binary)
+            sDir = Left(sBaseExt, iPos)
           End If
         Else
           GoTo SplitPathAtBackslash
@@ -156,12 +156,12 @@ SplitPathAtBackslash:
           sTempBase = Left(sFileSpec, sFileSpec.Length - sExt.Length)
           iPos = InStrRev(sFileSpec, "\")
           sBase = Right(sTempBase, sTempBase.Length - iPos)
-          sDir = Replace(sFileSpec, sBase & sExt, String.Empty, 1, -1, Microsoft.VisualBasic.CompareMethod.Binary)
+          sDir = Left(sFileSpec, iPos)
           iEndOf2ndArg = InStr(sFileSpec, ":")
         ElseIf iEndOf2ndArg > 0 And iEndOf2ndArg < temp And temp < iEndOf3rdArg Then
           sDriveLabel = Left(sFileSpec, 1)
           strTemp = Mid(sFileSpec, 2, 1)
-          If (sDriveLabel Like "[A-Z]") And (strTemp = ":") Then
+          If (sDriveLabel Like "[A-Za-z]") And (strTemp = ":") Then
             sDrive = sDriveLabel & ":"
           End If
         End If
@@ -177,7 +177,7 @@ SplitPathAtBackslash:
         If InStr(sFileSpec, ".") = 0 Then
           sDriveLabel = Left(sFileSpec, 1)
           strTemp = Mid(sFileSpec, 2, 1)
-          If (sDriveLabel Like "[A-Z]") And (strTemp = ":") Then
+          If (sDriveLabel Like "[A-Za-z]") And (strTemp = ":") Then
             sDrive = sDriveLabel & ":"
           Else
             GoTo SplitPathAtlastField

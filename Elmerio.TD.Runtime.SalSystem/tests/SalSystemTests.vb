@@ -146,6 +146,19 @@ Public Class FileJobTests
         Assert.Equal("a", base)
         Assert.Equal(".txt", ext)
         Assert.Equal(src, SalFile.VisDosMakePath(drive, folder, base, ext))
+        Assert.True(SalFile.VisDosSplitPath("c:\old.txt\d.txt", drive, folder, base, ext))
+        Assert.Equal({"c:", "\old.txt\", "d", ".txt"}, {drive, folder, base, ext})
+        Assert.True(SalFile.VisDosSplitPath("data\a", drive, folder, base, ext))
+        Assert.Equal("data\", folder)
+
+        ' A file only in the last PATH folder is found.
+        Dim oldPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", deep & ";" & dir)
+        Try
+            Assert.Equal(dir & "\a.txt", SalFile.VisFileFind("a.txt"))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", oldPath)
+        End Try
 
         SalFile.VisFileSetAttribute(src, SalFile.FA_ReadOnly, True)
         Assert.NotEqual(0L, SalFile.VisFileGetAttribute(src) And SalFile.FA_ReadOnly)
