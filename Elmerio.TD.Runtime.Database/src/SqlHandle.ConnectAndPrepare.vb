@@ -124,6 +124,8 @@ Partial Public Class SqlHandle
                                 SalConnection.UseRemoteConnections = True
                                 myConnection = New SalConnection(strOldConnectStr, myDataProvider, connection)
                                 myConnection.Open()
+                            Else
+                                Throw
                             End If
                         End Try
                     Else
@@ -566,11 +568,12 @@ l2:                 retVal = False
 
         Try
 
-            ' Grid queries need a connection of their own. GetExclusiveConnection can replace
-            ' myConnection, which is why it is checked again below.
+            ' Grid queries need a connection of their own. When none can be opened the query
+            ' fails and the shared connection stays in place.
             If (myCurStatement.Type = SqlStatement.SQLType.GridQuery) OrElse (myCurStatement.Type = SqlStatement.SQLType.GridQueryMixed) Then
                 If Not bHaveExclusiveConnection Then
                     GetExclusiveConnection()
+                    If Not bHaveExclusiveConnection Then Return False
                 End If
 
             End If
@@ -787,7 +790,7 @@ l2:                 retVal = False
             myCurStatement.ReplaceIntos(intoList)
 
         Catch e As Exception
-            Return retVal
+            Return False
         End Try
 
         Return retVal
@@ -842,6 +845,9 @@ l2:                 retVal = False
     Public Function OraPLSQLPrepare(ByVal curPLSQL As SqlStatement, ByVal useErrException As Boolean) As Boolean
         Dim retVal As Boolean
         If curPLSQL IsNot Nothing Then
+            If myConnection Is Nothing Then
+                Return False
+            End If
             Dim strPLSQL As String
             curPLSQL.ProviderType = myConnection.DataProvider
             ' Only ORACLE and ORAOLEDB are handled. Other databases return False without
@@ -894,6 +900,7 @@ l2:                 retVal = False
 
                     retVal = CInt(dbParam.Value)
                     status.Value = retVal
+                    OdrGetReturnStatus = True
                 End If
             End If
         End If

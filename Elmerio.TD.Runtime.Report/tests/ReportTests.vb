@@ -63,6 +63,14 @@ Public Class SalReportFileTests
         Assert.Equal(Path.Combine(Folder, "Sales.qrp"), reportFile)
         Assert.Equal(SalReport.ReportingToolName.ReportBuilder, CurrentTool())
         Assert.Equal(0D, lngErr.Value)
+
+        ' A Crystal file found where it was named is told by its extension in any case.
+        SalReport.ReportingTool = SalReport.ReportingToolName.Unspecified
+        Directory.CreateDirectory("sub")
+        File.WriteAllText(Path.Combine("sub", "Orders.rpt"), "")
+        reportFile = Path.Combine(Folder, "sub", "Orders.rpt")
+        Assert.True(Validate(reportFile, lngErr))
+        Assert.Equal(SalReport.ReportingToolName.CrystalReports, CurrentTool())
     End Sub
 
     <Fact>
@@ -170,6 +178,13 @@ Public Class ReportClassTests
         Dim lines As Long
         Assert.True(block.GetLineCount(lines))
         Assert.Equal(2L, lines)
+
+        ' A wrapper left Nothing comes back made.
+        Dim footer As cReportBlock = Nothing
+        Assert.True(group.CreateBlock(footer, SalReport.CGRE_BT_Footer))
+        Dim added As cReportLine = Nothing
+        Assert.True(footer.CreateLine(added, -1))
+        Assert.NotNull(added)
         Assert.True(group.Destroy2())
         Assert.False(group.Destroy2())
     End Sub

@@ -511,8 +511,9 @@ Public Class SalDecimalArray : Inherits SalNumberArray
             End If
             retVal = IndexDim0(UpperBound(0)) + 1
         Catch ex As Exception
-            ' Exceptions are traced at Error level and not rethrown; a failed sort returns 0.
+            ' Exceptions are traced at Error level and not rethrown; a failed sort returns -1.
             SalTrace.WriteLine("SalDecimalArray", "VisArraySort", "Exception Occurred: " & ex.Message, TraceLevel.[Error])
+            retVal = -1
         End Try
         Return retVal
     End Function
@@ -600,7 +601,7 @@ Public Class SalDecimalArray : Inherits SalNumberArray
                 right = right - 1
             Loop
             If left <> right Then
-                CType(m_Array, SalDecimal())(left).Value = CType(m_Array, SalDecimal())(right).Value
+                CType(m_Array, SalDecimal())(left) = CType(m_Array, SalDecimal())(right)
                 left = left + 1
             End If
 
@@ -608,7 +609,7 @@ Public Class SalDecimalArray : Inherits SalNumberArray
                 left = left + 1
             Loop
             If left <> right Then
-                CType(m_Array, SalDecimal())(right).Value = CType(m_Array, SalDecimal())(left).Value
+                CType(m_Array, SalDecimal())(right) = CType(m_Array, SalDecimal())(left)
                 right = right - 1
             End If
         Loop

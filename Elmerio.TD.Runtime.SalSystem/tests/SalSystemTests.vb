@@ -10,10 +10,18 @@ Public Class Account
     Public dtOpened As SalDate = New SalDate(New DateTime(2024, 3, 15))
     Public nLimit As Long = 7
     Public vStamp As Object = New DateTime(2024, 4, 1)
+    Public vUnset As Object
 
     Public Function Twice(ByVal n As SalDecimal) As SalDecimal
         Return New SalDecimal(n.Value * 2)
     End Function
+End Class
+
+''' <summary>
+''' A class whose delegation link is not set yet.
+''' </summary>
+Public Class Branch
+    <SalDelegationLink> Public Parent As Account
 End Class
 
 Public Class Quotes
@@ -138,6 +146,19 @@ Public Class FileJobTests
         Assert.Equal("a", base)
         Assert.Equal(".txt", ext)
         Assert.Equal(src, SalFile.VisDosMakePath(drive, folder, base, ext))
+        Assert.True(SalFile.VisDosSplitPath("c:\old.txt\d.txt", drive, folder, base, ext))
+        Assert.Equal({"c:", "\old.txt\", "d", ".txt"}, {drive, folder, base, ext})
+        Assert.True(SalFile.VisDosSplitPath("data\a", drive, folder, base, ext))
+        Assert.Equal("data\", folder)
+
+        ' A file only in the last PATH folder is found.
+        Dim oldPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", deep & ";" & dir)
+        Try
+            Assert.Equal(dir & "\a.txt", SalFile.VisFileFind("a.txt"))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", oldPath)
+        End Try
 
         SalFile.VisFileSetAttribute(src, SalFile.FA_ReadOnly, True)
         Assert.NotEqual(0L, SalFile.VisFileGetAttribute(src) And SalFile.FA_ReadOnly)
@@ -250,12 +271,21 @@ Public Class ArrayJobTests
     End Sub
 
     <Fact>
-    Public Sub MinimumOfNullElementIsNullAndMaximumSkipsIt()
+    Public Sub MinimumAndMaximumOfNullElementAreNull()
         Dim numbers As New SalDecimalArray()
         numbers(0) = New SalDecimal(3D)
         numbers(1) = SalDecimal.Null
         Assert.True(Sal.ArrayMin(numbers).IsNull)
-        Assert.Equal(3D, Sal.ArrayMax(numbers).Value)
+        Assert.True(Sal.ArrayMax(numbers).IsNull)
+        Dim generic As New SalNumericArray(Of SalDecimal)()
+        generic(0) = New SalDecimal(-5D)
+        generic(1) = SalDecimal.Null
+        Assert.True(Sal.ArrayMax(generic).IsNull)
+
+        ' A sort moves the null state with its element.
+        numbers(2) = New SalDecimal(5D)
+        Vis.ArraySort(numbers, SalBaseArray.SORT_Descending)
+        Assert.True(numbers(2).IsNull)
     End Sub
 
     <Fact>
@@ -300,6 +330,10 @@ Public Class ArrayJobTests
         Assert.Equal(1L, salLongs.Value(2))
         Assert.Equal(3L, Vis.ArraySort(strings, SalBaseArray.SORT_Descending))
         Assert.Equal(3L, Vis.ArraySort(dates, SalBaseArray.SORT_Descending))
+
+        For Each grid As Object In New Object() {New DecimalArray(2, 2), New LongArray(2, 2), New SalDecimalArray(2, 2), New SalLongArray(2, 2), New StringArray(2, 2)}
+            Assert.Equal(-1L, Vis.ArraySort(grid, SalBaseArray.SORT_Descending))
+        Next
     End Sub
 End Class
 
@@ -323,6 +357,8 @@ Public Class EvaluationJobTests
         Assert.Equal(New DateTime(2024, 3, 15), dtReturn.Value)
         Assert.Equal(SalEvaluator.EVAL_Date, Evaluate("vStamp", acct, nError, nReturn, strReturn, dtReturn))
         Assert.Equal(New DateTime(2024, 4, 1), dtReturn.Value)
+        Assert.Equal(0L, Evaluate("vUnset", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(0D, nError.Value)
 
         Assert.Equal(SalEvaluator.EVAL_Set, Evaluate("Set nCount = nLimit + 1", acct, nError, nReturn, strReturn, dtReturn))
         Assert.Equal(8D, acct.nCount.Value)
@@ -368,6 +404,7 @@ Public Class LateBindingJobTests
         Assert.Equal("late", acct.LateGet("sName"))
         Assert.Throws(Of SalReflectionException)(Function() SalReflection.LateGetEvaluator(acct, "nope", Nothing, True))
         Assert.True(SalReflection.ObjIsDerived(acct, GetType(SalFunctionalClass)))
+        Assert.False(SalReflection.ObjIsDerived(New Branch(), GetType(Quotes)))
         Assert.Equal("Account", SalReflection.ObjGetType(acct))
     End Sub
 

@@ -454,12 +454,12 @@ Namespace Windows
 
         ''' <summary>
         ''' The text is formatted with m_intFormat and cut to Length characters. The return value is
-        ''' the length after cutting: "12345.67" with Length 5 gives "12345" and returns 5. Length
-        ''' must not be negative, or Substring throws.
+        ''' the length after cutting: "12345.67" with Length 5 gives "12345" and returns 5. A Length
+        ''' of -1 keeps the whole text; any other negative Length makes Substring throw.
         ''' </summary>
         Public Function GetText(ByRef sText As String, ByVal Length As Long) As Long Implements ISalWindow.GetText
             sText = GetFormattedText(CurrentCellValue, Me.m_intFormat)
-            If sText.Length > Length Then
+            If Length <> -1 AndAlso sText.Length > Length Then
                 sText = sText.Substring(0, CInt(Length))
             End If
             Return sText.Length
@@ -562,9 +562,8 @@ Namespace Windows
                 Return ret
             End Get
             Set(ByVal value As String)
-                ' The caller's skip-event flag is saved here and put back on every text and typed
-                ' path, so a nested call leaves the outer setting as it found it. The check box
-                ' path leaves the flag set when it returns.
+                ' The caller's skip-event flag is saved here and put back on every text, typed and
+                ' check box path, so a nested call leaves the outer setting as it found it.
                 Dim origSkipEventFlag As Boolean = m_MySalGrid.SetValueByCode
                 ''set skip event flag
                 m_MySalGrid.SetValueByCode = True
@@ -577,6 +576,8 @@ Namespace Windows
                     Else
                         Me.CurrentCellValue = "false"
                     End If
+                    ''reset skip event flag
+                    m_MySalGrid.SetValueByCode = origSkipEventFlag
                 Else
                     ''reset skip event flag
                     m_MySalGrid.SetValueByCode = origSkipEventFlag

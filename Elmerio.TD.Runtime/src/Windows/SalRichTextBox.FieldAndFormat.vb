@@ -102,11 +102,13 @@ Partial Public Class SalRichTextBox
                 related.TabStop = True
                 Me.TabStop = True
 
-                ' The two controls swap tab indexes rather than shifting the others: if this field
-                ' has 3 and the other 7, they end with 7 and 3.
+                ' The two controls swap tab indexes, only when this field comes first, rather than
+                ' shifting the others: if this field has 3 and the other 7, they end with 7 and 3.
                 myTabIndex = Me.TabIndex
-                Me.TabIndex = related.TabIndex
-                related.TabIndex = myTabIndex
+                If myTabIndex < related.TabIndex Then
+                    Me.TabIndex = related.TabIndex
+                    related.TabIndex = myTabIndex
+                End If
 
                 Return True
             Else
@@ -267,9 +269,10 @@ Partial Public Class SalRichTextBox
 			End If
 		End Get
 		Set(ByVal Value As String)
-			' An empty or Nothing mask clears the mask but leaves MaxLength and KeepMaskLocal as
-			' they were.
+			' An empty or Nothing mask clears the mask and KeepMaskLocal but leaves MaxLength as it
+			' was.
 			If Value Is Nothing OrElse Value = String.Empty Then
+				KeepMaskLocal = False
 				m_strMask = String.Empty
 			Else
 				' A leading ^ marks the mask as local. It is stripped here and added back by the
@@ -475,11 +478,15 @@ Partial Public Class SalRichTextBox
                     'Convert the text in the text box to a value of the specified type
                     Select Case DataType
                         Case SalArgDataTypeConst.sqlDateTime
-                            ' Dates must parse with the Country provider. Any type other than date
-                            ' and 5 is reported as invalid.
+                            ' Dates must parse with the Country provider, and decimals must unformat as
+                            ' in ValidateField. The string types 0, 5 and 7 are always valid; any other
+                            ' type is reported as invalid.
                             System.DateTime.Parse(strText, SalFormat.GetFormatProvider(Country))
                             bRet = True
-                        Case 5
+                        Case SalArgDataTypeConst.sqlDecimal
+                            Dim decValue As Decimal
+                            bRet = TryUnformatDecimal(strText, decValue)
+                        Case 0, 5, 7
                             bRet = True
                         Case Else
                             SalTrace.WriteLine("SalTextBox", "IsValidField", "Unexpected type encountered", System.Diagnostics.TraceLevel.Error)
@@ -636,7 +643,7 @@ Partial Public Class SalRichTextBox
                 If Not TryUnformatDecimal(strText, strVal) Then
                     Return (False)
                 End If
-                strText = strVal.ToString()
+                strText = strVal.ToString(SalFormat.GetFormatProvider(Country))
                 SalDecimal.Value = Decimal.Parse(strText, Globalization.NumberStyles.Any, SalFormat.GetFormatProvider(Country))
                 m_bFormatting = True
                 FormatData(SalDecimal)
@@ -807,6 +814,8 @@ Partial Public Class SalRichTextBox
             If MaxDataLength > 0 Then
                 If MaxDataLength < Int32.MaxValue Then
                     Text = Microsoft.VisualBasic.Left(Val, CInt(MaxDataLength))
+                Else
+                    Text = Val
                 End If
             Else
                 Text = Val

@@ -48,6 +48,7 @@ Namespace Windows
 
         Public Function VisListClearSelection() As Boolean Implements ISalList.VisListClearSelection
             Me.SelectedNode = Nothing
+            Return True
         End Function
 
 
@@ -97,7 +98,7 @@ Namespace Windows
             If (nIdx < 0) Then Return -1
             Dim aNode As Wpf.Emulation.TreeNode
             Try
-                Dim aSalTreeItem As SalTreeItem = CType(CreateTreeItem(CType(newText, Boolean)), SalTreeItem)
+                Dim aSalTreeItem As SalTreeItem = CType(CreateTreeItem(newText), SalTreeItem)
                 aSalTreeItem.ForeColor = SalWindows.SalColorToDotNetColor(newColor, 8)
                 aNode = FindNode(nIdx)
                 If aNode IsNot Nothing Then
@@ -127,7 +128,7 @@ Namespace Windows
 
         Public Function VisListAddColor(ByVal newText As String, ByVal newColor As Long) As Long Implements ISalList.VisListAddColor
             Try
-                Dim aSalTreeItem As SalTreeItem = CType(CreateTreeItem(CType(newText, Boolean)), SalTreeItem)
+                Dim aSalTreeItem As SalTreeItem = CType(CreateTreeItem(newText), SalTreeItem)
                 aSalTreeItem.ForeColor = SalWindows.SalColorToDotNetColor(newColor, 8)
                 Me.Items.Add(aSalTreeItem)
                 ' The new item is always the last top-level item, so its index is looked up
@@ -264,6 +265,7 @@ Namespace Windows
             Else
                 Me.SuspendLayout()
             End If
+            Return True
         End Function
 
         Public Function Collapse(ByVal nIndex As Long) As Boolean
@@ -694,14 +696,13 @@ Namespace Windows
         Public Function GetParent(ByVal hItem As Wpf.Emulation.TreeNode) As Wpf.Emulation.TreeNode
             If hItem Is Nothing Then : Return Nothing
             Else
-                ' A top-level node with descendants returns itself, and a top-level leaf returns
-                ' Nothing.
+                ' A top-level node returns Nothing, whether or not it has descendants.
                 If (hItem.Parent IsNot Nothing) Then
                     Return hItem.Parent
                 Else
                     Dim nCount As Integer = hItem.GetNodeCount(True)
                     If (nCount > 0) Then
-                        Return hItem
+                        Return Nothing
                     Else
                         Return hItem.Parent
                     End If

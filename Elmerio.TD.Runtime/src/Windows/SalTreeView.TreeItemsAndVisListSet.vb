@@ -48,6 +48,16 @@ Partial Public Class SalTreeView
         Return item
     End Function
 
+    ''' <summary>
+    ''' Goes through the overridable overload, so a derived tree still sets up the item, and then
+    ''' sets the text.
+    ''' </summary>
+    Protected Function CreateTreeItem(text As String) As SalTreeItem
+        Dim item As SalTreeItem = CreateTreeItem(False)
+        item.Text = text
+        Return item
+    End Function
+
     Protected Overridable Sub InitializeTreeItem(item As SalTreeItem, initEditable As Boolean)
         ' Registers the node and, recursively, its whole subtree.
         m_items(item.NodeNumber) = item
@@ -282,7 +292,7 @@ Partial Public Class SalTreeView
             ByVal sText As StringArray, ByVal nValue As SalLongArray, ByVal nItemFlags As SalLongArray) As Long
         Dim retval As Integer = sText.Count
         For Idx As Int32 = 0 To retval - 1
-            Dim newItem As SalTreeItem = CreateTreeItem(CBool(sText(Idx)))
+            Dim newItem As SalTreeItem = CreateTreeItem(sText(Idx))
             Dim curNode As Wpf.Emulation.TreeNode
             If hItemParent Is Nothing Then
                 Items.Add(newItem)
@@ -312,7 +322,7 @@ Partial Public Class SalTreeView
             ByVal sText As SalArray(Of String), ByVal nValue As SalNumericArray(Of SalLong), ByVal nItemFlags As SalNumericArray(Of SalLong)) As Long
         Dim retval As Integer = sText.Count
         For Idx As Int32 = 0 To retval - 1
-            Dim newItem As SalTreeItem = CreateTreeItem(CBool(sText(Idx)))
+            Dim newItem As SalTreeItem = CreateTreeItem(sText(Idx))
             Dim curNode As Wpf.Emulation.TreeNode
             If hItemParent IsNot Nothing Then
                 hItemParent.Items.Add(newItem)
@@ -536,32 +546,32 @@ Partial Public Class SalTreeView
         ' A combined code such as 10 matches no case, and the function returns the default False.
         Select Case nFont
             Case 8
-                curFont = New Font(CStr(Drawing.FontStyle.Bold), Drawing.FontStyle.Bold)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Bold)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 1
-                curFont = New Font(CStr(Drawing.FontStyle.Regular), Drawing.FontStyle.Regular)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Regular)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 2
-                curFont = New Font(CStr(Drawing.FontStyle.Italic), Drawing.FontStyle.Italic)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Italic)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 0
-                curFont = New Font(CStr(Drawing.FontStyle.Regular), Drawing.FontStyle.Regular)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Regular)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 16
-                curFont = New Font(CStr(Drawing.FontStyle.Strikeout), Drawing.FontStyle.Strikeout)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Strikeout)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
             Case 4
-                curFont = New Font(CStr(Drawing.FontStyle.Underline), Drawing.FontStyle.Underline)
+                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Underline)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True

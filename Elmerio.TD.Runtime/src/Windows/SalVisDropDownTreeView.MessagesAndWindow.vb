@@ -179,7 +179,7 @@ Partial Public Class SalVisDropDownTreeView
     Public Function BringWindowToTop() As Boolean Implements ISalWindow.BringWindowToTop
 
         Me.BringToFront()
-        Return False
+        Return True
 
     End Function
     Public Function StatusGetText(ByRef Text As String, ByVal MaxLen As Long) As Long Implements ISalWindow.StatusGetText
@@ -519,7 +519,7 @@ Partial Public Class SalVisDropDownTreeView
             Return VisDropDownTreeView.VisWinGetText()
         Catch e As Exception
             SalTrace.WriteLine("SalVisDropDownTreeView", "VisWinGetText", "Exception occurred:  " + e.Message, TraceLevel.Warning)
-            Return False
+            Return String.Empty
         End Try
     End Function
     Public Function VisWinGetFlags() As Long Implements ISalWindow.VisWinGetFlags
