@@ -589,7 +589,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             chart.HasLabel = (XGraphStyle & 1) == 0;
 
 
-            chart.HasLegend = (XGraphStyle & (int)(1 << 6)) == 0;
+            chart.HasLegend = (XGraphStyle & (1 << 6)) == 0;
             chart.DrawStyle = (int)DrawStyle;
 
              // Option Value 값을 실제 font size에 맞춘다
@@ -828,7 +828,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         SalNumericArray<SalDecimal> YSet = GraphData[mIndex].Point;                    
                         // UpperBound + 1 is the set's length. A set shorter than NumPoints leaves
                         // its remaining points at 0, and a longer one is cut to NumPoints.
-                        itemCount = Math.Min(bufLen, (int)YSet.get_UpperBound(0) + 1);
+                        itemCount = Math.Min(bufLen, YSet.get_UpperBound(0) + 1);
 
                         for (int nIndex = 0; nIndex < itemCount; nIndex++)
                         {

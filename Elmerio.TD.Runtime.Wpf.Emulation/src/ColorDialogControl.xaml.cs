@@ -116,7 +116,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 
             // Get preferences file
-            object toolkitPath = ((object)Form.StartupPage != null) ? (object)Form.StartupPage : Form.StartupWindow;
+            object toolkitPath = (Form.StartupPage != null) ? (object)Form.StartupPage : Form.StartupWindow;
             System.Reflection.Assembly assembly = toolkitPath.GetType().Assembly;
             String dllPath = assembly.CodeBase;
             dllPath = dllPath.Substring(RECT.Length).Replace('/', '\\');

@@ -622,7 +622,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                             // The raise-window entries of the previous Windows menu are copied
                             // into the first new Windows menu, so the open-window list survives a
                             // menu swap.
-                            foreach (object item2 in ((IEnumerable)windowsMenu.Items))
+                            foreach (object item2 in windowsMenu.Items)
                             {
                                 if (item2 is ImageMenuItem)
                                 {

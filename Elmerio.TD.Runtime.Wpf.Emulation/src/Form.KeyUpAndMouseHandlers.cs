@@ -464,7 +464,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 										}
 										else if (sourceControl is CheckBox || sourceControl is ComboBox || sourceControl is ListBox || sourceControl is Button || sourceControl is RadioButton || sourceControl is RichTextBox || sourceControl is TreeView || Emulation.Form.focusForm != form)
 										{
-											sourceControl.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
+											sourceControl.OnMouseDown(new Emulation.MouseEventArgs(sourceControl, arg));
 										}
 										
 										// Once validation is cancelled and the focus form is
@@ -515,7 +515,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 											}
 											if (Form.ActiveForm.activeControl != null)
 											{
-												Form.ActiveForm.activeControl.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
+												Form.ActiveForm.activeControl.OnMouseDown(new Emulation.MouseEventArgs(sourceControl, arg));
 											}
 										}
 										this.mouseMode = MouseMode.SingleClick;
@@ -605,7 +605,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 												Emulation.Form.focusForm.activeControl.Focused = true;
 												if ((sourceControl is CheckBox || sourceControl is ComboBox || sourceControl is ListBox || Emulation.Form.focusForm != form))
 												{
-													sourceControl.OnMouseDown(new MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
+													sourceControl.OnMouseDown(new MouseEventArgs(sourceControl, arg));
 												}
 												this.mouseMode = MouseMode.None;
 												arg.Handled = true;
@@ -692,7 +692,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					ComboBox comboBox = sourceControl as ComboBox;
 					if (comboBox.IsDropDownOpen)
 					{
-						sourceControl.OnMouseDown(new MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
+						sourceControl.OnMouseDown(new MouseEventArgs(sourceControl, arg));
 						return;
 					}
 					else
@@ -744,11 +744,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 						return;
 					}
 					
-					sourceControl.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
+					sourceControl.OnMouseDown(new Emulation.MouseEventArgs(sourceControl, arg));
 				}
 				else if (!wasEmbedded)
 				{
-					sourceControl.OnMouseDown(new Emulation.MouseEventArgs((System.Windows.IInputElement)sourceControl, arg));
+					sourceControl.OnMouseDown(new Emulation.MouseEventArgs(sourceControl, arg));
 				}
 			}
 		}

@@ -456,7 +456,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         private void AnalyzeFormContents(out MainMenu menu, out Panel panel, out List<UIElement> children)
         {
             panel = Content as Panel;
-            formCanvas = panel as Canvas;
+            formCanvas = panel;
             children = new List<UIElement>();
             menu = null;
             foreach (UIElement element in panel.Children)

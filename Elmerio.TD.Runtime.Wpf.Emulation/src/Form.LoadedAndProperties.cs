@@ -753,7 +753,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                                      (currentWindow.containingForm as DockingForm).GetDirectionRelativeToWorkspace() !=
                                      Direction.Unknown &&
                                      (currentWindow.containingForm as DockingForm).DockSite ==
-                                     ((targetWindow.containingForm as MdiChildForm) as DockingWindow).DockSite)
+                                     (targetWindow.containingForm as MdiChildForm).DockSite)
                             {
                                 restoreVis = true;
                             }
@@ -766,7 +766,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                                      (targetWindow.containingForm as DockingForm).GetDirectionRelativeToWorkspace() !=
                                      Direction.Unknown &&
                                      (targetWindow.containingForm as DockingForm).DockSite ==
-                                     ((currentWindow.containingForm as MdiChildForm) as DockingWindow).DockSite)
+                                     (currentWindow.containingForm as MdiChildForm).DockSite)
                             {
                                 restoreVis = true;
                             }

@@ -51,7 +51,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
             if (control != null)
             {
-                MouseEventArgs mouseArg = new MouseEventArgs((IInputElement)control, arg);
+                MouseEventArgs mouseArg = new MouseEventArgs(control, arg);
                 ComboBoxItem comboBoxItem = GetAncestorOfType(arg.OriginalSource, typeof(ComboBoxItem)) as ComboBoxItem;
                 LabelEditor labelEditor = GetAncestorOfType(arg.OriginalSource, typeof(LabelEditor)) as LabelEditor;
 
@@ -65,7 +65,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 {
                     // A release in the top 38 units of an MDI child form is treated as the title
                     // area and raises no event.
-                    if (arg.GetPosition((IInputElement)control).Y < TITLE_BAR_HEIGHT)
+                    if (arg.GetPosition(control).Y < TITLE_BAR_HEIGHT)
                     {
                         return;
                     }

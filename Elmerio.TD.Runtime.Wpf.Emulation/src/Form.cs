@@ -540,7 +540,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation {
 				if (form.containingForm != null)
 				{
 					form.containingForm.Activate();
-					if (form.containingForm.FormType == ParentFormType.MdiChildForm && !((MdiChildForm)form.containingForm as MdiChildForm).IsSelected)
+					if (form.containingForm.FormType == ParentFormType.MdiChildForm && !((MdiChildForm)form.containingForm).IsSelected)
 					{
 						form.UpdateMDIParentTitle();
 					}

@@ -155,7 +155,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		protected override void OnPreviewKeyDown(System.Windows.Input.KeyEventArgs arg)
 		{
 			// Return and Escape are handled here only when the editor is not inside a Form.
-			Form parent = Form.FindForm(this) as Form;
+			Form parent = Form.FindForm(this);
 			base.OnPreviewKeyDown (arg);
 			if (parent==null) {
 				if (arg.Key==Key.Return) {

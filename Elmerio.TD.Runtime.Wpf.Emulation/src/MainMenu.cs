@@ -75,7 +75,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
     {
       get
       {
-        return ((ItemCollection)this.Items).Count;
+        return this.Items.Count;
       }
     }
 

@@ -329,7 +329,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             if (ToolBarWindow.IsMouseCaptured && arg.LeftButton == MouseButtonState.Pressed)
             {
-                IToolBarWindow window = ToolBarWindow as IToolBarWindow;
+                IToolBarWindow window = ToolBarWindow;
                 Point currentWindowPoint = arg.GetPosition(window as ToolBarInternalWindow);
                 double diffX = currentWindowPoint.X - (window as ToolBarInternalWindow).LastPoint.X;
                 double diffY = currentWindowPoint.Y - (window as ToolBarInternalWindow).LastPoint.Y;

@@ -37,7 +37,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         public NavigationPane SelectedPane
         {
             get { return base.SelectedPane as NavigationPane; }
-            set { SelectedItem = (object)value; }
+            set { SelectedItem = value; }
         }
         public bool TileToParent { get; set; }
 

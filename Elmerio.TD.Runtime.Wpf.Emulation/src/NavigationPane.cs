@@ -281,7 +281,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 expandedImage = value;
                 // The expanded image is shown as the Actipro large image and the collapsed image
                 // as the small image.
-                ActiproSoftware.Windows.Controls.Navigation.NavigationPane navPane = this as ActiproSoftware.Windows.Controls.Navigation.NavigationPane;
+                ActiproSoftware.Windows.Controls.Navigation.NavigationPane navPane = this;
                 navPane.ImageSourceLarge = Utils.GetImageSource(value); 
             }
         }
@@ -295,7 +295,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             set 
             {
                 collapsedImage = value;
-                ActiproSoftware.Windows.Controls.Navigation.NavigationPane navPane = this as ActiproSoftware.Windows.Controls.Navigation.NavigationPane;
+                ActiproSoftware.Windows.Controls.Navigation.NavigationPane navPane = this;
                 navPane.ImageSourceSmall = Utils.GetImageSource(value); 
             }
         }

@@ -1050,9 +1050,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 			set
 			{
 				borderStyle = value;
-				BorderStyle formBorder = (BorderStyle)value;
-
-				switch (formBorder)
+				switch (value)
 				{
 					case BorderStyle.Fixed3D:
 						this.BorderThickness = new Thickness(0.0);
@@ -1191,7 +1189,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				Paragraph paragraph = selection.Start.Paragraph;
 				Thickness thickness = paragraph.Margin;
 
-				paragraph.Margin = new Thickness(thickness.Left, thickness.Top, (int)(value / 1440 * 100 + 96), thickness.Bottom);
+				paragraph.Margin = new Thickness(thickness.Left, thickness.Top, value / 1440 * 100 + 96, thickness.Bottom);
 			}
 		}
 

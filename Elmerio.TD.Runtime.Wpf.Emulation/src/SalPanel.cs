@@ -176,7 +176,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
             // One-sided styles draw a 1-pixel edge on one side only. Flat, Etched, Double and
             // Shaded draw all four sides.
-            switch ((DisplayStyle)style)
+            switch (style)
             {
                 case DisplayStyle.Top:
                     border.CornerRadius = new CornerRadius(0);

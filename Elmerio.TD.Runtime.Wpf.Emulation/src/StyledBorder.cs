@@ -131,7 +131,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         {
             get
             {
-                return (object)GetValue(HeaderProperty);
+                return GetValue(HeaderProperty);
             }
             set
             {

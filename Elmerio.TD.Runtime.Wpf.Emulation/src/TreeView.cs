@@ -201,7 +201,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
       if(SelectedNode == null)
         this.Focus();
       else
-        ((TreeNode)SelectedNode).DoSetFocus();
+        SelectedNode.DoSetFocus();
     }
 
     public void Select(bool arg1, bool arg2)

@@ -67,7 +67,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
         protected override object ItemContainerDefaultStyleKey
         {
-            get { return itemStyle != null ? (object)itemStyle : base.ItemContainerDefaultStyleKey; }
+            get { return itemStyle != null ? itemStyle : base.ItemContainerDefaultStyleKey; }
         }
 
         protected override void PrepareItem(System.Windows.Controls.ListViewItem item)

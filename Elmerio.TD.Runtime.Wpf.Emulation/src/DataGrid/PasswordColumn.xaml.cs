@@ -165,7 +165,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
     private void editElem_TextChanged(object sender, System.Windows.Controls.TextChangedEventArgs e)
     {
       if (e.UndoAction != System.Windows.Controls.UndoAction.Clear && changed != null)
-        changed(sender, (EventArgs)e);
+        changed(sender, e);
     }
 
     /// <summary>
@@ -441,7 +441,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
       /// </summary>
       internal System.Windows.Media.SolidColorBrush Foreground
       {
-        set { passwordBox.Foreground = (System.Windows.Media.Brush)value; }
+        set { passwordBox.Foreground = value; }
       }
 
       internal TextAlignment TextAlignment

@@ -293,7 +293,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
         {
             get
             {
-                return this.ToolTip as object;
+                return this.ToolTip;
             }
             set
             {

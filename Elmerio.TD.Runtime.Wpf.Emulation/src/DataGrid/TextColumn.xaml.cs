@@ -228,7 +228,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
         Dispatcher.BeginInvoke((Action)(() =>
         {
           ignoreEvent = true;
-          changed(sender, (EventArgs)e);
+          changed(sender, e);
           ignoreEvent = false;
         }), DispatcherPriority.Input);
       }
