@@ -49,12 +49,12 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 if (content is DockingWindow && (content as DockingWindow).Content == panel)
                 {
                     DockingWindow dockingWindow = content as DockingWindow;
-                    Size size2 = ContentSize;
+                    Size contentSize = ContentSize;
                     scroller = new MyScroller(autoScroll, verticalScroll, horizontalScroll);
                     dockingWindow.Content = scroller;
                     scroller.Content = panel;
-                    panel.MinWidth = (double.IsNaN(size2.Width) ? 50.0 : size2.Width);
-                    panel.MinHeight = (double.IsNaN(size2.Height) ? 50.0 : size2.Height);
+                    panel.MinWidth = (double.IsNaN(contentSize.Width) ? 50.0 : contentSize.Width);
+                    panel.MinHeight = (double.IsNaN(contentSize.Height) ? 50.0 : contentSize.Height);
                 }
                 Workspace workspace = new Workspace();
                 workspace.Content = content;
@@ -225,11 +225,11 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             // If another tool window already reports the same side relative to the workspace, the
             // new window docks against that window with the opposite direction instead of against
             // the site. Only the first match is used.
-            foreach (ToolWindow toolWindow2 in dockSite.ToolWindows)
+            foreach (ToolWindow otherWindow in dockSite.ToolWindows)
             {
-                if (toolWindow2 != toolWindow && toolWindow2.GetDirectionRelativeToWorkspace() == direction)
+                if (otherWindow != toolWindow && otherWindow.GetDirectionRelativeToWorkspace() == direction)
                 {
-                    dockTarget = toolWindow2;
+                    dockTarget = otherWindow;
                     switch (direction)
                     {
                         case Direction.Bottom:
@@ -345,37 +345,37 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             // The window size is the larger of the initial and content sizes plus chrome. Height
             // gets 38 added, and width gets 8 for a docking form or 20 otherwise. For example,
             // InitialHeight 300 with content height 280 gives 338.
-            double num= Math.Max(InitialHeight, contentSize.Height)  + 38.0;
-            double num2;
+            double windowHeight= Math.Max(InitialHeight, contentSize.Height)  + 38.0;
+            double windowWidth;
             if (window is DockingForm)                       
             {
-                num2 = Math.Max(InitialWidth, contentSize.Width) + 8.0; 
+                windowWidth = Math.Max(InitialWidth, contentSize.Width) + 8.0; 
             }
             else
             {
-                num2 = Math.Max(InitialWidth, contentSize.Width) + 20.0;
+                windowWidth = Math.Max(InitialWidth, contentSize.Width) + 20.0;
             }
 
             if(Menu != null && Menu is MainMenu)
             {
                 MainMenu m = menu;
-                num += m.Height;
+                windowHeight += m.Height;
                 // In ribbon mode the extra 100 minus the menu height makes the menu and ribbon
                 // together take exactly 100 pixels. For example, a 22-pixel menu adds 22 plus 78.
                 if (Application.MenuBarAsRibbonBar)
-                    num += (100-m.Height);
+                    windowHeight += (100-m.Height);
             }
             else if(ribbon!=null)
             {
-                num += ribbon.Height;
+                windowHeight += ribbon.Height;
             }
 
             if (statusBar.Visibility == Visibility.Visible)
             {
-                num += statusBar.Height;
+                windowHeight += statusBar.Height;
             }
 
-            return new Size(num2, num);
+            return new Size(windowWidth, windowHeight);
         }
         private ImageMenuItem FindMenuItem(System.Windows.Controls.ItemsControl control, object text)
         {
@@ -427,9 +427,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 {
                     menuItems.Add(imageMenuItem);
                 }
-                foreach (UIElement item2 in imageMenuItem.Items)
+                foreach (UIElement item in imageMenuItem.Items)
                 {
-                    FindMenuItems(item2);
+                    FindMenuItems(item);
                 }
                 imageMenuItem.ParentForm = this;
             }
@@ -550,8 +550,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     }
                     else
                     {
-                        LayoutGrid layoutGrid2 = menuDecorator.Parent as LayoutGrid;
-                        layoutGrid2.SetElementVisibility(menuDecorator, visibility);
+                        LayoutGrid decoratorGrid = menuDecorator.Parent as LayoutGrid;
+                        decoratorGrid.SetElementVisibility(menuDecorator, visibility);
                     }
                     menu.Visibility = visibility;
                     OnSizeChanged(this, null);
@@ -592,61 +592,61 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 {
                     ImageMenuItem imageMenuItem = (ImageMenuItem)item;
                     object text = imageMenuItem.Text;
-                    ImageMenuItem imageMenuItem2 = FindMenuItem(parentControl, text);
-                    if (imageMenuItem2 == null)
+                    ImageMenuItem existingItem = FindMenuItem(parentControl, text);
+                    if (existingItem == null)
                     {
                         list.Add(new ImageMenuItem(imageMenuItem));
                     }
                     else
                     {
-                        MergeMenuItems(imageMenuItem2, imageMenuItem);
+                        MergeMenuItems(existingItem, imageMenuItem);
                     }
                 }
             }
-            ImageMenuItem imageMenuItem3 = null;
-            foreach (ImageMenuItem imageMenuItem4 in list)
+            ImageMenuItem firstWindowsMenu = null;
+            foreach (ImageMenuItem newItem in list)
             {
-                if (imageMenuItem4.IsWindowsMenu)
+                if (newItem.IsWindowsMenu)
                 {
                     // The Windows menu always ends with a separator before the window list.
                     // initialWindowsMenuItemCount records how many fixed items precede that list.
-                    if (imageMenuItem4.Items.Count == 0 || !(imageMenuItem4.Items[imageMenuItem4.Items.Count - 1] is Separator))
+                    if (newItem.Items.Count == 0 || !(newItem.Items[newItem.Items.Count - 1] is Separator))
                     {
-                        imageMenuItem4.Items.Add(new Separator());
+                        newItem.Items.Add(new Separator());
                     }
-                    if (imageMenuItem3 == null)
+                    if (firstWindowsMenu == null)
                     {
-                        initialWindowsMenuItemCount = imageMenuItem4.Items.Count;
+                        initialWindowsMenuItemCount = newItem.Items.Count;
                         if (windowsMenu != null)
                         {
                             // The raise-window entries of the previous Windows menu are copied
                             // into the first new Windows menu, so the open-window list survives a
                             // menu swap.
-                            foreach (object item2 in windowsMenu.Items)
+                            foreach (object entry in windowsMenu.Items)
                             {
-                                if (item2 is ImageMenuItem)
+                                if (entry is ImageMenuItem)
                                 {
-                                    ImageMenuItem imageMenuItem5 = (ImageMenuItem)item2;
-                                    if (imageMenuItem5.Command != null)
+                                    ImageMenuItem windowEntry = (ImageMenuItem)entry;
+                                    if (windowEntry.Command != null)
                                     {
-                                        if (imageMenuItem5.Command is RaiseWindowCommand)
+                                        if (windowEntry.Command is RaiseWindowCommand)
                                         {
-                                            ImageMenuItem imageMenuItem6 = new ImageMenuItem(imageMenuItem5);
-                                            imageMenuItem6.ForceMnemonicToDisplay();
-                                            imageMenuItem4.Items.Add(imageMenuItem6);
+                                            ImageMenuItem windowEntryCopy = new ImageMenuItem(windowEntry);
+                                            windowEntryCopy.ForceMnemonicToDisplay();
+                                            newItem.Items.Add(windowEntryCopy);
                                         }
                                     }
                                 }
                             }
                         }
-                        imageMenuItem3 = imageMenuItem4;
+                        firstWindowsMenu = newItem;
                     }
                 }
-                parentControl.Items.Add(imageMenuItem4);
+                parentControl.Items.Add(newItem);
             }
-            if (imageMenuItem3 != null)
+            if (firstWindowsMenu != null)
             {
-                windowsMenu = imageMenuItem3;
+                windowsMenu = firstWindowsMenu;
             }
             // Returns the number of top-level items added, not counting the merged ones.
             return list.Count;
@@ -683,16 +683,16 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 controls = new ControlList(this);
                 // Each open form of the same type cascades the new one by 20 pixels. With two
                 // already open, Left and top move by 40.
-                int num = 0;
+                int sameTypeCount = 0;
                 foreach (Form openForm in openForms)
                 {
                     if (openForm.GetType() == GetType())
                     {
-                        num++;
+                        sameTypeCount++;
                     }
                 }
-                Left += (num * 20);
-                top += (num * 20);
+                Left += (sameTypeCount * 20);
+                top += (sameTypeCount * 20);
                 if (MdiParent != null && !mdiChildConfigured)
                 {
                     containingForm = new MdiChildForm(this);
@@ -866,9 +866,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     }
                 }
             }
-            foreach (ImageMenuItem item2 in list)
+            foreach (ImageMenuItem clonedItem in list)
             {
-                control.Items.Remove(item2);
+                control.Items.Remove(clonedItem);
             }
         }
         public static Form FindForm(object control)
