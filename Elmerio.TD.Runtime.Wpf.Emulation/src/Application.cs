@@ -442,27 +442,27 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     Application.Log("Start setting theme");
                     System.Windows.Application app = System.Windows.Application.Current;
                     ThemeInfo themeInfo = null;
-                    string value2;
+                    string themeName;
                     // An empty value or the native name resolves by OS version: major below 6
                     // picks "XP", 6.1 with build above 7100 picks "Windows 7", anything else picks
-                    // "Vista". Only value2 is used for the lookup; theme later stores the value as
+                    // "Vista". Only themeName is used for the lookup; theme later stores the value as
                     // given, so the getter returns the caller's string.
                     if (string.IsNullOrEmpty(value) || value.Equals("Native Windows XP / Vista / 7")) {
                         Version v = Environment.OSVersion.Version;
                         if (v.Major < 6) {
-                            value2 = "XP";
+                            themeName = "XP";
                         } else if ((v.Major == 6) && (v.Minor == 1) && (v.Build > 7100)) {
-                            value2 = "Windows 7";
+                            themeName = "Windows 7";
                         } else {
-                            value2 = "Vista";
+                            themeName = "Vista";
                         }
                     } else if (value.Equals("None")) {
-                        value2 = "Office 2007 (Release 2) Luna-Blue";
+                        themeName = "Office 2007 (Release 2) Luna-Blue";
                     } else {
-                        value2 = value;
+                        themeName = value;
                     }
 					for (int i = 0; i < themes.Length; i++) {
-						if (value2 == themes[i].Name) {
+						if (themeName == themes[i].Name) {
 							themeIndex = i;
 							themeInfo = themes[i];
 							break;

@@ -209,7 +209,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         /// </summary>
         internal static Rect AdjustImageRect(Rect oldRect, System.Windows.Controls.Image image, HorizontalAlignment hAlign, VerticalAlignment vAlign, bool isOptionButton)
         {
-            double num4 = isOptionButton ? 4.0 : 3.0;
+            double frameCount = isOptionButton ? 4.0 : 3.0;
 
             double newX = oldRect.X;
             double newY = oldRect.Y;
@@ -218,7 +218,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             // Pixel sizes are used for bitmaps so that the frame size does not change with the
             // image's DPI. Other sources fall back to their size in device-independent units.
             double parW = image.Source is BitmapImage ? ((BitmapImage)image.Source).PixelWidth : image.Source.Width;
-            double parH = (image.Source is BitmapImage ? ((BitmapImage)image.Source).PixelHeight : image.Source.Height) / num4;
+            double parH = (image.Source is BitmapImage ? ((BitmapImage)image.Source).PixelHeight : image.Source.Height) / frameCount;
             // A frame as wide as the area, or wider, keeps oldRect.X. Left alignment never moves
             // it either.
             if (parW < width)

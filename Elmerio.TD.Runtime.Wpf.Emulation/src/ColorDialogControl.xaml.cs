@@ -80,7 +80,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
         protected override void OnInitialized(EventArgs arg)
         {
             // Prefix removed from the assembly CodeBase URI to get a local file path.
-            const String RECT = "file:///";
+            const String FILE_URI_PREFIX = "file:///";
 
             base.OnInitialized(arg);
             AddButtons(BasicColors, false);
@@ -119,7 +119,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             object toolkitPath = (Form.StartupPage != null) ? (object)Form.StartupPage : Form.StartupWindow;
             System.Reflection.Assembly assembly = toolkitPath.GetType().Assembly;
             String dllPath = assembly.CodeBase;
-            dllPath = dllPath.Substring(RECT.Length).Replace('/', '\\');
+            dllPath = dllPath.Substring(FILE_URI_PREFIX.Length).Replace('/', '\\');
             String directory = System.IO.Path.GetDirectoryName(dllPath);
             preferencesPath = directory + "\\ColorChooser.dat";
 

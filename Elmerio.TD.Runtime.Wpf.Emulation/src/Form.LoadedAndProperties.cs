@@ -177,14 +177,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     else if (control is DataGrid.ExtendedDataGrid)
                     {
                         var grid = control as DataGrid.ExtendedDataGrid;
-                        var name2 = grid.Name;
+                        var dataSourceName = grid.Name;
                         // On an ITopLevelGrid form, a grid outside a toolbar uses the form's Name
                         // for the lookup, so the form's Get<Name>DataSource method feeds it.
-                        if (this is ITopLevelGrid && !grid.HasAncestorOfType(typeof(ToolBar))) name2 = Name;
+                        if (this is ITopLevelGrid && !grid.HasAncestorOfType(typeof(ToolBar))) dataSourceName = Name;
                         // A public instance method named "Get" + grid name + "DataSource" is found
                         // by reflection and called with no arguments; without one, the grid keeps
                         // its current ItemsSource.
-                        MethodInfo info = GetType().GetMethod("Get" + name2 + "DataSource");
+                        MethodInfo info = GetType().GetMethod("Get" + dataSourceName + "DataSource");
                         if (info != null)
                         {
                             grid.ItemsSource = info.Invoke(this, new object[] { });

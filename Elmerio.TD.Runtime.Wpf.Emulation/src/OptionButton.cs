@@ -440,12 +440,12 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					imgWidth = wpfImage.Source.Width; 
 				}
 
-				System.Windows.Controls.Label wpfLabel1;
+				System.Windows.Controls.Label wpfLabel;
                 // A single child means the image-only canvas. The new label is never added to the
                 // tree, so sizing it has no visible effect.
                 if (canvasControl.Children.Count == 1)
                 {
-                    wpfLabel1 = new System.Windows.Controls.Label();
+                    wpfLabel = new System.Windows.Controls.Label();
                     imgRec = new Rect(0, 2, contentWidth - 6, contentHeight - 8);
                     textRec = new Rect(0, 0, 0, 0);
                 }
@@ -460,7 +460,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					double contentRectHeight = contentHeight - 4; 
 					double rectWidth = contentWidth - 6; 
 				
-					wpfLabel1 = canvasControl.Children[1] as System.Windows.Controls.Label;
+					wpfLabel = canvasControl.Children[1] as System.Windows.Controls.Label;
 
 					switch (textImageRelation)
 					{
@@ -633,10 +633,10 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 				}
 				
 				// Label
-				wpfLabel1.Width = textRec.Width;
-				wpfLabel1.Height = textRec.Height;
-				Canvas.SetTop(wpfLabel1, textRec.Y);
-				Canvas.SetLeft(wpfLabel1, textRec.X);
+				wpfLabel.Width = textRec.Width;
+				wpfLabel.Height = textRec.Height;
+				Canvas.SetTop(wpfLabel, textRec.Y);
+				Canvas.SetLeft(wpfLabel, textRec.X);
 
 				System.Windows.VerticalAlignment vertAlignment;
 				System.Windows.HorizontalAlignment horzAlignment;
@@ -653,8 +653,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 					Button.GetAlignment(textAlignment, out vertAlignment, out horzAlignment);
 				}
 
-				wpfLabel1.VerticalContentAlignment = vertAlignment;
-				wpfLabel1.HorizontalContentAlignment = horzAlignment;
+				wpfLabel.VerticalContentAlignment = vertAlignment;
+				wpfLabel.HorizontalContentAlignment = horzAlignment;
 
 				// Image
 				if (textImageRelation == TextImageRelation.Overlap)

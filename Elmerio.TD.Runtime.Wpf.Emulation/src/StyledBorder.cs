@@ -256,7 +256,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             Rect textRect;
             Point textPoint;
 
-            string header2 = null;
+            string headerText = null;
             FormattedText ft = null;
             MatrixTransform flip = null;
 
@@ -264,14 +264,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             {
                 // Only a string or a TextBlock's Text yields a caption. Other header content, and
                 // an empty string, draw no caption.
-                header2 = (header is string) ? header as string : (header is TextBlock) ? (header as TextBlock).Text : null;
+                headerText = (header is string) ? header as string : (header is TextBlock) ? (header as TextBlock).Text : null;
             }
 
-            if (!string.IsNullOrEmpty(header2))
+            if (!string.IsNullOrEmpty(headerText))
             {
                 Typeface typeface = new Typeface(FontFamily, FontStyle, FontWeights.Normal, new FontStretch());
 
-                ft = new FormattedText(header2, System.Globalization.CultureInfo.CurrentCulture,
+                ft = new FormattedText(headerText, System.Globalization.CultureInfo.CurrentCulture,
                     FlowDirection, typeface, FontSize, TextBrush);
 
                 // The patch starts 2 px before the text and is 4 px wider, so it spans roundSize -
@@ -370,7 +370,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                             PathGeometry pg = new PathGeometry();
 
                             double rr = 7;
-                            Size size2 = new Size(rr, rr);
+                            Size cornerSize = new Size(rr, rr);
 
                             // This is an open figure that starts right of the caption and runs
                             // clockwise to (rr, left). The top edge therefore stays broken from x
@@ -379,13 +379,13 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                             PathFigure border = new PathFigure();
                             border.StartPoint = new Point(roundSize + ft.Width + 2, left);
                             border.Segments.Add(new LineSegment(new Point(actualWidth - rr, left), true));
-                            border.Segments.Add(new ArcSegment(new Point(actualWidth, left + rr), size2, 90, false, SweepDirection.Clockwise, true));
+                            border.Segments.Add(new ArcSegment(new Point(actualWidth, left + rr), cornerSize, 90, false, SweepDirection.Clockwise, true));
                             border.Segments.Add(new LineSegment(new Point(actualWidth, actualHeight - rr), true));
-                            border.Segments.Add(new ArcSegment(new Point(actualWidth - rr, actualHeight), size2, 90, false, SweepDirection.Clockwise, true));
+                            border.Segments.Add(new ArcSegment(new Point(actualWidth - rr, actualHeight), cornerSize, 90, false, SweepDirection.Clockwise, true));
                             border.Segments.Add(new LineSegment(new Point(rr, actualHeight), true));
-                            border.Segments.Add(new ArcSegment(new Point(0, actualHeight - rr), size2, 90, false, SweepDirection.Clockwise, true));
+                            border.Segments.Add(new ArcSegment(new Point(0, actualHeight - rr), cornerSize, 90, false, SweepDirection.Clockwise, true));
                             border.Segments.Add(new LineSegment(new Point(0, left + rr), true));
-                            border.Segments.Add(new ArcSegment(new Point(rr, left), size2, 90, false, SweepDirection.Clockwise, true));
+                            border.Segments.Add(new ArcSegment(new Point(rr, left), cornerSize, 90, false, SweepDirection.Clockwise, true));
 
                             pg.Figures.Add(border);
                             context.DrawGeometry(null, pen, pg);
@@ -493,24 +493,24 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                         // innermost one comes first, then it works outward. For example, thickness
                         // 3 gives insets 2, 1 and 0. Below 1.0 the inset is -1, so the single
                         // rectangle lies one pixel outside the element.
-                        int thick2 = ((int)thickness - 1);
-                        context.DrawRectangle(Background, thin, new Rect(thick2, thick2, actualWidth - (thick2 * 2), actualHeight - (thick2 * 2)));
-                        while (thick2 > 0)
+                        int inset = ((int)thickness - 1);
+                        context.DrawRectangle(Background, thin, new Rect(inset, inset, actualWidth - (inset * 2), actualHeight - (inset * 2)));
+                        while (inset > 0)
                         {
-                            thick2--;
-                            context.DrawRectangle(null, thin, new Rect(thick2, thick2, actualWidth - (thick2 * 2), actualHeight - (thick2 * 2)));
+                            inset--;
+                            context.DrawRectangle(null, thin, new Rect(inset, inset, actualWidth - (inset * 2), actualHeight - (inset * 2)));
                         }
                     }
                     break;
 
                 case DisplayStyle.RoundedSingle:
                     {
-                        int thick2 = ((int)thickness - 1);
-                        context.DrawRoundedRectangle(Background, thin, new Rect(thick2, thick2, actualWidth - (thick2 * 2), actualHeight - (thick2 * 2)), size, size);
-                        while (thick2 > 0)
+                        int inset = ((int)thickness - 1);
+                        context.DrawRoundedRectangle(Background, thin, new Rect(inset, inset, actualWidth - (inset * 2), actualHeight - (inset * 2)), size, size);
+                        while (inset > 0)
                         {
-                            thick2--;
-                            context.DrawRoundedRectangle(null, thin, new Rect(thick2, thick2, actualWidth - (thick2 * 2), actualHeight - (thick2 * 2)), size, size);
+                            inset--;
+                            context.DrawRoundedRectangle(null, thin, new Rect(inset, inset, actualWidth - (inset * 2), actualHeight - (inset * 2)), size, size);
                         }
                     }
                     break;

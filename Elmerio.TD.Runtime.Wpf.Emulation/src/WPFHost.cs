@@ -340,8 +340,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                             int index = text.IndexOf("://");
                             if (index == -1 && text.IndexOf(":") == -1 && !text.StartsWith("/"))
                             {
-                                string name1 = System.Windows.Forms.Application.ExecutablePath;
-                                string directoryName = System.IO.Path.GetDirectoryName(name1);
+                                string executablePath = System.Windows.Forms.Application.ExecutablePath;
+                                string directoryName = System.IO.Path.GetDirectoryName(executablePath);
 
                                 text = Uri.UriSchemeFile + "://" + directoryName + "/" + text;
                             }
@@ -807,8 +807,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 this.controlName = controlName;
                 this.host = host;
                 Type delegateType = eventInfo.EventHandlerType;
-                MethodInfo info2 = delegateType.GetMethod("Invoke");
-                ParameterInfo[] parameters = info2.GetParameters();
+                MethodInfo invokeMethod = delegateType.GetMethod("Invoke");
+                ParameterInfo[] parameters = invokeMethod.GetParameters();
                 // Slot 0 is reserved for the wrapper instance, which CreateDelegate binds as the
                 // first argument; the event's own parameters follow.
                 Type[] parameterTypes = new Type[parameters.Length + 1];
@@ -817,7 +817,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                     parameterTypes[i + 1] = parameters[i].ParameterType;
                 }
                 parameterTypes[0] = typeof(WPFEventWrapper);
-                DynamicMethod method = new DynamicMethod("WPFEvent", info2.ReturnType, parameterTypes, typeof(WPFEventWrapper));
+                DynamicMethod method = new DynamicMethod("WPFEvent", invokeMethod.ReturnType, parameterTypes, typeof(WPFEventWrapper));
                 ILGenerator generator = method.GetILGenerator();
                 generator.Emit(OpCodes.Ldarg_0);
                 generator.Emit(OpCodes.Call, EventCallback);
