@@ -42,7 +42,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             else
             {
                 // The dock site is removed from the grid before it is wrapped. The toolbar site
-                // then takes its place, and line 66 adds it back as the grid's filling child.
+                // then takes its place, and the last line adds it back as the grid's filling child.
                 childGrid.Remove(dockSite);
                 // Same scroller wrapping as above, but here the panel sits inside a DockingWindow,
                 // so the scroller replaces that window's content.
