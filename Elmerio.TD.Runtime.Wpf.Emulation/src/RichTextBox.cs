@@ -2283,7 +2283,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 
 		private Corner GetCorner(Point point)
 		{
-			Corner corner = GetCorner1(point);
+			Corner corner = HitTestCorner(point);
 
 			Trace(corner.ToString());
 			return corner;
@@ -2294,7 +2294,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
 		/// tested before the edges next to them, and Top is tested before BottomLeft and Left, so a
 		/// point within MOUSE_DELTA of both top and bottom reports a top region.
 		/// </summary>
-		private Corner GetCorner1(Point point)
+		private Corner HitTestCorner(Point point)
 		{
 			if (IsWithinDelta(point.X) && IsWithinDelta(point.Y))
 			{
