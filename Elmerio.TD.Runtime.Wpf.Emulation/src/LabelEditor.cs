@@ -227,14 +227,14 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
                 }
                 else
                 {
-                    Rect r1 = GetRectFromCharacterIndex(0);
-                    Rect r2 = GetRectFromCharacterIndex(Text.Length - 1, true);
+                    Rect firstRect = GetRectFromCharacterIndex(0);
+                    Rect lastRect = GetRectFromCharacterIndex(Text.Length - 1, true);
 
                     // The character rectangles are empty before layout, so the width is left
                     // unchanged then.
-                    if (!r1.IsEmpty && !r2.IsEmpty)
+                    if (!firstRect.IsEmpty && !lastRect.IsEmpty)
                     {
-                        Width = r2.Right - r1.Left + PADDING;
+                        Width = lastRect.Right - firstRect.Left + PADDING;
                     }
                 }
             }

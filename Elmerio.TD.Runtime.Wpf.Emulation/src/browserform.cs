@@ -771,8 +771,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
          double y = 2;
          double length = actualHeight - 4;
 
-         Pen pen1 = new Pen(Brushes.DarkGray, 1);
-         Pen pen2 = new Pen(Brushes.White, 1);
+         Pen shadowPen = new Pen(Brushes.DarkGray, 1);
+         Pen highlightPen = new Pen(Brushes.White, 1);
 
          ToolBar toolbar = Form.GetAncestorOfType(this, typeof(ToolBar)) as ToolBar;
 
@@ -785,13 +785,13 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
          // further on, giving an etched look.
          if (toolbar.Rotated)
          {
-            context.DrawLine(pen1, new Point(x, y), new Point(x + length, y));
-            context.DrawLine(pen2, new Point(x + 1, y), new Point(x + length + 1, y));
+            context.DrawLine(shadowPen, new Point(x, y), new Point(x + length, y));
+            context.DrawLine(highlightPen, new Point(x + 1, y), new Point(x + length + 1, y));
          }
          else
          {
-            context.DrawLine(pen1, new Point(x, y), new Point(x, y + length));
-            context.DrawLine(pen2, new Point(x + 1, y), new Point(x + 1, y + length));
+            context.DrawLine(shadowPen, new Point(x, y), new Point(x, y + length));
+            context.DrawLine(highlightPen, new Point(x + 1, y), new Point(x + 1, y + length));
          }
       }
    }
