@@ -43,7 +43,7 @@ Partial Public Class SalVisDropDownTreeView
         MyBase.OnMouseMove(e)
         ' Packs the pointer position into one long with VisNumberMakeLong. FireNativeEvent raises
         ' the message as WMMouseMove.
-        SalWindows.SendMsg(Me, &H200, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+        SalWindows.SendMsg(Me, SalConstants.WM_MOUSEMOVE, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
     End Sub
 
     Public Overrides Sub OnMouseEnter(e As System.EventArgs)
@@ -56,7 +56,7 @@ Partial Public Class SalVisDropDownTreeView
         ' While m_bOnCreate is set, one selection is swallowed and the flag is cleared, so that
         ' selection sends no click message.
         If m_bOnCreate Then m_bOnCreate = False : Return
-        ' Selections made with m_bChangedByCode set send no &H2006. Only other selections reach
+        ' Selections made with m_bChangedByCode set send no CM_CLICKED. Only other selections reach
         ' Clicked handlers.
         If Not m_bChangedByCode Then
             ' With nothing selected, nIndex and nValue keep their previous values and no message
@@ -66,28 +66,28 @@ Partial Public Class SalVisDropDownTreeView
                 ' selection that caused it.
                 nIndex = VisListGetItemIndex(VisDropDownTreeView.SelectedNode)
                 nValue = VisListGetValue(nIndex)
-                SalWindows.SendMsg(Me, &H2006)
+                SalWindows.SendMsg(Me, SalConstants.CM_CLICKED)
             End If
         End If
     End Sub
 
     Public NotOverridable Overrides Sub OnDoubleClick(e As System.EventArgs)
         MyBase.OnDoubleClick(e)
-        ' The directory tree variant handles the double-click itself before &H2009 is sent.
+        ' The directory tree variant handles the double-click itself before CM_DOUBLECLICKED is sent.
         ' Handlers of DoubleClicked therefore see its result.
         If TypeOf VisDropDownTreeView Is SalDirTreeListBox Then
             CType(VisDropDownTreeView, SalDirTreeListBox).SalDirTreeListBox_DoubleClicked()
         End If
-        SalWindows.SendMsg(Me, &H2009)
+        SalWindows.SendMsg(Me, SalConstants.CM_DOUBLECLICKED)
     End Sub
 
     Public NotOverridable Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
         MyBase.OnGotFocus(e)
         ' Zero stands in for the previous control when none has been recorded yet.
         If SalManagedForm.LastControlWithFocus Is Nothing Then
-            SalWindows.SendMsg(Me, &H1007, SalMsgParam.Zero, SalMsgParam.Zero)
+            SalWindows.SendMsg(Me, SalConstants.WM_SETFOCUS, SalMsgParam.Zero, SalMsgParam.Zero)
         Else
-            SalWindows.SendMsg(Me, &H1007, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
+            SalWindows.SendMsg(Me, SalConstants.WM_SETFOCUS, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
         End If
     End Sub
 
@@ -98,15 +98,15 @@ Partial Public Class SalVisDropDownTreeView
         ' passed when neither is known.
         If SalWindows.GetFocus Is Me Then
             If SalManagedForm.NextControlToGetFocus Is Nothing Then
-                SalWindows.SendMsg(Me, &H1008, SalMsgParam.Zero, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalConstants.WM_KILLFOCUS, SalMsgParam.Zero, SalMsgParam.Zero)
             Else
-                SalWindows.SendMsg(Me, &H1008, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalConstants.WM_KILLFOCUS, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
             End If
         Else
             If SalWindows.GetFocus Is Nothing Then
-                SalWindows.SendMsg(Me, &H1008, SalMsgParam.Zero, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalConstants.WM_KILLFOCUS, SalMsgParam.Zero, SalMsgParam.Zero)
             Else
-                SalWindows.SendMsg(Me, &H1008, SalWindows.GetFocus, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalConstants.WM_KILLFOCUS, SalWindows.GetFocus, SalMsgParam.Zero)
             End If
         End If
         ' This must run after the kill-focus message. The next control's OnGotFocus then passes
@@ -300,7 +300,7 @@ Partial Public Class SalVisDropDownTreeView
     ''' </summary>
     Friend Sub FireNativeEvent(ByRef MsgEventArgs As WindowsMsgEventArgs) Implements IMessageable.FireNativeEvent
         Select Case MsgEventArgs.Message
-            Case &H1001
+            Case SalConstants.WM_CREATE
                 ' Create is raised before the directory tree is filled. A handler that marks the
                 ' message Processed therefore stops the default fill from the current directory.
                 RaiseEvent Create(MsgEventArgs)
@@ -313,85 +313,85 @@ Partial Public Class SalVisDropDownTreeView
                         CType(VisDropDownTreeView, SalDirTreeListBox).Populate2(System.Environment.CurrentDirectory)
                     End If
                 End If
-            Case &H1002
+            Case SalConstants.WM_DESTROY
                 RaiseEvent Destroy(MsgEventArgs)
-            Case &H2006
+            Case SalConstants.CM_CLICKED
                 RaiseEvent Clicked(MsgEventArgs)
-            Case &H2009
+            Case SalConstants.CM_DOUBLECLICKED
                 RaiseEvent DoubleClicked(MsgEventArgs)
-            Case &H1007
+            Case SalConstants.WM_SETFOCUS
                 RaiseEvent SetFocus(MsgEventArgs)
-            Case &H1008
+            Case SalConstants.WM_KILLFOCUS
                 RaiseEvent KillFocus(MsgEventArgs)
-            Case &H113
+            Case SalConstants.WM_TIMER
                 RaiseEvent Timer(MsgEventArgs)
-            Case &H200
+            Case SalConstants.WM_MOUSEMOVE
                 RaiseEvent WMMouseMove(MsgEventArgs)
-            Case &H200F
+            Case SalConstants.CM_REPORTSTART
                 RaiseEvent ReportStart(MsgEventArgs)
-            Case &H200D
+            Case SalConstants.CM_RPTFETCHINIT
                 RaiseEvent ReportFetchInit(MsgEventArgs)
-            Case &H200E
+            Case SalConstants.CM_RPTFETCHNEXT
                 RaiseEvent ReportFetchNext(MsgEventArgs)
-            Case &H2010
+            Case SalConstants.CM_REPORTFINISH
                 RaiseEvent ReportFinish(MsgEventArgs)
-            Case &H2021
+            Case SalConstants.CM_RPTNOTIFY
                 RaiseEvent ReportNotify(MsgEventArgs)
-            Case &H2004
+            Case SalConstants.CM_ANYEDIT
                 RaiseEvent AnyEdit(MsgEventArgs)
-            Case &H2002
+            Case SalConstants.CM_APPEXIT
                 RaiseEvent AppExit(MsgEventArgs)
-            Case &H2001
+            Case SalConstants.CM_APPSTARTUP
                 RaiseEvent AppStartup(MsgEventArgs)
-            Case &H2012
+            Case SalConstants.CM_CAPDBLCLK
                 RaiseEvent CaptionDoubleClick(MsgEventArgs)
-            Case &H10
+            Case SalConstants.WM_CLOSE
                 RaiseEvent CloseForm(MsgEventArgs)
-            Case &H201B
+            Case SalConstants.CM_COLSELECTCLK
                 RaiseEvent ColumnSelectClick(MsgEventArgs)
-            Case &H2048
+            Case SalConstants.CM_CONTEXTMENUCLK
                 RaiseEvent ContextMenuClick(MsgEventArgs)
-            Case &H2016
+            Case SalConstants.CM_CORNERCLK
                 RaiseEvent CornerClick(MsgEventArgs)
-            Case &H2017
+            Case SalConstants.CM_CORNERDBLCLK
                 RaiseEvent CornerDoubleClick(MsgEventArgs)
-            Case &H2011
+            Case SalConstants.CM_COUNTROWS
                 RaiseEvent CountRows(MsgEventArgs)
-            Case &H2019
+            Case SalConstants.CM_DROPPINGDOWN
                 RaiseEvent DropDown(MsgEventArgs)
-            Case &H233
+            Case SalConstants.WM_DROPFILES
                 RaiseEvent DropFiles(MsgEventArgs)
-            Case &H2018
+            Case SalConstants.CM_ENDCELLTAB
                 RaiseEvent EndCellTab(MsgEventArgs)
-            Case &H201A
+            Case SalConstants.CM_FETCHDONE
                 RaiseEvent FetchDone(MsgEventArgs)
-            Case &H2007
+            Case SalConstants.CM_FETCHROW
                 RaiseEvent FetchRow(MsgEventArgs)
-            Case &H2005
+            Case SalConstants.CM_FIELDEDIT
                 RaiseEvent FieldEdit(MsgEventArgs)
-            Case &H201C
+            Case SalConstants.CM_HELP
                 RaiseEvent Help(MsgEventArgs)
-            Case &H2013
+            Case SalConstants.CM_FORMPRINT
                 RaiseEvent Print(MsgEventArgs)
-            Case &H2014
+            Case SalConstants.CM_ROWHEADERCLK
                 RaiseEvent RowHeaderClick(MsgEventArgs)
-            Case &H2015
+            Case SalConstants.CM_ROWHEADERDBLCLK
                 RaiseEvent RowHeaderDoubleClick(MsgEventArgs)
-            Case &H201D
+            Case SalConstants.CM_ROWVALIDATE
                 RaiseEvent RowValidate(MsgEventArgs)
-            Case &H200A
+            Case SalConstants.CM_SCROLLBAR
                 RaiseEvent ScrollBar(MsgEventArgs)
-            Case &H2003
+            Case SalConstants.CM_SQLERROR
                 RaiseEvent SqlError(MsgEventArgs)
-            Case &H200C
+            Case SalConstants.CM_VALIDATE
                 RaiseEvent Validate(MsgEventArgs)
-            Case &H2041
+            Case SalConstants.CM_ACTIVATEFORM
                 RaiseEvent ActivateForm(MsgEventArgs)
-            Case &H2038
+            Case SalConstants.CM_CREATECOMPLETE
                 RaiseEvent CreateComplete(MsgEventArgs)
-            Case &H202D
+            Case SalConstants.CM_FETCHROWDONE
                 RaiseEvent FetchRowDone(MsgEventArgs)
-            Case &H2037
+            Case SalConstants.CM_ROWSETCONTEXT
                 RaiseEvent RowSetContext(MsgEventArgs)
         End Select
 
