@@ -531,22 +531,22 @@ Namespace Windows
             End If
 
             Select Case nFont
-                Case 8
+                Case SalWindows.FONT_EnhBold
                     hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Bold)
                     Return True
-                Case 1
+                Case SalWindows.FONT_EnhDefault
                     hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Regular)
                     Return True
-                Case 2
+                Case SalWindows.FONT_EnhItalic
                     hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Italic)
                     Return True
-                Case 0
+                Case SalWindows.FONT_EnhNormal
                     hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Regular)
                     Return True
-                Case 16
+                Case SalWindows.FONT_EnhStrikeOut
                     hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Strikeout)
                     Return True
-                Case 4
+                Case SalWindows.FONT_EnhUnderline
                     hItem.NodeFont = StyledFont(hItem.NodeFont, System.Drawing.FontStyle.Underline)
                     Return True
             End Select

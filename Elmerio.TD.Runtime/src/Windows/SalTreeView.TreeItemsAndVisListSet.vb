@@ -545,32 +545,32 @@ Partial Public Class SalTreeView
         ' Only one code is accepted: 0 and 1 regular, 2 italic, 4 underline, 8 bold, 16 strikeout.
         ' A combined code such as 10 matches no case, and the function returns the default False.
         Select Case nFont
-            Case 8
+            Case SalWindows.FONT_EnhBold
                 curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Bold)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
-            Case 1
+            Case SalWindows.FONT_EnhDefault
                 curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Regular)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
-            Case 2
+            Case SalWindows.FONT_EnhItalic
                 curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Italic)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
-            Case 0
+            Case SalWindows.FONT_EnhNormal
                 curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Regular)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
-            Case 16
+            Case SalWindows.FONT_EnhStrikeOut
                 curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Strikeout)
                 hItem.NodeFont = curFont
                 curFont = Nothing
                 Return True
-            Case 4
+            Case SalWindows.FONT_EnhUnderline
                 curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Underline)
                 hItem.NodeFont = curFont
                 curFont = Nothing
