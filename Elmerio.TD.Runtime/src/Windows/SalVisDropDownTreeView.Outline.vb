@@ -467,35 +467,35 @@ Partial Public Class SalVisDropDownTreeView
             ' returns False, the Boolean default. An unknown value is reported as a failure with
             ' no trace entry.
             Select Case nFont
-                Case 8
-                    Dim italicFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Bold)
-                    hItem.NodeFont = italicFont
-                    italicFont = Nothing
-                    Return True
-                Case 1
-                    Dim boldFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Regular)
+                Case SalWindows.FONT_EnhBold
+                    Dim boldFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Bold)
                     hItem.NodeFont = boldFont
                     boldFont = Nothing
                     Return True
-                Case 2
-                    Dim underlineFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Italic)
-                    hItem.NodeFont = underlineFont
-                    underlineFont = Nothing
+                Case SalWindows.FONT_EnhDefault
+                    Dim defaultFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Regular)
+                    hItem.NodeFont = defaultFont
+                    defaultFont = Nothing
                     Return True
-                Case 0
+                Case SalWindows.FONT_EnhItalic
+                    Dim italicFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Italic)
+                    hItem.NodeFont = italicFont
+                    italicFont = Nothing
+                    Return True
+                Case SalWindows.FONT_EnhNormal
                     Dim noneFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Regular)
                     hItem.NodeFont = noneFont
                     noneFont = Nothing
                     Return True
-                Case 16
+                Case SalWindows.FONT_EnhStrikeOut
                     Dim strikeFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Strikeout)
                     hItem.NodeFont = strikeFont
                     strikeFont = Nothing
                     Return True
-                Case 4
-                    Dim largeFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Underline)
-                    hItem.NodeFont = largeFont
-                    largeFont = Nothing
+                Case SalWindows.FONT_EnhUnderline
+                    Dim underlineFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Underline)
+                    hItem.NodeFont = underlineFont
+                    underlineFont = Nothing
                     Return True
             End Select
         Catch e As Exception
