@@ -261,9 +261,9 @@ Public Class SalBox
                 Return SalWindows.DotNetColorToSalColor(BackColor, salColorIndex)
             Case SalWindows.COLOR_IndexWindowText '->  SAM_Color_BtnText
                 Return SalWindows.DotNetColorToSalColor(ForeColor, salColorIndex)
-            Case 101 '->  SAM_Color_ToolBackground
+            Case SalWindows.COLOR_IndexTransparent '->  SAM_Color_ToolBackground
                 Return 0 ' no equivalent color within .NET, yet
-            Case 100 '->  SAM_Color_ToolText
+            Case SalWindows.COLOR_IndexCellText '->  SAM_Color_ToolText
                 Return 0 ' no equivalent color within .NET, yet
         End Select
 
@@ -279,10 +279,10 @@ Public Class SalBox
             Case SalWindows.COLOR_IndexWindowText '->  SAM_Color_BtnText
                 ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                 Return True
-            Case 101 '->  SAM_Color_ToolBackground
+            Case SalWindows.COLOR_IndexTransparent '->  SAM_Color_ToolBackground
                 Return False ' no equivalent color within .NET, yet
 
-            Case 100 '->  SAM_Color_ToolText
+            Case SalWindows.COLOR_IndexCellText '->  SAM_Color_ToolText
                 Return False ' no equivalent color within .NET, yet
         End Select
 

@@ -33,10 +33,10 @@ Namespace Windows
 
         ' Index 101 is always reported as 0, and SalColorSet rejects it. Any index not listed
         ' leaves clrValue at its default before conversion.
-        Case 101
+        Case SalWindows.COLOR_IndexTransparent
           Return 0
 
-        Case 100
+        Case SalWindows.COLOR_IndexCellText
           ' Outside a valid current row (for example -1 before any row exists, or a row at or past
           ' RowCount) the color reads as black.
           If m_MySalGrid.CurrentRowNum >= 0 AndAlso m_MySalGrid.CurrentRowNum < m_MySalGrid.RowCount Then
@@ -70,10 +70,10 @@ Namespace Windows
           m_MySalGrid.SetCellProperty(1, 73, 0, ColumnId, clrValue)
           blnResult = True
 
-        Case 101
+        Case SalWindows.COLOR_IndexTransparent
           blnResult = False
 
-        Case 100
+        Case SalWindows.COLOR_IndexCellText
           ' The per-row color is written only when a current row exists. Otherwise nothing changes
           ' and False is returned.
           If m_MySalGrid.CurrentRowNum >= 0 AndAlso m_MySalGrid.CurrentRowNum < m_MySalGrid.RowCount Then

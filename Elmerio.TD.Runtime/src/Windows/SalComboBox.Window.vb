@@ -42,9 +42,9 @@ Partial Public Class SalComboBox
         Case SalWindows.COLOR_IndexWindowText  ' WIN_COLOR_FCGND
           Me.ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
           Return True
-        Case 101  ' WIN_COLOR_FRAME
+        Case SalWindows.COLOR_IndexTransparent  ' WIN_COLOR_FRAME
           Return False
-        Case 100 ' WIN_COLOR_3DDKSHADOW
+        Case SalWindows.COLOR_IndexCellText ' WIN_COLOR_3DDKSHADOW
           Return False
       End Select
       Return False
@@ -63,9 +63,9 @@ Partial Public Class SalComboBox
           Return SalWindows.DotNetColorToSalColor(Me.BackColor, salColorIndex)
         Case SalWindows.COLOR_IndexWindowText  ' WIN_COLOR_FCGND
           Return SalWindows.DotNetColorToSalColor(Me.ForeColor, salColorIndex)
-        Case 101  ' WIN_COLOR_FRAME
+        Case SalWindows.COLOR_IndexTransparent  ' WIN_COLOR_FRAME
           Return 0
-        Case 100 ' WIN_COLOR_3DDKSHADOW
+        Case SalWindows.COLOR_IndexCellText ' WIN_COLOR_3DDKSHADOW
           Return 0
       End Select
       Return 0

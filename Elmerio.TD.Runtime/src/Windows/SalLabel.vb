@@ -266,10 +266,10 @@ Public Class SalLabel
             Case SalWindows.COLOR_IndexWindowText
                 Return SalWindows.DotNetColorToSalColor(Me.ForeColor, salColorIndex)
 
-            Case 101
+            Case SalWindows.COLOR_IndexTransparent
                 Return 0
 
-            Case 100
+            Case SalWindows.COLOR_IndexCellText
                 Return 0
 
             Case Else
@@ -291,10 +291,10 @@ Public Class SalLabel
                 Me.ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                 Return True
 
-            Case 101
+            Case SalWindows.COLOR_IndexTransparent
                 Return False
 
-            Case 100
+            Case SalWindows.COLOR_IndexCellText
                 Return False
 
             Case Else

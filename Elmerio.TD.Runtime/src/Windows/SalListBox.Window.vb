@@ -252,7 +252,7 @@ Namespace Windows
                   Return True
 
                   ' Not Possible To Set These Properties
-               Case 101, 100
+               Case SalWindows.COLOR_IndexTransparent, SalWindows.COLOR_IndexCellText
                   Return False
 
                Case Else
@@ -278,7 +278,7 @@ Namespace Windows
                   Return SalWindows.DotNetColorToSalColor(MyBase.ForeColor, salColorIndex)
 
                   ' Not Possible To Get These Properties
-               Case 101, 100
+               Case SalWindows.COLOR_IndexTransparent, SalWindows.COLOR_IndexCellText
                   Return 0
 
                Case Else

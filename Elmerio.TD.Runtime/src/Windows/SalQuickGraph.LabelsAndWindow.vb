@@ -87,7 +87,7 @@ Partial Public Class SalQuickGraph
             Case Api.WindowsMessages.WM_MOUSEMOVE
                 OnWMMouseMove(MsgEventArgs)
 
-            Case 8
+            Case SalWindows.WM_KILLFOCUS
                 OnWMKillFocus(MsgEventArgs)
 
             Case Api.WindowsMessages.WM_LBUTTONUP

@@ -115,7 +115,7 @@ Partial Public Class SalQuickGraph
                 Call Me.OnHotNotify(MsgEventArgs)
             ' Every code at or above 16384 goes to OnUserEvent. All the specific codes above are
             ' below 16384, so none of them is captured by this range.
-            Case Is >= 16384
+            Case Is >= SalWindows.SAM_User
                 Call Me.OnUserEvent(MsgEventArgs)
         End Select
     End Sub

@@ -983,13 +983,13 @@ Public Class SalLine
         ' Only index 5 (BackColor) and index 8 (ForeColor) are mapped; 100, 101 and every other
         ' index return 0.
         Select Case salColorIndex
-            Case 5
+            Case SalWindows.COLOR_IndexWindow
                 Return SalWindows.DotNetColorToSalColor(Me.BackColor, salColorIndex)
-            Case 8
+            Case SalWindows.COLOR_IndexWindowText
                 Return SalWindows.DotNetColorToSalColor(Me.ForeColor, salColorIndex)
-            Case 101
+            Case SalWindows.COLOR_IndexTransparent
                 Return 0
-            Case 100
+            Case SalWindows.COLOR_IndexCellText
                 Return 0
             Case Else
                 Return 0
@@ -1010,15 +1010,15 @@ Public Class SalLine
         ' Setting index 5 also changes Color, since both use MyBase.BackColor. Unmapped indexes
         ' return False and change nothing.
         Select Case salColorIndex
-            Case 5
+            Case SalWindows.COLOR_IndexWindow
                 Me.BackColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                 Return True
-            Case 8
+            Case SalWindows.COLOR_IndexWindowText
                 Me.ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                 Return True
-            Case 101
+            Case SalWindows.COLOR_IndexTransparent
                 Return False
-            Case 100
+            Case SalWindows.COLOR_IndexCellText
                 Return False
             Case Else
                 Return False

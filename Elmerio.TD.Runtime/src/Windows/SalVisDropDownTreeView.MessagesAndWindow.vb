@@ -105,7 +105,7 @@ Partial Public Class SalVisDropDownTreeView
             Case Else
                 ' Messages at 16384 and above go straight to OnUserEvent. They don't raise
                 ' UserEvent, so UserEvent subscribers never see them on this path.
-                If MsgEventArgs.Message >= 16384 Then
+                If MsgEventArgs.Message >= SalWindows.SAM_User Then
                     Me.OnUserEvent(MsgEventArgs)
                 End If
         End Select
@@ -408,18 +408,18 @@ Partial Public Class SalVisDropDownTreeView
     Function SalColorSet(ByVal salColorIndex As Long, ByVal salColor As Long) As Boolean Implements ISalWindow.SalColorSet
         Try
             Select Case salColorIndex
-                Case 5
+                Case SalWindows.COLOR_IndexWindow
                     VisDropDownTreeView.BackColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                     Me.cmbControl.BackColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                     Return True
 
-                Case 8
+                Case SalWindows.COLOR_IndexWindowText
                     VisDropDownTreeView.ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                     Me.cmbControl.ForeColor = SalWindows.SalColorToDotNetColor(salColor, salColorIndex)
                     Return True
-                Case 101
+                Case SalWindows.COLOR_IndexTransparent
                     Return False
-                Case 100
+                Case SalWindows.COLOR_IndexCellText
                     Return False
                 Case Else
                     Return False
