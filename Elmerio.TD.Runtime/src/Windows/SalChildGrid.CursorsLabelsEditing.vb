@@ -235,14 +235,14 @@ Namespace Windows
         SalTrace.WriteLine("SalPicture", "CursorSet", "Argument 'curResource As Cursor' is null", TraceLevel.Error)
       Else
         Select Case lngType
-          Case 1
+          Case SalWindows.CURSOR_Window
             Me.Cursor = curResource
             m_NormalCursor = curResource
             bSuccess = True
-          Case 2
+          Case SalWindows.CURSOR_DragDrop
             m_DragCursor = curResource
             bSuccess = True
-          Case 3
+          Case SalWindows.CURSOR_DisableDrop
             m_NoDragCursor = curResource
             bSuccess = True
           Case Else
@@ -263,14 +263,14 @@ Namespace Windows
       Dim bSuccess As Boolean = False
 
       Select Case lngType
-        Case 1
+        Case SalWindows.CURSOR_Window
           Me.Cursor = System.Windows.Input.Cursors.Arrow
           m_NormalCursor = Me.Cursor
           bSuccess = True
-        Case 2
+        Case SalWindows.CURSOR_DragDrop
           m_DragCursor = Nothing
           bSuccess = True
-        Case 3
+        Case SalWindows.CURSOR_DisableDrop
           m_NoDragCursor = Nothing
           bSuccess = True
         Case Else
@@ -300,14 +300,14 @@ Namespace Windows
         End Try
         If (Not (newCursor Is Nothing)) Then
           Select Case lngType
-            Case 1
+            Case SalWindows.CURSOR_Window
               Me.Cursor = newCursor
               m_NormalCursor = newCursor
               bSuccess = True
-            Case 2
+            Case SalWindows.CURSOR_DragDrop
               m_DragCursor = newCursor
               bSuccess = True
-            Case 3
+            Case SalWindows.CURSOR_DisableDrop
               m_NoDragCursor = newCursor
               bSuccess = True
             Case Else
@@ -340,14 +340,14 @@ Namespace Windows
         End Try
         If Not (newCursor Is Nothing) Then
           Select Case lngType
-            Case 1
+            Case SalWindows.CURSOR_Window
               Me.Cursor = newCursor
               m_NormalCursor = newCursor
               bSuccess = True
-            Case 2
+            Case SalWindows.CURSOR_DragDrop
               m_DragCursor = newCursor
               bSuccess = True
-            Case 3
+            Case SalWindows.CURSOR_DisableDrop
               m_NoDragCursor = newCursor
               bSuccess = True
             Case Else

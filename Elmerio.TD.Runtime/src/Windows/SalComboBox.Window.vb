@@ -470,16 +470,16 @@ Partial Public Class SalComboBox
     End If
 
     Select Case lngType
-      Case 1   ' WIN_CRS_NORMAL
+      Case SalWindows.CURSOR_Window   ' WIN_CRS_NORMAL
         ' Only the normal cursor is applied at once. Drag and no-drag cursors are only stored
         ' here.
         Me.Cursor = curResource
         m_NormalCursor = curResource
         bRetVal = True
-      Case 2   ' WIN_CRS_DRAG
+      Case SalWindows.CURSOR_DragDrop   ' WIN_CRS_DRAG
         m_DragCursor = curResource
         bRetVal = True
-      Case 3   ' WIN_CRS_NO_DRAG
+      Case SalWindows.CURSOR_DisableDrop   ' WIN_CRS_NO_DRAG
         m_NoDragCursor = curResource
         bRetVal = True
       Case Else
@@ -493,16 +493,16 @@ Partial Public Class SalComboBox
     Dim bRetVal As Boolean = False
 
     Select Case lngType
-      Case 1   ' WIN_CRS_NORMAL
+      Case SalWindows.CURSOR_Window   ' WIN_CRS_NORMAL
         ' Clearing the normal cursor resets it to the arrow and records that as the normal cursor.
         ' Clearing either drag cursor sets it to Nothing.
         Me.Cursor = Cursors.Arrow
         m_NormalCursor = Me.Cursor
         bRetVal = True
-      Case 2   ' WIN_CRS_DRAG
+      Case SalWindows.CURSOR_DragDrop   ' WIN_CRS_DRAG
         m_DragCursor = Nothing
         bRetVal = True
-      Case 3   ' WIN_CRS_NO_DRAG
+      Case SalWindows.CURSOR_DisableDrop   ' WIN_CRS_NO_DRAG
         m_NoDragCursor = Nothing
         bRetVal = True
       Case Else
@@ -529,14 +529,14 @@ Partial Public Class SalComboBox
 
     If Not crs Is Nothing Then
       Select Case lngType
-        Case 1   ' WIN_CRS_NORMAL
+        Case SalWindows.CURSOR_Window   ' WIN_CRS_NORMAL
           Me.Cursor = crs
           m_NormalCursor = crs
           bRetVal = True
-        Case 2   ' WIN_CRS_DRAG
+        Case SalWindows.CURSOR_DragDrop   ' WIN_CRS_DRAG
           m_DragCursor = crs
           bRetVal = True
-        Case 3   ' WIN_CRS_NO_DRAG
+        Case SalWindows.CURSOR_DisableDrop   ' WIN_CRS_NO_DRAG
           m_NoDragCursor = crs
           bRetVal = True
         Case Else
@@ -564,14 +564,14 @@ Partial Public Class SalComboBox
 
     If Not crs Is Nothing Then
       Select Case lngType
-        Case 1   ' WIN_CRS_NORMAL
+        Case SalWindows.CURSOR_Window   ' WIN_CRS_NORMAL
           Me.Cursor = crs
           m_NormalCursor = crs
           bRetVal = True
-        Case 2   ' WIN_CRS_DRAG
+        Case SalWindows.CURSOR_DragDrop   ' WIN_CRS_DRAG
           m_DragCursor = crs
           bRetVal = True
-        Case 3   ' WIN_CRS_NO_DRAG
+        Case SalWindows.CURSOR_DisableDrop   ' WIN_CRS_NO_DRAG
           m_NoDragCursor = crs
           bRetVal = True
         Case Else

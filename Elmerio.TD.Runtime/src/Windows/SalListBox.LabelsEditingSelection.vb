@@ -40,14 +40,14 @@ Partial Public Class SalListBox
             ' Type 1 is applied to the control at once and also kept as the normal cursor. Types 2
             ' and 3 are only stored, and the control's cursor is not changed.
             Select Case lngType
-                Case 1
+                Case SalWindows.CURSOR_Window
                     Me.Cursor = curResource
                     m_NormalCursor = curResource
                     bRet = True
-                Case 2
+                Case SalWindows.CURSOR_DragDrop
                     m_DragCursor = curResource
                     bRet = True
-                Case 3
+                Case SalWindows.CURSOR_DisableDrop
                     m_NoDragCursor = curResource
                     bRet = True
                 Case Else
@@ -62,12 +62,12 @@ Partial Public Class SalListBox
         Select Case lngType
             ' The normal cursor cannot be cleared. Type 1 leaves all cursors as they are and
             ' returns False.
-            Case 1
+            Case SalWindows.CURSOR_Window
                 Exit Select
-            Case 2
+            Case SalWindows.CURSOR_DragDrop
                 m_DragCursor = Nothing
                 bRet = True
-            Case 3
+            Case SalWindows.CURSOR_DisableDrop
                 m_NoDragCursor = Nothing
                 bRet = True
             Case Else
@@ -103,14 +103,14 @@ Partial Public Class SalListBox
         ' False is returned.
         If resource IsNot Nothing Then
             Select Case lngType
-                Case 1
+                Case SalWindows.CURSOR_Window
                     Me.Cursor = resource
                     m_NormalCursor = resource
                     bRet = True
-                Case 2
+                Case SalWindows.CURSOR_DragDrop
                     m_DragCursor = resource
                     bRet = True
-                Case 3
+                Case SalWindows.CURSOR_DisableDrop
                     m_NoDragCursor = resource
                     bRet = True
                 Case Else
@@ -144,14 +144,14 @@ Partial Public Class SalListBox
             ' and False is returned.
             If resource IsNot Nothing Then
                 Select Case lngType
-                    Case 1
+                    Case SalWindows.CURSOR_Window
                         Me.Cursor = resource
                         m_NormalCursor = resource
                         bRet = True
-                    Case 2
+                    Case SalWindows.CURSOR_DragDrop
                         m_DragCursor = resource
                         bRet = True
-                    Case 3
+                    Case SalWindows.CURSOR_DisableDrop
                         m_NoDragCursor = resource
                         bRet = True
                     Case Else

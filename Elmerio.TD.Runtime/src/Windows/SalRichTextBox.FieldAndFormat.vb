@@ -59,14 +59,14 @@ Partial Public Class SalRichTextBox
                 ' Type 1 applies the cursor now and keeps it as the normal one. Types 2 and 3 only
                 ' store the drag and no-drag cursors.
                 Select Case lngType
-                    Case 1
+                    Case SalWindows.CURSOR_Window
                         Me.Cursor = cursor
                         m_NormalCursor = cursor
                         bRet = True
-                    Case 2
+                    Case SalWindows.CURSOR_DragDrop
                         m_DragCursor = cursor
                         bRet = True
-                    Case 3
+                    Case SalWindows.CURSOR_DisableDrop
                         m_NoDragCursor = cursor
                         bRet = True
                     Case Else
