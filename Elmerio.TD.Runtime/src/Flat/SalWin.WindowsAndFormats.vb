@@ -511,27 +511,27 @@ Partial Public NotInheritable Class SalWin
             ' Numbers outside 1 to 11 match no case. They are passed on as the original Int64, as
             ' are objects of any other type.
             Select Case SalWinCursor
-                Case 1 ' CS_ARROW
+                Case SalWindows.CURSOR_Arrow ' CS_ARROW
                     arg1 = System.Windows.Input.Cursors.Arrow
-                Case 2 ' CS_CROSS
+                Case SalWindows.CURSOR_Cross ' CS_CROSS
                     arg1 = System.Windows.Input.Cursors.Cross
-                Case 3 ' CS_IBEAM
+                Case SalWindows.CURSOR_IBeam ' CS_IBEAM
                     arg1 = System.Windows.Input.Cursors.IBeam
-                Case 4 ' CS_NO
+                Case SalWindows.CURSOR_Icon ' CS_NO
                     arg1 = System.Windows.Input.Cursors.No
-                Case 5 ' CS_SIZEALL
+                Case SalWindows.CURSOR_Size ' CS_SIZEALL
                     arg1 = System.Windows.Input.Cursors.SizeAll
-                Case 6 ' CS_SIZENESW
+                Case SalWindows.CURSOR_SizeNESW ' CS_SIZENESW
                     arg1 = System.Windows.Input.Cursors.SizeNESW
-                Case 7 ' CS_SIZENS
+                Case SalWindows.CURSOR_SizeNS ' CS_SIZENS
                     arg1 = System.Windows.Input.Cursors.SizeNS
-                Case 8 ' CS_SIZENWSE
+                Case SalWindows.CURSOR_SizeNWSE ' CS_SIZENWSE
                     arg1 = System.Windows.Input.Cursors.SizeNWSE
-                Case 9 ' CS_SIZEWE
+                Case SalWindows.CURSOR_SizeWE ' CS_SIZEWE
                     arg1 = System.Windows.Input.Cursors.SizeWE
-                Case 10 ' CS_UPARROW
+                Case SalWindows.CURSOR_UpArrow ' CS_UPARROW
                     arg1 = System.Windows.Input.Cursors.UpArrow
-                Case 11 ' CS_WAIT
+                Case SalWindows.CURSOR_Wait ' CS_WAIT
                     arg1 = System.Windows.Input.Cursors.Wait
             End Select
         End If
