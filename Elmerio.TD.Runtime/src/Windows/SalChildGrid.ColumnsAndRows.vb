@@ -232,7 +232,7 @@ Namespace Windows
             Try
                 ' Only 5 (string), 3 (decimal) and 2 (date) are accepted. Any other type returns 0
                 ' and changes nothing.
-                If nDataType <> 5 AndAlso nDataType <> 3 AndAlso nDataType <> 2 Then
+                If nDataType <> SalWindows.DT_String AndAlso nDataType <> SalWindows.DT_Number AndAlso nDataType <> SalWindows.DT_DateTime Then
                     CreateColumnEx = 0
                     Exit Function
                 End If
@@ -283,11 +283,11 @@ Namespace Windows
                 End If
                 m_intNumColumns = m_intNumColumns + 1
                 Select Case nDataType
-                    Case 5
+                    Case SalWindows.DT_String
                         hSalColumn = New SalColumnString(Me, iCount)
-                    Case 3
+                    Case SalWindows.DT_Number
                         hSalColumn = New SalColumnDecimal(Me, iCount)
-                    Case 2
+                    Case SalWindows.DT_DateTime
                         hSalColumn = New SalColumnDate(Me, iCount)
                 End Select
                 hSalColumn.IsRunTimeColumn = True

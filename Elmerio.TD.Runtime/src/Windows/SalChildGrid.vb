@@ -753,9 +753,9 @@ Namespace Windows
 
                         Select Case m_SalColumnHandler(colNum - 1).DataType
 
-                            Case 5
+                            Case SalWindows.DT_String
                                 newRowVals(colNum) = "false"
-                            Case 3
+                            Case SalWindows.DT_Number
                                 newRowVals(colNum) = 0L
 
                             Case Else
@@ -793,9 +793,9 @@ Namespace Windows
                                 ' IgnoreCase, "y" becomes 1L on a type 3 column, while "Y " does
                                 ' not match.
                                 Select Case m_SalColumnHandler(colNum - 1).DataType
-                                    Case 5
+                                    Case SalWindows.DT_String
                                         newRowVals(colNum) = "true"
-                                    Case 3
+                                    Case SalWindows.DT_Number
                                         newRowVals(colNum) = 1L
 
                                     Case Else
@@ -809,9 +809,9 @@ Namespace Windows
                                 ' Every value other than the check value maps to unchecked,
                                 ' including the unchecked value itself and any unrelated text.
                                 Select Case m_SalColumnHandler(colNum - 1).DataType
-                                    Case 5
+                                    Case SalWindows.DT_String
                                         newRowVals(colNum) = "false"
-                                    Case 3
+                                    Case SalWindows.DT_Number
                                         newRowVals(colNum) = 0L
                                     Case Else
                                         SalTrace.WriteLine("SalChildGrid", "ProcessCheckBoxValues", _

@@ -354,11 +354,11 @@ Partial Public Class SalColumn
             ' get number formatting and only Date values get date formatting; anything else falls
             ' through to ToString.
             Select Case Me.DataType
-                Case 3
+                Case SalWindows.DT_Number
                     If TypeOf value Is Decimal Then
                         Return SalFormat.FormatNumber(CType(value, Decimal), format, Me.m_strPicture, Me.m_Country)
                     End If
-                Case 2
+                Case SalWindows.DT_DateTime
                     If TypeOf value Is Date Then
                         Return SalFormat.FormatDateTime(CType(value, Date), format, m_strPicture, Me.m_Country)
                     End If
@@ -463,7 +463,7 @@ Partial Public Class SalColumn
     ''' <remarks></remarks>
     Private Sub SetColumnFormat()
         If Me.m_MySalColumn Is Nothing Then Return
-        If Me.DataType = 3 Then
+        If Me.DataType = SalWindows.DT_Number Then
             Select Case m_intFormat
                 Case SalFormat.Format.FMT_Unformatted
                     Me.m_MySalColumn.Format = "{0:G}"
@@ -478,7 +478,7 @@ Partial Public Class SalColumn
                 Case Else
                     Me.m_MySalColumn.Format = "{0:G}"
             End Select
-        ElseIf Me.DataType = 2 AndAlso Me.InputMask = String.Empty Then
+        ElseIf Me.DataType = SalWindows.DT_DateTime AndAlso Me.InputMask = String.Empty Then
             Select Case m_intFormat
                 Case SalFormat.Format.FMT_Unformatted
                     ' FFFFFF prints up to six fractional-second digits and drops trailing zeros.
@@ -547,7 +547,7 @@ Partial Public Class SalColumn
                 Me.TextChange()
             End If
 
-            If Me.DataType = 2 Then
+            If Me.DataType = SalWindows.DT_DateTime Then
                 ' Only date columns push the mask to the formatter. SetColumnFormat also skips
                 ' date display formats while a mask is set.
                 Me.FmtSetInputMask(m_strMask)
@@ -648,7 +648,7 @@ Partial Public Class SalColumn
             End If
 
             Select Case Me.DataType
-                Case 3
+                Case SalWindows.DT_Number
                     If TypeOf Me Is SalColumnDecimal Then
                         ' NumberStyles.Any accepts currency symbols, grouping and exponents once
                         ' the decimal has been unformatted.
@@ -668,12 +668,12 @@ Partial Public Class SalColumn
                         Decimal.Parse(currentValue, NumberStyles.Any, SalFormat.GetFormatProvider(Me.Country))
                         Return True
                     End If
-                Case 2
+                Case SalWindows.DT_DateTime
                     Date.Parse(currentValue, SalFormat.GetFormatProvider(Me.Country))
                     Return True
                 ' Type 5 is always valid. Unknown types, including the base DataType of 0, are
                 ' invalid.
-                Case 5
+                Case SalWindows.DT_String
                     Return True
                 Case Else
                     SalTrace.WriteLine("SalColumn", "IsValidField", "Unexpected type encountered", TraceLevel.[Error])
@@ -734,12 +734,12 @@ Partial Public Class SalColumn
             If value <> String.Empty Then
                 ' Stored in .NET format and converted back to the TD form by the getter.
                 m_strPicture = SalFormat.ToNetDateTimeFormat(value)
-                If Me.DataType = 3 Then
+                If Me.DataType = SalWindows.DT_Number Then
                     ' if the picture is quoted, trim the quotes (could crash otherwise)
                     If m_strPicture.StartsWith("'") AndAlso m_strPicture.EndsWith("'") Then
                         m_strPicture = m_strPicture.Substring(1, m_strPicture.Length - 2)
                     End If
-                ElseIf Me.DataType = 2 Then
+                ElseIf Me.DataType = SalWindows.DT_DateTime Then
                     If m_strPicture.StartsWith("'") Then
                         m_strPicture = m_strPicture.Substring(1)
                     End If

@@ -28,7 +28,7 @@ Partial Public Class SalColumn
       Dim sValue As String
       ' DataType 2 stores the Date itself, to the open editor or the cell, and skips the string
       ' formatting below.
-      If DataType = 2 Then
+      If DataType = SalWindows.DT_DateTime Then
          ' Only while this very cell is being edited does the value go to the editor; otherwise it
          ' is written to the row.
          If m_MySalGrid.IsInEditMode AndAlso m_MySalGrid.CurrentColumnIdx = m_intColumnIndex AndAlso m_MySalGrid.CurrentCell IsNot Nothing Then
@@ -159,7 +159,7 @@ Partial Public Class SalColumn
          Val = Decimal.Round(Val, 2, MidpointRounding.AwayFromZero)
       End If
       ' DataType 3 stores the Decimal itself; other types store a display string.
-      If DataType = 3 Then
+      If DataType = SalWindows.DT_Number Then
          m_MySalGrid.SetCellValue(m_MySalGrid.CurrentRowNum, m_intColumnIndex, Val)
       Else
          Dim sValue As String

@@ -583,12 +583,12 @@ Public ReadOnly Property SalProperties() As SalPropertyCollection
 
         'Exception is that count can be used on all types of data
 
-        If newFcn <> 5 AndAlso Not Me.DataType = 3 Then
+        If newFcn <> 5 AndAlso Not Me.DataType = SalWindows.DT_Number Then
 
             ' Count (5) is allowed on any DataType. Every other code, including -1 and 6, needs
             ' DataType 3, except that DataType 2 also allows Minimum (1) and Maximum (2). A
             ' rejected change exits before Clear, so the existing aggregate stays in place.
-            If Not (Me.DataType = 2 AndAlso (newFcn = 2 OrElse newFcn = 1)) Then
+            If Not (Me.DataType = SalWindows.DT_DateTime AndAlso (newFcn = 2 OrElse newFcn = 1)) Then
                 Exit Sub ' can't convert to this type
             End If
 
@@ -840,7 +840,7 @@ Public ReadOnly Property SalProperties() As SalPropertyCollection
         ' Only DataType 5 gets case folding and a TextChange call. With IgnoreCase, ToUpper is
         ' called on CheckBoxValue and UnCheckBoxValue, so both must be non-Nothing before this
         ' runs.
-        If DataType = 5 Then
+        If DataType = SalWindows.DT_String Then
             ' for character columns
             ' we're setting the checkbox value (i.e. checked)
             ' if the value has not already been set

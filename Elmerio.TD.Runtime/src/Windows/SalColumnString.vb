@@ -61,7 +61,7 @@ Namespace Windows
                 Return String.Empty
             End Get
             Set(ByVal Value As String)
-                If DataType = 2 OrElse DataType = 3 Then
+                If DataType = SalWindows.DT_DateTime OrElse DataType = SalWindows.DT_Number Then
                     MyBase.Picture = Value
                 End If
             End Set
@@ -265,9 +265,9 @@ Namespace Windows
             Get
                 ' Data type code 7 for LongStringType, 5 for any other string type.
                 If Me.StringType = StringType.LongStringType Then
-                    Return 7
+                    Return SalWindows.DT_LongString
                 Else
-                    Return 5
+                    Return SalWindows.DT_String
                 End If
             End Get
         End Property
@@ -499,7 +499,7 @@ Namespace Windows
         Public Overrides ReadOnly Property DataType() As Long
             Get
                 ' Code 3, the same code SalColumnDecimal reports.
-                Return 3
+                Return SalWindows.DT_Number
             End Get
         End Property
 #End Region
@@ -768,7 +768,7 @@ Namespace Windows
         Public Overrides ReadOnly Property DataType() As Long
             Get
                 ' Same data type code as SalColumnLong.
-                Return 3
+                Return SalWindows.DT_Number
             End Get
         End Property
 #End Region

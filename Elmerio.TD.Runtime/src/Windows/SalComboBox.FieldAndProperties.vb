@@ -240,7 +240,7 @@ Namespace Windows
         Public Overridable ReadOnly Property DataType() As Long Implements ISalField.DataType
 
             Get
-                Return If(StringType = StringType.LongStringType, 7L, 5L)
+                Return If(StringType = StringType.LongStringType, SalWindows.DT_LongString, SalWindows.DT_String)
             End Get
         End Property
 

@@ -107,7 +107,7 @@ Namespace Windows
             ' accepted validation. Otherwise only ValidateField runs.
             If m_bEdited Then
                 Try
-                    If DataType = 2L Then
+                    If DataType = SalWindows.DT_DateTime Then
                         If Me.Text <> "" Then
                             m_bFormatting = True
                             'If the incorrect mask is in Design Mode, swallow the error.
@@ -142,7 +142,7 @@ Namespace Windows
                 ' may have changed the text.
                 Try
                     If nMsgResult <> 3 Then
-                        If DataType = 2L Then
+                        If DataType = SalWindows.DT_DateTime Then
                             If Me.Text <> "" Then
                                 m_bFormatting = True
                                 FormatData(CDate(Me.Text))
@@ -342,7 +342,7 @@ Namespace Windows
         Public Overrides Property Text() As String
             Get
                 'Return the stripped or masked text based on data type
-                If m_strMask = "" OrElse SalFormat.KeepMask OrElse KeepMaskLocal OrElse DataType = 2L Then
+                If m_strMask = "" OrElse SalFormat.KeepMask OrElse KeepMaskLocal OrElse DataType = SalWindows.DT_DateTime Then
                     Return MyBase.Text
                 Else
                     Dim str As String = MyBase.Text

@@ -486,7 +486,7 @@ Partial Public Class SalRichTextBox
                         Case SalArgDataTypeConst.sqlDecimal
                             Dim decValue As Decimal
                             bRet = TryUnformatDecimal(strText, decValue)
-                        Case 0, 5, 7
+                        Case 0, SalWindows.DT_String, SalWindows.DT_LongString
                             bRet = True
                         Case Else
                             SalTrace.WriteLine("SalTextBox", "IsValidField", "Unexpected type encountered", System.Diagnostics.TraceLevel.Error)
@@ -610,7 +610,7 @@ Partial Public Class SalRichTextBox
         Dim strText As String = Me.Text
         Dim strVal As Decimal
         ' Empty text, and data type 5, pass without parsing.
-        If DataType = 5 OrElse strText = String.Empty Then 'these are always valid
+        If DataType = SalWindows.DT_String OrElse strText = String.Empty Then 'these are always valid
             Return (True)
         ElseIf DataType = SalArgDataTypeConst.sqlDateTime Then
             SalDate = SalSystem.SalDate.Null

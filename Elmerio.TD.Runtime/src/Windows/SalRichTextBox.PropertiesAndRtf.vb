@@ -322,7 +322,7 @@ Partial Public Class SalRichTextBox
 
     ' Case forcing applies only when DataType is 5. An empty Text exits early, so no reassignment
     ' happens.
-    If DataType = 5 Then
+    If DataType = SalWindows.DT_String Then
       If sValue = String.Empty Then Exit Sub
 
       If m_intFormat = SalFormat.Format.FMT_Uppercase Then

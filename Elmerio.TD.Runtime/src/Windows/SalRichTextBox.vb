@@ -281,7 +281,7 @@ Namespace Windows
         If m_bValidationCancelled Then
           m_bValidationCancelled = False
         Else
-          If DataType = 3 And Not (Text = String.Empty) Then 's_kbNumber
+          If DataType = SalWindows.DT_Number And Not (Text = String.Empty) Then 's_kbNumber
             ' m_bFormatting brackets the assignment that replaces the formatted text with the
             ' plain number.
             m_bFormatting = True

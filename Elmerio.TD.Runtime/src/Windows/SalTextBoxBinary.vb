@@ -42,7 +42,7 @@ Public Class SalTextBoxBinary
     Public Overrides ReadOnly Property DataType() As Long
         Get
             ' This is the same code SalTextBoxString reports for a short string.
-            Return 5
+            Return SalWindows.DT_String
         End Get
     End Property
 

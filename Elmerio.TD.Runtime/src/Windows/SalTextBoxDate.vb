@@ -192,7 +192,7 @@ Public Class SalTextBoxDate
 
     Public Overrides ReadOnly Property DataType() As Long
         Get
-            Return 2
+            Return SalWindows.DT_DateTime
         End Get
     End Property
 

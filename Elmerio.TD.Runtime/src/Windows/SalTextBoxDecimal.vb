@@ -47,7 +47,7 @@ Public Class SalTextBoxDecimal
     Public Overrides ReadOnly Property DataType() As Long
         Get
             ' This is the same code as SalTextBoxLong, so both numeric controls report 3.
-            Return 3
+            Return SalWindows.DT_Number
         End Get
     End Property
 

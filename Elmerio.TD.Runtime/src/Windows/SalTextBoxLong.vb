@@ -45,7 +45,7 @@ Public Class SalTextBoxLong
     ''' </summary>
     Public Overrides ReadOnly Property DataType() As Long
         Get
-            Return 3
+            Return SalWindows.DT_Number
         End Get
     End Property
 

@@ -77,8 +77,8 @@ Public Class SalTextBoxString
         Get
             ' Returns 7 for the long string type and 5 otherwise. The Picture setter depends on
             ' this value.
-            If StringType = Wpf.Emulation.StringType.LongStringType Then Return 7
-            Return 5
+            If StringType = Wpf.Emulation.StringType.LongStringType Then Return SalWindows.DT_LongString
+            Return SalWindows.DT_String
         End Get
     End Property
 
