@@ -55,7 +55,7 @@ Namespace Windows
         Public Function MoveDown(nIndex As Long) As Boolean
             Dim bSucess As Boolean = False
             Dim nSelectedNode As Integer = -1
-            Dim selNode As TreeNode = DirectCast(SelectedNode, TreeNode)
+            Dim selNode As TreeNode = SelectedNode
             Try
                 Dim item As TreeNode = FindNode(nIndex)
                 If item IsNot Nothing Then
@@ -105,7 +105,7 @@ Namespace Windows
         Public Function MoveUp(nIndex As Long) As Boolean
             Dim bSuccess As Boolean
             Dim nSelectedNode As Integer = -1
-            Dim selNode As TreeNode = DirectCast(SelectedNode, TreeNode)
+            Dim selNode As TreeNode = SelectedNode
             bSuccess = False
             Try
                 Dim item As TreeNode = FindNode(nIndex)

@@ -221,7 +221,7 @@ Public Class VisMessageBox
         frmMsgBox.StartPosition = Emulation.StartPosition.CenterScreen
         ' Modal: returns only after a button click closes the form.
         frmMsgBox.ShowDialog()
-        RetButton = CLng(CType(frmMsgBox, System.Windows.FrameworkElement).Tag)
+        RetButton = CLng(frmMsgBox.Tag)
         f.Dispose()
 
         Return RetButton
