@@ -118,11 +118,11 @@ Public Class SalLabel
     ''' </summary>
     Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalLong) As Boolean Implements ISalWindow.FontGet
         Dim bResult As Boolean
-        Dim args1 As SalLong = Size.ToSalLong
+        Dim sizeAsLong As SalLong = Size.ToSalLong
 
-        bResult = FontGet(FontName, args1, EnhancementFlags)
+        bResult = FontGet(FontName, sizeAsLong, EnhancementFlags)
 
-        Size = args1.ToSalDecimal
+        Size = sizeAsLong.ToSalDecimal
 
         Return bResult
 
@@ -130,11 +130,11 @@ Public Class SalLabel
 
     Public Function FontGet(ByRef FontName As String, ByRef Size As SalLong, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalWindow.FontGet
         Dim bResult As Boolean
-        Dim args2 As SalLong = EnhancementFlags.ToSalLong
+        Dim flagsAsLong As SalLong = EnhancementFlags.ToSalLong
 
-        bResult = FontGet(FontName, Size, args2)
+        bResult = FontGet(FontName, Size, flagsAsLong)
 
-        EnhancementFlags = args2.ToSalDecimal
+        EnhancementFlags = flagsAsLong.ToSalDecimal
 
         Return bResult
 
@@ -143,13 +143,13 @@ Public Class SalLabel
 
     Public Function FontGet(ByRef FontName As String, ByRef Size As SalDecimal, ByRef EnhancementFlags As SalDecimal) As Boolean Implements ISalWindow.FontGet
         Dim bResult As Boolean
-        Dim args1 As SalLong = Size.ToSalLong
-        Dim args2 As SalLong = EnhancementFlags.ToSalLong
+        Dim sizeAsLong As SalLong = Size.ToSalLong
+        Dim flagsAsLong As SalLong = EnhancementFlags.ToSalLong
 
-        bResult = FontGet(FontName, args1, args2)
+        bResult = FontGet(FontName, sizeAsLong, flagsAsLong)
 
-        Size = args1.ToSalDecimal
-        EnhancementFlags = args2.ToSalDecimal
+        Size = sizeAsLong.ToSalDecimal
+        EnhancementFlags = flagsAsLong.ToSalDecimal
 
         Return bResult
 
