@@ -21,10 +21,6 @@ Partial Public Class VisListBox
     Private m_TabsArray As SalDecimalArray
 
 
-    ''' <summary>
-    ''' These flags are also read by Files as attribute selectors: &amp;H20 archive files, &amp;H10
-    ''' folders, &amp;H4000 drives, &amp;H2000 queued and &amp;H8000 exclusive.
-    ''' </summary>
     Public Const LBS_ShowNoSelect As Long = &H2000&
     Public Const LBS_ShowSelectBkgd As Long = &H8000&
 
@@ -478,11 +474,10 @@ Partial Public Class VisListBox
             ' leaves it empty and returns False.
             Me.Items.Clear()
 
-            ' The LBS_ constants double as file attribute selectors here. Each case also accepts
-            ' the same flag combined with &H8000; for example, &H8020 is &H8000 Or &H20. Only
+            ' Each case also accepts its file attribute flag combined with FA_Exclusive. Only
             ' these exact values match, so other combinations of bits fall to Case Else.
             Select Case fileAttrs
-                Case LBS_ShowPicCenter, &H8020&
+                Case SalFile.FA_Archive, SalFile.FA_Exclusive Or SalFile.FA_Archive
                     For i = 0 To out.GetUpperBound(0)
                         myAttr = FileSystem.GetAttr(out(i).FullName)
                         ' Files are kept when the Archive bit is set, whatever other attributes
@@ -492,25 +487,25 @@ Partial Public Class VisListBox
                         End If
                     Next i
                     Return True
-                Case LBS_ShowSelectText, &H8010&
+                Case SalFile.FA_Directory, SalFile.FA_Exclusive Or SalFile.FA_Directory
                     ' Folders are listed by full path, while the file cases list bare names.
                     Dim theDirectories() As DirectoryInfo = dir.GetDirectories
                     For i = 0 To theDirectories.GetUpperBound(0)
                         Me.Items.Add(theDirectories(i).FullName)
                     Next i
                     Return True
-                Case LBS_ShowSelectTextPicture, &HC000&
+                Case SalFile.FA_Drive, SalFile.FA_Exclusive Or SalFile.FA_Drive
                     ' Drives come from the machine, not from the given path.
                     Dim theDrives() As String = Environment.GetLogicalDrives
                     For i = 0 To theDrives.GetUpperBound(0)
                         Me.Items.Add(theDrives(i))
                     Next i
                     Return True
-                ' &H8000 on its own adds nothing and still reports success.
-                Case LBS_ShowSelectBkgd
+                ' FA_Exclusive on its own adds nothing and still reports success.
+                Case SalFile.FA_Exclusive
                     SalTrace.WriteLine("VisListBox", "Files", "Flag FA_Exclusive should be used only with other file attribute flags.", TraceLevel.Warning)
                     Return True
-                Case &H2&, &H8002&
+                Case SalFile.FA_Hidden, SalFile.FA_Exclusive Or SalFile.FA_Hidden
                     For i = 0 To out.GetUpperBound(0)
                         myAttr = FileSystem.GetAttr(out(i).FullName)
                         If (myAttr And FileAttribute.Hidden) = FileAttribute.Hidden Then
@@ -519,10 +514,10 @@ Partial Public Class VisListBox
                     Next i
                     Return True
                 ' This flag is accepted and reported as success, but the list stays empty.
-                Case LBS_ShowNoSelect, &HA000&
+                Case SalFile.FA_Queued, SalFile.FA_Exclusive Or SalFile.FA_Queued
                     SalTrace.WriteLine("VisListBox", "Files", "Flag FA_Queued is not currently implemented.", TraceLevel.Warning)
                     Return True
-                Case &H1&, &H8001&
+                Case SalFile.FA_ReadOnly, SalFile.FA_Exclusive Or SalFile.FA_ReadOnly
                     For i = 0 To out.GetUpperBound(0)
                         myAttr = FileSystem.GetAttr(out(i).FullName)
                         If (myAttr And FileAttribute.ReadOnly) = FileAttribute.ReadOnly Then
@@ -530,7 +525,7 @@ Partial Public Class VisListBox
                         End If
                     Next i
                     Return True
-                Case &H0&
+                Case SalFile.FA_Standard
                     For i = 0 To out.GetUpperBound(0)
                         myAttr = FileSystem.GetAttr(out(i).FullName)
                         ' With no flags, a file is listed only when its attributes include neither
@@ -540,7 +535,7 @@ Partial Public Class VisListBox
                         End If
                     Next i
                     Return True
-                Case &H4&, &H8004&
+                Case SalFile.FA_System, SalFile.FA_Exclusive Or SalFile.FA_System
                     For i = 0 To out.GetUpperBound(0)
                         myAttr = FileSystem.GetAttr(out(i).FullName)
                         If (myAttr And FileAttribute.System) = FileAttribute.System Then
