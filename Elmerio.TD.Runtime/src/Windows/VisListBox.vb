@@ -45,20 +45,20 @@ Namespace Windows
 #Region ".Net Events"
 
         ''' <summary>
-        ''' The base handler runs first, then &amp;H2009 (8201) is sent, which FireNativeEvent
+        ''' The base handler runs first, then SAM_DoubleClick is sent, which FireNativeEvent
         ''' raises as DoubleClicked.
         ''' </summary>
         Public NotOverridable Overrides Sub OnDoubleClick(ByVal e As System.EventArgs)
             MyBase.OnDoubleClick(e)
-            SalWindows.SendMsg(Me, &H2009&, 0, 0) ' WM_AccelDoubleClick 
+            SalWindows.SendMsg(Me, SalWindows.SAM_DoubleClick, 0, 0) ' WM_AccelDoubleClick 
 
         End Sub    ' OnDoubleClick
 
         Public NotOverridable Overrides Sub OnMouseMove(ByVal e As Wpf.Emulation.MouseEventArgs)
             MyBase.OnMouseMove(e)
-            ' The constant equals 512, the number FireNativeEvent raises as WMMouseMove. lParam
+            ' FireNativeEvent raises WM_MOUSEMOVE as WMMouseMove. lParam
             ' carries the pointer coordinates through VisNumberMakeLong, and wParam is zero.
-            SalWindows.SendMsg(Me, VisListBox.LBS_KillFocusNoSelect, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+            SalWindows.SendMsg(Me, SalWindows.WM_MOUSEMOVE, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
         End Sub 'OnMouseMove
 
 
@@ -71,17 +71,17 @@ Namespace Windows
                 If e.Button = Forms.MouseButtons.Left Then
                     ' Send the OnClick 
                     If e.Clicks = 1 Then
-                        ' &H2006 is 8198 and raises Clicked. No FireNativeEvent case matches
-                        ' &H6001, so it only reaches FireClassEvent, unless a handler sets
+                        ' SAM_Click raises Clicked. No FireNativeEvent case matches
+                        ' VTM_Click, so it only reaches FireClassEvent, unless a handler sets
                         ' Processed.
-                        SalWindows.SendMsg(Me, &H2006&)
-                        SalWindows.SendMsg(Me, &H6001&)
+                        SalWindows.SendMsg(Me, SalWindows.SAM_Click)
+                        SalWindows.SendMsg(Me, SalWindows.VTM_Click)
                     End If
                 ElseIf e.Button = Forms.MouseButtons.Right Then
                     If e.Clicks = 1 Then
-                        ' &H2048 is 8264 and raises ContextMenuClick. Here X and Y go as separate
+                        ' SAM_ContextMenu raises ContextMenuClick. Here X and Y go as separate
                         ' wParam and lParam, unlike the packed lParam on mouse down.
-                        SalWindows.SendMsg(Me, &H2048&, e.X, e.Y)
+                        SalWindows.SendMsg(Me, SalWindows.SAM_ContextMenu, e.X, e.Y)
                     End If
                 End If
             Catch ex As Exception
@@ -97,9 +97,9 @@ Namespace Windows
             End If
             If e.Button = Forms.MouseButtons.Right Then
                 If e.Clicks = 1 Then
-                    ' &H204 is 516 and raises WMRButtonDown, with the packed coordinates in
+                    ' WM_RBUTTONDOWN raises WMRButtonDown, with the packed coordinates in
                     ' lParam.
-                    SalWindows.SendMsg(Me, &H204, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
+                    SalWindows.SendMsg(Me, SalWindows.WM_RBUTTONDOWN, SalMsgParam.Zero, SalNumber.VisNumberMakeLong(e.X, e.Y))
                 End If
             End If
         End Sub 'OnMouseDown
@@ -114,8 +114,8 @@ Namespace Windows
         Public NotOverridable Overrides Sub OnKeyUp(ByVal e As Wpf.Emulation.KeyEventArgs)
             MyBase.OnKeyUp(e)
 
-            ' The key code goes in wParam. &H101 is 257, which raises WMKeyUp.
-            SalWindows.SendMsg(Me, &H101&, CLng(e.KeyValue), SalMsgParam.Zero) ' WM_KeyUp
+            ' The key code goes in wParam. WM_KEYUP raises WMKeyUp.
+            SalWindows.SendMsg(Me, SalWindows.WM_KEYUP, CLng(e.KeyValue), SalMsgParam.Zero) ' WM_KeyUp
 
 
         End Sub  'OnKeyUp
@@ -125,9 +125,9 @@ Namespace Windows
             MyBase.OnGotFocus(e)
             ' wParam names the control that lost focus, or zero on the first focus change.
             If SalManagedForm.LastControlWithFocus Is Nothing Then
-                SalWindows.SendMsg(Me, &H1007&, SalMsgParam.Zero, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_SetFocus, SalMsgParam.Zero, SalMsgParam.Zero)
             Else
-                SalWindows.SendMsg(Me, &H1007&, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
+                SalWindows.SendMsg(Me, SalWindows.SAM_SetFocus, SalManagedForm.LastControlWithFocus, SalMsgParam.Zero)
             End If
         End Sub 'GotFocus
 
@@ -138,15 +138,15 @@ Namespace Windows
             ' branch.
             If SalWindows.GetFocus() Is Me Then
                 If SalManagedForm.NextControlToGetFocus Is Nothing Then
-                    SalWindows.SendMsg(Me, &H1008&, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 Else
-                    SalWindows.SendMsg(Me, &H1008&, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalManagedForm.NextControlToGetFocus, SalMsgParam.Zero)
                 End If
             Else
                 If SalWindows.GetFocus() Is Nothing Then
-                    SalWindows.SendMsg(Me, &H1008&, SalMsgParam.Zero, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalMsgParam.Zero, SalMsgParam.Zero)
                 Else
-                    SalWindows.SendMsg(Me, &H1008&, SalWindows.GetFocus, SalMsgParam.Zero)
+                    SalWindows.SendMsg(Me, SalWindows.SAM_KillFocus, SalWindows.GetFocus, SalMsgParam.Zero)
                 End If
             End If
             ' This is set only after the KillFocus message, so handlers still see the previous
@@ -171,7 +171,7 @@ Namespace Windows
             ' now has focus.
             nIndex = VisListGetFocusIndex()
             nValue = VisListGetValue(nIndex)
-            SalWindows.SendMsg(Me, &H2006&) ' Clicked
+            SalWindows.SendMsg(Me, SalWindows.SAM_Click) ' Clicked
         End Sub
 
         Protected Overridable Sub OnClicked(ByVal WindowsMsgArgs As WindowsMsgEventArgs)
