@@ -176,7 +176,7 @@ Namespace Windows
                     ' messages are sent, and none when the node has no parent node. nIdx is reused
                     ' as the loop counter, so the requested index is gone after this point.
                     While nIdx < 20 And anode.ParentNode IsNot Nothing
-                        DLLPrep.SendMessage(Me.hwnd, &H115, 1, 0) ' WM_VSCROLL
+                        DLLPrep.SendMessage(Me.hwnd, SalWindows.WM_VSCROLL, 1, 0)
                         nIdx += 1
                     End While
                 Else
@@ -191,13 +191,13 @@ Namespace Windows
                     If item < nIdx Then
                         nIdx = 0
                         While nIdx < 20 And anode.ParentNode IsNot Nothing
-                            DLLPrep.SendMessage(Me.hwnd, &H115, 1, 0) ' WM_VSCROLL
+                            DLLPrep.SendMessage(Me.hwnd, SalWindows.WM_VSCROLL, 1, 0)
                             nIdx += 1
                         End While
                     Else
                         nIdx = 0
                         While nIdx < 20 And anode.ParentNode IsNot Nothing
-                            DLLPrep.SendMessage(Me.hwnd, &H115, 0, 0) ' WM_VSCROLL
+                            DLLPrep.SendMessage(Me.hwnd, SalWindows.WM_VSCROLL, 0, 0)
                             nIdx += 1
                         End While
                     End If
