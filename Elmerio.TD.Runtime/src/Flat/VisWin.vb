@@ -148,55 +148,55 @@ Namespace Flat
                 If th.Left <> 0 OrElse th.Top <> 0 OrElse th.Right <> 0 OrElse th.Bottom <> 0 Then
                     ' Plain assignment is enough here because flags is still 0. Every later step
                     ' ORs into it, so this step must stay first or it would wipe bits already set.
-                    flags = &H800000
+                    flags = SalWindows.WS_BORDER
                 End If
             End If
 
-            ' Exactly one of these two bits is set: &HC00000 for a top-level window, &H40000000
+            ' Exactly one of these two bits is set: WS_CAPTION for a top-level window, WS_CHILD
             ' for anything else.
             If TypeOf obj Is ISalTopLevelWindow Then
-                flags = flags Or &HC00000
+                flags = flags Or SalWindows.WS_CAPTION
             Else
-                flags = flags Or &H40000000
+                flags = flags Or SalWindows.WS_CHILD
             End If
 
             Dim ctrl As IControl = CType(obj, IControl)
             ' This bit marks a disabled control, so an enabled control leaves it clear.
             If Not ctrl.Enabled Then
-                flags = flags Or &H8000000
+                flags = flags Or SalWindows.WS_DISABLED
             End If
 
             ' These are the Form-only bits. Maximized and minimized are exclusive, so at most one
-            ' of &H1000000 and &H20000000 appears. A resizable Form adds &H10000 and &H20000
-            ' together, and &H80000 is added to every Form whatever its state.
+            ' of WS_MAXIMIZE and WS_MINIMIZE appears. A resizable Form adds WS_MAXIMIZEBOX and
+            ' WS_MINIMIZEBOX together, and WS_SYSMENU is added to every Form whatever its state.
             If TypeOf (obj) Is Form Then
                 fg = CType(obj, Form)
                 If fg.WindowState = FormWindowState.Maximized Then
-                    flags = flags Or &H1000000
+                    flags = flags Or SalWindows.WS_MAXIMIZE
                 ElseIf fg.WindowState = FormWindowState.Minimized Then
-                    flags = flags Or &H20000000
+                    flags = flags Or SalWindows.WS_MINIMIZE
                 End If
                 If fg.Resizable Then
-                    flags = flags Or &H10000 Or &H20000
+                    flags = flags Or SalWindows.WS_MAXIMIZEBOX Or SalWindows.WS_MINIMIZEBOX
                 End If
-                flags = flags Or &H80000
+                flags = flags Or SalWindows.WS_SYSMENU
 
                 If fg.HorizontalScroll Then
-                    flags = flags Or &H100000
+                    flags = flags Or SalWindows.WS_HSCROLL
                 End If
                 If fg.VerticalScroll Then
-                    flags = flags Or &H200000
+                    flags = flags Or SalWindows.WS_VSCROLL
                 End If
             End If
-            ' Visibility is read for every control, Form or not, so &H10000000 can appear in any
+            ' Visibility is read for every control, Form or not, so WS_VISIBLE can appear in any
             ' result.
             If ctrl.Visible Then
-                flags = flags Or &H10000000
+                flags = flags Or SalWindows.WS_VISIBLE
             End If
             ' Combo and list boxes always report both scroll bits, whatever their actual scroll
             ' state. These are the same two bits a Form reports for its own scrolling.
             If TypeOf (obj) Is SalComboBox OrElse TypeOf (obj) Is SalListBox Then
-                flags = flags Or &H100000 Or &H200000
+                flags = flags Or SalWindows.WS_HSCROLL Or SalWindows.WS_VSCROLL
             End If
 
             ' The highest bit used is &H40000000, so the OR never reaches the sign bit of the
