@@ -13,13 +13,6 @@ Friend NotInheritable Class SalControlWindow
     Private Sub New()
     End Sub
 
-    ' Window flags of VisWinSetFlags; RTYP_FLG_DISPLAY_ONLY also disables the control.
-    Private Const RTYP_FLG_DISPLAY_ONLY As Long = 16
-    ' Cursor kinds of CursorSet, CursorSetFile and CursorClear.
-    Private Const WIN_CRS_NORMAL As Long = 1
-    Private Const WIN_CRS_DRAG As Long = 2
-    Private Const WIN_CRS_NO_DRAG As Long = 3
-
     ''' <summary>
     ''' The nearest ancestor that looks up variables as a parent window (form, tab page, grid).
     ''' </summary>
@@ -257,10 +250,10 @@ Friend NotInheritable Class SalControlWindow
     End Function
 
     ''' <summary>
-    ''' The flags with winFlags set or cleared; RTYP_FLG_DISPLAY_ONLY also disables the control.
+    ''' The flags with winFlags set or cleared; WF_DisplayOnly also disables the control.
     ''' </summary>
     Public Shared Function VisWinSetFlags(ByVal ctrl As IControl, ByVal flags As Long, ByVal winFlags As Long, ByVal bState As Boolean) As Long
-        If (winFlags And RTYP_FLG_DISPLAY_ONLY) <> 0 Then ctrl.Enabled = Not bState
+        If (winFlags And SalWindows.WF_DisplayOnly) <> 0 Then ctrl.Enabled = Not bState
         If bState Then Return flags Or winFlags
         Return flags And Not winFlags
     End Function
@@ -295,13 +288,13 @@ Friend NotInheritable Class SalControlWindow
     ''' </summary>
     Public Shared Function SetCursor(ByVal element As FrameworkElement, ByVal crs As Cursor, ByVal lngType As Long, ByRef normal As Cursor, ByRef drag As Cursor, ByRef noDrag As Cursor) As Boolean
         Select Case lngType
-            Case WIN_CRS_NORMAL
+            Case SalWindows.CURSOR_Window
                 If crs Is Nothing Then crs = Cursors.Arrow
                 element.Cursor = crs
                 normal = crs
-            Case WIN_CRS_DRAG
+            Case SalWindows.CURSOR_DragDrop
                 drag = crs
-            Case WIN_CRS_NO_DRAG
+            Case SalWindows.CURSOR_DisableDrop
                 noDrag = crs
             Case Else
                 SalTrace.WriteLine("SalControlWindow", "SetCursor", "Incorrect value given for argument 'lngType'", TraceLevel.Warning)
