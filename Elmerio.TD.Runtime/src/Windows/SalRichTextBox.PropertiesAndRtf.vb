@@ -417,7 +417,7 @@ Partial Public Class SalRichTextBox
     Try
       ' The colour comes back as a Sal colour, like the text colour of SalColorGet.
       Dim c As System.Windows.Media.Color = MyBase.SelectionForeground
-      Return SalWindows.DotNetColorToSalColor(System.Drawing.Color.FromArgb(c.A, c.R, c.G, c.B), 8)
+      Return SalWindows.DotNetColorToSalColor(System.Drawing.Color.FromArgb(c.A, c.R, c.G, c.B), SalWindows.COLOR_IndexWindowText)
     Catch ex As Exception
       SalTrace.WriteLine("SalRichTextBox", "TextGetColor", "Exception occured: " & ex.Message, System.Diagnostics.TraceLevel.Error)
       Return 0
@@ -426,7 +426,7 @@ Partial Public Class SalRichTextBox
 
   Public Function TextSetColor(ByVal color As Long) As Boolean
     Try
-      Dim c As System.Drawing.Color = SalWindows.SalColorToDotNetColor(color, 8)
+      Dim c As System.Drawing.Color = SalWindows.SalColorToDotNetColor(color, SalWindows.COLOR_IndexWindowText)
       MyBase.SelectionForeground = System.Windows.Media.Color.FromArgb(c.A, c.R, c.G, c.B)
 
       Return True

@@ -99,7 +99,7 @@ Namespace Windows
             Dim aNode As Wpf.Emulation.TreeNode
             Try
                 Dim aSalTreeItem As SalTreeItem = CType(CreateTreeItem(newText), SalTreeItem)
-                aSalTreeItem.ForeColor = SalWindows.SalColorToDotNetColor(newColor, 8)
+                aSalTreeItem.ForeColor = SalWindows.SalColorToDotNetColor(newColor, SalWindows.COLOR_IndexWindowText)
                 aNode = FindNode(nIdx)
                 If aNode IsNot Nothing Then
                     ' The new item goes before the node that now holds nIdx, at that node's level,
@@ -129,7 +129,7 @@ Namespace Windows
         Public Function VisListAddColor(ByVal newText As String, ByVal newColor As Long) As Long Implements ISalList.VisListAddColor
             Try
                 Dim aSalTreeItem As SalTreeItem = CType(CreateTreeItem(newText), SalTreeItem)
-                aSalTreeItem.ForeColor = SalWindows.SalColorToDotNetColor(newColor, 8)
+                aSalTreeItem.ForeColor = SalWindows.SalColorToDotNetColor(newColor, SalWindows.COLOR_IndexWindowText)
                 Me.Items.Add(aSalTreeItem)
                 ' The new item is always the last top-level item, so its index is looked up
                 ' afterwards rather than computed.
@@ -520,7 +520,7 @@ Namespace Windows
         ''' </summary>
         Public Function GetItemColor2(ByVal hItem As Wpf.Emulation.TreeNode) As Long
             If hItem IsNot Nothing Then
-                Return SalWindows.DotNetColorToSalColor(hItem.BackColor, 5)
+                Return SalWindows.DotNetColorToSalColor(hItem.BackColor, SalWindows.COLOR_IndexWindow)
             Else
                 Return 0
             End If
@@ -528,7 +528,7 @@ Namespace Windows
 
         Public Function GetItemColor(ByVal hItem As Wpf.Emulation.TreeNode) As Long
             If hItem IsNot Nothing Then
-                Return SalWindows.DotNetColorToSalColor(hItem.BackColor, 5)
+                Return SalWindows.DotNetColorToSalColor(hItem.BackColor, SalWindows.COLOR_IndexWindow)
             Else
                 Return 0
             End If

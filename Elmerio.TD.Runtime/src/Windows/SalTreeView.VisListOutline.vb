@@ -441,7 +441,7 @@ Namespace Windows
         Public Function VisListGetItemColor(hItem As TreeNode) As Long
             If (hItem IsNot Nothing) Then
                 ' A null item gives 0, a value a real colour can also produce.
-                Return SalWindows.DotNetColorToSalColor(hItem.BackColor, 5)
+                Return SalWindows.DotNetColorToSalColor(hItem.BackColor, SalWindows.COLOR_IndexWindow)
             End If
             Return 0
         End Function

@@ -126,7 +126,7 @@ Partial Public Class SalVisDropDownTreeView
     Public Shared Function GetItemColor(hItem As TreeNode) As Long
         Try
             If hItem IsNot Nothing Then
-                Return SalWindows.DotNetColorToSalColor(hItem.BackColor, 5)
+                Return SalWindows.DotNetColorToSalColor(hItem.BackColor, SalWindows.COLOR_IndexWindow)
             Else
                 Return 0
             End If

@@ -93,7 +93,7 @@ Partial Public Class VisListBox
                     SalTrace.WriteLine("VisListBox", "AddColor", "The flag ITEM_IsSelected is not implemented.", TraceLevel.Warning)
                 End If
 
-                newItem = New VisListItem(sText, SalWindows.SalColorToDotNetColor(nColor, 8))
+                newItem = New VisListItem(sText, SalWindows.SalColorToDotNetColor(nColor, SalWindows.COLOR_IndexWindowText))
                 ' On success this returns the index that Items.Add gives the new item. Any
                 ' exception is traced and turned into -1 instead.
                 AddColor = DirectCast(Me, System.Windows.Controls.ItemsControl).Items.Add(newItem)
@@ -136,7 +136,7 @@ Partial Public Class VisListBox
                     SalTrace.WriteLine("VisListBox", "AddColorValue", "The flag ITEM_IsSelected is not implemented.", TraceLevel.Warning)
                 End If
 
-                newItem = New VisListItem(sText, SalWindows.SalColorToDotNetColor(nColor, 8))
+                newItem = New VisListItem(sText, SalWindows.SalColorToDotNetColor(nColor, SalWindows.COLOR_IndexWindowText))
                 ' Value is stored on the item alone. It has no effect on the caption's colour.
                 newItem.Value = nValue
                 AddColorValue = DirectCast(Me, System.Windows.Controls.ItemsControl).Items.Add(newItem)

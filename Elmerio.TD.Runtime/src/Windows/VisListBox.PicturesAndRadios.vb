@@ -229,16 +229,16 @@ Namespace Windows
           index = Insert(nIdx, newText)
         ElseIf mBehaviorType = VisListType.Radiobutton Or mBehaviorType = VisListType.Checkbox Then
           index = Me.InsertRadio(nIdx, newText, False)
-          CType(Items(index), VisListItem).SetColor(SalWindows.SalColorToDotNetColor(newColor, 8))
+          CType(Items(index), VisListItem).SetColor(SalWindows.SalColorToDotNetColor(newColor, SalWindows.COLOR_IndexWindowText))
           Return index
         ElseIf mBehaviorType = VisListType.Color Then
-          Dim newItem As New VisListItem(newText, SalWindows.SalColorToDotNetColor(newColor, 8))
+          Dim newItem As New VisListItem(newText, SalWindows.SalColorToDotNetColor(newColor, SalWindows.COLOR_IndexWindowText))
           Items.Insert(nIdx, newItem)
           Return nIdx
         End If
         If index <> -1 Then
           ' Skipped when the insert returned -1, so no item is recolored after a failed insert.
-          CType(Me.Items(index), Runtime.Wpf.Emulation.ListViewItem).ForeColor = SalWindows.SalColorToDotNetColor(newColor, 8)
+          CType(Me.Items(index), Runtime.Wpf.Emulation.ListViewItem).ForeColor = SalWindows.SalColorToDotNetColor(newColor, SalWindows.COLOR_IndexWindowText)
         End If
         Return index
       Catch ex As Exception
@@ -498,7 +498,7 @@ Namespace Windows
             Return -1
           End If
           Dim newItem As VisListItem = CType(Items(index), VisListItem)
-          WinFormsColor = SalWindows.SalColorToDotNetColor(color, 8)
+          WinFormsColor = SalWindows.SalColorToDotNetColor(color, SalWindows.COLOR_IndexWindowText)
           newItem.SetColor(WinFormsColor)
           Return 1
         Catch ex As Exception
