@@ -98,7 +98,7 @@ Namespace Windows
             If (nIdx < 0) Then Return -1
             Dim aNode As Wpf.Emulation.TreeNode
             Try
-                Dim aSalTreeItem As SalTreeItem = CType(CreateTreeItem(newText), SalTreeItem)
+                Dim aSalTreeItem As SalTreeItem = CreateTreeItem(newText)
                 aSalTreeItem.ForeColor = SalWindows.SalColorToDotNetColor(newColor, SalWindows.COLOR_IndexWindowText)
                 aNode = FindNode(nIdx)
                 If aNode IsNot Nothing Then
@@ -128,7 +128,7 @@ Namespace Windows
 
         Public Function VisListAddColor(ByVal newText As String, ByVal newColor As Long) As Long Implements ISalList.VisListAddColor
             Try
-                Dim aSalTreeItem As SalTreeItem = CType(CreateTreeItem(newText), SalTreeItem)
+                Dim aSalTreeItem As SalTreeItem = CreateTreeItem(newText)
                 aSalTreeItem.ForeColor = SalWindows.SalColorToDotNetColor(newColor, SalWindows.COLOR_IndexWindowText)
                 Me.Items.Add(aSalTreeItem)
                 ' The new item is always the last top-level item, so its index is looked up
