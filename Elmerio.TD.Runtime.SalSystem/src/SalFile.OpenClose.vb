@@ -109,16 +109,16 @@ Partial Public Class SalFile
 
     Private Shared Function GetOpenMode(ByVal intStyleFlags As Long) As OpenMode
         Select Case True
-            ' The append bits are tested before OF_Binary, so OF_Binary combined with bit 3 or 4
-            ' still opens for append. Every other combination, including no flags, opens in Binary
-            ' mode.
-            Case (intStyleFlags And 3) = 3
+            ' The append bits are tested before OF_Binary, so OF_Binary combined with OF_Append or
+            ' OF_ReadAppend still opens for append. Every other combination, including no flags,
+            ' opens in Binary mode.
+            Case (intStyleFlags And OF_Append) = OF_Append
                 Return OpenMode.Append
-            Case (intStyleFlags And 4) = 4
+            Case (intStyleFlags And OF_ReadAppend) = OF_ReadAppend
                 Return OpenMode.Append
             Case (intStyleFlags And OF_Binary) = OF_Binary
                 Return OpenMode.Binary
-            Case (intStyleFlags And 1) = 1
+            Case (intStyleFlags And OF_Write) = OF_Write
                 Return OpenMode.Binary
             Case Else
                 Return OpenMode.Binary
@@ -130,13 +130,13 @@ Partial Public Class SalFile
         Select Case True
             ' The first matching case wins, so any flags with bit 2 set give ReadWrite; for
             ' example 3 yields ReadWrite, not Write.
-            Case (intStyleFlags And 2) = 2
+            Case (intStyleFlags And OF_ReadWrite) = OF_ReadWrite
                 Return OpenAccess.ReadWrite
-            Case (intStyleFlags And 1) = 1
+            Case (intStyleFlags And OF_Write) = OF_Write
                 Return OpenAccess.Write
-            Case (intStyleFlags And 3) = 3
+            Case (intStyleFlags And OF_Append) = OF_Append
                 Return OpenAccess.Write
-            Case (intStyleFlags And 4) = 4
+            Case (intStyleFlags And OF_ReadAppend) = OF_ReadAppend
                 Return OpenAccess.ReadWrite
             Case (intStyleFlags And OF_Create) = OF_Create And (intStyleFlags And 0) = 0
                 Return OpenAccess.Read
@@ -153,12 +153,12 @@ Partial Public Class SalFile
             ' set.
             Case (intStyleFlags And OF_Share_Deny_None) = OF_Share_Deny_None
                 Return OpenShare.Shared
-            ' The masks overlap: OF_Share_Deny_Read (&H30) contains bit 32 (&H20), so it must be
-            ' tested before the bit-32 case or it would yield LockWrite. The first matching case
-            ' wins throughout.
+            ' The masks overlap: OF_Share_Deny_Read (&H30) contains OF_Share_Deny_Write (&H20), so
+            ' it must be tested before that case or it would yield LockWrite. The first matching
+            ' case wins throughout.
             Case (intStyleFlags And OF_Share_Deny_Read) = OF_Share_Deny_Read
                 Return OpenShare.LockRead
-            Case (intStyleFlags And 32) = 32
+            Case (intStyleFlags And OF_Share_Deny_Write) = OF_Share_Deny_Write
                 Return OpenShare.LockWrite
             Case (intStyleFlags And OF_Share_Exclusive) = OF_Share_Exclusive
                 Return OpenShare.LockReadWrite
@@ -168,8 +168,8 @@ Partial Public Class SalFile
     End Function
 
     Public Shared Function Open(ByRef intFileNumber As Integer, ByVal strFileName As String, ByVal intStyleFlags As Long) As Boolean
-        ' Flag &H8000 is refused here; of the public entry points, only OpenExt passes it on.
-        If ((intStyleFlags And &H8000&) <> 0) Then Return False
+        ' OF_Reopen is refused here; of the public entry points, only OpenExt passes it on.
+        If ((intStyleFlags And OF_Reopen) <> 0) Then Return False
         Return OpenInternal(intFileNumber, strFileName, intStyleFlags, 0)
     End Function
 
@@ -188,11 +188,11 @@ Partial Public Class SalFile
     ' *******************************************************************
 
     Public Shared Function OpenCP(ByRef intFileNumber As Integer, ByVal strFileName As String, ByVal intStyleFlags As Long, ByVal lCodePage As Long) As Boolean
-        If ((intStyleFlags And &H8000&) <> 0) Then Return False
+        If ((intStyleFlags And OF_Reopen) <> 0) Then Return False
         ' Code page 1 maps the system ANSI code page to its OEM counterpart; for example 1252
         ' gives 850 and 1251 gives 866. An unlisted ANSI page gives 0, which selects no code page,
         ' so the encoding then comes from the file's BOM if any.
-        If (lCodePage = 1) Then
+        If (lCodePage = ENC_OEMCP) Then
             Select Case Encoding.Default.CodePage
                 Case 1250 : lCodePage = 852
                 Case 1251 : lCodePage = 866
@@ -204,7 +204,7 @@ Partial Public Class SalFile
                 Case 1257 : lCodePage = 775
                 Case Else : lCodePage = 0
             End Select
-        ElseIf (lCodePage = 2) Then
+        ElseIf (lCodePage = ENC_MACCP) Then
             lCodePage = 10000
         Else
             ' lCodePage must be specific code page
@@ -233,10 +233,10 @@ Partial Public Class SalFile
             m_strLastFileOpened = OpenInfo.FullName
 
             ' These cases match only when the flags equal the value exactly; combined with other
-            ' bits they fall through. &H4000 only tests existence and leaves intFileNumber
+            ' bits they fall through. OF_Exist only tests existence and leaves intFileNumber
             ' unchanged.
             Select Case intStyleFlags
-                Case &H4000&
+                Case OF_Exist
                     If (OpenInfo.Exists) Then
                         Return True
                     Else
@@ -245,7 +245,7 @@ Partial Public Class SalFile
                 ' The number must already be registered in isOpen. The stored name is opened again
                 ' under a newly allocated number with flags 0, which means Binary, Read and
                 ' Shared.
-                Case &H8000&
+                Case OF_Reopen
                     If (Not isOpen.ContainsKey(intFileNumber)) Then Return False
                     strFileName = CStr(isOpen(intFileNumber))
                     intStyleFlags = 0L
@@ -315,15 +315,15 @@ Partial Public Class SalFile
                 Case OF_Delete
                     Kill(strFileName)
                     Return True
-                Case &H8000&
+                Case OF_Reopen
                     Return False
             End Select
 
-            ' A missing file fails unless OF_Create was given. Flag &H2000 reports it in a message
+            ' A missing file fails unless OF_Create was given. OF_Prompt reports it in a message
             ' box instead of the trace, and intFileNumber keeps the allocated number.
             If (Not CreateOption) Then
                 If (Not OpenInfo.Exists) Then
-                    If ((intStyleFlags And &H2000&) = &H2000&) Then
+                    If ((intStyleFlags And OF_Prompt) = OF_Prompt) Then
                         System.Windows.Forms.MessageBox.Show("Cannot find " & strFileName, "File Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
                     Else
                         SalTrace.WriteLine("SalFile", "Open", "Cannot find " & strFileName, TraceLevel.Warning)
@@ -439,13 +439,13 @@ Partial Public Class SalFile
     End Function
 
     Public Shared Function OpenExt(ByRef intFileNumber As Integer, ByVal strFileName As String, ByVal intStyleFlags As Long, ByRef strReopen As String) As Boolean
-        ' Only an empty name with &H8000 reuses the last opened full path and reports it in
+        ' Only an empty name with OF_Reopen reuses the last opened full path and reports it in
         ' strReopen. The flag is then cleared so the file opens with the remaining flags. A
         ' non-empty name passes the flags on unchanged.
-        If (strFileName = String.Empty AndAlso (intStyleFlags And &H8000&) = &H8000&) Then
+        If (strFileName = String.Empty AndAlso (intStyleFlags And OF_Reopen) = OF_Reopen) Then
             strFileName = m_strLastFileOpened
             strReopen = m_strLastFileOpened
-            intStyleFlags = intStyleFlags And Not &H8000&
+            intStyleFlags = intStyleFlags And Not OF_Reopen
         End If
         Return OpenInternal(intFileNumber, strFileName, intStyleFlags, 0)
     End Function
