@@ -23,33 +23,33 @@ Partial Public Class SalFile
                     'test if directory only
                     Dim dInfo As New DirectoryInfo(sFile)
                     If dInfo.Exists Then
-                        Return 4
+                        Return FILETYPE_Other
                     Else
-                        Return -3
+                        Return VTERR_PathNotFound
                     End If
                 Else
-                    Return -2
+                    Return VTERR_FileNotFound
                 End If
             Else
                 Dim fileType As String = fInfo.Extension.ToLower()
 
                 If fileType = String.Empty OrElse Not fileType.StartsWith(".") Then
-                    Return 4
+                    Return FILETYPE_Other
                 End If
 
                 If fileType = ".exe" OrElse fileType = ".bat" OrElse fileType = ".com" OrElse fileType = ".pif" Then
-                    Return 1
+                    Return FILETYPE_Program
                 End If
 
                 If IsAssociatedWithAProgram(fileType) Then
-                    Return 2
+                    Return FILETYPE_Document
                 End If
 
                 If (fInfo.Attributes And FileAttributes.System) = FileAttributes.System OrElse (fInfo.Attributes And FileAttributes.Hidden) = FileAttributes.Hidden Then
-                    Return 3
+                    Return FILETYPE_System
                 End If
 
-                Return 4
+                Return FILETYPE_Other
 
             End If
 
@@ -186,7 +186,7 @@ Partial Public Class SalFile
 
         Catch e As FileNotFoundException
             SalTrace.WriteLine("SalFile", "VisDosEnumFiles", e.Message, TraceLevel.Warning)
-            Return -2
+            Return VTERR_FileNotFound
         Catch e As Exception
             SalTrace.WriteLine("SalFile", "VisDosEnumFiles", e.Message, TraceLevel.Warning)
             Return -1
@@ -252,7 +252,7 @@ Partial Public Class SalFile
 
         Catch e As FileNotFoundException
             SalTrace.WriteLine("SalFile", "VisDosEnumFiles", e.Message, TraceLevel.Warning)
-            Return -2
+            Return VTERR_FileNotFound
         Catch e As Exception
             SalTrace.WriteLine("SalFile", "VisDosEnumFiles", e.Message, TraceLevel.Warning)
             Return -1
@@ -311,7 +311,7 @@ Partial Public Class SalFile
 
         Catch e As FileNotFoundException
             SalTrace.WriteLine("SalFile", "VisDosEnumFiles", e.Message, TraceLevel.Warning)
-            Return -2
+            Return VTERR_FileNotFound
         Catch e As Exception
             SalTrace.WriteLine("SalFile", "VisDosEnumFiles", e.Message, TraceLevel.Warning)
             Return -1
@@ -361,7 +361,7 @@ Partial Public Class SalFile
 
         Catch e As FileNotFoundException
             SalTrace.WriteLine("SalFile", "VisDosEnumDirs", e.Message, TraceLevel.Warning)
-            Return -2
+            Return VTERR_FileNotFound
         Catch e As Exception
             SalTrace.WriteLine("SalFile", "VisDosEnumDirs", e.Message, TraceLevel.Warning)
             Return -1
@@ -555,19 +555,19 @@ Partial Public Class SalFile
 
             Select Case info.DriveType
                 Case DriveType.CDRom
-                    Return 5
+                    Return DRIVE_CDROM
                 Case DriveType.Fixed
-                    Return 3
+                    Return DRIVE_FIXED
                 Case DriveType.Network
-                    Return 4
+                    Return DRIVE_REMOTE
                 Case DriveType.NoRootDirectory
-                    Return 1
+                    Return DRIVE_NO_ROOT_DIR
                 Case DriveType.Ram
-                    Return 6
+                    Return DRIVE_RAMDISK
                 Case DriveType.Removable
-                    Return 2
+                    Return DRIVE_REMOVABLE
                 Case DriveType.Unknown
-                    Return 0
+                    Return DRIVE_UNKNOWN
                 Case Else
                     Return info.DriveType
             End Select
@@ -657,7 +657,7 @@ Partial Public Class SalFile
 
         Catch e As FileNotFoundException
             SalTrace.WriteLine("SalFile", "VisDosEnumDirs", e.Message, TraceLevel.Warning)
-            Return -2
+            Return VTERR_FileNotFound
         Catch e As Exception
             SalTrace.WriteLine("SalFile", "VisDosEnumDirs", e.Message, TraceLevel.Warning)
             Return -1

@@ -46,7 +46,7 @@ Partial Public Class SalFile
             If targetFileInfo.Extension = String.Empty Then
                 ' A target without extension is refused before any source is looked at:
                 ' "C:\out" returns -3, "C:\out.txt" goes on.
-                Return -3
+                Return VTERR_PathNotFound
             End If
 
 
@@ -61,7 +61,7 @@ Partial Public Class SalFile
 
                 If currentSourceDirectory.Exists = False Then
                     ' no point in going down this path...
-                    lngRc = -3
+                    lngRc = VTERR_PathNotFound
                     ' lngRc is set before the throw so the general handler returns -3 instead
                     ' of -1.
                     Throw New System.ApplicationException("Could not find directory '" & _
@@ -75,7 +75,7 @@ Partial Public Class SalFile
                 ' subdirectories.
                 fileList = currentSourceDirectory.GetFiles(sSourceFileNamePart)
                 If fileList.Length = 0 Then
-                    lngRc = -2
+                    lngRc = VTERR_FileNotFound
                     Throw New System.ApplicationException("No files found in directory '" & _
                                                           sSourceDirectory & _
                                                           "' that match file search criteria '" & _
@@ -99,7 +99,7 @@ Partial Public Class SalFile
                 individualFile = New FileInfo(sSourceFile)
                 If individualFile.Exists = False Then
                     ' no point in going down this path...
-                    lngRc = -2
+                    lngRc = VTERR_FileNotFound
                     Throw New System.ApplicationException("Source file '" & _
                                                           sSourceFile & "' could not be found.")
                 End If ' If individualFile.Exists = False
@@ -113,13 +113,13 @@ Partial Public Class SalFile
             End If ' If / Else
 
         Catch exIO As DirectoryNotFoundException
-            lngRc = -3
+            lngRc = VTERR_PathNotFound
             SalTrace.WriteLine("SalFile",
                                "VisFileAppend",
                                exIO.Message,
                                TraceLevel.Warning)
         Catch exUnAuth As UnauthorizedAccessException
-            lngRc = -5
+            lngRc = VTERR_AccessDenied
             SalTrace.WriteLine("SalFile",
                                "VisFileAppend",
                                exUnAuth.Message,
@@ -217,7 +217,7 @@ Partial Public Class SalFile
 
                     If currentTargetDirectory.Exists = False Then
                         ' no point in going down this path...
-                        lngRc = -3
+                        lngRc = VTERR_PathNotFound
                         Throw New System.ApplicationException("Target directory '" & _
                                                               sNewFileName & _
                                                               "' could not be found.")
@@ -240,7 +240,7 @@ Partial Public Class SalFile
 
                 If currentSourceDirectory.Exists = False Then
                     ' no point in going down this path...
-                    lngRc = -3
+                    lngRc = VTERR_PathNotFound
                     Throw New System.ApplicationException("Could not find directory '" & _
                                                           sSourceDirectory & _
                                                           "' preceding wildcard character")
@@ -250,7 +250,7 @@ Partial Public Class SalFile
 
                 fileList = currentSourceDirectory.GetFiles(sSourceFileNamePart)
                 If fileList.Length = 0 Then
-                    lngRc = -2
+                    lngRc = VTERR_FileNotFound
                     Throw New System.ApplicationException("No files found in directory '" & _
                                                           sSourceDirectory & _
                                                           "' that match file search criteria '" & _
@@ -295,7 +295,7 @@ Partial Public Class SalFile
                 individualFile = New FileInfo(sOldFileName)
                 If individualFile.Exists = False Then
                     ' no point in going down this path...
-                    lngRc = -2
+                    lngRc = VTERR_FileNotFound
                     Throw New System.ApplicationException("Source file '" & _
                                                           sOldFileName & "' could not be found.")
                 End If ' If individualFile.Exists = False
@@ -329,13 +329,13 @@ Partial Public Class SalFile
             End If ' If bOldWildCardFound = True
 
         Catch exIO As DirectoryNotFoundException
-            lngRc = -3
+            lngRc = VTERR_PathNotFound
             SalTrace.WriteLine("SalFile",
                                "VisFileRename",
                                exIO.Message,
                                TraceLevel.Warning)
         Catch exUnAuth As UnauthorizedAccessException
-            lngRc = -5
+            lngRc = VTERR_AccessDenied
             SalTrace.WriteLine("SalFile",
                                "VisFileRename",
                                exUnAuth.Message,
@@ -780,7 +780,7 @@ Partial Public Class SalFile
                                    TraceLevel.Warning)
 
                 ' An empty spec returns -3 before any file system call.
-                Return -3
+                Return VTERR_PathNotFound
             End If
 
             If InStr(strFileSpec, "*") > 0 Or _
@@ -848,7 +848,7 @@ Partial Public Class SalFile
                                "VisFileDelete", _
                                "File not found.", _
                                TraceLevel.Warning)
-            Return -2
+            Return VTERR_FileNotFound
 
         Catch IOEx As System.IO.IOException
             ' DirectoryNotFoundException also lands here, for example a wildcard spec in a
@@ -866,7 +866,7 @@ Partial Public Class SalFile
                                "VisFileDelete", _
                                "FileName is a null reference.", _
                                TraceLevel.Warning)
-            Return -3
+            Return VTERR_PathNotFound
 
         Catch ArgEx As System.ArgumentException
             SalTrace.WriteLine("SalFile", _

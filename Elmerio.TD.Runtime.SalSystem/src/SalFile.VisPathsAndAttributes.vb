@@ -479,7 +479,7 @@ SplitPathAtlastField:
       If File.Exists(sFile) Then
         Return File.GetAttributes(sFile)
       Else
-        Return -2
+        Return VTERR_FileNotFound
       End If
     Catch e As Exception
       SalTrace.WriteLine("SalFile", "VisFileGetAttribute", e.Message, System.Diagnostics.TraceLevel.Error)
