@@ -400,7 +400,7 @@ Catch_handler:
 
         Try
             Select Case initialPosition
-                Case 0
+                Case FILE_SeekBegin
 
                     If lngBytes < 0 Then
                         Return False
@@ -417,7 +417,7 @@ Catch_handler:
 
                     End If
 
-                Case 1
+                Case FILE_SeekCurrent
 
                     ' Seek returns the 1-based next position, so adding the offset keeps the
                     ' target 1-based.
@@ -435,7 +435,7 @@ Catch_handler:
                         Return False
                     End If
 
-                Case 2
+                Case FILE_SeekEnd
 
                     ' LOF + 1 is just past the last byte, so lngBytes is normally zero or
                     ' negative. Example: LOF 100 and -10 give position 91, which leaves 10
@@ -686,56 +686,56 @@ Catch_handler:
                 ' The read-only test comes first, so 2 is returned even when the source is
                 ' missing.
                 SalTrace.WriteLine("SalFile", "Copy", "The destination file is ReadOnly.", TraceLevel.Warning)
-                Return 2
+                Return FILE_CopyDest
             End If
 
             If sourceFile.Exists = True Then
 
                 sourceFile.CopyTo(strDestPath, blnOverWrite)
 
-                Copy = 0 'normal return value
+                Copy = FILE_CopyOK 'normal return value
 
             Else
 
                 SalTrace.WriteLine("SalFile", "Copy", "The source file does not exist OR cannot be opened.", TraceLevel.Warning)
-                Copy = 1
+                Copy = FILE_CopySrc
 
             End If
 
         Catch ex As System.Security.SecurityException
 
             SalTrace.WriteLine("SalFile", "Copy", "The caller does not have the required permission.", TraceLevel.Warning)
-            Copy = 1
+            Copy = FILE_CopySrc
 
         Catch ex As System.UnauthorizedAccessException
 
             SalTrace.WriteLine("SalFile", "Copy", "A directory path is passed in, or the file is being moved to a different drive.", TraceLevel.Warning)
-            Copy = 1
+            Copy = FILE_CopySrc
 
         Catch ex As System.IO.PathTooLongException
 
             SalTrace.WriteLine("SalFile", "Copy", "The specified path, file name, or both are too long. After full qualification, each must contain fewer than 256 characters.", TraceLevel.Warning)
-            Copy = 4
+            Copy = FILE_CopyRead
 
         Catch ex As ArgumentNullException
 
             SalTrace.WriteLine("SalFile", "Copy", "destFileName is a null reference.", TraceLevel.Warning)
-            Copy = 2
+            Copy = FILE_CopyDest
 
         Catch ex As System.ArgumentException
 
             SalTrace.WriteLine("SalFile", "Copy", "destFileName is empty, or contains only white spaces, or invalid characters.", TraceLevel.Warning)
-            Copy = 2
+            Copy = FILE_CopyDest
 
         Catch ex As System.IO.IOException
 
             SalTrace.WriteLine("SalFile", "Copy", "An error occurs, or the destination file already exists and overwrite is false.", TraceLevel.Warning)
-            Copy = 3
+            Copy = FILE_CopyExist
 
         Catch ex As System.NotSupportedException
 
             SalTrace.WriteLine("SalFile", "Copy", "destFileName contains a colon (:) in the middle of the string.", TraceLevel.Warning)
-            Copy = 5
+            Copy = FILE_CopyWrite
 
         End Try
 
