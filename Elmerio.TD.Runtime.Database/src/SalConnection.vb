@@ -658,7 +658,7 @@ Public Class SalConnection
                 ' set in memory instead of using a server-side cursor.  This option is included
                 ' to maintain the same behavior as 4GL SAL tool(s).
                 Select Case nPropertyID
-                    Case 3
+                    Case SqlHandle.DBP_PRESERVE
                         ' Any nonzero nValue counts as True: both 1 and -1 switch the option
                         ' on.
                         If (0 = nValue) Then
@@ -667,7 +667,7 @@ Public Class SalConnection
                             shouldPreserveRecordset = True
                         End If
                         Return True
-                    Case 1
+                    Case SqlHandle.DBP_AUTOCOMMIT
                         If (0 = nValue) Then
                             shouldAutoCommit = False
                         Else
@@ -675,7 +675,7 @@ Public Class SalConnection
                         End If
                         Return True
 
-                    Case 9
+                    Case SqlHandle.DBP_TIMEOUT
                         ' Accepts 0 through 31999. Out-of-range values return False without
                         ' the warning traced for unknown IDs.
                         If (nValue >= 0 AndAlso nValue < 32000) Then
@@ -710,7 +710,7 @@ Public Class SalConnection
                 Select Case nPropertyID
 
 
-                    Case 3
+                    Case SqlHandle.DBP_PRESERVE
                         If (shouldPreserveRecordset) Then
                             nValue = 1
                         Else
@@ -718,16 +718,16 @@ Public Class SalConnection
                         End If
                         Return True
 
-                    Case 1
+                    Case SqlHandle.DBP_AUTOCOMMIT
                         nValue = If(shouldAutoCommit, 1, 0)
 
                         Return True
-                    Case 9
+                    Case SqlHandle.DBP_TIMEOUT
                         nValue = myTimeout
 
                         Return True
 
-                    Case 2
+                    Case SqlHandle.DBP_BRAND
                         ' Instance contains information about the specific data provder implementation that the current handle is using.
 
                         Select Case DataProvider
@@ -748,7 +748,7 @@ Public Class SalConnection
                         End Select
                         Return True
 
-                    Case 4
+                    Case SqlHandle.DBP_VERSION
                         ' dbImplementation is only assigned on the local (non-remote) setup
                         ' path.
                         sValue = dbImplementation.GetServerVersion(Connection)

@@ -52,7 +52,7 @@ Partial Public Class SqlHandle
                 Call curHandle.FetchNext(fetchStatus, hContext, useErrException)
                 ' Status 0 means the first row was read, and that row is the only evidence of a
                 ' match.
-                If fetchStatus.Value = 0 Then existsFlag = True
+                If fetchStatus.Value = FETCH_Ok Then existsFlag = True
             End If
 
             ' The handle is private to this call and is released before returning, so no cursor
@@ -147,8 +147,8 @@ Partial Public Class SqlHandle
 
 
             If immediateHandle.Connect(False, True) = False Then Return False
-            Call immediateHandle.SetParameter(9, 60, "")
-            Call immediateHandle.SetParameter(3, -1, "")
+            Call immediateHandle.SetParameter(DBP_TIMEOUT, 60, "")
+            Call immediateHandle.SetParameter(DBP_PRESERVE, -1, "")
             ' Passing transactionless as True turns transactions off on the handle. Commit is
             ' still called in the Finally block.
             immediateHandle.UseTransactions = Not transactionless
@@ -219,7 +219,7 @@ Partial Public Class SqlHandle
                 If myConnection.DataReader Is Nothing = False Then
                     rowRead = myConnection.DataReader.Read()
                     If rowRead Then
-                        fetchStatus.Value = 0
+                        fetchStatus.Value = FETCH_Ok
                         myRowCount += 1
                         Return True
                     Else
@@ -227,11 +227,11 @@ Partial Public Class SqlHandle
                         ' status 1 without touching the database.
                         myConnection.DataReader.Close()
                         myConnection.DataReader = Nothing
-                        fetchStatus.Value = 1
+                        fetchStatus.Value = FETCH_EOF
                         Return False
                     End If
                 Else
-                    fetchStatus.Value = 1
+                    fetchStatus.Value = FETCH_EOF
                     Return False
                 End If
             Else
@@ -248,10 +248,10 @@ Partial Public Class SqlHandle
                 ' the position at -1.
                 If myCurrentRow >= myDataTable.Rows.Count Then
                     myCurrentRow = myDataTable.Rows.Count - 1
-                    fetchStatus.Value = 1
+                    fetchStatus.Value = FETCH_EOF
                 Else
                     myCurStatement.CurrentRow = myDataTable.Rows(myCurrentRow)
-                    fetchStatus.Value = 0
+                    fetchStatus.Value = FETCH_Ok
                     ' The return value is True only when a row was positioned. It is False at the
                     ' end of the data and after a handled exception.
                     errorOccurred = True
@@ -321,10 +321,10 @@ Partial Public Class SqlHandle
             ' returns row 1.
             If myCurrentRow < 0 Then
                 myCurrentRow = 0
-                fetchStatus.Value = 1
+                fetchStatus.Value = FETCH_EOF
             Else
                 myCurStatement.CurrentRow = myDataTable.Rows(myCurrentRow)
-                fetchStatus.Value = 0
+                fetchStatus.Value = FETCH_Ok
                 errorOccurred = True
             End If
         Catch ex As Exception
@@ -397,11 +397,11 @@ Partial Public Class SqlHandle
             ' rowNum is a zero-based index into the buffered table. An out-of-range number leaves
             ' the current position unchanged and reports status 1.
             If rowNum < 0 OrElse rowNum >= myDataTable.Rows.Count Then
-                fetchStatus.Value = 1
+                fetchStatus.Value = FETCH_EOF
             Else
                 myCurrentRow = rowNum
                 myCurStatement.CurrentRow = myDataTable.Rows(myCurrentRow)
-                fetchStatus.Value = 0
+                fetchStatus.Value = FETCH_Ok
                 errorOccurred = True
             End If
         Catch ex As Exception

@@ -154,21 +154,21 @@ Partial Public Class SqlHandle
         Try
             Select Case parameterToGet
             ' Supported parameters
-                Case 3
+                Case DBP_PRESERVE
                     ' Unsupported codes fall through with bRet False and both outputs
                     ' untouched. paramValueStr is never written by any code.
                     paramValueNum.Value = If(Me.shouldPreserveRecordset, 1, 0)
                     bRet = True
 
-                Case 1
+                Case DBP_AUTOCOMMIT
                     paramValueNum.Value = If(Me.shouldAutoCommit, 1, 0)
                     bRet = True
 
-                Case 2
+                Case DBP_BRAND
                     paramValueNum.Value = GetBrandParameter()
                     bRet = True
 
-                Case 9
+                Case DBP_TIMEOUT
                     paramValueNum.Value = myTimeout
                     bRet = True
 
@@ -195,14 +195,14 @@ Partial Public Class SqlHandle
     End Function
 
     ''' <summary>
-    ''' Reads session parameter 2 from the connection and ignores the string result. The Long is
+    ''' Reads session parameter DBP_BRAND from the connection and ignores the string result. The Long is
     ''' narrowed to Integer on return.
     ''' </summary>
     Protected Function GetBrandParameter() As Integer
         Dim vendor As Long = 0
         Dim sessionString As String = String.Empty
 
-        myConnection.GetSessionParameter(2, vendor, sessionString)
+        myConnection.GetSessionParameter(DBP_BRAND, vendor, sessionString)
 
         Return vendor
     End Function
@@ -259,7 +259,7 @@ Partial Public Class SqlHandle
         Try
             Select Case parameterToSet
                 ' Supported parameters
-                Case 3
+                Case DBP_PRESERVE
                     ' Any non-zero value turns the flag on, so 2 and -1 both mean True.
                     If newValueNum = 0 Then
                         Me.shouldPreserveRecordset = False
@@ -269,8 +269,8 @@ Partial Public Class SqlHandle
 
                     bRet = True
 
-                Case 1
-                    ' Same rule as code 3: zero turns autocommit off and any other value turns
+                Case DBP_AUTOCOMMIT
+                    ' Same rule as DBP_PRESERVE: zero turns autocommit off and any other value turns
                     ' it on.
                     If newValueNum = 0 Then
                         Me.shouldAutoCommit = False
@@ -281,7 +281,7 @@ Partial Public Class SqlHandle
 
                     bRet = True
 
-                Case 9
+                Case DBP_TIMEOUT
                     ' Accepts 0 through 31999 only. For example 45 is stored, while -1 or
                     ' 32000 leave myTimeout unchanged and return False.
                     If Not ((newValueNum < 0) OrElse (newValueNum >= 32000)) Then
@@ -309,7 +309,7 @@ Partial Public Class SqlHandle
                         SalTrace.WriteLine("SqlHandle", "SetParameter", "DBP_ROLLBACKONTIMEOUT only supported for SQLBase.", TraceLevel.[Error])
                     End If
 
-                Case 5
+                Case DBP_LOCKWAITTIMEOUT
                     SetLockTimeout(newValueNum, useErrException)
 
                 Case Else
