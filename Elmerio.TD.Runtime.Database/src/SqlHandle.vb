@@ -654,10 +654,9 @@ Partial Public Class SqlHandle
                 End If
             Next
         Catch ex As Exception
-            Dim msgText As String = "Connect"
             ' Any failure in Open or in the password scan goes through HandleException, and the
             ' method returns False.
-            HandleException(ex, useErrException, msgText, False, lastKnownError, errorEventOff, Me)
+            HandleException(ex, useErrException, "Connect", False, lastKnownError, errorEventOff, Me)
             Return False
         End Try
 
