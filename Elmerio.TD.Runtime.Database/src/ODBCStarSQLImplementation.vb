@@ -9,9 +9,7 @@ Public Class ODBCStarSQLImplementation
 
     Public Overrides Function OriginalTypeToProviderType(ByVal orig As OriginalParamType, ByVal serverVersion As String) As Integer
         Select Case orig
-            Case OriginalParamType.RealParam
-                Return Odbc.OdbcType.Int
-            Case OriginalParamType.IntegerParam
+            Case OriginalParamType.RealParam, OriginalParamType.IntegerParam
                 Return Odbc.OdbcType.Int
             Case Else
                 Return OriginalTypeToProviderTypeCommon(orig, serverVersion)
