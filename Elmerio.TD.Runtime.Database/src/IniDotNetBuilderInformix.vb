@@ -39,9 +39,9 @@ Public Class IniDotNetBuilderInformix
 					End If
 
 					Dim remoteDbName As String = splitString(0).Trim
-					Dim informixStuff As String = splitString(1)
+					Dim informixDefinition As String = splitString(1)
 
-					Dim splitString2() As String = informixStuff.Split(CChar(""""))
+					Dim splitString2() As String = informixDefinition.Split(CChar(""""))
 					'We should have
 					' position 0 = "DATABASE"
 					' position 1 = @MY_DB @my_server

@@ -306,11 +306,11 @@ Public Class LongArray  '' Long Array
     Private Sub ArraySortInternalAsc(ByVal left As Integer, ByVal right As Integer)
         ' Hole-style quicksort partition. The pivot is lifted out of the left slot. Values below
         ' it then move into the hole from the right, and values above it move back into the hole
-        ' from the left. l_hold and right1 keep the range because left and right are used up by
-        ' the scans. Example: 3,1,4,2 becomes 2,1,3,4 with the pivot at position 2, then 0..1 and
-        ' 3..3 recurse.
-        Dim l_hold As Integer = left
-        Dim right1 As Integer = right
+        ' from the left. leftHold and rightHold keep the range because left and right are used up
+        ' by the scans. Example: 3,1,4,2 becomes 2,1,3,4 with the pivot at position 2, then 0..1
+        ' and 3..3 recurse.
+        Dim leftHold As Integer = left
+        Dim rightHold As Integer = right
 
         ' The first element is the pivot, so input already in order recurses once per element.
         Dim pivot As Long = DirectCast(m_Array, Long())(left)
@@ -341,8 +341,8 @@ Public Class LongArray  '' Long Array
         ' The Long pivot variable is reused to hold the pivot's final position, hence the CInt
         ' conversions below.
         pivot = left
-        left = l_hold
-        right = right1
+        left = leftHold
+        right = rightHold
 
         If (left < CInt(pivot)) Then
             ArraySortInternalAsc(left, CInt(pivot) - 1)
@@ -359,8 +359,8 @@ Public Class LongArray  '' Long Array
     Private Sub ArraySortInternalDesc(ByVal left As Integer, ByVal right As Integer)
         ' Mirror of the ascending partition with the comparisons reversed, so larger values end on
         ' the left.
-        Dim l_hold As Integer = left
-        Dim right1 As Integer = right
+        Dim leftHold As Integer = left
+        Dim rightHold As Integer = right
 
         Dim pivot As Long = DirectCast(m_Array, Long())(left)
         While (left < right)
@@ -385,8 +385,8 @@ Public Class LongArray  '' Long Array
 
         DirectCast(m_Array, Long())(left) = pivot
         pivot = left
-        left = l_hold
-        right = right1
+        left = leftHold
+        right = rightHold
 
         If (left < CInt(pivot)) Then
             ArraySortInternalDesc(left, CInt(pivot) - 1)

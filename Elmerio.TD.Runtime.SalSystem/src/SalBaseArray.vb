@@ -1159,7 +1159,7 @@ Partial Public MustInherit Class SalBaseArray
         Try
             Dim appendCount As Integer
             Dim baseCount As Integer
-            Dim sndBaseArray As Array
+            Dim combinedArray As Array
 
             If (Me.Rank > 1) Then
                 SalTrace.WriteLine("SalBaseArray", "VisArrayAppend", _
@@ -1185,11 +1185,11 @@ Partial Public MustInherit Class SalBaseArray
             ' Both counts are logical counts, not native lengths. Example: CopyTo holds 3
             ' items (lower 0, upper 2) and this array holds 2. The new native array has length
             ' 6, CopyTo's upper bound becomes 4, and the result is 5.
-            sndBaseArray = Array.CreateInstance(Me.m_Type, baseCount + appendCount + 1)
-            Array.Copy(CopyTo.m_Array, 0, sndBaseArray, 0, baseCount)
-            Array.Copy(Me.m_Array, 0, sndBaseArray, baseCount, appendCount)
+            combinedArray = Array.CreateInstance(Me.m_Type, baseCount + appendCount + 1)
+            Array.Copy(CopyTo.m_Array, 0, combinedArray, 0, baseCount)
+            Array.Copy(Me.m_Array, 0, combinedArray, baseCount, appendCount)
 
-            CopyTo.m_Array = sndBaseArray
+            CopyTo.m_Array = combinedArray
             ' CopyTo.m_Array is replaced before the bound is raised. Because the new native
             ' length is the combined count plus one, the setter never calls AddCapacity here.
             ' The setter does call InitializeElements over the appended range, and those slots

@@ -70,7 +70,7 @@ Public Class SalToken
         Dim bOK As Boolean
         Dim eDataType As TokenDataType
         Dim eTokenType As TokenType
-        Dim cDummy As Char
+        Dim cNext As Char
         Dim lAdvanceBy As Integer
         Dim lEndOfStr As Integer
         Dim lCurrentPos As Integer
@@ -123,18 +123,18 @@ Public Class SalToken
                             lAdvanceBy = 2
                         End If
                     End If
-                ' When the dot is the last character cDummy stays Chr(0), so it becomes a plain
+                ' When the dot is the last character cNext stays Chr(0), so it becomes a plain
                 ' "." token. A dot before a digit starts a number, so ".5" is a decimal literal.
                 Case "."
                     If lCurrentPos + 1 <= lEndOfStr Then
-                        cDummy = strInput.Chars(lCurrentPos + 1)
+                        cNext = strInput.Chars(lCurrentPos + 1)
                     End If
-                    If Char.IsDigit(cDummy) Then
+                    If Char.IsDigit(cNext) Then
                         bOK = TokenizeNumber(strInput, eDataType,
                             lCurrentPos, lAdvanceBy, strTokenText)
                         eTokenType = TokenType.TokenLiteral
                     Else
-                        If cDummy = "."c Then
+                        If cNext = "."c Then
                             strTokenText = ".."
                             lAdvanceBy = 2
                         Else
@@ -368,7 +368,7 @@ Public Class SalToken
         Dim lEndPos As Integer       ' the end of the number
         Dim lCountDigits As Integer  ' # of digits for internal use
         Dim lExpPos As Integer       ' end of digits in leading num string
-        Dim cDummy As Char   ' dummy for end of e[+-] values on FP
+        Dim cNext As Char   ' the character after the E of a FP exponent
         Dim bPass As Boolean         ' used to tell if it passes a test
         Dim bZeroPadAtEnd As Boolean ' used to tell an  exception of .0E# or .E#
 
@@ -396,9 +396,9 @@ Public Class SalToken
             If strInput.Chars(lEndPos) = "E"c Then
                 lExpPos = lEndPos
                 lEndPos += 1
-                If lCharsLeft > 1 Then cDummy = strInput.Chars(lEndPos)
-                If lCharsLeft > 1 AndAlso cDummy = "-"c _
-                    Or cDummy = "+"c Then
+                If lCharsLeft > 1 Then cNext = strInput.Chars(lEndPos)
+                If lCharsLeft > 1 AndAlso cNext = "-"c _
+                    Or cNext = "+"c Then
                     lEndPos += 1
                 End If
                 bPass = EatDigits(strInput, lEndPos, lCountDigits)
