@@ -1129,8 +1129,7 @@ Public Class SalEvaluator
     ' on.
     evalSetDumpCtr += 1
 
-    Dim dummyName As String = "il_eval_dump_" & evalSetDumpCtr
-    Dim dumpAssemblyName As AssemblyName = New AssemblyName(dummyName)
+    Dim dumpAssemblyName As AssemblyName = New AssemblyName("il_eval_dump_" & evalSetDumpCtr)
     ' RunAndSave assemblies cannot be unloaded, so each call adds one to the AppDomain for its
     ' lifetime.
     Dim myAssembly As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(dumpAssemblyName, AssemblyBuilderAccess.RunAndSave)

@@ -277,8 +277,7 @@ Partial Public Class SalFile
                         currentFile.Delete()
                     Else
                         If bTargetIsFile = True Then
-                            Dim sDummy As String = sNewFileName & currentFile.Name
-                            currentFile.CopyTo(sDummy)
+                            currentFile.CopyTo(sNewFileName & currentFile.Name)
                         Else
                             ' With several matches every file is copied to the same name, so
                             ' the second copy finds it taken and the call ends with -183 after
