@@ -16,7 +16,7 @@ Public Class SqlIniParser
         Dim fileName As String = Path.Combine(dir, "sqlbapw.dll")
         If File.Exists(fileName) Then
             Dim info As FileVersionInfo = FileVersionInfo.GetVersionInfo(fileName)
-            Return CBool(info.FileMajorPart > 11 OrElse (info.FileMajorPart = 11 AndAlso info.FileMinorPart >= 6))
+            Return info.FileMajorPart > 11 OrElse (info.FileMajorPart = 11 AndAlso info.FileMinorPart >= 6)
         End If
 
         Return False
