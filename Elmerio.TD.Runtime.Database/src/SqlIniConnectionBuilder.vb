@@ -106,8 +106,7 @@ Friend Class SqlIniConnectionBuilder
 			''' </summary>
 			Public Function GetConnections(ByRef connections() As ConnectionDefinition) As Boolean Implements IConnectionBuilder.GetConnections
 				Dim MapOfSections As HybridDictionary = GetIniFileAsMap()
-				Dim success As Boolean = FindConnectionsInSections(MapOfSections, connections)
-				Return success
+				Return FindConnectionsInSections(MapOfSections, connections)
 			End Function
 
 			''' <summary>

@@ -1378,8 +1378,7 @@ Public Class SalEvaluator
   ''' <returns>Returns the grid's parent or NOTHING if the item is not found or has no grid.</returns>
   ''' <remarks>Used when looking for variables in the CodeContext's grid and from the CodeContext it cannot be located in the Data Dictionary.</remarks>
   Public Shared Function GetParentGrid(ByVal column As IVarLookupColumn) As IVarLookupParent
-    Dim grid As IVarLookupParent = column.GetParentGrid()
-    Return grid
+    Return column.GetParentGrid()
   End Function
 
   ''' <summary>

@@ -688,8 +688,7 @@ Partial Public Class SalFile
             ' GetTempFileName creates an empty file in the temp folder and returns its full
             ' path; strPrefix is not used and the caller owns deleting the file. An empty
             ' string means no file was created.
-            Dim strTemp As String = System.IO.Path.GetTempFileName()
-            Return strTemp
+            Return System.IO.Path.GetTempFileName()
         Catch ex As Exception
             SalTrace.WriteLine("SalFile", _
                         "VisFileCreateTemp", _

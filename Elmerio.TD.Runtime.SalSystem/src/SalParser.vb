@@ -644,8 +644,7 @@ Public Class SalParser
 
 		' Every form builds a simple reference with NoDot. Indexes stay Nothing unless brackets
 		' were present.
-		Dim objNewExp As SalReferenceSimple = New SalReferenceSimple(DotType.NoDot, mcTokens(lStartPos).Text, cIndexes)
-		Return objNewExp
+		Return New SalReferenceSimple(DotType.NoDot, mcTokens(lStartPos).Text, cIndexes)
 	End Function ' ParseSingleRef
 
 	''' <summary>

@@ -424,8 +424,7 @@ Namespace Global.Elmerio.TD.Runtime.Flat
 
         Public Shared Function VisGetWinVersion() As SalDecimal
             Dim major As Decimal = Environment.OSVersion.Version.Major
-            Dim result As SalDecimal = New SalDecimal(major)
-            Return result
+            Return New SalDecimal(major)
         End Function
 
         Public Shared Function VisDebugSetTime(context As String) As Boolean
@@ -599,8 +598,7 @@ Namespace Global.Elmerio.TD.Runtime.Flat
         End Function
 
         Public Shared Function SalGetVersion() As SalDecimal
-            Dim salVersion As SalDecimal = New SalDecimal(61)
-            Return salVersion
+            Return New SalDecimal(61)
         End Function
 
         Public Shared Function SalFontGetNames(nGet As Long, ByRef strArrayFontNames As SalArray(Of String)) As Long
