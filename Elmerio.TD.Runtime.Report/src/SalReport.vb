@@ -1159,9 +1159,9 @@ Public Class SalReport
     Next
 
     If Not fileExists Then
-      ' 5 is RPT_ErrFileOpen. lngErr is written only on failure; on success it keeps whatever
-      ' value the caller passed in.
-      lngErr.Value = 5
+      ' lngErr is written only on failure; on success it keeps whatever value the caller
+      ' passed in.
+      lngErr.Value = RPT_ErrFileOpen
       Return False
     Else
       Return True
@@ -1174,7 +1174,7 @@ Public Class SalReport
     Dim result As String = String.Empty
     Dim column As Windows.SalColumn
 
-    column = CType(targetGrid.GetFirstChild(4096), SalColumn)
+    column = CType(targetGrid.GetFirstChild(SalWindows.TYPE_TableColumn), SalColumn)
 
     ' A grid with no columns yields an empty string.
     If column Is Nothing Then
@@ -1186,7 +1186,7 @@ Public Class SalReport
       If column.Visible Then
         result &= "," & column.ColumnIndex.ToString
       End If
-      column = CType(column.GetNextChild(4096), SalColumn)
+      column = CType(column.GetNextChild(SalWindows.TYPE_TableColumn), SalColumn)
     Loop
 
     ' Each visible column appends a comma and its index; Substring(1) drops the leading comma,

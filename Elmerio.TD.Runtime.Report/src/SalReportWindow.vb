@@ -1012,8 +1012,8 @@ Public Class SalReportWindow
                     myGetDataArrayDelegate = SalEvaluator.BuildGetDataArrayDelegate(myBindVars, New SalContext(myDrivingWindow), m)
                 End If
             Catch ex As Exception
-                ' Error number 3 is recorded, and the exception still reaches the caller.
-                myErrorNumber = 3
+                ' RPT_ErrBind is recorded, and the exception still reaches the caller.
+                myErrorNumber = SalReport.RPT_ErrBind
                 Throw
             End Try
         End If
@@ -1214,21 +1214,21 @@ Public Class SalReportWindow
                         Select Case myReportCommand
                             Case 1 To 9
                                 Select Case myReportCommand
-                                    Case 1
+                                    Case SalReport.RPT_CmdFirstPage
                                         myForm.ReportViewer1.CurrentPage = 1
-                                    Case 2
+                                    Case SalReport.RPT_CmdLastPage
                                         myForm.ReportViewer1.CurrentPage = myRDLLocalReport.GetTotalPages
-                                    Case 3
+                                    Case SalReport.RPT_CmdNextPage
                                         If myForm.ReportViewer1.CurrentPage < myRDLLocalReport.GetTotalPages Then
                                             myForm.ReportViewer1.CurrentPage = myForm.ReportViewer1.CurrentPage + 1
                                         End If
-                                    Case 4
+                                    Case SalReport.RPT_CmdPrint
                                         myForm.ReportViewer1.PrintDialog()
-                                    Case 5
+                                    Case SalReport.RPT_CmdSizeFit
                                         myForm.ReportViewer1.AutoSize = True
-                                    Case 6
+                                    Case SalReport.RPT_CmdSizeActual
                                         myForm.ReportViewer1.AutoSize = False
-                                    Case 7
+                                    Case SalReport.RPT_CmdPrinterSetup
                                         'preserve the settings in case the user already defined them.
                                         'create new form if necessary.
                                         myForm.myPageSetupDialog.PageSettings = New PageSettings()
@@ -1242,8 +1242,8 @@ Public Class SalReportWindow
                                             Dim printerSettings As PrinterSettings = myForm.myPageSetupDialog.PrinterSettings
                                             printerSettings = Nothing
                                         End If
-                                    Case 8
-                                    Case 9
+                                    Case SalReport.RPT_CmdPrevPage
+                                    Case SalReport.RPT_CmdGoToPage
                                 End Select
                         End Select
                         myForm.ReportViewer1.Refresh()
@@ -1310,19 +1310,19 @@ Public Class SalReportWindow
                         Select Case myReportCommand
                             Case 1 To 9
                                 Select Case myReportCommand
-                                    Case 1
+                                    Case SalReport.RPT_CmdFirstPage
                                         myForm.CrystalReportViewer1.ShowFirstPage()
-                                    Case 2
+                                    Case SalReport.RPT_CmdLastPage
                                         myForm.CrystalReportViewer1.ShowLastPage()
-                                    Case 3
+                                    Case SalReport.RPT_CmdNextPage
                                         myForm.CrystalReportViewer1.ShowNextPage()
-                                    Case 4
+                                    Case SalReport.RPT_CmdPrint
                                         myForm.CrystalReportViewer1.PrintReport()
-                                    Case 5
+                                    Case SalReport.RPT_CmdSizeFit
                                         myForm.CrystalReportViewer1.AutoSize = True
-                                    Case 6
+                                    Case SalReport.RPT_CmdSizeActual
                                         myForm.CrystalReportViewer1.AutoSize = False
-                                    Case 7
+                                    Case SalReport.RPT_CmdPrinterSetup
                                         'preserve the settings in case the user already defined them.
                                         'create new form if necessary.
                                         myForm.myPageSetupDialog.PageSettings = New PageSettings()
@@ -1339,9 +1339,9 @@ Public Class SalReportWindow
                                             ReportDocument.PrintToPrinter(printerSettings.Copies, printerSettings.Collate, printerSettings.FromPage, printerSettings.ToPage)
                                             printerSettings = Nothing
                                         End If
-                                    Case 8
+                                    Case SalReport.RPT_CmdPrevPage
                                         myForm.CrystalReportViewer1.ShowPreviousPage()
-                                    Case 9
+                                    Case SalReport.RPT_CmdGoToPage
                                         myForm.CrystalReportViewer1.ShowGotoPageButton = True
                                 End Select
                         End Select
@@ -1591,34 +1591,34 @@ Public Class SalReportWindow
             ' rc stays 0 for Preview and TableView, so only print and save runs can log an
             ' error here.
             Select Case rc
-                Case 0                      'REPORT_BUILDER_PRINT_OK
-                Case 1                      'REPORT_BUILDER_PRINT_ERROR_NO_REPORT
+                Case SalReport.kSuccess              'REPORT_BUILDER_PRINT_OK
+                Case SalReport.kNoReport             'REPORT_BUILDER_PRINT_ERROR_NO_REPORT
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: No report.", TraceLevel.Warning)
-                Case 2                      'REPORT_BUILDER_PRINT_ERROR_NOT_OPEN
+                Case SalReport.kReportNotOpen        'REPORT_BUILDER_PRINT_ERROR_NOT_OPEN
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Report not open.", TraceLevel.Warning)
-                Case 3                      'REPORT_BUILDER_PRINT_ERROR_PRINTER_NOT_SUPPORTED
+                Case SalReport.kPrinterNotSupported  'REPORT_BUILDER_PRINT_ERROR_PRINTER_NOT_SUPPORTED
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Printer not supported.", TraceLevel.Warning)
-                Case 4                      'REPORT_BUILDER_PRINT_ERROR_NO_PRINTER_DEFINED
+                Case SalReport.kNoPrinterDefined     'REPORT_BUILDER_PRINT_ERROR_NO_PRINTER_DEFINED
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: No printer defined.", TraceLevel.Warning)
-                Case 5                      'REPORT_BUILDER_PRINT_ERROR_PRINTER_INACTIVE
+                Case SalReport.kPrinterInactive      'REPORT_BUILDER_PRINT_ERROR_PRINTER_INACTIVE
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Printer inactive.", TraceLevel.Warning)
-                Case 6                      'REPORT_BUILDER_PRINT_ERROR_PRINTER_CREATE
+                Case SalReport.kPrinterCreateError   'REPORT_BUILDER_PRINT_ERROR_PRINTER_CREATE
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Printer Create error.", TraceLevel.Warning)
-                Case 7                      'REPORT_BUILDER_PRINT_ERROR_FROMTO_INVALID
+                Case SalReport.kInvalidFromTo        'REPORT_BUILDER_PRINT_ERROR_FROMTO_INVALID
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Invalid From-To.", TraceLevel.Warning)
-                Case 8                      'REPORT_BUILDER_PRINT_ERROR_PRINTER
+                Case SalReport.kErrorDuringPrinting  'REPORT_BUILDER_PRINT_ERROR_PRINTER
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Error during printing.", TraceLevel.Warning)
-                Case 9                      'REPORT_BUILDER_PRINT_ERROR_CANCEL_USER
+                Case SalReport.kUserCancel           'REPORT_BUILDER_PRINT_ERROR_CANCEL_USER
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: User cancel.", TraceLevel.Warning)
-                Case 10                     'REPORT_BUILDER_PRINT_ERROR_BAD_COPYCOUNT
+                Case SalReport.kInvalidCopyCount     'REPORT_BUILDER_PRINT_ERROR_BAD_COPYCOUNT
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Invalid Copy count.", TraceLevel.Warning)
-                Case 11                     'REPORT_BUILDER_PRINT_ERROR_MEMORY
+                Case SalReport.kLowMemory            'REPORT_BUILDER_PRINT_ERROR_MEMORY
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Low memory.", TraceLevel.Warning)
-                Case 12                     'REPORT_BUILDER_PRINT_ERROR_SPL_DISKFULL
+                Case SalReport.kSpoolerOutOfDisk     'REPORT_BUILDER_PRINT_ERROR_SPL_DISKFULL
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Spooler out of disk.", TraceLevel.Warning)
-                Case 13                     'REPORT_BUILDER_PRINT_ERROR_SPL_ERROR
+                Case SalReport.kSpoolerError         'REPORT_BUILDER_PRINT_ERROR_SPL_ERROR
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Spooler error.", TraceLevel.Warning)
-                Case 14                     'REPORT_BUILDER_PRINT_ERROR_SPL_APPABORT
+                Case SalReport.kSpoolerAppAbort      'REPORT_BUILDER_PRINT_ERROR_SPL_APPABORT
                     SalTrace.WriteLine("SalReportWindow", "ExecuteAsync", "Printing Error: Spooler app abort.", TraceLevel.Warning)
             End Select
 
