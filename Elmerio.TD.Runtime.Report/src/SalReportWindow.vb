@@ -1562,7 +1562,7 @@ Public Class SalReportWindow
                     SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFinish, m_handle, SalMsgParam.Zero)
                     myDrivingWindow = Nothing
                 Case ReportAct.PrintToFile
-                    Dim _RB_PrintFormat As Integer = CType(Me.ReportBuildPrintFormat, Integer)
+                    Dim printFormat As Integer = CType(Me.ReportBuildPrintFormat, Integer)
                     ' Deleting the old file first means a failed save cannot leave earlier
                     ' output that looks like the result of this run.
                     If File.Exists(OutputFile) Then
@@ -1578,11 +1578,11 @@ Public Class SalReportWindow
 
                     If Me.ReportBuildPrintFormat = RBPrintFormat.usePDF Then
                         rc = m_RB_Doc.SavePagesAsPDF(Not m_bPrintRange, FirstPage.Value, LastPage.Value, _
-                            _RB_PrintFormat, m_nFontOption, m_bEmbed, _
+                            printFormat, m_nFontOption, m_bEmbed, _
                             m_nImageOption, m_bSuppress, OutputFile)
                     Else
                         rc = m_RB_Doc.SavePagesAs(Not m_bPrintRange, FirstPage.Value, LastPage.Value, _
-                            _RB_PrintFormat, OutputFile)
+                            printFormat, OutputFile)
                     End If
                     SalWindows.SendMsg(myDrivingWindow, SalWindows.SAM_ReportFinish, m_handle, SalMsgParam.Zero)
                     myDrivingWindow = Nothing
