@@ -265,7 +265,7 @@ Public Class cReport
 				Select Case groupType
 					' Only group types 1 to 8 are built. Any other value is traced as a
 					' warning and returns False. Within this range CInt cannot overflow.
-					Case 1 To 8
+					Case SalReport.CGRE_GT_Break01 To SalReport.CGRE_GT_Break08
 						If input IsNot Nothing Then
 							sName = String.Empty
 							' The break group is keyed on the input's name. An input that
