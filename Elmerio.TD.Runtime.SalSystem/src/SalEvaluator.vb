@@ -1067,24 +1067,22 @@ Public Class SalEvaluator
     'Create delegate (return function) to pick the method up.
 
     Select Case evalBaseType
-      ' These literal cases mirror EVAL_Number, EVAL_Date, EVAL_String and EVAL_Handle as set by
-      ' TypeToReturnType. If those constants change, these cases must change with them.
-      Case 1 'numbers
+      Case EVAL_Number
         ' CreateDelegate requires each delegate's signature to match the dynamic method exactly:
         ' parameters (IVariableLookup, IVarLookupWindow) and the return type chosen by
         ' TypeToReturnType. Any mismatch raises ArgumentException.
         Dim getNumDelegate As GetNumValDelegate = CType(myMethod.CreateDelegate(GetType(GetNumValDelegate)), GetNumValDelegate)
         nReturn = getNumDelegate(strContext.CodeContext, strContext.hWndItem)
         Return evalBaseType
-      Case 3 'dates
+      Case EVAL_Date
         Dim getDateDelegate As GetDateValDelegate = CType(myMethod.CreateDelegate(GetType(GetDateValDelegate)), GetDateValDelegate)
         dtReturn = getDateDelegate(strContext.CodeContext, strContext.hWndItem)
         Return evalBaseType
-      Case 2 'strings
+      Case EVAL_String
         Dim getStrDelegate As GetStrValDelegate = CType(myMethod.CreateDelegate(GetType(GetStrValDelegate)), GetStrValDelegate)
         strReturn = getStrDelegate(strContext.CodeContext, strContext.hWndItem)
         Return evalBaseType
-      Case 4 'handles
+      Case EVAL_Handle
         Dim getHandleDelegate As GetHandleValDelegate = CType(myMethod.CreateDelegate(GetType(GetHandleValDelegate)), GetHandleValDelegate)
         hWndReturn = getHandleDelegate(strContext.CodeContext, strContext.hWndItem)
         Return evalBaseType
@@ -1097,17 +1095,17 @@ Public Class SalEvaluator
         ' try again to see if we have a more specific cast.
         methodRetType = TypeToReturnType(retValue.GetType, evalBaseType)
         Select Case evalBaseType
-          Case 1 'numbers
+          Case EVAL_Number
             ' A late-bound number of any mapped type is converted to SalDecimal here.
             nReturn = SalNumber.ToSalDecimal(retValue)
             Return evalBaseType
-          Case 3 'dates
+          Case EVAL_Date
             dtReturn = New SalDate(retValue)
             Return evalBaseType
-          Case 2 'strings
+          Case EVAL_String
             strReturn = CType(retValue, String)
             Return evalBaseType
-          Case 4 'handles
+          Case EVAL_Handle
             hWndReturn = CType(retValue, IVarLookupWindow)
             Return evalBaseType
           Case Else
