@@ -63,7 +63,7 @@ Public Class SalConnection
     Friend shouldAutoCommit As Boolean = False
     ' True once a transaction is rolled back, until the next one begins.
     Friend RolledBack As Boolean
-    Friend myTimeout As Integer = 30
+    Friend myTimeout As Integer = SqlHandle.DEFAULT_TIMEOUT
     Friend dbImplementation As ADOImplementation
     Friend _invariantName As String
 

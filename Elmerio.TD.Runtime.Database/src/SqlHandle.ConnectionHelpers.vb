@@ -416,8 +416,8 @@ Partial Public Class SqlHandle
 		Dim appType As Int64
 		Flat.Sal.SalIsDotNet(appType)
 
-		' When SalIsDotNet reports type 5, no dialog is shown and the message is discarded.
-		If (appType <> 5) Then
+		' When SalIsDotNet reports TARGET_Web_Service, no dialog is shown and the message is discarded.
+		If (appType <> Flat.Sal.TARGET_Web_Service) Then
 			MessageBox.Show(msg, "Error", MessageBoxButtons.OK)
 		End If
 	End Sub

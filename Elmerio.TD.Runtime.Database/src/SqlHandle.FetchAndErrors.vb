@@ -457,11 +457,11 @@ Partial Public Class SqlHandle
         Try
 
             If FetchErrorFromErrorDotSql(errorNumber, textOfError, reason, remedy) Then
-                ' typeOfText 1 returns the reason and 2 returns the remedy. Any other value
-                ' returns the message line.
-                If typeOfText = 1 Then
+                ' SQLERROR_Reason returns the reason and SQLERROR_Remedy the remedy. Any other
+                ' value returns the message line.
+                If typeOfText = SQLERROR_Reason Then
                     textOfError = reason
-                ElseIf typeOfText = 2 Then
+                ElseIf typeOfText = SQLERROR_Remedy Then
                     textOfError = remedy
                 End If
 
