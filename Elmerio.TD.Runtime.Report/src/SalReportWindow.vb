@@ -2341,10 +2341,10 @@ Public Class SalReportWindow
             Dim I As Integer
             For I = 0 To myGridSourceCols.GetUpperBound(0)
                 If TypeOf myGridSourceCols(I) Is SalColumnString Then
-                    ' An empty string in a column whose DataType is 3 is stored as 0.
-                    If CType(myGridSourceCols(I), SalColumnString).Value = "" AndAlso myGridSourceCols(I).DataType = 3 Then
+                    ' An empty string in a column whose DataType is DT_Number is stored as 0.
+                    If CType(myGridSourceCols(I), SalColumnString).Value = "" AndAlso myGridSourceCols(I).DataType = SalWindows.DT_Number Then
                         newRow.Item(I) = 0
-                    ElseIf myGridSourceCols(I).DataType <> 5 Then
+                    ElseIf myGridSourceCols(I).DataType <> SalWindows.DT_String Then
                         newRow.Item(I) = CObj(myGridSourceCols(I)).Value
                     Else
                         ' Type is SAL_DATA_CHAR Take away the padding
