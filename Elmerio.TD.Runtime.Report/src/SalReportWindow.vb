@@ -2018,15 +2018,15 @@ Public Class SalReportWindow
 
         myDataTable = New DataTable()
         ' <Field Name="col_0"><DataField>COL_0</DataField><rd:TypeName>System.String</rd:TypeName></Field>
-        For Each _Node As XmlNode In RDLNodes
+        For Each fieldNode As XmlNode In RDLNodes
             newColumn = New DataColumn
-            For Each _Node2 As XmlNode In _Node.ChildNodes
-                If _Node2.Name = "DataField" Then
-                    newColumn.ColumnName = _Node2.InnerText.ToUpper
-                ElseIf _Node2.Name = "rd:TypeName" Then
+            For Each childNode As XmlNode In fieldNode.ChildNodes
+                If childNode.Name = "DataField" Then
+                    newColumn.ColumnName = childNode.InnerText.ToUpper
+                ElseIf childNode.Name = "rd:TypeName" Then
                     ' Type names resolve case-insensitively. An unknown name throws instead of
                     ' leaving the column untyped.
-                    newColumn.DataType = System.Type.GetType(_Node2.InnerText, True, True)
+                    newColumn.DataType = System.Type.GetType(childNode.InnerText, True, True)
                 End If
             Next
             myDataTable.Columns.Add(newColumn)
