@@ -1763,7 +1763,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 			// The target handle is the low 28 bits of TargetID, so any flag bits in the top nibble
 			// are dropped. For example, 0x20000005 & 0x0FFFFFFF = 5. A result of 0 means no branch
 			// target precedes this expression.
-			int hElement = TargetID & 0x0FFFFFFF;
+			int hElement = TargetID & MiniFrameInfo.TARGETMASK;
 			switch(meExpressionType)
 			{
 				case ExpType.ExpTypeLiteral:
@@ -2569,7 +2569,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 		{
 			// Only this exact TargetID value emits a target line here. Emit already placed targets
 			// for masked values greater than 0.
-			if(this.TargetID == 0x20000000)
+			if(this.TargetID == MiniFrameInfo.UNARYTARGET)
 			{
 				CompilationContext.EmitEngine.AddTargetLine(System.Reflection.Emit.OpCodes.Nop, "", mhItem, this.TargetID);
 			}

@@ -1485,9 +1485,9 @@ namespace Elmerio.TD.Compiler.Typhoon
 
             // Emit a loadArg for each Actual
             mcArgs[idx].Emit(bPushOnly);
-            // This fixed TargetID marks an argument that is a jump target, so a labelled Nop is
+            // The parameter target ID marks an argument that is a jump target, so a labelled Nop is
             // emitted after its load.
-            if (mcArgs[idx].TargetID == 805306368) {
+            if (mcArgs[idx].TargetID == MiniFrameInfo.PARAMTARGET) {
                 CompilationContext.EmitEngine.AddTargetLine(OpCodes.Nop, "", mcArgs[idx].hItem, mcArgs[idx].TargetID);
             }
             

@@ -989,9 +989,9 @@ namespace Elmerio.TD.Compiler.Typhoon
                 }
             }
 
-            // 268435456 is 0x10000000. An expression with this target ID needs a Nop branch target
+            // An expression with the set/return target ID needs a Nop branch target
             // placed right after its value.
-            if (mRExpression.TargetID == 268435456)
+            if (mRExpression.TargetID == MiniFrameInfo.SETTARGET)
             {
                 CompilationContext.EmitEngine.AddTargetLine(OpCodes.Nop, string.Empty, mhItem, mRExpression.TargetID);
             }
@@ -1376,7 +1376,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             mRExpression.Emit(false);
 
             // The same target marker handling as in EmitSet.
-            if (mRExpression.TargetID == 268435456)
+            if (mRExpression.TargetID == MiniFrameInfo.SETTARGET)
             {
                 CompilationContext.EmitEngine.AddTargetLine(OpCodes.Nop, string.Empty, mhItem, mRExpression.TargetID);
             }
@@ -1526,7 +1526,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 
                 mRExpression.Emit(false); //add the children
 
-                if (mRExpression.TargetID == 268435456)
+                if (mRExpression.TargetID == MiniFrameInfo.SETTARGET)
                 {
                     CompilationContext.EmitEngine.AddTargetLine(OpCodes.Nop, string.Empty, mhItem, mRExpression.TargetID);
                 }
