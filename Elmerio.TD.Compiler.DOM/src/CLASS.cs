@@ -845,7 +845,7 @@ namespace Elmerio.TD.Compiler.DOM
             // inner switches come before outer ones (as a window class's are).
             for (int i = 0; i < mClasses.Count; i++)
             {
-                childSymbol = (mClasses[i] as ISymbol);
+                childSymbol = mClasses[i];
                 if (childSymbol.FindItem(itemName, ref newReference, ref foundItem, scopeList, searchParent))
                 {
                     if (i != mClassWithTrueInheritance)

@@ -781,7 +781,7 @@ namespace Elmerio.TD.Compiler.DOM
                 // -1 means no class with true inheritance, and the property then returns null.
                 if (mClassWithTrueInheritance == -1)
                     return null;
-                return (ISymbol)(mClasses[mClassWithTrueInheritance]);
+                return mClasses[mClassWithTrueInheritance];
             }
         }
 
@@ -943,9 +943,9 @@ namespace Elmerio.TD.Compiler.DOM
             {
                 // External classes are not searched for inherited messages. Only the first class
                 // is considered.
-                if (!(((Elmerio.TD.Compiler.Typhoon.ISymbol)(mClasses[0])) is Elmerio.TD.Compiler.Typhoon.ExternalClass))
+                if (!(mClasses[0] is Elmerio.TD.Compiler.Typhoon.ExternalClass))
                 {
-                    return ((IGUISymbol)(((Elmerio.TD.Compiler.Typhoon.ISymbol)mClasses[0]))).FindInheritedMessageToUse(sClassName, itemMsgNum, true, ref foundMsgItem, scopeSwitchList, ref nDepth);     // true, since the current window has not been searched yet.
+                    return ((IGUISymbol)mClasses[0]).FindInheritedMessageToUse(sClassName, itemMsgNum, true, ref foundMsgItem, scopeSwitchList, ref nDepth);     // true, since the current window has not been searched yet.
                 }
             }
             return InheritedMsgKind.None;

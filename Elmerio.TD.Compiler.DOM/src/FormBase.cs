@@ -1455,7 +1455,7 @@ namespace Elmerio.TD.Compiler.DOM
                 Variable iAsVar = item as Variable;
                 if (iAsVar != null && iAsVar.IsParameter)
                 {
-                    argInfo.Add(new FcnArgInfo(iAsVar.Type, iAsVar.IsByRef, (iAsVar.Type == Datatype.Object || iAsVar.Type == Datatype.ObjectNative || iAsVar.Type == Datatype.ComProxy) ? item.TrueInheritedClass : "", iAsVar as ISymbol));
+                    argInfo.Add(new FcnArgInfo(iAsVar.Type, iAsVar.IsByRef, (iAsVar.Type == Datatype.Object || iAsVar.Type == Datatype.ObjectNative || iAsVar.Type == Datatype.ComProxy) ? item.TrueInheritedClass : "", iAsVar));
                 }
             }
         }

@@ -1163,7 +1163,7 @@ namespace Elmerio.TD.Compiler.DOM
                 // routes to the user-message path.
                 if (int.TryParse(mName.Substring(2), NumberStyles.HexNumber, new CultureInfo("en-US"), out n))
                 {
-                    mMsgNumber = (int)n;
+                    mMsgNumber = n;
                     return true;
                 }
                 else
@@ -1178,7 +1178,7 @@ namespace Elmerio.TD.Compiler.DOM
                 // produces a warning rather than an error.
                 if (int.TryParse(mName, NumberStyles.None, new CultureInfo("en-US"), out n))
                 {
-                    mMsgNumber = (int)n;
+                    mMsgNumber = n;
                     return true;
                 }
                 else
@@ -1602,7 +1602,7 @@ namespace Elmerio.TD.Compiler.DOM
                 {
                     return null;
                 }
-                return (ISymbol)mClasses[mClassWithTrueInheritance];
+                return mClasses[mClassWithTrueInheritance];
             }
         }
 

@@ -435,7 +435,7 @@ namespace Elmerio.TD.Compiler.DOM
         public Typhoon.ISymbol ClassSymbol
         {
             // -1 means no class gives the true inheritance, and then no class symbol is returned.
-            get { return mClassWithTrueInheritance == -1 ? null : (Typhoon.ISymbol)mClasses[mClassWithTrueInheritance]; }
+            get { return mClassWithTrueInheritance == -1 ? null : mClasses[mClassWithTrueInheritance]; }
         }
 
         public Typhoon.Datatype DataType
@@ -458,7 +458,7 @@ namespace Elmerio.TD.Compiler.DOM
             // Both the window's own name and hWndMDI resolve to the current instance.
             if (itemName == mName || itemName == "hWndMDI")
             {
-                foundItem = (Typhoon.ISymbol)this;
+                foundItem = this;
                 newReference = "this";
                 return true;
             }

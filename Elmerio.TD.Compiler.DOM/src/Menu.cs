@@ -1387,7 +1387,7 @@ namespace Elmerio.TD.Compiler.DOM
                     // menu. Its kind follows whether the root named menu is in its context pass.
                     if (mIsPopup || mIsWindowsMenu)
                     {
-                        ISALDOM root = GetRootParent() as ISALDOM;
+                        ISALDOM root = GetRootParent();
                         if (root is Menu && (root as Menu).IsNamedCtxMenu)
                         {
                             EmitPopupEventCode(true);

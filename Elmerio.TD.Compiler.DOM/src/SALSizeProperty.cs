@@ -86,7 +86,7 @@ namespace Elmerio.TD.Compiler.DOM
                     if (mPropType == PropertyType.LocationY || mPropType == PropertyType.Height || mPropType == PropertyType.BeginY || mPropType == PropertyType.EndY 
                         || mPropType == PropertyType.TopMargin || mPropType == PropertyType.BottomMargin)
                 {
-					decOrgValue = decOrgValue * (decimal)useFontRatio.DpiY;
+					decOrgValue = decOrgValue * useFontRatio.DpiY;
                     if (mPropType == PropertyType.Height && mParentType == Datatype.TextBox)
                     {
                         // TextBox heights are shortened by 8%. For example, 1 inch at 96 DPI gives
@@ -98,18 +98,18 @@ namespace Elmerio.TD.Compiler.DOM
                 {
                     if (mConvertVertical)
                     {
-                        decOrgValue = decOrgValue * (decimal)useFontRatio.DpiY;
+                        decOrgValue = decOrgValue * useFontRatio.DpiY;
                     }
                     else
                     {
                         // A horizontal toolbar gets 5 extra pixels. For example, 0.5 inch at 96
                         // DPI gives 48 + 5 = 53.
-                        decOrgValue = (decOrgValue * (decimal)useFontRatio.DpiX) + 5;
+                        decOrgValue = (decOrgValue * useFontRatio.DpiX) + 5;
                     }
                 }
                 else
                 {
-					decOrgValue = decOrgValue * (decimal)useFontRatio.DpiX;
+					decOrgValue = decOrgValue * useFontRatio.DpiX;
                 }
 
                 // Floor, not round, so 88.9 becomes 88.

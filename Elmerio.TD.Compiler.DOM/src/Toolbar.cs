@@ -74,7 +74,7 @@ namespace Elmerio.TD.Compiler.DOM
                     // Embedded controls are reached through their class, except child grids.
                     if (child.IsEmbedded && child.Type != Datatype.ChildGrid)
                         return false;
-                    foundItem = child as ISymbol;
+                    foundItem = child;
                     newReference = child.TrueInheritedClass + " " + child.FullName;
                     return true;
                 }

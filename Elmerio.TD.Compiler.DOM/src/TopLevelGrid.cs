@@ -652,7 +652,7 @@ namespace Elmerio.TD.Compiler.DOM
                 if (mClassWithTrueInheritance == -1)
                     return null;
                 else
-                    return mClasses[(int)mClassWithTrueInheritance];
+                    return mClasses[mClassWithTrueInheritance];
             }
         }
 

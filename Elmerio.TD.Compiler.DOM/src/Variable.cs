@@ -69,7 +69,7 @@ namespace Elmerio.TD.Compiler.DOM
 			{
 				if (mBaseClasses.Count > 0)
 				{
-					return (string)(mBaseClasses[0]);
+					return mBaseClasses[0];
 				}
 				else
 				{
@@ -733,7 +733,7 @@ namespace Elmerio.TD.Compiler.DOM
 		{
 			if (dimension >= 0 && dimension < mArrayDimSize.Count)
 			{
-				return (int)(mArrayDimSize[dimension].Start);
+				return mArrayDimSize[dimension].Start;
 			}
 			return 0;
 		}
@@ -742,7 +742,7 @@ namespace Elmerio.TD.Compiler.DOM
 		{
 			if (dimension >= 0 && dimension < mArrayDimSize.Count)
 			{
-				return (int)(mArrayDimSize[dimension].End);
+				return mArrayDimSize[dimension].End;
 			}
 			return 0;
 		}
@@ -1039,7 +1039,7 @@ namespace Elmerio.TD.Compiler.DOM
 				}
 				else
 				{
-					return mClasses[mClassWithTrueInheritance] as ISymbol;
+					return mClasses[mClassWithTrueInheritance];
 				}
 			}
 		}
@@ -1074,7 +1074,7 @@ namespace Elmerio.TD.Compiler.DOM
 
 			if (mClasses.Count > 0)
 			{
-				if ((mClasses[0] as ISymbol).FindItem(itemName, ref newReference, ref foundItem, scopeList, searchParent))
+				if (mClasses[0].FindItem(itemName, ref newReference, ref foundItem, scopeList, searchParent))
 				{
 					// Array variables get no scope switch; the found member is still reported.
 					if (! IsArray)

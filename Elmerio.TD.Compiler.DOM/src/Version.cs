@@ -267,7 +267,7 @@ namespace Elmerio.TD.Compiler.DOM
             int childSize = 0;
             // Each child is cut out using the wLength from PeekKey and parsed on its own byte
             // array. The peeked key itself is not used.
-            while (br.BaseStream.Position < (long)br.BaseStream.Length)
+            while (br.BaseStream.Position < br.BaseStream.Length)
             {
 
                 PeekKey(ref childSize);

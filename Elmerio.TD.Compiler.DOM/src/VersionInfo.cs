@@ -18,7 +18,7 @@ namespace Elmerio.TD.Compiler.DOM
 			wType = 0;
 			// 52 bytes is the size of the fixed file info value; GetSizeChildren counts the same
 			// amount.
-			wValueLength = (ushort)52;
+			wValueLength = 52;
 			szKey = "VS_VERSION_INFO";
 
 		}

@@ -631,7 +631,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             {
                 if (itemLink.SymbolName == itemName)
                 {
-                    foundItem = ((ISymbol)itemLink);
+                    foundItem = itemLink;
                     returnResult = true;
                 }
                 else
@@ -642,7 +642,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                         itemLink = itemLink.SideLink;
                         if (itemLink.SymbolName == itemName)
                         {
-                            foundItem = ((ISymbol)itemLink);
+                            foundItem = itemLink;
                             returnResult = true;
                             break;
                         }

@@ -952,7 +952,7 @@ namespace Elmerio.TD.Compiler.Typhoon
             Datatype rightDatatype = Datatype.NoneVoid;
 
             //do not load twice
-            if ((int)CatchBlockID == 0)
+            if (CatchBlockID == 0)
             {
                 EmitSetRefLoad();    // loads references to be set later: it is done at the end for control variables and controls
 

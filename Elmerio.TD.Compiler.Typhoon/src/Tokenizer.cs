@@ -84,7 +84,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 			int nCtr;
 
 			int lenInput = strInput.Length;
-			nCtr = (int)lStartPos;
+			nCtr = lStartPos;
 			bool bNotFoundNonWhiteSpace = false;
 			while (nCtr < lenInput && !bNotFoundNonWhiteSpace)
 			{
@@ -108,7 +108,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 		internal static int Asc(char chr)
 		{
 			//convert a unicode character to ANSI value.
-			return (int)chr;
+			return chr;
 		}
 	}
 }
