@@ -770,8 +770,7 @@ namespace Elmerio.TD.Compiler.Debugger
 
 			// Quote characters used in IL names are removed because the debugger's name syntax
 			// does not accept them.
-			string reflectionString = stringBuilder.ToString().Replace("'", "");
-			return reflectionString;
+			return stringBuilder.ToString().Replace("'", "");
 		}
 
 

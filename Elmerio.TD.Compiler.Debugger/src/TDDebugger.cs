@@ -418,27 +418,27 @@ namespace Elmerio.TD.Compiler.Debugger
             CorEval eval = this.ActiveProcess.Threads.Active.CorThread.CreateEval();
             CorValue val = null;
             CorGenericValue v = null;
-            string t;
-            string v2;
-            ParsePrimitiveValueExpression(input, out t, out v2);
+            string typeName;
+            string valueText;
+            ParsePrimitiveValueExpression(input, out typeName, out valueText);
             // If the input does not parse as a primitive, this returns null. If the text cannot be
             // converted to the named type, Convert.ChangeType throws.
-            if (!(t == null) && !(v2 == null))
+            if (!(typeName == null) && !(valueText == null))
             {
-                PrimitiveType type = primitiveTypes[t];
+                PrimitiveType type = primitiveTypes[typeName];
 
                 val = eval.CreateValue(type.elementType, null);
                 v = val.CastToGenericValue();
-                object obj = Convert.ChangeType(v2, type.type);
+                object obj = Convert.ChangeType(valueText, type.type);
                 v.SetValue(obj);
             }
             return v;
         }
         internal string NewString(string value)
         {
-            CorReferenceValue value2 = this.CreateString(value);
+            CorReferenceValue stringRef = this.CreateString(value);
             MDbgDebuggerVar var = this.CreateDebuggerVariable();
-            var.Value = value2;
+            var.Value = stringRef;
             return var.Name;
         }
         private CorReferenceValue CreateString(string value)
@@ -1003,8 +1003,7 @@ namespace Elmerio.TD.Compiler.Debugger
         }
         public string Evaluate(string expression, List<string> errors)
         {
-            string bFormat = "true";
-            object result = CallDelegate(this.EvaluateDelegate, new object[] { expression, errors, bFormat });
+            object result = CallDelegate(this.EvaluateDelegate, new object[] { expression, errors, "true" });
             return result as string;
         }
         private void EvaluateDelegate(object[] inputs, out object output)
@@ -1296,13 +1295,13 @@ namespace Elmerio.TD.Compiler.Debugger
                     }
                     else
                     {
-                        int temp;
-                        if (!int.TryParse(arg, out temp))
+                        int intArg;
+                        if (!int.TryParse(arg, out intArg))
                         {
                             return StopReason.UserError;
                         }
                         CorGenericValue v = eval.CreateValue(CorElementType.ELEMENT_TYPE_I4, null).CastToGenericValue();
-                        v.SetValue(temp);
+                        v.SetValue(intArg);
                         parameters[i] = v;
                         types[i] = parameters[i].ExactType;
                     }
@@ -1376,8 +1375,7 @@ namespace Elmerio.TD.Compiler.Debugger
             {
                 return StopReason.FileNotFound;
             }
-            object t = CallDelegate(this.RunDelegate, new object[] { program, arguments });
-            return (StopReason)t;
+            return (StopReason)CallDelegate(this.RunDelegate, new object[] { program, arguments });
         }
         private void RunDelegate(object[] inputs, out object output)
         {
@@ -1440,8 +1438,7 @@ namespace Elmerio.TD.Compiler.Debugger
             {
                 return StopReason.FileNotFound;
             }
-            object t = CallDelegate(this.RunBrowserAppDelegate, new object[] { xbap });
-            return (StopReason)t;
+            return (StopReason)CallDelegate(this.RunBrowserAppDelegate, new object[] { xbap });
         }
 
         private void RunBrowserAppDelegate(object[] inputs, out object output)
@@ -1477,8 +1474,7 @@ namespace Elmerio.TD.Compiler.Debugger
         }
         public void SetBreakpoint(string file, int magicNumber, string condition, out int breakpointNumber)
         {
-            object bn = CallDelegate(this.SetBreakpointDelegate, new object[] { file, magicNumber, condition});
-            breakpointNumber = (int)bn;
+            breakpointNumber = (int)CallDelegate(this.SetBreakpointDelegate, new object[] { file, magicNumber, condition});
         }
 
         private void SetBreakpointDelegate(object[] inputs, out object output)
@@ -1508,8 +1504,7 @@ namespace Elmerio.TD.Compiler.Debugger
 
         public bool SetVariable(string name, int frameNumber, string value)
         {
-            object result = CallDelegate(this.SetVariableDelegate, new object[]{ name, frameNumber, value});
-            return (bool)result;
+            return (bool)CallDelegate(this.SetVariableDelegate, new object[]{ name, frameNumber, value});
         }
 
         private void SetVariableDelegate(object[] inputs, out object output)
