@@ -270,7 +270,7 @@ namespace Elmerio.TD.Compiler.DOM
         {
             if (this.mType == Datatype.Column || this.mType == Datatype.TextBox)
             {
-                bool flag = false;
+                bool typeNarrowed = false;
                 Datatype inheritedType = this.mType;
                 // Convert has to run before ILValue is read, so the Datatype value gets mapped to
                 // an enum value here.
@@ -281,17 +281,17 @@ namespace Elmerio.TD.Compiler.DOM
                     if (dataType == Datatype.Decimal)
                     {
                         this.mType = Datatype.ColumnDecimal;
-                        flag = true;
+                        typeNarrowed = true;
                     }
                     else if (dataType == Datatype.String)
                     {
                         this.mType = Datatype.ColumnString;
-                        flag = true;
+                        typeNarrowed = true;
                     }
                     else if (dataType == Datatype.Date)
                     {
                         this.mType = Datatype.ColumnDateTime;
-                        flag = true;
+                        typeNarrowed = true;
                     }
 
                     // Checked after the Datatype, so a Picture cell type wins over Decimal, String
@@ -299,7 +299,7 @@ namespace Elmerio.TD.Compiler.DOM
                     if (mProperties[PropertyType.CellType].Value == "Picture")
                     {
                         this.mType = Datatype.ColumnBinary;
-                        flag = true;
+                        typeNarrowed = true;
                     }
                 }
                 else if (this.mType == Datatype.TextBox)
@@ -307,17 +307,17 @@ namespace Elmerio.TD.Compiler.DOM
                     if (dataType == Datatype.Decimal)
                     {
                         this.mType = Datatype.TextBoxDecimal;
-                        flag = true;
+                        typeNarrowed = true;
                     }
                     else if (dataType == Datatype.String)
                     {
                         this.mType = Datatype.TextBoxString;
-                        flag = true;
+                        typeNarrowed = true;
                     }
                     else if (dataType == Datatype.Date)
                     {
                         this.mType = Datatype.TextBoxDateTime;
-                        flag = true;
+                        typeNarrowed = true;
                     }
                 }
                 // to populate inheritance properly 
@@ -326,7 +326,7 @@ namespace Elmerio.TD.Compiler.DOM
                 {
                     // Only rewritten when a narrower type was picked and the stored name is still
                     // empty or still names the generic type, so a name set on purpose is kept.
-                    if (flag && (inheritedType.ToILString("") == mTrueInheritedClass || this.mTrueInheritedClass.Length == 0))
+                    if (typeNarrowed && (inheritedType.ToILString("") == mTrueInheritedClass || this.mTrueInheritedClass.Length == 0))
                     {
                         mTrueInheritedClass = this.mType.ToILString("");
                     }
@@ -1337,22 +1337,22 @@ namespace Elmerio.TD.Compiler.DOM
                     string typeStr;
                     Datatype dType = Type;
                     typeStr = TrueInheritedClass;
-                    string temp;
+                    string baseTypeIL;
                     if (dType.IsDescendantOf(Datatype.TextBox) || dType == Datatype.Multiline)
                     {
-                        temp = Datatype.TextBox.ToILString("TextBox");
+                        baseTypeIL = Datatype.TextBox.ToILString("TextBox");
                     }
                     else if (dType.IsDescendantOf(Datatype.Column))
                     {
-                        temp = Datatype.Column.ToILString("Column");
+                        baseTypeIL = Datatype.Column.ToILString("Column");
                     }
                     else
                     {
-                        temp = dType.ToILString("");
+                        baseTypeIL = dType.ToILString("");
                     }
                     // Drops everything up to the first space of the IL type string, for example
                     // "class X" becomes "X"; with no space the whole string is kept.
-                    string base_str = temp.Substring(temp.IndexOf(' ') + 1);
+                    string base_str = baseTypeIL.Substring(baseTypeIL.IndexOf(' ') + 1);
                     if (this is Control && (this as Control).IsEmbedded)
                     {
                         userEvent = (this as Control).ParentSymbol.FullName;
@@ -1378,7 +1378,7 @@ namespace Elmerio.TD.Compiler.DOM
                     // The handler is built as base_str/UserEventEventHandler and subscribed to the
                     // field FullName; this pairs with the method named in EmitUserEventMethod.
                     CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt,
-                        "instance void " + base_str + "::add_UserEvent(" + temp + "/UserEventEventHandler)", mhItem);
+                        "instance void " + base_str + "::add_UserEvent(" + baseTypeIL + "/UserEventEventHandler)", mhItem);
                 }
                 catch (Exception exp)
                 {
