@@ -18,7 +18,7 @@ namespace Elmerio.TD.Compiler.DOM
         /// FindItem answers lookups of this name with a temporary Boolean variable, so the
         /// expression is checked as a Boolean assignment.
         /// </summary>
-        private const string MENU_EXPRESSION_VARAIBLE = "menu_prop_temp";
+        private const string MENU_EXPRESSION_VARIABLE = "menu_prop_temp";
 
 		ISymbol mSideLink;
         private bool mIsPopup;
@@ -392,7 +392,7 @@ namespace Elmerio.TD.Compiler.DOM
             // lines to the item where the expression was written.
             mEnabledWhen = new CodeLine(this);
             mEnabledWhen.StatementType = StatementType.Assignment;
-            mEnabledWhen.Text = MENU_EXPRESSION_VARAIBLE + " = " + expression;
+            mEnabledWhen.Text = MENU_EXPRESSION_VARIABLE + " = " + expression;
             mEnabledWhen.hItem = hItem;
         }
 
@@ -405,7 +405,7 @@ namespace Elmerio.TD.Compiler.DOM
         {
             mCheckedWhen = new CodeLine(this);
             mCheckedWhen.StatementType = StatementType.Assignment;
-            mCheckedWhen.Text = MENU_EXPRESSION_VARAIBLE + " = " + expression;
+            mCheckedWhen.Text = MENU_EXPRESSION_VARIABLE + " = " + expression;
             mCheckedWhen.hItem = hItem;
         }
 
@@ -1470,11 +1470,11 @@ namespace Elmerio.TD.Compiler.DOM
         {
             // The temporary name used by the When expressions resolves to a fresh Boolean variable
             // on every lookup.
-            if (itemName.Equals(MENU_EXPRESSION_VARAIBLE))
+            if (itemName.Equals(MENU_EXPRESSION_VARIABLE))
             {
                 // Locally created member for evaluating predicate
                 Variable tempVariable = new Variable(mParent);
-                tempVariable.Name = MENU_EXPRESSION_VARAIBLE;
+                tempVariable.Name = MENU_EXPRESSION_VARIABLE;
                 tempVariable.Type = Datatype.Boolean;
                 foundItem = tempVariable;
 
