@@ -439,11 +439,11 @@ namespace Elmerio.TD.Compiler.Typhoon
             XmlNode nodeEntryPoint = xmlDoc.GetElementsByTagName("entryPoint")[0];
             XmlElement newElement = xmlDoc.CreateElement("hostInBrowser", "urn:schemas-microsoft-com:asm.v3");
             nodeEntryPoint.AppendChild(newElement);
-            using (XmlTextWriter xmlTextWriter2 = new XmlTextWriter(manPath, Encoding.UTF8))
+            using (XmlTextWriter xmlTextWriter = new XmlTextWriter(manPath, Encoding.UTF8))
             {
-                xmlTextWriter2.Formatting = Formatting.Indented;
-                xmlTextWriter2.Indentation = 4;
-                xmlDoc.WriteTo(xmlTextWriter2);
+                xmlTextWriter.Formatting = Formatting.Indented;
+                xmlTextWriter.Indentation = 4;
+                xmlDoc.WriteTo(xmlTextWriter);
             }
         }
 
