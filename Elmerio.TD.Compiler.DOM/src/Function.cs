@@ -271,7 +271,6 @@ namespace Elmerio.TD.Compiler.DOM
             bool validNum = false;
             bool validDataType = false;
             string eventNameAlias = "";
-            string eventMethodNameAlias = "";
             ISymbol myValidationSymbol = null;
             string oldRef = "";
             ScopeSwitchList switchList = null;
