@@ -241,9 +241,9 @@ namespace Elmerio.TD.Compiler.Typhoon
 		/// </summary>
 		internal static System.Reflection.Assembly GetAssembly(String name)
 		{
-			System.Reflection.Assembly temp;
-			AssemblyCache.TryGetValue(name, out temp);
-			return temp;
+			System.Reflection.Assembly assembly;
+			AssemblyCache.TryGetValue(name, out assembly);
+			return assembly;
 		}
 
 		private static IDictionary<string, System.Reflection.Assembly> AssemblyCache

@@ -94,20 +94,20 @@ namespace Elmerio.TD.Compiler.Typhoon
 			}
 
 
-			CompilationContext temp = new CompilationContext();
-			temp.emitEngine = emitEng;
-			temp.errEngine = errEng;
-			temp.target = compileType;
-			temp.wpfType = applicationWPFType;
-			temp.symbolTable = symbolTable;
-			temp.netRuntime = NetRuntimeTarget.V_20;
+			CompilationContext context = new CompilationContext();
+			context.emitEngine = emitEng;
+			context.errEngine = errEng;
+			context.target = compileType;
+			context.wpfType = applicationWPFType;
+			context.symbolTable = symbolTable;
+			context.netRuntime = NetRuntimeTarget.V_20;
 			// Compiler settings carry over from the previous context, so settings made before
 			// re-initializing are kept. The other fields are all replaced.
-			temp.compSettings = current == null ? new CompilerSettings() : current.compSettings;
+			context.compSettings = current == null ? new CompilerSettings() : current.compSettings;
 			// Library targets get an identifier-safe global class name, while other targets use
 			// the "$" form.
-			temp.salGlobalClass = compileType == CompileTarget.Library ? "SAL_Globals" : "SAL$Globals";
-			current = temp;
+			context.salGlobalClass = compileType == CompileTarget.Library ? "SAL_Globals" : "SAL$Globals";
+			current = context;
 		}
 
 		public static void InitializeContext(CompileTarget compileTarget, WPFApplicationType wpfAppType)
@@ -117,16 +117,16 @@ namespace Elmerio.TD.Compiler.Typhoon
 			// Unlike the string overload, a failure here propagates unfiltered.
 			SALSymbolTable symbolTable = new SALSymbolTable();
 
-			CompilationContext temp = new CompilationContext();
-			temp.emitEngine = emitEng;
-			temp.errEngine = errEng;
-			temp.target = compileTarget;
-			temp.wpfType = wpfAppType;
-			temp.symbolTable = symbolTable;
-			temp.netRuntime = NetRuntimeTarget.V_20;
-			temp.compSettings = current == null ? new CompilerSettings() : current.compSettings;
-			temp.salGlobalClass = compileTarget == CompileTarget.Library ? "SAL_Globals" : "SAL$Globals";
-			current = temp;
+			CompilationContext context = new CompilationContext();
+			context.emitEngine = emitEng;
+			context.errEngine = errEng;
+			context.target = compileTarget;
+			context.wpfType = wpfAppType;
+			context.symbolTable = symbolTable;
+			context.netRuntime = NetRuntimeTarget.V_20;
+			context.compSettings = current == null ? new CompilerSettings() : current.compSettings;
+			context.salGlobalClass = compileTarget == CompileTarget.Library ? "SAL_Globals" : "SAL$Globals";
+			current = context;
 		}
 
 		public static CompilationContext Current

@@ -725,11 +725,11 @@ namespace Elmerio.TD.Compiler.Typhoon
 			if (!descMap.TryGetValue(mType, out parents))
                         {
 				// Need to calc
-				System.Collections.Generic.List<InternalType> temp = new System.Collections.Generic.List<InternalType>();
+				System.Collections.Generic.List<InternalType> parentList = new System.Collections.Generic.List<InternalType>();
 
-				FindParents(mType, temp);
+				FindParents(mType, parentList);
 
-				parents = temp.ToArray();
+				parents = parentList.ToArray();
 				descMap[mType] = parents;
 			}
 

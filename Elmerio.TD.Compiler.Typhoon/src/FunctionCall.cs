@@ -885,14 +885,14 @@ namespace Elmerio.TD.Compiler.Typhoon
                         if (terms[iterm].StartsWith(":"))
                         {
                             // hack for structs
-                            string xx = terms[iterm].Substring(1);
+                            string bindName = terms[iterm].Substring(1);
                             // Dotted names are skipped, so struct member binds are not marked used
                             // here.
-                            if (xx.IndexOf(".") == -1)
+                            if (bindName.IndexOf(".") == -1)
                             {
                                 ScopeSwitchList switchList = new ScopeSwitchList();
                                 ISymbol iSym = null;
-                                if (mHostFunc.FindItem(xx, ref sName, ref iSym, switchList, true))
+                                if (mHostFunc.FindItem(bindName, ref sName, ref iSym, switchList, true))
                                 {
                                     iSym.MarkUsed();
                                 }

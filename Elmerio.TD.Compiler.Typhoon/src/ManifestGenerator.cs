@@ -258,14 +258,14 @@ namespace Elmerio.TD.Compiler.Typhoon
 
                         foreach (FileInfo fileInfo in dirInfo.GetFiles("*.*", SearchOption.AllDirectories))
                         {
-                            string extendion = fileInfo.Extension.ToLower();
+                            string extension = fileInfo.Extension.ToLower();
                             if (IsInHiddenFolder(fileInfo, dirInfo.FullName) ||
-                                excludeExtentions.Contains(extendion) ||
+                                excludeExtentions.Contains(extension) ||
                                 fileInfo.Length == 0)
                                 continue;
 
                             dirName = fileInfo.FullName.Substring(rootDirLength);
-                            if (extendion == ".dll" && AssemblyIdentity.FromFile(fileInfo.FullName) != null)
+                            if (extension == ".dll" && AssemblyIdentity.FromFile(fileInfo.FullName) != null)
                                 man.AssemblyReferences.Add(dirName);
                             else
                                 man.FileReferences.Add(dirName);

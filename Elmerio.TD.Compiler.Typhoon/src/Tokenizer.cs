@@ -67,13 +67,13 @@ namespace Elmerio.TD.Compiler.Typhoon
 		//==================================================================================
 		public override string ToString()
 		{
-			string temp = "";
+			string text = "";
 			foreach (Token cTok in mcTokens)
 			{
 				// Every token, including the first, is preceded by a CR LF.
-				temp += "\r\n" + cTok.ToString();
+				text += "\r\n" + cTok.ToString();
 			}
-			return temp;
+			return text;
 		}
 
 		//==================================================================================
