@@ -669,7 +669,7 @@ namespace Elmerio.TD.Compiler.DOM
             // all parameters still has room for the WinCtx argument.
             string[] args = new string[mChildren.Count + 1];
             int x;
-            int z = 0;
+            int argCount = 0;
             System.Text.StringBuilder declaration = new System.Text.StringBuilder(64);
 
             foreach (ISALDOM dom in mChildren)
@@ -681,14 +681,14 @@ namespace Elmerio.TD.Compiler.DOM
                     break;
                 }
                 
-                args[z] = (dom as Variable).GetIL();
-                z++;
+                args[argCount] = (dom as Variable).GetIL();
+                argCount++;
             }
 
             if (EmitWinCtxArg)
             {
-                args[z] = "class " + Application.WindowsAssembly + "Elmerio.TD.Runtime.Windows.ISalWindow SAL$WinCtx";
-                z++;
+                args[argCount] = "class " + Application.WindowsAssembly + "Elmerio.TD.Runtime.Windows.ISalWindow SAL$WinCtx";
+                argCount++;
             }
 
             if (!asInterface)
@@ -749,9 +749,9 @@ namespace Elmerio.TD.Compiler.DOM
 
             // A single argument is closed on the declaration line. With more arguments, each one
             // goes on its own continuation line, and the last one carries ") cil managed".
-            if (z > 0)
+            if (argCount > 0)
             {
-                if (z == 1)
+                if (argCount == 1)
                 {
                     declaration.Append("(").Append(args[0]).Append(") cil managed");
                     if (asInterface && mIsAxMessage)
@@ -772,9 +772,9 @@ namespace Elmerio.TD.Compiler.DOM
                 }
             }
             CompilationContext.EmitEngine.Add(declaration.ToString());
-            for (x = 1; x < z; x++)
+            for (x = 1; x < argCount; x++)
             {
-                if (x < z - 1)
+                if (x < argCount - 1)
                 {
                     CompilationContext.EmitEngine.Add("                                                            " + args[x] + ",");
                 }

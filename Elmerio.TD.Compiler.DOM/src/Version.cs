@@ -113,7 +113,7 @@ namespace Elmerio.TD.Compiler.DOM
 		/// </summary>
         protected void Populate()
         {
-            string nchara = "";
+            string nextChar = "";
 
             // check if we are at the end of byte buffer
             if (br.BaseStream.Position >= br.BaseStream.Length)
@@ -126,10 +126,10 @@ namespace Elmerio.TD.Compiler.DOM
 
             while (1==1)
             {
-                nchara = Encoding.Unicode.GetString(br.ReadBytes(sizeof(char)));
-                if (nchara == "\0")
+                nextChar = Encoding.Unicode.GetString(br.ReadBytes(sizeof(char)));
+                if (nextChar == "\0")
                     break;
-                szKey += nchara;
+                szKey += nextChar;
             }
             RealignBoundary(br);
         }
@@ -218,7 +218,7 @@ namespace Elmerio.TD.Compiler.DOM
 		protected string PeekKey(ref int childSize)
 		{
 			string answer="";
-			string nchara = "";
+			string nextChar = "";
 			MemoryStream ms = new MemoryStream(source);
 			BinaryReader br = new BinaryReader(ms);
 			// Advances the separate reader to the main reader's current position.
@@ -229,10 +229,10 @@ namespace Elmerio.TD.Compiler.DOM
 			
 			while (1==1)
 			{
-				nchara = Encoding.Unicode.GetString(br.ReadBytes(sizeof(char)));
-				if (nchara == "\0")
+				nextChar = Encoding.Unicode.GetString(br.ReadBytes(sizeof(char)));
+				if (nextChar == "\0")
 					break;
-				answer += nchara;
+				answer += nextChar;
 			}
 
 
