@@ -4,8 +4,8 @@ namespace Elmerio.TD.Compiler.Debugger
     {
         public void TDDebugger_DebuggerStopped(object sender, DebuggerStoppedEventArgs eventArgs)
         {
-            int N = eventArgs.Errors.Count;
-            string[] errorArray = new string[N];
+            int nErrors = eventArgs.Errors.Count;
+            string[] errorArray = new string[nErrors];
 
             int n = 0;
             // Copies the collection into an array sized from Count, so nErrors always equals the
@@ -16,7 +16,7 @@ namespace Elmerio.TD.Compiler.Debugger
                 n++;
             }
 
-            Seneo.DebuggerStop(errorArray, N, eventArgs.VariableName, eventArgs.File, eventArgs.StopReason, eventArgs.HItemLow, eventArgs.HItemHigh);
+            Seneo.DebuggerStop(errorArray, nErrors, eventArgs.VariableName, eventArgs.File, eventArgs.StopReason, eventArgs.HItemLow, eventArgs.HItemHigh);
         }
     }
 }
