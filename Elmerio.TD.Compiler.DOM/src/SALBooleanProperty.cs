@@ -9,9 +9,9 @@ namespace Elmerio.TD.Compiler.DOM
     {
         private bool	mILValue;
 
-        public SALBooleanProperty(PropertyType newPropType, Datatype mParentType, string newPropValue, SALPropertyInstruction newPropInstruction,
+        public SALBooleanProperty(PropertyType newPropType, Datatype parentType, string newPropValue, SALPropertyInstruction newPropInstruction,
             PropertyTargetInfo newTargetInfoWinform) :
-            base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfoWinform)
+            base(newPropType, parentType, newPropValue, newPropInstruction, newTargetInfoWinform)
         { 
         }
 

@@ -10,9 +10,9 @@ namespace Elmerio.TD.Compiler.DOM
         bool mSkipXAML = false;
 
         public SALBrushProperty(
-            PropertyType newPropType, Datatype mParentType, string newPropValue,
+            PropertyType newPropType, Datatype parentType, string newPropValue,
             SALPropertyInstruction newPropInstruction, PropertyTargetInfo newTargetInfo)
-            : base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfo)
+            : base(newPropType, parentType, newPropValue, newPropInstruction, newTargetInfo)
         {
         }
 

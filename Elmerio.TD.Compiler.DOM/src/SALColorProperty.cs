@@ -19,8 +19,8 @@ namespace Elmerio.TD.Compiler.DOM
         /// </summary>
         private bool mSkipXAML = false;
 
-        public SALColorProperty(PropertyType newPropType, Datatype mParentType, string newPropValue, SALPropertyInstruction newPropInstruction, PropertyTargetInfo newTargetInfo)
-            : base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfo)
+        public SALColorProperty(PropertyType newPropType, Datatype parentType, string newPropValue, SALPropertyInstruction newPropInstruction, PropertyTargetInfo newTargetInfo)
+            : base(newPropType, parentType, newPropValue, newPropInstruction, newTargetInfo)
         {
         }
 

@@ -24,11 +24,11 @@ namespace Elmerio.TD.Compiler.DOM {
 
     public SALFontProperty(
       PropertyType newPropType
-      , Typhoon.Datatype mParentType
+      , Typhoon.Datatype parentType
       , string newPropValue
       , SALPropertyInstruction newPropInstruction
       , PropertyTargetInfo newTargetInfoWinform
-    ) : base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfoWinform) { }
+    ) : base(newPropType, parentType, newPropValue, newPropInstruction, newTargetInfoWinform) { }
 
     public override string ILValue {
       get { return mILValue; }

@@ -13,9 +13,9 @@ namespace Elmerio.TD.Compiler.DOM
     {
         private string mILValue = "";
 
-        public SALImageProperty(PropertyType newPropType, Datatype mParentType, string newPropValue,
+        public SALImageProperty(PropertyType newPropType, Datatype parentType, string newPropValue,
             SALPropertyInstruction newPropInstruction, PropertyTargetInfo newTargetInfo)
-            : base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfo)
+            : base(newPropType, parentType, newPropValue, newPropInstruction, newTargetInfo)
         {
         }
 

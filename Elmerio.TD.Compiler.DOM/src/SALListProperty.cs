@@ -8,9 +8,9 @@ namespace Elmerio.TD.Compiler.DOM
     /// </summary>
     public class SALListProperty : SALStringProperty
     {
-        public SALListProperty(PropertyType newPropType, Datatype mParentType, string newPropValue,
+        public SALListProperty(PropertyType newPropType, Datatype parentType, string newPropValue,
             SALPropertyInstruction newPropInstruction, PropertyTargetInfo newTargetInfo)
-            : base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfo)
+            : base(newPropType, parentType, newPropValue, newPropInstruction, newTargetInfo)
         {
         }
 

@@ -15,8 +15,8 @@ namespace Elmerio.TD.Compiler.DOM
         private string mWPFValue;
         #region "Constructors"
 
-        public SALNumericProperty(PropertyType newPropType, Datatype mParentType, string newPropValue, SALPropertyInstruction newPropInstruction, PropertyTargetInfo newTargetInfo)
-            : base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfo)
+        public SALNumericProperty(PropertyType newPropType, Datatype parentType, string newPropValue, SALPropertyInstruction newPropInstruction, PropertyTargetInfo newTargetInfo)
+            : base(newPropType, parentType, newPropValue, newPropInstruction, newTargetInfo)
         {
         }
 

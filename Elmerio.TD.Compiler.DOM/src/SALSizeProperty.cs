@@ -34,9 +34,9 @@ namespace Elmerio.TD.Compiler.DOM
             }
         }
 
-        public SALSizeProperty(PropertyType newPropType, Datatype mParentType, string newPropValue, SALPropertyInstruction newPropInstruction,
+        public SALSizeProperty(PropertyType newPropType, Datatype parentType, string newPropValue, SALPropertyInstruction newPropInstruction,
             PropertyTargetInfo newTargetInfo)
-            : base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfo)
+            : base(newPropType, parentType, newPropValue, newPropInstruction, newTargetInfo)
         { }
 
         public override string ILValue

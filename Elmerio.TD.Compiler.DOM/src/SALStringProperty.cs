@@ -9,9 +9,9 @@ namespace Elmerio.TD.Compiler.DOM
     {
 
         string mILValue;
-        public SALStringProperty(PropertyType newPropType, Datatype mParentType, string newPropValue, 
+        public SALStringProperty(PropertyType newPropType, Datatype parentType, string newPropValue, 
             SALPropertyInstruction newPropInstruction, PropertyTargetInfo newTargetInfoWinform) :
-            base(newPropType, mParentType, newPropValue, newPropInstruction, newTargetInfoWinform)
+            base(newPropType, parentType, newPropValue, newPropInstruction, newTargetInfoWinform)
         { 
         }
 
