@@ -2218,7 +2218,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 				}
 
 				// A null right operand against a FileHandle or DataObject is pushed as the integer
-				// 0. This matches the left side, which is turned into a Boolean at 2021 or
+				// 0. This matches the left side, which is turned into a Boolean above or
 				// compared as a raw value, so Ceq sees two int32 values.
 				if(mOperand2.IsNull)
 				{
