@@ -28,7 +28,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         [Fact]
         public void LibraryProgramCompilesAssemblesAndRuns()
         {
-            ProgramBuilder b = new ProgramBuilder("JobOneLib", CompileTarget.Library);
+            ProgramBuilder b = new ProgramBuilder("CalcLib", CompileTarget.Library);
             b.Constant("STEP", Datatype.DecimalNative, "10");
             b.Var(b.App, "gnTotal", Datatype.Decimal, false, 0);
 
@@ -77,8 +77,8 @@ namespace Elmerio.TD.Compiler.DOM.Tests
 
             b.App.Compile();
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
-            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domjob1" + Guid.NewGuid().ToString("N")))
-                .GetType("JobOneLib.SAL_Globals");
+            Type globals = b.Assemble(Path.Combine(Path.GetTempPath(), "domlib" + Guid.NewGuid().ToString("N")))
+                .GetType("CalcLib.SAL_Globals");
 
             Assert.Equal((SalDecimal)120m, Call(globals, "Factorial", (SalDecimal)5m));
             Assert.Equal("A", Call(globals, "Grade", (SalDecimal)95m));
