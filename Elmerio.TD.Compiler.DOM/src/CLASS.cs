@@ -13,7 +13,7 @@ namespace Elmerio.TD.Compiler.DOM
 	{
 		private ISymbol mSideLink = null;
         private bool mAutoCreated = false;
-        private bool mHastaticVars = false;
+        private bool mHasStaticVars = false;
         private bool mIsActiveXClass = false;
         private FoundSymbolInfoList mDelegateMethodList = null;
         private bool mUseJSON = false;
@@ -579,12 +579,12 @@ namespace Elmerio.TD.Compiler.DOM
                     {
                         if (variable is Variable && (variable as Variable).IsStatic)
                         {
-                            mHastaticVars = true;
+                            mHasStaticVars = true;
                             break;
                         }
                         if (variable is Function && (variable as Function).HasStaticVars)
                         {
-                            mHastaticVars = true;
+                            mHasStaticVars = true;
                         }
                     }
                     // Must run before the runtime interface is added so this class's own parallel
@@ -662,7 +662,7 @@ namespace Elmerio.TD.Compiler.DOM
             EmitFunctionCtxClasses();
             EmitConstructor();
             EmitDelegateConstructor();
-            if (mHastaticVars)
+            if (mHasStaticVars)
             {
                 EmitSharedConstructor();
             }

@@ -18,7 +18,7 @@ namespace Elmerio.TD.Compiler.DOM
         private List<String> mImplementedInterfaces = new List<String>();
         private ISymbol mSideLink = null;
         private bool mAutoCreated = false;
-        private bool mHastaticVars = false;
+        private bool mHasStaticVars = false;
         private GUIBase mLinkedGridHost = null;
         private Control mLinkedGrid = null;
         private FoundSymbolInfoList mDelegateMethodList = null;
@@ -1683,10 +1683,10 @@ namespace Elmerio.TD.Compiler.DOM
                         if ((child is Variable) &&
                             ((child as Variable).IsStatic))
                         {
-                            mHastaticVars = true;
+                            mHasStaticVars = true;
                         }
                         else if ((child is Function) && ((child as Function).HasStaticVars))
-                            mHastaticVars = true;
+                            mHasStaticVars = true;
                         else if (child is Menu)
                         {
                             mHasMenu = true;
@@ -1825,7 +1825,7 @@ namespace Elmerio.TD.Compiler.DOM
 
                 EmitDelegateConstructor();
 
-                if (mHastaticVars)
+                if (mHasStaticVars)
                     EmitSharedConstructor();
 
                 if ((mType == Datatype.ChildGrid) || (mType == Datatype.ParentGrid))

@@ -252,14 +252,14 @@ namespace Elmerio.TD.Compiler.DOM
             if (!string.IsNullOrEmpty(mExpandedPicture))
             {
                 // translate relative paths into full path
-                mQualifiedExpndedPicture = Path.Combine(Application.GetApplication().AppPath, mExpandedPicture);
+                mQualifiedExpandedPicture = Path.Combine(Application.GetApplication().AppPath, mExpandedPicture);
                 // Path.Combine returns a rooted picture path unchanged. A rooted path that does
                 // not exist is reported at once, while a relative one is also searched for via
                 // FindFileInPath. When the file cannot be found, the qualified path stays null, so
                 // no resource is enumerated or generated for it.
-                if (!File.Exists(mQualifiedExpndedPicture) &&
+                if (!File.Exists(mQualifiedExpandedPicture) &&
                     (Path.IsPathRooted(mExpandedPicture) ||
-                     !FindFileInPath(mExpandedPicture, ref mQualifiedExpndedPicture)))
+                     !FindFileInPath(mExpandedPicture, ref mQualifiedExpandedPicture)))
                 {
                     //============================================================
                     // Log an error if we are unable to find the image source file
@@ -268,11 +268,11 @@ namespace Elmerio.TD.Compiler.DOM
                                                        ErrorSeverity.Warn,
                                                        mhItem,
                                                        "");
-                    mQualifiedExpndedPicture = null;
+                    mQualifiedExpandedPicture = null;
                 }
                 else
                 {
-                    mExpandedResourceName = SALImageProperty.CreateResourceName(mQualifiedExpndedPicture);
+                    mExpandedResourceName = SALImageProperty.CreateResourceName(mQualifiedExpandedPicture);
                 }
             }
 
@@ -379,9 +379,9 @@ namespace Elmerio.TD.Compiler.DOM
         {
             // Resources are keyed by their full path, and a path already listed by another object
             // is not added twice.
-            if ((!string.IsNullOrEmpty(mQualifiedExpndedPicture)) &&
-                (!resList.Contains(mQualifiedExpndedPicture)))
-                resList.Add(mQualifiedExpndedPicture);
+            if ((!string.IsNullOrEmpty(mQualifiedExpandedPicture)) &&
+                (!resList.Contains(mQualifiedExpandedPicture)))
+                resList.Add(mQualifiedExpandedPicture);
 
             if ((!string.IsNullOrEmpty(mQualifiedCollapsedPicture)) &&
                 (!resList.Contains(mQualifiedCollapsedPicture)))
@@ -393,19 +393,19 @@ namespace Elmerio.TD.Compiler.DOM
 
         void IResourceable.GenerateResource(IResourceWriter resWriter, ref bool resFileCreated)
         {
-            if (!string.IsNullOrEmpty(mQualifiedExpndedPicture))
+            if (!string.IsNullOrEmpty(mQualifiedExpandedPicture))
             {
                 // Files ending in .ICO, compared case-insensitively, are stored as Icon objects.
                 // All other files are loaded through Image.FromFile.
-                if (mQualifiedExpndedPicture.EndsWith(".ICO", StringComparison.OrdinalIgnoreCase))
+                if (mQualifiedExpandedPicture.EndsWith(".ICO", StringComparison.OrdinalIgnoreCase))
                 {
-                    System.Drawing.Icon ico = new Icon(mQualifiedExpndedPicture);
+                    System.Drawing.Icon ico = new Icon(mQualifiedExpandedPicture);
                     resWriter.AddResource(mExpandedResourceName, ico);
                     ico = null;
                 }
                 else
                 {
-                    Image image = Image.FromFile(mQualifiedExpndedPicture);
+                    Image image = Image.FromFile(mQualifiedExpandedPicture);
                     resWriter.AddResource(mExpandedResourceName, image);
                     image = null;
                 }
@@ -450,7 +450,7 @@ namespace Elmerio.TD.Compiler.DOM
         /// These stay null until Analyze finds the image file. A null value suppresses resource
         /// output.
         /// </summary>
-        private string mQualifiedExpndedPicture;
+        private string mQualifiedExpandedPicture;
         private string mExpandedResourceName;
         private string mQualifiedCollapsedPicture;
         private string mCollapsedResourceName;
