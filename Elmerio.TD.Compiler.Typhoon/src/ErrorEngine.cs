@@ -130,7 +130,6 @@ namespace Elmerio.TD.Compiler.Typhoon
 
         public void Export(TextWriter writer, ErrorItem ei)
         {
-            string itemName = mErrorLookupTable[(int)ei.Code].Message;
             string severity;
             if (!mSeverityNames.TryGetValue(ei.Severity, out severity))
                 severity = ei.Severity.ToString();
