@@ -1459,8 +1459,8 @@ namespace Elmerio.TD.Compiler.Typhoon
 		/// </summary>
 		public string ToILString(string strBaseClass, bool includePrefix)
                 {
-			// A copy of mType, used by the array switch below.
-			InternalType ej=this.mType;
+			// A copy of mType, the element kind that the array switch below reads.
+			InternalType elementType=this.mType;
 			string str = "";
 			string prefix = "";
 
@@ -2027,7 +2027,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 			// SalBaseArray.
 			if (mIsArray && mType != (InternalType.Array))
 			{
-				switch (ej)
+				switch (elementType)
 	                        {
 					case InternalType.Long:
 					case InternalType.Decimal:
