@@ -9,10 +9,10 @@ namespace Elmerio.TD.Compiler.DOM {
         bool HasResource {
             get;
         }
-        void EnumerateResources(List<string> ls);
+        void EnumerateResources(List<string> resList);
         /// <summary>
-        /// hr is passed by reference so each call can update one shared flag.
+        /// resFileCreated is passed by reference so each call can update one shared flag.
         /// </summary>
-        void GenerateResource(IResourceWriter rw, ref bool hr);
+        void GenerateResource(IResourceWriter resWriter, ref bool resFileCreated);
     }
 }
