@@ -702,15 +702,15 @@ namespace Elmerio.TD.Compiler.DOM
         {
             CodeLine whenCatchNameLine = null;
             CodeLine line = this;
-            bool b = false;
+            bool catchFound = false;
             while (line != null)
             {
                 if (line.StatementType == StatementType.SqlCatch)
                 {
                     whenCatchNameLine = line;
-                    b = true;
+                    catchFound = true;
                 }
-                if (b)
+                if (catchFound)
                 {
                     if (line.Statement.AnySQLExceptionParam() && line.WhenCatchBlock == null)
                     {
