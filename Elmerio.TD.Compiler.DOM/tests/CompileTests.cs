@@ -188,7 +188,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
 
             ProgramBuilder b = new ProgramBuilder("ExplorerLib", CompileTarget.Library);
             CodeBlock code = b.Function("DeserializeNumber", Datatype.Boolean, new object[] { "paramPayLoad", Datatype.String, "returnPayLoad", Datatype.Decimal });
-            foreach (Variable parameter in ((ISALDOM)code.Parent).Children.OfType<Variable>())
+            foreach (Variable parameter in code.Parent.Children.OfType<Variable>())
                 parameter.IsByRef = true;
             for (int i = at + 1; lines[i].StartsWith("Set "); i++)
                 b.Line(code, StatementType.Set, lines[i].Substring(4));
@@ -224,7 +224,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Datatype shapes = Datatype.Object;
             shapes.IsArray = true;
             code = b.Function("Shapes", Datatype.String, new object[0], "t", Datatype.Object, "s", Datatype.Object, "a", shapes, "i", Datatype.Decimal, "nSum", Datatype.Decimal);
-            Variable[] locals = ((ISALDOM)code.Parent).Children.OfType<Variable>().ToArray();
+            Variable[] locals = code.Parent.Children.OfType<Variable>().ToArray();
             locals[0].BaseClass = "cTri";
             locals[1].BaseClass = "cShape";
             locals[2].BaseClass = "cShape";
@@ -276,7 +276,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
 
             code = b.Function("Run", Datatype.String, new object[0], "d", Datatype.Object, "e", Datatype.Object, "o", Datatype.Object, "w", Datatype.Object);
             string[] classes = { "cDog", "cDerived", "cBoth", "cWhere" };
-            foreach (Variable local in ((ISALDOM)code.Parent).Children.OfType<Variable>())
+            foreach (Variable local in code.Parent.Children.OfType<Variable>())
                 local.BaseClass = classes[local.Position];
             b.Line(code, StatementType.Return, "d.Both() || ' ' || e.Say() || ' ' || o.Names() || ' ' || o.RightName() || ' ' || SalNumberToStrX(w.NoItem(), 0)");
 
@@ -298,11 +298,11 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Class("cTri", "cShape");
             CodeBlock code = b.Function("Make", Datatype.Object, new object[0], "s", Datatype.Object);
             ((Function)code.Parent).BaseClass = "cShape";
-            ((ISALDOM)code.Parent).Children.OfType<Variable>().Single().BaseClass = "cShape";
+            code.Parent.Children.OfType<Variable>().Single().BaseClass = "cShape";
             b.Line(code, StatementType.Set, "s.nId = 1");
             b.Line(code, StatementType.Return, "s");
             code = b.Function("Mark", Datatype.Boolean, new object[] { "a", Datatype.Object, "c", Datatype.Object });
-            foreach (Variable p in ((ISALDOM)code.Parent).Children.OfType<Variable>())
+            foreach (Variable p in code.Parent.Children.OfType<Variable>())
             {
                 p.BaseClass = "cShape";
                 p.IsByRef = true;
@@ -310,7 +310,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Line(code, StatementType.Set, "c.nId = a.nId + 6");
             b.Line(code, StatementType.Return, "TRUE");
             code = b.Function("Run", Datatype.String, new object[0], "t", Datatype.Object);
-            ((ISALDOM)code.Parent).Children.OfType<Variable>().Single().BaseClass = "cTri";
+            code.Parent.Children.OfType<Variable>().Single().BaseClass = "cTri";
             b.Line(code, StatementType.Call, "Mark(Make(), t)");
             b.Line(code, StatementType.Return, "SalNumberToStrX(t.nId, 0)");
 
@@ -395,7 +395,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         {
             ProgramBuilder b = new ProgramBuilder("SignLib", CompileTarget.Library);
             CodeBlock code = b.Function("Sign", Datatype.String, Number, "nCalls", Datatype.Decimal);
-            ((ISALDOM)code.Parent).Children.OfType<Variable>().Single(v => !v.IsParameter).IsStatic = true;
+            code.Parent.Children.OfType<Variable>().Single(v => !v.IsParameter).IsStatic = true;
             b.Line(code, StatementType.Set, "nCalls = nCalls + 1");
             CodeLine select = b.Line(code, StatementType.Select, "n");
             b.Line(b.Line(select, StatementType.Case, "-1"), StatementType.Return, "'minus ' || SalNumberToStrX(nCalls, 0)");
