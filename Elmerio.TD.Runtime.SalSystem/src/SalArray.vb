@@ -727,6 +727,7 @@ Public Class SalArray(Of elementType)
 			Return CType((-1), Long)
 		Catch ex As Exception
 			SalTrace.WriteLine("SalNumericArray", "VisArraySort", "Exception Occurred: " & ex.Message, TraceLevel.Error)
+			Return -1
 		End Try
 	End Function
 
