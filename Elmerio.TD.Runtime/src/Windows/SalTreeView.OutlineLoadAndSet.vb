@@ -524,7 +524,10 @@ Namespace Windows
         End Function
 
 
-        Public Function SetItemFont(ByVal hItem As TreeNode, ByVal nFont As Long) As Boolean
+        ''' <summary>
+        ''' Shared, so that the drop-down tree's shared SetItemFont sets its nodes' fonts here too.
+        ''' </summary>
+        Public Shared Function SetItemFont(ByVal hItem As TreeNode, ByVal nFont As Long) As Boolean
 
             If IsNothing(hItem) Then
                 Return False

@@ -539,44 +539,9 @@ Partial Public Class SalTreeView
     End Function
 
     Public Function VisListSetItemFont(ByVal hItem As Wpf.Emulation.TreeNode, ByVal nFont As Long) As Boolean
-        If hItem Is Nothing Then Return False
-
-        Dim curFont As Font
         ' Only one code is accepted: 0 and 1 regular, 2 italic, 4 underline, 8 bold, 16 strikeout.
         ' A combined code such as 10 matches no case, and the function returns the default False.
-        Select Case nFont
-            Case SalWindows.FONT_EnhBold
-                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Bold)
-                hItem.NodeFont = curFont
-                curFont = Nothing
-                Return True
-            Case SalWindows.FONT_EnhDefault
-                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Regular)
-                hItem.NodeFont = curFont
-                curFont = Nothing
-                Return True
-            Case SalWindows.FONT_EnhItalic
-                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Italic)
-                hItem.NodeFont = curFont
-                curFont = Nothing
-                Return True
-            Case SalWindows.FONT_EnhNormal
-                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Regular)
-                hItem.NodeFont = curFont
-                curFont = Nothing
-                Return True
-            Case SalWindows.FONT_EnhStrikeOut
-                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Strikeout)
-                hItem.NodeFont = curFont
-                curFont = Nothing
-                Return True
-            Case SalWindows.FONT_EnhUnderline
-                curFont = StyledFont(hItem.NodeFont, Drawing.FontStyle.Underline)
-                hItem.NodeFont = curFont
-                curFont = Nothing
-                Return True
-        End Select
-
+        Return SetItemFont(hItem, nFont)
     End Function
 
     Public Function VisListSetItemPicture(ByVal hItem As Long, ByVal hPicNormal As Object, ByVal hPicSelect As Object) As Boolean

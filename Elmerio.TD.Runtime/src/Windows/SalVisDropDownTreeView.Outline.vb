@@ -459,45 +459,9 @@ Partial Public Class SalVisDropDownTreeView
     End Function
     Public Shared Function SetItemFont(hItem As TreeNode, nFont As Long) As Boolean
         Try
-            If (hItem Is Nothing) Then
-                Return False
-            End If
-            Dim baseFont As System.Drawing.Font = If(hItem.NodeFont, System.Drawing.SystemFonts.DefaultFont)
-            ' Any nFont value not listed here leaves the Select without a Return, so the function
-            ' returns False, the Boolean default. An unknown value is reported as a failure with
-            ' no trace entry.
-            Select Case nFont
-                Case SalWindows.FONT_EnhBold
-                    Dim boldFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Bold)
-                    hItem.NodeFont = boldFont
-                    boldFont = Nothing
-                    Return True
-                Case SalWindows.FONT_EnhDefault
-                    Dim defaultFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Regular)
-                    hItem.NodeFont = defaultFont
-                    defaultFont = Nothing
-                    Return True
-                Case SalWindows.FONT_EnhItalic
-                    Dim italicFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Italic)
-                    hItem.NodeFont = italicFont
-                    italicFont = Nothing
-                    Return True
-                Case SalWindows.FONT_EnhNormal
-                    Dim noneFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Regular)
-                    hItem.NodeFont = noneFont
-                    noneFont = Nothing
-                    Return True
-                Case SalWindows.FONT_EnhStrikeOut
-                    Dim strikeFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Strikeout)
-                    hItem.NodeFont = strikeFont
-                    strikeFont = Nothing
-                    Return True
-                Case SalWindows.FONT_EnhUnderline
-                    Dim underlineFont As New System.Drawing.Font(baseFont, System.Drawing.FontStyle.Underline)
-                    hItem.NodeFont = underlineFont
-                    underlineFont = Nothing
-                    Return True
-            End Select
+            ' The inner tree's SetItemFont returns False for Nothing and for a code other than
+            ' one FONT_Enh* value, with no trace entry.
+            Return SalTreeView.SetItemFont(hItem, nFont)
         Catch e As Exception
             Elmerio.TD.Runtime.SalSystem.SalTrace.WriteLine("SalVisDropDownTreeView", "SetItemFont", e.Message, System.Diagnostics.TraceLevel.Error)
             Return False
