@@ -51,14 +51,13 @@ namespace Elmerio.TD.Compiler.Typhoon
         void DoAdd(ErrorItem errItem)
         {
             // After 2000 entries new items are no longer stored, but their severity is still
-            // checked, so errors still throw. A Default severity is resolved only for stored
-            // items; an unstored Default item is neither Warning nor Info and always throws.
+            // resolved and checked, so errors still throw and warnings do not.
+            if (errItem.Severity == ErrorSeverity.Default)
+            {
+                errItem.Severity = mErrorLookupTable[(int)errItem.Code].DefaultSeverity;
+            }
             if (base.Count < 2000)
             {
-                if (errItem.Severity == ErrorSeverity.Default)
-                {
-                    errItem.Severity = mErrorLookupTable[(int)errItem.Code].DefaultSeverity;
-                }
                 this.Add(errItem);
             }
             if (errItem.Severity == ErrorSeverity.Warning)

@@ -106,6 +106,11 @@ namespace Elmerio.TD.Compiler.Typhoon.Tests
             Assert.Equal(ErrorSeverity.SevereError, emitError.FailureSeverity);
             Assert.Equal(3, errors.Count);
             Assert.Equal(ErrorSeverity.Warning, errors[0].Severity);
+
+            // Past the 2000 stored entries a warning is still only a warning.
+            while (errors.Count < 2000)
+                errors.Add(ErrorPhase.Analyze, ErrorCode.CompileDeprecatedFunction, ErrorSeverity.Default, 4, "SalOld");
+            errors.Add(ErrorPhase.Analyze, ErrorCode.CompileDeprecatedFunction, ErrorSeverity.Default, 5, "SalOld");
         }
     }
 }
