@@ -99,13 +99,13 @@ namespace Elmerio.TD.Compiler.Typhoon
 
 
         /// <summary>
-        /// FullName is the same as the name. Any assignment clears the name, and with it Name and
-        /// SymbolName, whatever value is given.
+        /// FullName is the same as the name. An assignment sets the name, and with it Name and
+        /// SymbolName.
         /// </summary>
         public string FullName
         {
             get { return mName; }
-            set { mName = ""; }
+            set { mName = value; }
         }
 
         public SALContext GetContext()
