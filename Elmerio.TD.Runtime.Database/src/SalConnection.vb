@@ -245,6 +245,10 @@ Public Class SalConnection
                     ClearConnection(connection)
                     Throw New SqlPromptAbortException(errorMsg)
 
+                Catch ex3 As Exception
+                    ClearConnection(connection)
+                    Throw
+
                 End Try
 
                 If udlProviderType = ProviderType.SQLServer_OLEDB Then

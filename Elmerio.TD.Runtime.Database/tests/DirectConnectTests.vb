@@ -19,4 +19,13 @@ Public Class DirectConnectTests
 
         Assert.False(Sql.ConnectDotNet(New SqlHandle, connectString & "wrong", "System.Data.Odbc", New SalLong(0)))
     End Sub
+
+    <Fact>
+    Public Sub SessionWhoseOpenFailsIsNotReused()
+        ' The Informix client hands its work on to ODBC, so its failed open is no OLE DB error.
+        Const properties As String = "Provider=IfxOLEDB;Driver={No Such Driver}"
+        Dim session As SalConnection = Nothing
+        Assert.Throws(Of SalSqlException)(Function() SalConnection.CreateSession(session, properties, True))
+        Assert.Throws(Of SalSqlException)(Function() SalConnection.CreateSession(session, properties, True))
+    End Sub
 End Class
