@@ -10,8 +10,8 @@ Public Class SqlParser
 
     Private mcTokens As List(Of SalToken)
     ''' <summary>
-    ''' Set to True only by the StringArray Parse overload, for a statement whose first token is
-    ''' MERGE.
+    ''' Cleared by each Parse; set to True only by the StringArray Parse overload, for a statement
+    ''' whose first token is MERGE.
     ''' </summary>
     Private _isMerge As Boolean = False
 
@@ -29,6 +29,7 @@ Public Class SqlParser
     Friend Sub Parse(theSQLStatement As String, provider As ProviderType, ByRef intoVars As StringArray, ByRef bindVars As StringArray, ByRef paramNames As StringArray, ByRef parsedSQL As String, ByRef sqlType As SqlStatement.SQLType)
 
         parsedSQL = ""
+        _isMerge = False
         intoVars = New StringArray
         bindVars = New StringArray
         paramNames = New StringArray
@@ -109,6 +110,7 @@ Public Class SqlParser
     ''' </summary>
     Public Sub Parse(theSQLStatement As String, provider As ProviderType, ByRef intoVars As SalArray(Of String), ByRef bindVars As SalArray(Of String), ByRef paramNames As SalArray(Of String), ByRef parsedSQL As String, ByRef sqlType As SqlStatement.SQLType)
         parsedSQL = ""
+        _isMerge = False
         intoVars = New SalArray(Of String)
         bindVars = New SalArray(Of String)
         paramNames = New SalArray(Of String)
