@@ -839,12 +839,11 @@ Partial Public MustInherit Class SalBaseArray
             m_Array = Array.CreateInstance(ArrayType, DetermineNewCapacity(0))
         ElseIf Rank = 2 Then
             max1 = m_Array.GetUpperBound(1)
-            m_Array = Array.CreateInstance(ArrayType, DetermineNewCapacity(0), max1 - m_LowerBoundDim1 + 1)
+            m_Array = Array.CreateInstance(ArrayType, DetermineNewCapacity(0), max1 + 1)
         ElseIf Rank = 3 Then
             max2 = m_Array.GetUpperBound(2)
             max1 = m_Array.GetUpperBound(1)
-            m_Array = Array.CreateInstance(ArrayType, DetermineNewCapacity(0), max1 - m_LowerBoundDim1 + 1, _
-                                            max2 - m_LowerBoundDim2 + 1)
+            m_Array = Array.CreateInstance(ArrayType, DetermineNewCapacity(0), max1 + 1, max2 + 1)
         Else
             ' Multi dimensional arrays don't take kindly to resetting one dimension.
             lengths = Me.Lengths

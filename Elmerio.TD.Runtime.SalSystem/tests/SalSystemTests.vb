@@ -298,6 +298,11 @@ Public Class ArrayJobTests
         Assert.True(grid.GetUpperBound(2, bound))
         Assert.Equal(2L, bound.Value)
         Assert.False(grid.GetUpperBound(3, bound))
+
+        ' Emptying the array keeps the other dimensions' bounds.
+        Dim table As New LongArray(New Bounds(0, 2), New Bounds(1, 3))
+        Assert.True(Sal.ArraySetUpperBound(table, 1, -1))
+        Assert.Equal(3, table.UpperBound(1))
     End Sub
 
     <Fact>
