@@ -125,6 +125,14 @@ Public Class EvalOp
         Return a - b
     End Function
 
+    Public Shared Function Multiply(ByVal a As SalDecimal, ByVal b As SalDecimal) As SalDecimal
+        Return a * b
+    End Function
+
+    Public Shared Function Divide(ByVal a As SalDecimal, ByVal b As SalDecimal) As SalDecimal
+        Return a / b
+    End Function
+
     ''' <summary>
     ''' The object a context step loads: the context itself, the window it sits in, its MDI
     ''' window or the host of a function context.
@@ -319,6 +327,32 @@ Public Class EvalOpSubtraction
 
     Public Overrides Sub GenerateIL()
         EmitHelper("Subtract")
+        EmitToSetType(GetType(SalDecimal))
+    End Sub
+End Class
+
+Public Class EvalOpMultiplication
+    Inherits EvalOpTyped
+
+    Public Sub New(ByVal setDataType As Type)
+        MyBase.New(setDataType)
+    End Sub
+
+    Public Overrides Sub GenerateIL()
+        EmitHelper("Multiply")
+        EmitToSetType(GetType(SalDecimal))
+    End Sub
+End Class
+
+Public Class EvalOpDivision
+    Inherits EvalOpTyped
+
+    Public Sub New(ByVal setDataType As Type)
+        MyBase.New(setDataType)
+    End Sub
+
+    Public Overrides Sub GenerateIL()
+        EmitHelper("Divide")
         EmitToSetType(GetType(SalDecimal))
     End Sub
 End Class

@@ -109,6 +109,10 @@ Public Class SalExpressionOp
 					evaluationSteps.Add(New EvalOpAddition(setDataType))
 				Case OperatorType.OpSub
 					evaluationSteps.Add(New EvalOpSubtraction(setDataType))
+				Case OperatorType.OpMultiply
+					evaluationSteps.Add(New EvalOpMultiplication(setDataType))
+				Case OperatorType.OpDivide
+					evaluationSteps.Add(New EvalOpDivision(setDataType))
 
 			End Select
 				

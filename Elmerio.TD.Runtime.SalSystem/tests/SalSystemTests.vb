@@ -356,6 +356,8 @@ Public Class EvaluationJobTests
 
         Assert.Equal(SalEvaluator.EVAL_Number, Evaluate("nCount + 5 - 2", acct, nError, nReturn, strReturn, dtReturn))
         Assert.Equal(13D, nReturn.Value)
+        Assert.Equal(SalEvaluator.EVAL_Number, Evaluate("nCount * 3 / 4", acct, nError, nReturn, strReturn, dtReturn))
+        Assert.Equal(7.5D, nReturn.Value)
         Assert.Equal(SalEvaluator.EVAL_String, Evaluate("sName", acct, nError, nReturn, strReturn, dtReturn))
         Assert.Equal("acct", strReturn)
         Assert.Equal(SalEvaluator.EVAL_Date, Evaluate("dtOpened", acct, nError, nReturn, strReturn, dtReturn))
