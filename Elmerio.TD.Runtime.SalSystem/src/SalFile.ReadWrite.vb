@@ -498,6 +498,7 @@ Catch_handler:
                     'Got a char from the file.
                     If pendingCR = True Then
                         'The last byte of the previous block was a Carriage Return.
+                        pendingCR = False
 
                         If (lng And &HFF) = &HA Then
                             lngLength -= 1
@@ -557,6 +558,7 @@ Catch_handler:
                     lngLength -= 1
 
                     If pendingCR = True Then
+                        pendingCR = False
                         If [byteRead] = 10 Then
                             Exit While
                         Else

@@ -113,6 +113,13 @@ Public Class FileJobTests
         Assert.Equal(SalFile.FILE_CopyOK, SalFile.Copy(name, copy, False))
         Assert.Equal("first line" & vbCrLf & "second" & vbCrLf, File.ReadAllText(copy))
 
+        ' A CR that ends an eight-byte block with no LF after it is one data byte.
+        File.WriteAllText(name, "abcdefg" & vbCr & "hijklmnopq" & vbCrLf)
+        Assert.True(SalFile.Open(hFile, name, SalFile.OF_Read))
+        Assert.True(SalFile.GetStr(hFile, line, 100))
+        Assert.Equal("abcdefg" & vbCr & "hijklmnopq", line)
+        Assert.True(SalFile.Close(hFile))
+
         Dim subDir As String = dir & "\sub"
         Assert.True(SalFile.CreateDirectory(subDir))
         Assert.True(Directory.Exists(subDir))
