@@ -575,8 +575,8 @@ Partial Public Class SalFile
           Throw New ApplicationException("No files found in directory '" + sourceDir + "' that match file search criteria '" + sourceFile + "'")
         End If
         For Each file In files
-          ' With a wildcard target, matches are copied without checking the Compressed
-          ' attribute.
+          ' With a wildcard target, matches are copied without checking whether they are
+          ' compressed.
           If targetFiles Then
             sourceFile = file.Name
             sourceFile = sourceFile.Substring(0, sourceFile.LastIndexOf("."))
@@ -584,7 +584,7 @@ Partial Public Class SalFile
             lFile += 1
           Else
             Dim sSourceFullName As String = file.DirectoryName & "\" & file.Name
-            Dim isCompressed As Boolean = (System.IO.File.GetAttributes(sSourceFullName) And System.IO.FileAttributes.Compressed) <> 0
+            Dim isCompressed As Boolean = IsCompressedFile(sSourceFullName)
             If wasTargetDir Then
               Dim newFile As String = sTargetFile + file.Name
               If isCompressed Then
@@ -608,7 +608,7 @@ Partial Public Class SalFile
           lFile = VTERR_FileNotFound
           Throw New ApplicationException("Source file '" + sSourceFile + "' could not be found.")
         End If
-        Dim isCompressed As Boolean = (System.IO.File.GetAttributes(sSourceFile) And System.IO.FileAttributes.Compressed) <> 0
+        Dim isCompressed As Boolean = IsCompressedFile(sSourceFile)
         If wasTargetDir Then
           sTargetFile += file.Name
         ElseIf targetFiles Then
@@ -670,6 +670,17 @@ Partial Public Class SalFile
     ' Each path is wrapped in double quotes so paths with spaces stay one argument each.
     LoadAppAndWait("expand.exe", """" & src & """ """ & dst & """")
   End Sub
+
+  Private Shared Function IsCompressedFile(path As String) As Boolean
+    ' expand.exe takes a cabinet (MSCF) or a file made by compress.exe (SZDD); both begin with
+    ' their signature.
+    Dim signature(3) As Byte
+    Using stream As New FileStream(path, FileMode.Open, FileAccess.Read)
+      stream.Read(signature, 0, 4)
+    End Using
+    Dim text As String = Encoding.ASCII.GetString(signature)
+    Return text = "MSCF" OrElse text = "SZDD"
+  End Function
 
 
 #End Region

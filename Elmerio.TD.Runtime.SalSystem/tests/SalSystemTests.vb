@@ -188,6 +188,12 @@ Public Class FileJobTests
 
         Assert.Equal(1L, SalFile.VisFileDelete(dir & "\c.txt"))
         Assert.False(File.Exists(dir & "\c.txt"))
+
+        ' A plain file is copied; a cabinet goes to expand.exe and is never copied as it is.
+        Assert.Equal(1L, SalFile.VisFileExpand(src, dir & "\e.txt"))
+        File.WriteAllText(dir & "\p.cab", "MSCF0000")
+        SalFile.VisFileExpand(dir & "\p.cab", dir & "\p.txt")
+        Assert.False(File.Exists(dir & "\p.txt"))
         Directory.Delete(dir, True)
     End Sub
 
