@@ -141,7 +141,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
       // Clear the existing tabs
       ribbonBar.Items.Clear();
       // Tabs are copied, so later changes to fromRibbon do not reach this ribbon.
-      foreach (RibbonTab tab in fromRibbon.ribbonBar.Items)
+      foreach (RibbonTab tab in fromRibbon.ribbonBar.Items.OfType<RibbonTab>())
         ribbonBar.Items.Add(new RibbonTab(tab));
     }
 
