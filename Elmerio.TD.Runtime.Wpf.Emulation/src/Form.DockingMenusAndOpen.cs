@@ -810,6 +810,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
             catch (Exception ex)
             {
                 Log("open got exception " + ex.Message + "\n" + ex.StackTrace);
+                // Rethrown after logging so the caller learns that the form did not open.
+                throw;
             }
             Application.Log("End Open " + Name);
         }
