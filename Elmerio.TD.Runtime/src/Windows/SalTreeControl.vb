@@ -806,6 +806,10 @@ Namespace Windows
                 Return CType(0, Int64)
             End If
 
+            If item.ParentNode Is Nothing Then
+                Return CType(0, Int64)
+            End If
+
             Return CType(CType(item.ParentNode, SalTreeItem).NodeNumber, Int64)
 
         End Function
