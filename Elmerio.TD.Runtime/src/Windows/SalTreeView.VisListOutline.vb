@@ -446,7 +446,11 @@ Namespace Windows
             Return 0
         End Function
         Public Function VisListGetItemData(hItem As TreeNode, ByRef sText As String, ByRef nValue As SalDecimal, ByRef nItemFlags As SalDecimal) As Boolean
-            Return VisListGetItemData(hItem, sText, nValue, nItemFlags)
+            Dim lValue As SalLong = nValue
+            Dim lItemFlags As SalLong = nItemFlags
+            VisListGetItemData = VisListGetItemData(hItem, sText, lValue, lItemFlags)
+            nValue = lValue
+            nItemFlags = lItemFlags
         End Function
 
         Public Function VisListGetItemData(hItem As Long, ByRef sText As String, ByRef nValue As SalLong, ByRef nItemFlags As SalLong) As Boolean
