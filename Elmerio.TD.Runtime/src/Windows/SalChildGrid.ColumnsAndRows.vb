@@ -337,13 +337,16 @@ Namespace Windows
                         Case "Popup Edit"
                             myColumn = New Wpf.Emulation.DataGrid.PopupEditColumn()
                         Case "Check Box"
-                            'Unsupported.
+                            myColumn = New Wpf.Emulation.DataGrid.CheckBoxColumn()
                         Case "Checkbox Title"
                             myColumn = New Wpf.Emulation.DataGrid.CheckBoxColumn()
                         Case "Radio Button"
                             myColumn = New Wpf.Emulation.DataGrid.RadioButtonColumn()
                         Case "Date Time"
                             myColumn = New Wpf.Emulation.DataGrid.DateTimeColumn()
+                        Case Else
+                            ' No cell type, or one without its own case, gives a standard column.
+                            myColumn = New Wpf.Emulation.DataGrid.TextColumn()
                     End Select
 
                     ' A clash with an existing table column appends the table's column count, for
