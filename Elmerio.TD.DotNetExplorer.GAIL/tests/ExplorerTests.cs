@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using Xunit;
 
 namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
@@ -37,6 +38,15 @@ namespace Elmerio.TD.DotNetExplorer.GAIL.Tests
 			list.LoadReleatedAssemblies(byPath);
 			Assert.Equal(count, list.Count);
 			Assert.Equal(byPath.NETAssembly.GetReferencedAssemblies().Length, byPath.ReferencedAssemblies.Count);
+			// a reference that cannot be loaded is left out, not listed without its assembly
+			IGAssembly broken = new CustomAssembly(Path.GetFileName(TestFile), Path.GetDirectoryName(TestFile)) { NETAssembly = new MissingReference() };
+			list.LoadReleatedAssemblies(broken);
+			Assert.Empty(broken.ReferencedAssemblies);
+		}
+
+		class MissingReference : Assembly
+		{
+			public override AssemblyName[] GetReferencedAssemblies() { return new[] { new AssemblyName("Missing, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null") }; }
 		}
 
 		[Fact]

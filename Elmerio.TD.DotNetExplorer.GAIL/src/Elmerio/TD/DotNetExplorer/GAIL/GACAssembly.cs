@@ -16,14 +16,8 @@ namespace Elmerio.TD.DotNetExplorer.GAIL
 		/// <param name="assemblyName"></param>
 		public GACAssembly(AssemblyName assemblyName)
 		{
-			// A load failure is swallowed. NETAssembly stays null and Path empty, but Name and
-			// Initialize still use the requested name.
-			try
-			{
-				this.NETAssembly = Assembly.Load(assemblyName); 
-			}
-			catch(Exception)
-			{}
+			// A load failure reaches the caller, so no assembly is listed without its NETAssembly.
+			this.NETAssembly = Assembly.Load(assemblyName); 
 
 			this.Name = assemblyName.Name;
 			this.Path = (this.NETAssembly != null) ? this.NETAssembly.Location : string.Empty;
