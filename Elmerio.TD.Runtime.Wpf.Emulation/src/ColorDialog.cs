@@ -35,7 +35,7 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
       stack.Height = control.Height + 30;
       // Horizontal layout places the custom colours panel to the right of the picker when shown.
       stack.Orientation = Orientation.Horizontal;
-      this.Cancelled = false;
+      this.Cancelled = true;
       ResizeMode = System.Windows.ResizeMode.NoResize;
       Title = "Color";
       Background = FindResource("DialogBackgroundBrush") as System.Windows.Media.Brush;
@@ -90,8 +90,8 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation
     internal bool Cancelled { get; set; }
 
     /// <summary>
-    /// A null owner falls back to the active window. The result depends only on Cancelled, so
-    /// anything not flagged as cancelled reports OK.
+    /// A null owner falls back to the active window. The result depends only on Cancelled, which
+    /// stays set unless OK or a double-click closed the dialog, so the close button reports Cancel.
     /// </summary>
     public DialogResult ShowDialog(Window window)
     {
