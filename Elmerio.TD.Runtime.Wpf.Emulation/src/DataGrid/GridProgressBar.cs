@@ -15,10 +15,9 @@ namespace Elmerio.TD.Runtime.Wpf.Emulation.DataGrid
     public class GridProgressBar : Border
     {
         /// <summary>
-        /// Changes to Value alone do not call Configure. The layout updates when another property
-        /// changes or when the bar loads.
+        /// Each change of Value, set or bound, calls Configure, as the other properties do.
         /// </summary>
-        public static readonly DependencyProperty ValueProperty = RangeBase.ValueProperty.AddOwner(typeof(GridProgressBar));
+        public static readonly DependencyProperty ValueProperty = RangeBase.ValueProperty.AddOwner(typeof(GridProgressBar), new PropertyMetadata((d, e) => ((GridProgressBar)d).Configure()));
 
         private double maximum = 4000.0;
         private Border bar;
