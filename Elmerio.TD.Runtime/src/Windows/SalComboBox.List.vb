@@ -21,6 +21,8 @@ Namespace Windows
 
         Private m_TabsArray As SalDecimalArray
         Private m_TabsNumArray As SalNumericArray(Of SalDecimal)
+        ' The directory that Files last listed; QueryFile resolves the bare names it added there.
+        Private m_FilesDir As String
 
 #Region " Methods "
 
@@ -344,6 +346,7 @@ Namespace Windows
                 Dim arrFiles As FileInfo() = dirInfo.GetFiles()
 
                 path.Value = dirInfo.FullName
+                m_FilesDir = dirInfo.FullName
 
                 Me.Clear()
 
@@ -464,10 +467,9 @@ Namespace Windows
                 ' turns into an empty path and False.
                 Dim rec As VisComboRecord = DirectCast(Me.SelectedItem, VisComboRecord)
                 Dim sFile As String = rec.Text
-                ' A relative entry text is resolved against the process's current directory. For
-                ' names filled in by Files, the result depends on that directory rather than the
-                ' listed one.
-                Dim fileInfo As New FileInfo(sFile)
+                ' A relative entry text is resolved against the directory that Files last listed,
+                ' or against the process's current directory when Files has not filled the list.
+                Dim fileInfo As New FileInfo(System.IO.Path.Combine(If(m_FilesDir, String.Empty), sFile))
                 Dim sDir As String = fileInfo.DirectoryName
                 Dim dirInfo As New DirectoryInfo(sDir)
                 ' True hands back the containing directory, while False hands back the entry text

@@ -19,6 +19,8 @@ Partial Public Class VisListBox
     ''' </summary>
     Private m_TabsNumArray As SalNumericArray(Of SalDecimal)
     Private m_TabsArray As SalDecimalArray
+    ' The directory that Files last listed; QueryFile resolves the bare names it added there.
+    Private m_FilesDir As String
 
 
     Public Const LBS_ShowNoSelect As Long = &H2000&
@@ -467,6 +469,7 @@ Partial Public Class VisListBox
             ' The path is reported back before the list is refilled, so it is set even when a
             ' later step fails.
             strReceivePathName = path.Value
+            m_FilesDir = dir.FullName
             Dim i As Integer
             Dim myAttr As FileAttribute
 

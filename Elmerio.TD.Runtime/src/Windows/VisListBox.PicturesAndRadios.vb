@@ -44,13 +44,14 @@ Namespace Windows
     ''' <summary>
     ''' Reports the folder of the first selected item, read as a file path. For "C:\data\a.txt" it
     ''' returns "C:\data" and True. If that folder does not exist, the full item text is returned
-    ''' with False. If nothing is selected or any step fails, the result is an empty path and False.
+    ''' with False. A bare name is read in the directory that Files last listed. If nothing is
+    ''' selected or any step fails, the result is an empty path and False.
     ''' </summary>
     Public Function QueryFile(ByRef strPath As String) As Boolean Implements ISalList.QueryFile
       Try
         Dim selectedItem As Object = SelectedItems(0)
         Dim fileName As String = CType(selectedItem, String)
-        Dim fileInfo As New IO.FileInfo(fileName)
+        Dim fileInfo As New IO.FileInfo(IO.Path.Combine(If(m_FilesDir, String.Empty), fileName))
         Dim directory As String = fileInfo.DirectoryName
         Dim dirInfo As New IO.DirectoryInfo(directory)
         If dirInfo.Exists Then
