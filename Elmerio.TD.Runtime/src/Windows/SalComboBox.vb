@@ -561,9 +561,6 @@ Partial Public Class SalComboBox
     Protected ReadOnly Property StrippedText() As String
         Get
             If m_strMask = String.Empty OrElse Not (SalFormat.KeepMask OrElse KeepMaskLocal) Then
-                ' Reading this property writes Text through the setter above, so truncation and
-                ' list matching also run on read.
-                Me.Text = MyBase.Text
                 Return Me.Text
             End If
 
