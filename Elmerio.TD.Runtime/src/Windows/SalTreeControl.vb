@@ -638,14 +638,15 @@ Namespace Windows
                     Return False
                 End If
 
-                Dim parent As SalTreeItem = CType(swap.Parent, SalTreeItem)
+                ' A top-level item's parent is the tree itself, whose Nodes hold its siblings.
+                Dim siblings As System.Windows.Controls.ItemCollection = If(TypeOf swap.Parent Is SalTreeItem, CType(swap.Parent, SalTreeItem).Nodes, Me.Nodes)
                 ' The index of swap is read before item is removed, which gives the right slot in
                 ' both directions. [A,B,C] moving B down: swap C is at 2, removing B gives [A,C],
                 ' inserting at 2 gives [A,C,B]. Moving B up: swap A is at 0, inserting at 0 gives
                 ' [B,A,C].
-                Dim nodeIndex As Int32 = parent.Nodes.IndexOf(swap)
-                parent.Nodes.Remove(item)
-                parent.Nodes.Insert(nodeIndex, item)
+                Dim nodeIndex As Int32 = siblings.IndexOf(swap)
+                siblings.Remove(item)
+                siblings.Insert(nodeIndex, item)
 
                 Return True
             Else
