@@ -536,8 +536,8 @@ Namespace Windows
       ' list type.
       If mBehaviorType = VisListType.Radiobutton Or mBehaviorType = VisListType.Checkbox Then
         Dim newItem As New VisListItem(newValue, (Me.SelectionMode = SelectionMode.Multiple))
-        newItem.SetChecked(isChecked)
         Dim index As Long = Items.Add(newItem)
+        newItem.SetChecked(isChecked)
         Return index
       End If
       Return -1
@@ -551,7 +551,6 @@ Namespace Windows
         If mBehaviorType = VisListType.Radiobutton Or mBehaviorType = VisListType.Checkbox Then
           newItem = New VisListItem(strText, (mBehaviorType = VisListType.Checkbox))
           newItem.Value = itemValue
-          newItem.SetChecked(bChecked)
           If mBehaviorType = VisListType.Checkbox Then
             If bChecked Then
             End If
@@ -559,6 +558,7 @@ Namespace Windows
           Else
             Items.Add(newItem)
           End If
+          newItem.SetChecked(bChecked)
           Return Items.IndexOf(newItem)
         Else
           Return -1
