@@ -67,6 +67,9 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             // A literal with a trailing decimal point and an exponent.
             code = b.Function("Scale", Datatype.Decimal, Number);
             b.Line(code, StatementType.Return, "n * 25.e-1");
+            // Two native dates subtract to the days between them.
+            code = b.Function("Days", Datatype.Decimal, new object[] { "dtA", Datatype.DateNative, "dtB", Datatype.DateNative });
+            b.Line(code, StatementType.Return, "dtA - dtB");
             // A function of parameters alone, with no actions, still takes the window argument.
             Function declared = new Function(b.App);
             declared.hItem = 1000;
@@ -94,6 +97,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.Equal(@"ABC 's \ ""!""", Call(globals, "Shout", "abc"));
             Assert.Equal((SalDecimal)0m, Call(globals, "Positive", (SalDecimal)(-5m)));
             Assert.Equal((SalDecimal)5m, Call(globals, "Scale", (SalDecimal)2m));
+            Assert.Equal((SalDecimal)3m, globals.GetMethod("Days").Invoke(null, new object[] { new DateTime(2024, 3, 4), new DateTime(2024, 3, 1), null }));
             Assert.Equal((SalDecimal)0m, Call(globals, "Declared", (SalDecimal)1m));
         }
 

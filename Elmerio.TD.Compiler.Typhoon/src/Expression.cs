@@ -1491,7 +1491,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                 }
                 else if (type2 == Datatype.DateNative)
                 {
-                    mMinimumNumericType = Datatype.Date;
+                    mMinimumDateType = Datatype.Date;
                     mConvertedType = Datatype.DecimalNative;
                 }
                 else if (type2 == Datatype.LongNative || type2 == Datatype.DecimalNative)
