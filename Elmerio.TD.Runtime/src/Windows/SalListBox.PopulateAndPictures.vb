@@ -262,6 +262,9 @@ Namespace Windows
             Return bToReturn
         End Function
 
+        ' The directory that Files last listed; QueryFile resolves the bare names it added there.
+        Private m_FilesDir As String
+
         ''' <summary>
         ''' Lists the folder named by strReceivePathName, not the one in path. path receives the
         ''' full name of the listed folder.
@@ -277,6 +280,7 @@ Namespace Windows
                 fileList = folder.GetFiles()
 
                 path.Value = folder.FullName
+                m_FilesDir = folder.FullName
 
                 Clear()
 
@@ -421,10 +425,10 @@ Namespace Windows
                     selectedItem = selectedItem.Substring(1, selectedItem.Length - 2)
                 End If
 
-                ' A bare name resolves against the current directory. strPath gets that directory
-                ' and True only when it exists. Otherwise strPath gets the stripped text and the
-                ' result is False.
-                fleinfo = New System.IO.FileInfo(selectedItem)
+                ' A bare name resolves against the directory that Files last listed, or the current
+                ' directory when Files has not filled the list. strPath gets that directory and True
+                ' only when it exists. Otherwise strPath gets the stripped text and the result is False.
+                fleinfo = New System.IO.FileInfo(System.IO.Path.Combine(If(m_FilesDir, String.Empty), selectedItem))
 
                 fileDir = fleinfo.DirectoryName
                 resDir = New System.IO.DirectoryInfo(fileDir)
