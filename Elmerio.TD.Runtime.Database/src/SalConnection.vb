@@ -996,6 +996,7 @@ Public Class SalConnection
 
             End Try
         End If
+        If Not Connection Is Nothing Then Connection.ConnectionString = connectString
         ' Counted like the other connections, so the handle's Disconnect ends and closes it.
         Uses = 1
     End Sub
