@@ -745,9 +745,9 @@ Public Class SqlParser
                 paramEnd = FindParameterEnd(position)
                 paramValue = ""
                 paramName = ":param" & (count + 1).ToString
-                ' For an argument of several tokens, Literals are joined with a leading space and
-                ' their ":" removed, Identifiers are joined with no space, and string data is put
-                ' back inside single quotes. The leading space is trimmed afterwards.
+                ' For an argument of several tokens, identifiers (their ":" removed) and literals are
+                ' joined with a leading space, operators with no space, and string data is put back
+                ' inside single quotes. The leading space is trimmed afterwards.
                 If paramEnd > position Then
                     Do While position <= paramEnd
                         If mcTokens(position).TokenType = TokenType.TokenIdentifier Then
@@ -762,6 +762,8 @@ Public Class SqlParser
                         ElseIf mcTokens(position).TokenType = TokenType.TokenLiteral Then
                             If mcTokens(position).DataType = TokenDataType.TokenDataString Then
                                 paramValue = paramValue & " '" & mcTokens(position).Text & "'"
+                            Else
+                                paramValue = paramValue & " " & mcTokens(position).Text
                             End If
                         End If
                         position += 1
@@ -845,6 +847,8 @@ Public Class SqlParser
                         ElseIf mcTokens(position).TokenType = TokenType.TokenLiteral Then
                             If mcTokens(position).DataType = TokenDataType.TokenDataString Then
                                 paramValue = paramValue & " '" & mcTokens(position).Text & "'"
+                            Else
+                                paramValue = paramValue & " " & mcTokens(position).Text
                             End If
                         End If
                         position += 1

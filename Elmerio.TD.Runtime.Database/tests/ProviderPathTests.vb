@@ -35,6 +35,15 @@ Public Class PlsqlTests
         Assert.True(Sql.OraPLSQLPrepare(h, New SqlStatement(True, "BEGIN NOT ATOMIC INSERT INTO sal_items (id) VALUES (8); INSERT INTO sal_items (id) VALUES (9); END")))
         Assert.True(Sql.OraPLSQLExecute(h))
         Assert.Equal(2L, CountItems(h))
+
+        ' A procedure argument of several tokens, such as an array element, is bound whole.
+        Dim vars As New SalVars With {.sNames = New StringArray()}
+        vars.sNames(1) = "second"
+        Dim bound As Boolean
+        Assert.True(Sql.Prepare(h, New SqlStatement(True, "call sal_name(:sNames[1])")))
+        h.CurrentStatement.SetupBindDelegate(vars.Context, bound)
+        h.CurrentStatement.SetMyBinds()
+        Assert.Equal("second", h.CurrentStatement.DbCommand.Parameters(0).Value)
         Sql.Disconnect(h)
 
         h = Connect(MARIA)

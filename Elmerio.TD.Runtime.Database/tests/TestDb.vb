@@ -10,6 +10,7 @@ Public Class SalVars
 
     Public nId As SalDecimal
     Public sName As String
+    Public sNames As StringArray
     Public nAmount As SalDecimal
     Public dtWhen As SalDate
     Public nCount As SalLong
