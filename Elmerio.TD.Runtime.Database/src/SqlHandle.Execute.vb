@@ -763,6 +763,7 @@ Partial Public Class SqlHandle
         Dim newstmt As New SqlStatement(True, strSqlStatement)
         newstmt.InvariantName = myConnection.InvariantName
         Dim retstatus As Boolean = Prepare(newstmt, False)
+        If Not retstatus Then Return False
         ' After preparing with the bind list, both the statement text and the command text are set
         ' back to the plain name.
         newstmt.ResetSQLStatement(strName)

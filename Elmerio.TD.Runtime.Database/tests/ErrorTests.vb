@@ -52,4 +52,21 @@ Public Class ErrorTests
         Assert.True(SqlHandle.ErrorText(401, SqlHandle.SQLERROR_Remedy, text, 100, length))
         Assert.Equal("Check the remotedbname lines of sql.ini.", text)
     End Sub
+
+    <Fact>
+    Public Sub StoredCommandRetrieveFailsWhenItsPrepareFails()
+        ' The session is ended from another one, so preparing the stored command fails.
+        Init()
+        Dim h As New SqlHandle
+        Assert.True(Sql.ConnectDotNet(h, "Driver={MariaDB Unicode};Server=127.0.0.1;Port=3306;Database=saltest;Uid=sal;Pwd=sal", "", New SalLong(CInt(ProviderType.SQLBase))))
+        Dim vars As New SalVars
+        Exec(h, "SELECT CONNECTION_ID() INTO :nCount", vars)
+        Assert.True(Sql.FetchNext(h, New SalLong, vars.Context))
+        Assert.True(Sql.Commit(h))
+        Dim killer As SqlHandle = Connect(MARIA)
+        Exec(killer, "KILL " & vars.nCount.Value.ToString())
+        Sql.Disconnect(killer)
+
+        Assert.False(Sql.SqlRetrieve(h, "q1", "", ":nCount"))
+    End Sub
 End Class
