@@ -831,9 +831,9 @@ Partial Public MustInherit Class SalBaseArray
         Dim max1, max2 As Integer
         Dim lengths() As Integer
 
-        ' Lower bounds, element type and the lengths of the other dimensions are kept. With
-        ' lower bound 0, the array then has Count 0 and IsEmpty is True.
-        m_TrueUpperBoundDim0 = -1
+        ' Lower bounds, element type and the lengths of the other dimensions are kept. The
+        ' upper bound falls to one below the lower bound, so Count is 0 and IsEmpty is True.
+        m_TrueUpperBoundDim0 = m_LowerBoundDim0 - 1
 
         If Rank = 1 Then
             m_Array = Array.CreateInstance(ArrayType, DetermineNewCapacity(0))

@@ -316,6 +316,9 @@ Public Class ArrayJobTests
         Dim table As New LongArray(New Bounds(0, 2), New Bounds(1, 3))
         Assert.True(Sal.ArraySetUpperBound(table, 1, -1))
         Assert.Equal(3, table.UpperBound(1))
+        Dim fromOne As New LongArray(New Bounds(1, 3))
+        Assert.True(Sal.ArraySetUpperBound(fromOne, 1, -1))
+        Assert.Equal(0, fromOne.Count)
     End Sub
 
     <Fact>
