@@ -138,8 +138,10 @@ Partial Public Class SalFile
                 Return OpenAccess.Write
             Case (intStyleFlags And OF_ReadAppend) = OF_ReadAppend
                 Return OpenAccess.ReadWrite
-            Case (intStyleFlags And OF_Create) = OF_Create And (intStyleFlags And 0) = 0
-                Return OpenAccess.Read
+            ' OF_Read is 0, so create with no write bits asks to read the new file: it opens
+            ' ReadWrite, because a file opened for Read alone can't be created.
+            Case (intStyleFlags And OF_Create) = OF_Create And (intStyleFlags And OF_Read) = OF_Read
+                Return OpenAccess.ReadWrite
             Case (intStyleFlags And OF_Create) = OF_Create
                 Return OpenAccess.Write
             Case Else

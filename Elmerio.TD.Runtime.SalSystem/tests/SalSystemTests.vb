@@ -112,6 +112,10 @@ Public Class FileJobTests
         Dim copy As String = dir & "\copy.txt"
         Assert.Equal(SalFile.FILE_CopyOK, SalFile.Copy(name, copy, False))
         Assert.Equal("first line" & vbCrLf & "second" & vbCrLf, File.ReadAllText(copy))
+        Assert.True(SalFile.Open(hFile, copy, SalFile.OF_Create))
+        Assert.True(SalFile.PutStr(hFile, "new"))
+        Assert.True(SalFile.Close(hFile))
+        Assert.Equal("new" & vbCrLf, File.ReadAllText(copy))
 
         ' A CR that ends an eight-byte block with no LF after it is one data byte.
         File.WriteAllText(name, "abcdefg" & vbCr & "hijklmnopq" & vbCrLf)
