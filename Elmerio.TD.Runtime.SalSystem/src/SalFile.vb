@@ -458,9 +458,14 @@ Partial Public Class SalFile
           If targetFiles Then
             sourceFile = file.Name
             ' Each copy keeps the source base name and takes the target extension. For example,
-            ' "a.txt" copied to "*.bak" becomes "a.bak".
-            sourceFile = sourceFile.Substring(0, sourceFile.LastIndexOf("."))
-            file.CopyTo(targetDir + sourceFile + targetFile, True)
+            ' "a.txt" copied to "*.bak" becomes "a.bak". A wildcard extension, as in "*.*", keeps
+            ' the source name unchanged.
+            If targetFile.Contains("*") Or targetFile.Contains("?") Then
+              file.CopyTo(targetDir + sourceFile, True)
+            Else
+              sourceFile = sourceFile.Substring(0, sourceFile.LastIndexOf("."))
+              file.CopyTo(targetDir + sourceFile + targetFile, True)
+            End If
             lFile += 1
           Else
             If wasTargetDir Then

@@ -149,6 +149,8 @@ Public Class FileJobTests
         Dim deep As String = dir & "\x\y"
         SalFile.VisDosMakeAllDir(deep)
         Assert.True(Directory.Exists(deep))
+        Assert.Equal(2L, SalFile.VisFileCopy(dir & "\*.txt", dir & "\x\*.*"))
+        Assert.True(File.Exists(dir & "\x\c.txt"))
         Dim dirs As New SalArray(Of String)()
         Assert.Equal(1L, SalFile.VisDosEnumDirs(dir & "\*", dirs))
 
