@@ -646,20 +646,20 @@ End Class
    Public Class RemoteDateConstant
        Inherits RemoteConstant
 
-       Private myValue As Boolean
+       Private myValue As Date
 
 
        Public Sub New(ByVal constantName As String)
            MyBase.New(constantName)
        End Sub
 
-       Public ReadOnly Property Value() As Boolean
+       Public ReadOnly Property Value() As Date
            Get
                If (Not Me.valueInitialized) Then
                    Try
-                       myValue = CType(RetrieveValue(), Boolean)
+                       myValue = CType(RetrieveValue(), Date)
                    Catch
-                       myValue = False
+                       myValue = Nothing
                    End Try
                End If
                Return myValue
