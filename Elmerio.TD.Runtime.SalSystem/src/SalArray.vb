@@ -692,6 +692,7 @@ Public Class SalArray(Of elementType)
 
 		Catch ex As Exception
 			SalTrace.WriteLine("SalArray", "VisArrayFindNumber", "Exception Occurred: " & ex.Message, TraceLevel.Error)
+			Return (-1)
 		End Try
 	End Function
 

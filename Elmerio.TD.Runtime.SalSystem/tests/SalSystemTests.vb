@@ -287,6 +287,7 @@ Public Class ArrayJobTests
         names(1) = "a"
         Vis.ArraySort(names, SalBaseArray.SORT_Ascending)
         Assert.Equal("a", names(0))
+        Assert.Equal(-1L, names.VisArrayFindNumber(Nothing))
     End Sub
 
     <Fact>
