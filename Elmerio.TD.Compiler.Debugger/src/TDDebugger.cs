@@ -1360,11 +1360,13 @@ namespace Elmerio.TD.Compiler.Debugger
             catch
             {
             }
-            // This clears the pending breakpoint with the same number. Slots are set to null
-            // rather than removed, so the numbers of later entries do not shift.
-            if (breakpointNumber > 0 && breakpointNumber <= this.initialBreakpoints.Count)
+            // This clears the pending breakpoint with the same number, which follows the numbered
+            // ones. Slots are set to null rather than removed, so the numbers of later entries do
+            // not shift.
+            int pending = breakpointNumber - this.conditions.Count;
+            if (pending > 0 && pending <= this.initialBreakpoints.Count)
             {
-                this.initialBreakpoints[breakpointNumber - 1] = null;
+                this.initialBreakpoints[pending - 1] = null;
             }
             output = null;
         }
@@ -1412,11 +1414,16 @@ namespace Elmerio.TD.Compiler.Debugger
             }
             int bpNumber;
             // Pending breakpoints are applied after the process is created. Each is recorded again
-            // through SetBreakpoint and may be numbered afresh. The pending list is then cleared.
+            // through SetBreakpoint under the number it was given; a removed one takes its number
+            // and is deleted at once. The pending list is then cleared.
             foreach (BreakPointInfo info in this.initialBreakpoints)
             {
                 if (info == null)
+                {
+                    newProc.Breakpoints.CreateBreakpoint(new BreakpointLineNumberLocation("", 0)).Delete();
+                    this.conditions.Add(null);
                     continue;
+                }
                 this.SetBreakpoint(info.file, info.line, info.condition, out bpNumber);
             }
             this.initialBreakpoints.Clear();
@@ -1496,9 +1503,9 @@ namespace Elmerio.TD.Compiler.Debugger
             {
                 // wasn't there, add it so when the next process starts, we'll stop
                 this.initialBreakpoints.Add(new BreakPointInfo(file, magicNumber, condition));
-                // Pending breakpoints are numbered by their own list count, which can clash with
-                // numbers given to live breakpoints.
-                output = this.initialBreakpoints.Count;
+                // Pending breakpoints are numbered as Run will number them: after the breakpoints
+                // already numbered, in the order of the pending list.
+                output = this.conditions.Count + this.initialBreakpoints.Count;
             }
         }
 

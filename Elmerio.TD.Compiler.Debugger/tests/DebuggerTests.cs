@@ -345,13 +345,17 @@ namespace Elmerio.TD.Compiler.Debugger.Tests
         }
 
         [Fact]
-        public void ABreakpointRemovedBeforeRunIsNotSet()
+        public void ABreakpointRemovedBeforeRunIsNotSetAndOneSetAfterItIsRemovedByItsOwnNumber()
         {
             GiveGreetRun();
             debugger = new TDDebugger(new MDbgEngine());
-            int number;
-            debugger.SetBreakpoint(File, gradeSet.hItem, out number);
-            debugger.RemoveBreakpoint(number);
+            int first, second;
+            debugger.SetBreakpoint(File, gradeIf.hItem, out first);
+            debugger.RemoveBreakpoint(first);
+            debugger.SetBreakpoint(File, gradeSet.hItem, out second);
+            Assert.Equal(StopReason.BreakpointHit, debugger.Run(Program, ""));
+            Assert.Equal(gradeSet.hItem, debugger.CallStack[0].HItemLow);
+            debugger.RemoveBreakpoint(second);
             Assert.Equal(StopReason.ProcessExited, debugger.Run(Program, ""));
         }
 
