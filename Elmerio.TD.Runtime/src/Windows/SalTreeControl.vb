@@ -1094,12 +1094,16 @@ Namespace Windows
         ''' <summary>
         ''' Moves an item, possibly between two trees. With flag 2 it becomes the next sibling of
         ''' dstIdx. With any other flag it becomes the first child of dstIdx, because popInAfter
-        ''' stays 0. The item is taken out of the source tree before the destination is looked up.
+        ''' stays 0. With flag 2 a destination that is unknown or top-level returns False before the
+        ''' item is taken out of the source tree, so the item stays where it was.
         ''' </summary>
         Public Shared Function DragDropItem(ByVal srcTree As SalTreeControl, ByVal srcIdx As Int64, ByVal dstTree As SalTreeControl, _
           ByVal dstIdx As Int64, ByVal flag As Int64) As Boolean
             If srcTree.Equals(dstTree) AndAlso srcIdx = dstIdx Then
                 ' nothing to do very useful...
+                Return False
+            End If
+            If flag = 2 AndAlso Not (dstTree.m_items.ContainsKey(dstIdx) AndAlso dstTree.m_items(dstIdx).ParentNode IsNot Nothing) Then
                 Return False
             End If
 
