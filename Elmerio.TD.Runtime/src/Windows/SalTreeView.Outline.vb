@@ -366,13 +366,13 @@ Namespace Windows
                 Dim myNode As Wpf.Emulation.TreeNode = FindNode(nIndex)
                 Dim parentNode As Wpf.Emulation.TreeNode = CType(myNode.Parent, Wpf.Emulation.TreeNode)
                 If (parentNode IsNot Nothing) Then
-                    MyBase.Items.Remove(myNode)
-                    If (parentNode.Parent Is Nothing) Then
+                    parentNode.Items.Remove(myNode)
+                    If (parentNode.ParentNode Is Nothing) Then
                         ' When the parent is top-level, the node is placed just after its former
                         ' parent.
                         Me.Items.Insert(parentNode.Index + 1, myNode)
                     Else
-                        parentNode.ParentNode.Items.Insert(parentNode.ParentNode.Index + 1, myNode)
+                        parentNode.ParentNode.Items.Insert(parentNode.Index + 1, myNode)
                     End If
                     Return True
                 Else
