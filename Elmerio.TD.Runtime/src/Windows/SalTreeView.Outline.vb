@@ -343,7 +343,7 @@ Namespace Windows
                 ' and the function returns False.
                 Dim aSalTreeNodeSibling As Wpf.Emulation.TreeNode = aSalTreeNodeChild.PrevNode
                 If (aSalTreeNodeSibling IsNot Nothing) Then
-                    MyBase.Items.Remove(aSalTreeNodeChild)
+                    aSalTreeNodeChild.Remove()
                     aSalTreeNodeSibling.Items.Add(aSalTreeNodeChild)
                     ' Expanding the new parent keeps the moved node visible.
                     If (Not (aSalTreeNodeSibling.IsExpanded)) Then
