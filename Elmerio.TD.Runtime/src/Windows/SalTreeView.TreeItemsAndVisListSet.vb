@@ -367,14 +367,14 @@ Partial Public Class SalTreeView
         ' promotion therefore needs the flag set again.
         If VisListGetFocusIndx Then
             VisListGetFocusIndx = False
-            If SelectedNode.Parent IsNot Nothing Then
+            If SelectedNode.ParentNode IsNot Nothing Then
                 Dim parentNode As Wpf.Emulation.TreeNode = CType(SelectedNode.Parent, Wpf.Emulation.TreeNode)
                 Dim srcNode As Wpf.Emulation.TreeNode = SelectedNode
-                Items.Remove(srcNode)
+                parentNode.Items.Remove(srcNode)
                 ' The node moves up one level. Under a grandparent it is appended after that
                 ' grandparent's existing children. At the top level it goes right after its former
                 ' parent: a parent at index 3 puts the node at index 4.
-                If parentNode.Parent IsNot Nothing Then
+                If parentNode.ParentNode IsNot Nothing Then
                     parentNode.ParentNode.Items.Add(srcNode)
                 Else
                     Dim prevIdx As Int32 = parentNode.Index
