@@ -209,6 +209,11 @@ Public Class VisListItem
     Private mDataValue As Long
 
     ''' <summary>
+    ''' The pictures a picture item was made with, which VisListBox.GetPicture hands back.
+    ''' </summary>
+    Friend ReadOnly NormalPicture, SelectPicture As System.Drawing.Bitmap
+
+    ''' <summary>
     ''' The picture is built only from deselectedImage. When it is Nothing, the item shows just the
     ''' label.
     ''' </summary>
@@ -217,6 +222,8 @@ Public Class VisListItem
                    ByVal deselectedImage As System.Drawing.Bitmap)
 
         MyBase.new()
+        NormalPicture = deselectedImage
+        SelectPicture = selectedImage
 
         Dim newContainer As New System.Windows.Controls.StackPanel
         Dim newPic As Controls.Image

@@ -452,8 +452,8 @@ Namespace Windows
         MyBase.Refresh()
         If mBehaviorType = VisListType.Picture Then
           Dim cListViewItem As VisListItem = CType(Items(index), VisListItem)
-          picNormal = m_ArrayListSmall(j)
-          picSelect = m_ArrayListSmall(j + 1)
+          picNormal = cListViewItem.NormalPicture
+          picSelect = cListViewItem.SelectPicture
           Return 0
         Else
           Return -1
