@@ -778,6 +778,9 @@ Namespace Windows
       Catch fex As FormatException
         SalTrace.WriteLine("SalListBox", "VisListGetValue", "The item text is not a number.", TraceLevel.Error)
         result = -1
+      Catch icex As InvalidCastException
+        SalTrace.WriteLine("SalListBox", "VisListGetValue", "The column is not a dropdown column.", TraceLevel.Error)
+        result = -1
       End Try
 
       Return result
