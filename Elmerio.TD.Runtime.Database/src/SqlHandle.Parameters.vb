@@ -918,7 +918,7 @@ Partial Public Class SqlHandle
             bRet = True
 
         Catch ex
-            HandleException(ex, useErrException, Me.myCurStatement.SQLStatement, bRet, lastKnownError, errorEventOff, Me)
+            HandleException(ex, useErrException, If(Me.myCurStatement Is Nothing, "Commit", Me.myCurStatement.SQLStatement), bRet, lastKnownError, errorEventOff, Me)
         End Try
 
         Return bRet

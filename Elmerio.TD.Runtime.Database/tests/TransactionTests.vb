@@ -35,6 +35,22 @@ Public Class TransactionTests
     End Sub
 
     <Fact>
+    Public Sub CommitThatFailsOnAHandleWithNoStatementReturnsFalse()
+        ' The deferred key is checked at commit, on a second handle that shares the connection.
+        Dim h As SqlHandle = Connect(PG)
+        Exec(h, "DROP TABLE IF EXISTS rt_children")
+        Exec(h, "DROP TABLE IF EXISTS rt_parents")
+        Exec(h, "CREATE TABLE rt_parents (id integer primary key)")
+        Exec(h, "CREATE TABLE rt_children (parent integer REFERENCES rt_parents DEFERRABLE INITIALLY DEFERRED)")
+        Assert.True(Sql.Commit(h))
+        Exec(h, "INSERT INTO rt_children (parent) VALUES (1)")
+        Dim other As SqlHandle = Connect(PG)
+        Assert.False(Sql.Commit(other))
+        Sql.Disconnect(other)
+        Sql.Disconnect(h)
+    End Sub
+
+    <Fact>
     Public Sub IsolationLevelAppliesToNewConnections()
         Dim h As SqlHandle = Connect(PG)
         Assert.True(Sql.SetIsolationLevel(h, "RR"))
