@@ -303,7 +303,7 @@ Partial Public Class SqlHandle
                 ' leaving the previous results in place.
                 errorVal = 201
 
-                SignalError(Me, errorVal, GetErrorTextX(errorVal), Nothing, errorVal, useErrException, myCurStatement.SQLStatement, Execute)
+                SignalError(Me, errorVal, GetErrorTextX(errorVal), Nothing, errorVal, useErrException, If(myCurStatement Is Nothing, "Execute", myCurStatement.SQLStatement), Execute)
 
                 Return False
 

@@ -22,6 +22,12 @@ Public Class ErrorTests
         Dim ex As SalSqlException = Assert.Throws(Of SalSqlException)(Sub() Sql.Execute(h, True))
         Assert.Equal(1062, ex.ErrorNum)
         Sql.Disconnect(h)
+
+        ' A handle that has prepared nothing signals error 201.
+        h = Connect(MARIA)
+        Assert.False(Sql.Execute(h))
+        Assert.Equal(201L, LastErrorNum)
+        Sql.Disconnect(h)
     End Sub
 
     <Fact>
