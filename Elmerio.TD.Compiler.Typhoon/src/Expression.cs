@@ -702,6 +702,7 @@ namespace Elmerio.TD.Compiler.Typhoon
                         (((Literal)mOperand1.Singleton).Text == "0")))
                 {
                     mMinimumNumericType = Datatype.LongNative;
+					mConvertedType = Datatype.Boolean;
 					return;
 				}
 
