@@ -70,9 +70,11 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             // Two native dates subtract to the days between them.
             code = b.Function("Days", Datatype.Decimal, new object[] { "dtA", Datatype.DateNative, "dtB", Datatype.DateNative });
             b.Line(code, StatementType.Return, "dtA - dtB");
-            // A file handle compared with a zero literal gives a Boolean.
+            // A file handle compared with a zero literal, on either side, gives a Boolean.
             code = b.Function("IsUnopened", Datatype.Boolean, new object[] { "hF", Datatype.FileHandle });
             b.Line(code, StatementType.Return, "hF = 0");
+            code = b.Function("IsUnopenedZeroFirst", Datatype.Boolean, new object[] { "hF", Datatype.FileHandle });
+            b.Line(code, StatementType.Return, "0 = hF");
             // A function of parameters alone, with no actions, still takes the window argument.
             Function declared = new Function(b.App);
             declared.hItem = 1000;
@@ -103,6 +105,8 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             Assert.Equal((SalDecimal)3m, globals.GetMethod("Days").Invoke(null, new object[] { new DateTime(2024, 3, 4), new DateTime(2024, 3, 1), null }));
             Assert.Equal(true, globals.GetMethod("IsUnopened").Invoke(null, new object[] { 0, null }));
             Assert.Equal(false, globals.GetMethod("IsUnopened").Invoke(null, new object[] { 7, null }));
+            Assert.Equal(true, globals.GetMethod("IsUnopenedZeroFirst").Invoke(null, new object[] { 0, null }));
+            Assert.Equal(false, globals.GetMethod("IsUnopenedZeroFirst").Invoke(null, new object[] { 7, null }));
             Assert.Equal((SalDecimal)0m, Call(globals, "Declared", (SalDecimal)1m));
         }
 

@@ -2265,7 +2265,7 @@ namespace Elmerio.TD.Compiler.Typhoon
 					}
 					else if(operand2Type == Datatype.FileHandle && mOperand1.ExpressionType == ExpType.ExpTypeLiteral)
 					{
-						Datatype cnvtType = mOperand1.ConvertedType;
+						Datatype cnvtType = mOperand2.ConvertedType;
 						cnvtType.EmitTypeConversion(mMinimumNumericType, mhItem);
 					}
 					else if (mEmitAsBoolean)
