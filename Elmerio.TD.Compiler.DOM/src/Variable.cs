@@ -184,7 +184,7 @@ namespace Elmerio.TD.Compiler.DOM
 				{
 					((ExternalFunction) mParent).EmitAsNoOp = true;
 					CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.ExtDllAnyWindow,
-						ErrorSeverity.Error, mhItem, 
+						ErrorSeverity.Warning, mhItem, 
 						mMappedTypeName != "" ? mMappedTypeName : mType.ToSALString());
 				}
 				else

@@ -362,7 +362,11 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             ProgramBuilder b = new ProgramBuilder("ConApp", CompileTarget.Console);
             b.App.AppPath = dir;
             b.Var(b.App, "hFile", Datatype.FileHandle, false, 0);
+            // With the window option set, a native function taking a window is a warning and its call does nothing.
+            b.External("user32.dll", "SetFocus", Datatype.Decimal, "LONG", "hWnd", Datatype.AnyWindow, "HWND", false);
+            CompilationContext.CompileSettings.EmitExtWndsAsNoOp = true;
             CodeBlock code = b.Message(b.App, "SAM_AppStartup");
+            b.Line(code, StatementType.Call, "SetFocus(hWndNULL)");
             b.Line(b.Line(code, StatementType.If, "NOT SalFileOpen(hFile, 'greeting.txt', OF_Create | OF_Write)"), StatementType.Return, "1");
             b.Line(code, StatementType.Call, "SalFilePutStr(hFile, 'started')");
             code = b.Message(b.App, "SAM_AppExit");
@@ -371,6 +375,7 @@ namespace Elmerio.TD.Compiler.DOM.Tests
 
             b.App.Compile();
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            Assert.Equal(ErrorCode.ExtDllAnyWindow, CompilationContext.ErrorEngine.Single().Code);
             string exe = b.Assemble(dir, true).Location;
             ProcessStartInfo psi = new ProcessStartInfo("mono", "\"" + exe + "\"");
             psi.UseShellExecute = false;
