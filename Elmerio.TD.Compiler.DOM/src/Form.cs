@@ -542,12 +542,12 @@ namespace Elmerio.TD.Compiler.DOM
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4, mProperties[PropertyType.Height].ILValue, mhItem);
             CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void [System.Windows.Forms]System.Windows.Forms.Control::set_Height(int32)", mhItem);
 
-            // Also if this is a modal dialog box, disable the border style.
+            // Also if this is a dialog box, give it a fixed dialog border.
             if (FormType == FormBase.FormTypes.DialogBox)
             {
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldarg_0, mhItem);
-                // This border style value applies only to dialog boxes.
-                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4, "6", mhItem);
+                // FormBorderStyle value 3 is FixedDialog, the border style for dialog boxes.
+                CompilationContext.EmitEngine.AddCodeLine(OpCodes.Ldc_I4, "3", mhItem);
                 CompilationContext.EmitEngine.AddCodeLine(OpCodes.Callvirt, "instance void [System.Windows.Forms]System.Windows.Forms.Form::set_FormBorderStyle(valuetype [System.Windows.Forms]System.Windows.Forms.FormBorderStyle)", mhItem);
             }
 

@@ -107,6 +107,22 @@ namespace Elmerio.TD.Compiler.DOM.Tests
         }
 
         [Fact]
+        public void WindowsFormsDialogBoxGetsAFixedDialogBorder()
+        {
+            ProgramBuilder b = new ProgramBuilder("DlgApp", CompileTarget.WinForm);
+            Form dialog = b.Window(b.App, "dlgAsk", Datatype.Form);
+            dialog.FormType = FormBase.FormTypes.DialogBox;
+            dialog.Properties.Add(PropertyType.Width, "3");
+            dialog.Properties.Add(PropertyType.Height, "2");
+
+            b.App.Compile();
+            Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
+            // FormBorderStyle 3 is FixedDialog.
+            Assert.Matches(@"ldc\.i4 3\s+callvirt instance void \[System\.Windows\.Forms\]System\.Windows\.Forms\.Form::set_FormBorderStyle\(",
+                Method(CompilationContext.EmitEngine.GetText(), "InitializeComponent"));
+        }
+
+        [Fact]
         public void WindowClassesAssembleAndTheirActionsReachTheirWindows()
         {
             string dir = Path.Combine(Path.GetTempPath(), "domwincls" + Guid.NewGuid().ToString("N"));
