@@ -182,7 +182,11 @@ namespace Elmerio.TD.Compiler.DOM
 			{
 				if (CompilationContext.CompileSettings.EmitExtWndsAsNoOp)
 				{
-					((ExternalFunction) mParent).EmitAsNoOp = true;
+					// A struct member's external function is further up.
+					ISALDOM fcn = mParent;
+					while (!(fcn is ExternalFunction))
+						fcn = fcn.Parent;
+					((ExternalFunction) fcn).EmitAsNoOp = true;
 					CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.ExtDllAnyWindow,
 						ErrorSeverity.Warning, mhItem, 
 						mMappedTypeName != "" ? mMappedTypeName : mType.ToSALString());

@@ -362,8 +362,10 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             ProgramBuilder b = new ProgramBuilder("ConApp", CompileTarget.Console);
             b.App.AppPath = dir;
             b.Var(b.App, "hFile", Datatype.FileHandle, false, 0);
-            // With the window option set, a native function taking a window is a warning and its call does nothing.
+            // With the window option set, a native function taking a window, or a struct holding one, is a warning and its call does nothing.
             b.External("user32.dll", "SetFocus", Datatype.Decimal, "LONG", "hWnd", Datatype.AnyWindow, "HWND", false);
+            ISALDOM info = b.External("user32.dll", "GetWindowInfo", Datatype.Boolean, "BOOL", "info", Datatype.StructPtr, "structPointer", false).Children.Cast<ISALDOM>().Last();
+            b.Var(info, "hWnd", Datatype.AnyWindow, true, 0);
             CompilationContext.CompileSettings.EmitExtWndsAsNoOp = true;
             CodeBlock code = b.Message(b.App, "SAM_AppStartup");
             b.Line(code, StatementType.Call, "SetFocus(hWndNULL)");
@@ -374,8 +376,9 @@ namespace Elmerio.TD.Compiler.DOM.Tests
             b.Line(code, StatementType.Call, "SalFileClose(hFile)");
 
             b.App.Compile();
+            CompilationContext.CompileSettings.EmitExtWndsAsNoOp = false;
             Assert.Equal(0, CompilationContext.ErrorEngine.NumErrors);
-            Assert.Equal(ErrorCode.ExtDllAnyWindow, CompilationContext.ErrorEngine.Single().Code);
+            Assert.Equal(new[] { ErrorCode.ExtDllAnyWindow, ErrorCode.ExtDllAnyWindow }, CompilationContext.ErrorEngine.Select(e => e.Code).ToArray());
             string exe = b.Assemble(dir, true).Location;
             ProcessStartInfo psi = new ProcessStartInfo("mono", "\"" + exe + "\"");
             psi.UseShellExecute = false;
