@@ -635,11 +635,10 @@ Partial Public MustInherit Class SalBaseArray
                                     CType(m_Array, SalDate(,))(j, k) = CType(oldDimen, SalDate(,))(j, k)
                                 Case "Object"
                                     CType(m_Array, Object(,))(j, k) = CType(oldDimen, Object(,))(j, k)
-                                ' Element types not listed are not copied and stay at their
-                                ' default in the new array. A warning is traced for each such
-                                ' element, and the function still returns True.
+                                ' Element types not listed, such as byte arrays, are copied
+                                ' through Array.GetValue and SetValue.
                                 Case Else
-                                    SalTrace.WriteLine("SalBaseArray", "SetUpperBoundMultiDim", "Function not implemented for current data type.", TraceLevel.Warning)
+                                    m_Array.SetValue(oldDimen.GetValue(j, k), j, k)
                             End Select
                         Next
                     Next
@@ -687,7 +686,7 @@ Partial Public MustInherit Class SalBaseArray
                                     Case "Object"
                                         CType(m_Array, Object(,,))(j, k, l) = CType(oldDimen, Object(,,))(j, k, l)
                                     Case Else
-                                        SalTrace.WriteLine("SalBaseArray", "SetUpperBoundMultiDim", "Function not implemented for current data type.", TraceLevel.Warning)
+                                        m_Array.SetValue(oldDimen.GetValue(j, k, l), j, k, l)
                                 End Select
                             Next
                         Next
@@ -734,7 +733,7 @@ Partial Public MustInherit Class SalBaseArray
                                         Case "Object"
                                             CType(m_Array, Object(,,,))(j, k, l, m) = CType(oldDimen, Object(,,,))(j, k, l, m)
                                         Case Else
-                                            SalTrace.WriteLine("SalBaseArray", "SetUpperBoundMultiDim", "Function not implemented for current data type.", TraceLevel.Warning)
+                                            m_Array.SetValue(oldDimen.GetValue(j, k, l, m), j, k, l, m)
                                     End Select
                                 Next
                             Next
@@ -786,7 +785,7 @@ Partial Public MustInherit Class SalBaseArray
                                             Case "Object"
                                                 CType(m_Array, Object(,,,,))(j, k, l, m, n) = CType(oldDimen, Object(,,,,))(j, k, l, m, n)
                                             Case Else
-                                                SalTrace.WriteLine("SalBaseArray", "SetUpperBoundMultiDim", "Function not implemented for current data type.", TraceLevel.Warning)
+                                                m_Array.SetValue(oldDimen.GetValue(j, k, l, m, n), j, k, l, m, n)
                                         End Select
                                     Next
                                 Next

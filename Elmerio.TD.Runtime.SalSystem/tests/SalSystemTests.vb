@@ -326,6 +326,11 @@ Public Class ArrayJobTests
         Dim fromOne As New LongArray(New Bounds(1, 3))
         Assert.True(Sal.ArraySetUpperBound(fromOne, 1, -1))
         Assert.Equal(0, fromOne.Count)
+        ' Growing the second dimension keeps elements of a type that has no case of its own.
+        Dim blobs As New ByteArrayArray(2, 2)
+        blobs(1, 1) = New Byte() {7}
+        Assert.True(Sal.ArraySetUpperBound(blobs, 2, 3))
+        Assert.Equal(New Byte() {7}, blobs(1, 1))
     End Sub
 
     <Fact>
