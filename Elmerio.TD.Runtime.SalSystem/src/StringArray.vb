@@ -236,16 +236,18 @@ Public Class StringArray
 
 
     ''' <summary>
-    ''' In-place quicksort on slots left to right, with the first slot as pivot. Comparisons use
+    ''' In-place quicksort on slots left to right, with the middle slot as pivot. Comparisons use
     ''' VB string operators, so the order follows Option Compare and Nothing sorts as an empty
     ''' string. It need not match the case-insensitive search above.
     ''' </summary>
     Private Sub ArraySortInternalAsc(ByVal left As Integer, ByVal right As Integer)
         Dim i As Integer = left
         Dim j As Integer = right
-        ' The pivot is held in temp, leaving slot left as a hole that the partition loop fills
-        ' from alternate ends.
-        Dim temp As String = CType(m_Array, System.String())(left)
+        ' The middle slot's value is held in temp and slot left's value moves into its place,
+        ' leaving slot left as a hole that the partition loop fills from alternate ends. Text
+        ' already in order is then split in halves, not one element per nested call.
+        Dim temp As String = CType(m_Array, System.String())((left + right) \ 2)
+        CType(m_Array, System.String())((left + right) \ 2) = CType(m_Array, System.String())(left)
 
         Do While (left < right)
 
@@ -296,7 +298,8 @@ Public Class StringArray
     Private Sub ArraySortInternalDesc(ByVal left As Integer, ByVal right As Integer)
         Dim i As Integer = left
         Dim j As Integer = right
-        Dim temp As String = CType(m_Array, System.String())(left)
+        Dim temp As String = CType(m_Array, System.String())((left + right) \ 2)
+        CType(m_Array, System.String())((left + right) \ 2) = CType(m_Array, System.String())(left)
 
         Do While (left < right)
 

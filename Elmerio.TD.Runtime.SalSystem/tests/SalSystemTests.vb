@@ -288,6 +288,15 @@ Public Class ArrayJobTests
         Vis.ArraySort(names, SalBaseArray.SORT_Ascending)
         Assert.Equal("a", names(0))
         Assert.Equal(-1L, names.VisArrayFindNumber(Nothing))
+
+        ' Text already in order sorts without one nested call per element.
+        Dim ordered As New StringArray()
+        For index As Integer = 0 To 99999
+            ordered(index) = index.ToString("D6")
+        Next
+        Assert.Equal(100000L, Vis.ArraySort(ordered, SalBaseArray.SORT_Ascending))
+        Assert.Equal(100000L, Vis.ArraySort(ordered, SalBaseArray.SORT_Descending))
+        Assert.Equal({"099999", "000000"}, {ordered(0), ordered(99999)})
     End Sub
 
     <Fact>
