@@ -261,9 +261,8 @@ Partial Public Class SalFile
                     If bNewWildCardFound = True Then
                         sSourceFileNamePart = currentFile.Name
                         ' Only the stem before the last dot is kept, so "a.b.txt" moved with
-                        ' ".bak" becomes "a.b.bak". A matched name without a dot makes this
-                        ' Substring throw.
-                        sSourceFileNamePart = sSourceFileNamePart.Substring(0, sSourceFileNamePart.LastIndexOf("."))
+                        ' ".bak" becomes "a.b.bak", and a name without a dot is kept whole.
+                        sSourceFileNamePart = Path.GetFileNameWithoutExtension(sSourceFileNamePart)
                         ' Overwrite is True here, so existing targets are replaced; the
                         ' non-wildcard copies below pass no overwrite flag and stop with -183
                         ' when the name is taken.
@@ -315,7 +314,7 @@ Partial Public Class SalFile
                         sNewFileName = sTargetDirectory & sSourceFileNamePart
                     Else
                         ' strip extension from sourcefile and add target extension
-                        sSourceFileNamePart = sSourceFileNamePart.Substring(0, sSourceFileNamePart.LastIndexOf("."))
+                        sSourceFileNamePart = Path.GetFileNameWithoutExtension(sSourceFileNamePart)
                         sNewFileName = sTargetDirectory & sSourceFileNamePart & sTargetFileNamePart
                     End If
                 End If

@@ -463,7 +463,7 @@ Partial Public Class SalFile
             If targetFile.Contains("*") Or targetFile.Contains("?") Then
               file.CopyTo(targetDir + sourceFile, True)
             Else
-              sourceFile = sourceFile.Substring(0, sourceFile.LastIndexOf("."))
+              sourceFile = Path.GetFileNameWithoutExtension(sourceFile)
               file.CopyTo(targetDir + sourceFile + targetFile, True)
             End If
             lFile += 1
@@ -493,7 +493,7 @@ Partial Public Class SalFile
             'We are dealing with the ? and * wildcards
             sTargetFile = targetDir + sourceFile
           Else
-            sourceFile = sourceFile.Substring(0, sourceFile.LastIndexOf("."))
+            sourceFile = Path.GetFileNameWithoutExtension(sourceFile)
             sTargetFile = targetDir + sourceFile + targetFile
           End If
         End If
@@ -584,7 +584,7 @@ Partial Public Class SalFile
           ' compressed.
           If targetFiles Then
             sourceFile = file.Name
-            sourceFile = sourceFile.Substring(0, sourceFile.LastIndexOf("."))
+            sourceFile = Path.GetFileNameWithoutExtension(sourceFile)
             file.CopyTo(targetDir + sourceFile + targetFile, True)
             lFile += 1
           Else
@@ -622,7 +622,7 @@ Partial Public Class SalFile
             'We are dealing with the ? and * wildcards
             sTargetFile = targetDir + sourceFile
           Else
-            sourceFile = sourceFile.Substring(0, sourceFile.LastIndexOf("."))
+            sourceFile = Path.GetFileNameWithoutExtension(sourceFile)
             sTargetFile = targetDir + sourceFile + targetFile
           End If
         End If

@@ -151,6 +151,12 @@ Public Class FileJobTests
         Assert.True(Directory.Exists(deep))
         Assert.Equal(2L, SalFile.VisFileCopy(dir & "\*.txt", dir & "\x\*.*"))
         Assert.True(File.Exists(dir & "\x\c.txt"))
+        ' A name with no extension takes the target extension whole.
+        File.WriteAllText(dir & "\x\readme", "r")
+        Assert.Equal(1L, SalFile.VisFileCopy(dir & "\x\read*", dir & "\x\y\*.bak"))
+        Assert.Equal(1L, SalFile.VisFileExpand(dir & "\x\read*", dir & "\x\y\*.old"))
+        Assert.Equal(1L, SalFile.VisFileRename(dir & "\x\read*", dir & "\x\y\*.txt"))
+        Assert.True(File.Exists(dir & "\x\y\readme.txt"))
         Dim dirs As New SalArray(Of String)()
         Assert.Equal(1L, SalFile.VisDosEnumDirs(dir & "\*", dirs))
 
