@@ -262,13 +262,15 @@ Partial Public Class SalFile
                         sSourceFileNamePart = currentFile.Name
                         ' Only the stem before the last dot is kept, so "a.b.txt" moved with
                         ' ".bak" becomes "a.b.bak", and a name without a dot is kept whole.
-                        sSourceFileNamePart = Path.GetFileNameWithoutExtension(sSourceFileNamePart)
+                        ' A wildcard in the target part, as in ".*", keeps the full source name.
+                        If Not (sTargetFileNamePart.Contains("*") OrElse sTargetFileNamePart.Contains("?")) Then
+                            sSourceFileNamePart = Path.GetFileNameWithoutExtension(sSourceFileNamePart) & sTargetFileNamePart
+                        End If
                         ' Overwrite is True here, so existing targets are replaced; the
                         ' non-wildcard copies below pass no overwrite flag and stop with -183
                         ' when the name is taken.
                         currentFile.CopyTo(sTargetDirectory & _
-                                            sSourceFileNamePart & _
-                                            sTargetFileNamePart, True)
+                                            sSourceFileNamePart, True)
                         lngRc += 1
                         ' Copy then delete: lngRc already counts this file, so if Delete fails
                         ' the source and its copy both remain and the error code replaces the

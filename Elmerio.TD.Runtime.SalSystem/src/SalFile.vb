@@ -584,8 +584,11 @@ Partial Public Class SalFile
           ' compressed.
           If targetFiles Then
             sourceFile = file.Name
-            sourceFile = Path.GetFileNameWithoutExtension(sourceFile)
-            file.CopyTo(targetDir + sourceFile + targetFile, True)
+            ' As in VisFileCopy, a wildcard extension, as in "*.*", keeps the source name.
+            If Not (targetFile.Contains("*") Or targetFile.Contains("?")) Then
+              sourceFile = Path.GetFileNameWithoutExtension(sourceFile) + targetFile
+            End If
+            file.CopyTo(targetDir + sourceFile, True)
             lFile += 1
           Else
             Dim sSourceFullName As String = file.DirectoryName & "\" & file.Name

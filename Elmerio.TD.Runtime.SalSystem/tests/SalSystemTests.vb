@@ -151,6 +151,10 @@ Public Class FileJobTests
         Assert.True(Directory.Exists(deep))
         Assert.Equal(2L, SalFile.VisFileCopy(dir & "\*.txt", dir & "\x\*.*"))
         Assert.True(File.Exists(dir & "\x\c.txt"))
+        Assert.Equal(1L, SalFile.VisFileRename(dir & "\x\c*", dir & "\x\y\*.*"))
+        Assert.True(File.Exists(dir & "\x\y\c.txt"))
+        Assert.Equal(1L, SalFile.VisFileExpand(dir & "\x\y\c*", dir & "\x\*.*"))
+        Assert.True(File.Exists(dir & "\x\c.txt"))
         ' A name with no extension takes the target extension whole.
         File.WriteAllText(dir & "\x\readme", "r")
         Assert.Equal(1L, SalFile.VisFileCopy(dir & "\x\read*", dir & "\x\y\*.bak"))
