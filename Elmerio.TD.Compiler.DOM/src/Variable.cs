@@ -183,10 +183,7 @@ namespace Elmerio.TD.Compiler.DOM
 				if (CompilationContext.CompileSettings.EmitExtWndsAsNoOp)
 				{
 					// A struct member's external function is further up.
-					ISALDOM fcn = mParent;
-					while (!(fcn is ExternalFunction))
-						fcn = fcn.Parent;
-					((ExternalFunction) fcn).EmitAsNoOp = true;
+					((ExternalFunction) Utils.GetParentOfType(this, SymbolType.eExternalFunction)).EmitAsNoOp = true;
 					CompilationContext.ErrorEngine.Add(ErrorPhase.Analyze, ErrorCode.ExtDllAnyWindow,
 						ErrorSeverity.Warning, mhItem, 
 						mMappedTypeName != "" ? mMappedTypeName : mType.ToSALString());
