@@ -16,7 +16,6 @@ Namespace Windows
     ''' current type return -1 without changing the list.
     ''' </summary>
     Private mBehaviorType As VisListType
-    Private m_ArrayListSmall As ArrayList
 #End Region
 
     ''' <summary>
@@ -447,7 +446,6 @@ Namespace Windows
 
 
     Function GetPicture(ByVal index As Long, ByRef picNormal As Object, ByRef picSelect As Object) As Long
-      Dim j As Integer
       Try
         MyBase.Refresh()
         If mBehaviorType = VisListType.Picture Then
